@@ -1,0 +1,49 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents mnuServizioCompleanni As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuServizioCompleanni_Attiva As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuServizioCompleanni_Informazioni As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem76 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuServizioCompleanni_Configurazione As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmdTicket As System.Windows.Forms.ToolStripButton
+    Friend WithEvents mnuPannelloOnline As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem32 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents lblCondominioDefaultInferiore As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents mnuVerificaDatiCatastali As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuVerificaDatiCatastali_Servizio As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem79 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuVerificaDatiCatastali_Esegui As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSeparatorDopoVerificaAggiornamenti As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuVerificaAggiornamentiADE As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuAssistenza As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuYouTube As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSchermataAssistenza As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTicket As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuAssistenzaSep1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem81 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuSitoBignamino As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBignaminoSpotify As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuManualiDiConfigurazione As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem77 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuPulisciLog As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuCaricaOggetto As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuInviaXMLCondomini As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem83 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem85 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuADE_EFATT_AssegnaIndirizzoTelematico As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuADE_EFATT_VisualizzaIndirizzoTelematico As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem86 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuServizioCondominio360 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuServizioCondominio360NQT As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuServizioPrivacyPlus As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuImportaBuffetti_ElaboraSQL As ToolStripMenuItem
+    Friend WithEvents mnuImportaBuffetti_DaCSV As ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem22 As ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem33 As ToolStripSeparator
+    Friend WithEvents mnuChiediALauncherDatilicenza As ToolStripMenuItem
+    Friend WithEvents cmdImportaCityUp As ToolStripMenuItem
+    Friend WithEvents cmdImportaCityCloud As ToolStripMenuItem
+    Friend WithEvents mnuPagoPA As ToolStripMenuItem
+End Class
