@@ -37,17 +37,6 @@ Partial Public Class CImportaDati_PIGC
 
 
     ''' <summary>
-    ''' Holds the building, staircase and unit number parsed from one text.
-    ''' </summary>
-    Private Class CPIGC_DatiInterno
-
-        Public Edificio As String
-        Public Scala As String
-        Public Interno As String
-
-    End Class
-
-    ''' <summary>
     ''' Splits a unit description at "int." into the unit number and the part before it.
     ''' </summary>
     Private Function ScorporaDatiInterno(ByVal pTesto As String) As CPIGC_DatiInterno

@@ -19,7 +19,6 @@ Partial Public Module FunzioniEStampeBralaTix
   Public gOnlineInvioInCorso As Boolean
 
 
-  Public Const cPasswordAssistenza As String = "<PASSWORD_ASSISTENZA>"
 
   Public Const CODICE_ImportaERP = "ERP"
 
@@ -201,16 +200,6 @@ Partial Public Module FunzioniEStampeBralaTix
 
   Public gErroreMSDB As Boolean = False
   Public gProgrammaInizializzato As Boolean = False
-
-  Public Class DatiCapMultidialogo
-
-    Public Nazione As String
-    Public Zona As String
-    Public Prevalenza As Boolean
-    Public CAP As String
-    Public Localita As String
-
-  End Class
 
   Public gListaCAP As List(Of DatiCapMultidialogo) = New List(Of DatiCapMultidialogo)
   Public gMostraPagoPA As Boolean = False
