@@ -135,7 +135,7 @@ Partial Public Class frmMain
         MainGestoreServizi.ApriFormLicenzaServizio("DIS")
     End Sub
 
-    Private Sub MnuConfigurazione_Click(sender As Object, e As EventArgs)
+    Private Sub MnuConfigurazione_Click(sender As Object, e As EventArgs) Handles mnuConfigurazione.Click
         Call AggiornaStatoMenuServiziAggiuntivi()
     End Sub
 
@@ -211,7 +211,7 @@ Partial Public Class frmMain
         mnuScriviLogCache.Enabled = GlobParametriComuniProgramma.AbilitaLogCache AndAlso MainGarbage.LogDaScrivere.Count > 0
     End Sub
 
-    Private Sub mnuFixPatch_Click(sender As Object, e As EventArgs)
+    Private Sub mnuFixPatch_Click(sender As Object, e As EventArgs) Handles mnuFixPatch.Click
         Call AggiornaMnuStatoDebug()
     End Sub
 
@@ -386,7 +386,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub mnuLicenzaPannelloOnline_Click(sender As Object, e As EventArgs)
+    Private Sub mnuLicenzaPannelloOnline_Click(sender As Object, e As EventArgs) Handles mnuLicenzaPannelloOnline.Click
         MainGestoreServizi.ApriPannelloCliente()
     End Sub
 

@@ -489,7 +489,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub cmdIAF_TMAX_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdIAF_TMAX.Click
+    Private Sub cmdIAF_TMAX_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdIAF_DALRINIX.Click
         ' This button and the ADE button below only trigger their menu items, so each download
         ' runs through one handler whichever control starts it.
         mnuIAF_FattureElettroniche_ScaricaEImportaTMAX.PerformClick()
@@ -500,7 +500,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuIAF_FattureElettroniche_ScaricaEImportaTMAX_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuIAF_FattureElettroniche_ScaricaEImportaTMAX.Click
-        Dim TimAX As CGestoreFattureTelematiche = IAF_GetGestoreDaElaborare_TMAX(True)
+        Dim TimAX As CGestoreFattureTelematiche = IAF_GetGestoreDaElaborare_TMAX(True, False)
         IAF_Scarica(TimAX)
     End Sub
 

@@ -225,7 +225,7 @@ Partial Public Class frmMain
     ''' [QuiCondominio]
     ''' Procedura per importare i dati da Gartevia
     ''' </summary>
-    Private Sub mnuImportaCSV_PIGC_Gartevia_Click(sender As Object, e As EventArgs) Handles mnuImportaGartevia_ElaboraSQL.Click
+    Private Sub mnuImportaCSV_PIGC_Gartevia_Click(sender As Object, e As EventArgs) Handles mnuImportaBuffetti_ElaboraSQL.Click
         Dim mImportaCSV_GarteviaSQL As CElaboraSQLLite_GC = New CElaboraSQLLite_GC()
         mImportaCSV_GarteviaSQL.ElaboraFileSQLLite("", "")
     End Sub
@@ -239,7 +239,7 @@ Partial Public Class frmMain
         ChiediDatiLicenzaALauncher(True)
     End Sub
 
-    Private Sub mnuImportaGartevia_DaCSV_Click(sender As Object, e As EventArgs) Handles mnuImportaGartevia_DaCSV.Click
+    Private Sub mnuImportaGartevia_DaCSV_Click(sender As Object, e As EventArgs) Handles mnuImportaBuffetti_DaCSV.Click
         ApriImportazioneCSVAvanzati(New CImportaDati_GestionaleCondominio(), "")
     End Sub
 
@@ -261,7 +261,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub mnuImportaGartevia_EsportaSQL_Click(sender As Object, e As EventArgs) Handles mnuImportaGartevia_EsportaSQL.Click
+    Private Sub mnuImportaGartevia_EsportaSQL_Click(sender As Object, e As EventArgs) Handles mnuImportaBuffetti_EsportaSQL.Click
         Dim mfrmCreaSQLLitePIGC As frmCreaSQLLitePIGC = New frmCreaSQLLitePIGC()
         mfrmCreaSQLLitePIGC.Show()
     End Sub

@@ -23,7 +23,7 @@ Partial Public Class frmMain
     Friend WithEvents mnuIAF_Multidialogo As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuMultidialogo_AccediAlsito As System.Windows.Forms.ToolStripMenuItem
 
-Private Sub mnuFixStruttura_SingolaClasse_Click(sender As System.Object, e As System.EventArgs)
+Private Sub mnuFixStruttura_SingolaClasse_Click(sender As System.Object, e As System.EventArgs) Handles mnuFixStruttura_SingolaClasse.Click
     ' In debug, execution stops and metadata are rebuilt for CRegistrazioneContabile only.
     If MainController.IsDebugging Then
         Stop
@@ -79,7 +79,7 @@ End Sub
         ev.HasMorePages = False
     End Sub
 
-    Private Sub cmdTest_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdTest_Click(sender As System.Object, e As System.EventArgs) Handles cmdTest.Click
 
 
         ' The simulated click runs only in debug.
@@ -93,16 +93,16 @@ End Sub
 #End Region
 
 
-    Private Sub mnuFattureFornitori_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuFattureFornitori_Click(sender As System.Object, e As System.EventArgs) Handles mnuFattureFornitori.Click
         FunzioniEStampeBralaTix.MostraFattureFornitori(Me)
     End Sub
 
-    Private Sub mnuInteressiDiMora_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuInteressiDiMora_Click(sender As System.Object, e As System.EventArgs) Handles mnuInteressiDiMora.Click
         Dim mObj As New CInteressiDiMora
         mObj.RichiamaModifica()
     End Sub
 
-    Private Sub ToolStripButton4_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ToolStripButton4_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton4.Click
         MostraAnagrafiche()
     End Sub
 
@@ -336,7 +336,7 @@ End Sub
         MainController.CreaForm(mColl, , , Application.OpenForms(0))
     End Sub
 
-    Private Sub ToolStripButton6_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ToolStripButton6_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton6.Click
         MostraTabelleMillesimali()
     End Sub
 
@@ -362,13 +362,13 @@ End Sub
         mObjUI.RichiamaModifica()
     End Sub
 
-    Private Sub ToolStripButton8_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ToolStripButton8_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton8.Click
 
         MostraUnitàImmobiliari()
 
     End Sub
 
-    Private Sub ToolStripButton9_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ToolStripButton9_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton9.Click
         MostraPianoDeiConti(sender)
     End Sub
 
@@ -427,11 +427,11 @@ End Sub
         MainController.CreaForm(mColl, , , Application.OpenForms(0))
     End Sub
 
-    Private Sub cmdGruppiRate_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdGruppiRate_Click(sender As System.Object, e As System.EventArgs) Handles cmdGruppiRate.Click
         MostraGruppiRate()
     End Sub
 
-    Private Sub cmdConsuntivo_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdConsuntivo_Click(sender As System.Object, e As System.EventArgs) Handles cmdConsuntivo.Click
         MostraRegistrazioniDettagli(sender)
     End Sub
 
@@ -504,7 +504,7 @@ End Sub
                 'se vengo chiamato dall'Installer (all'atto di installazione di una nuova versione) non devo accedere al DB.
                 ' 'qundi non devo far gestire il backup automatico e non devo chiedere il nome del file al gestore del DB.
 
-                MainGestoreServizi.GetLicenzaGeCo().GetPostazioneAttuale().AggiornaPostazioneSuWeb(False)
+                MainGestoreServizi.GetLicenzaGeCo().GetPostazioneAttuale().AggiornaPostazioneSuWeb(False, False)
 
                 Dim mBTemp As Boolean = False
                 ' With transactions still pending, both the closing confirmation and the automatic
@@ -527,7 +527,7 @@ End Sub
 
                         ' If the backup throws, both database connections are closed and the error
                         ' is not rethrown, so closing goes ahead.
-                        EseguiIBackUpSeNecessario()
+                        EseguiIBackUpSeNecessario(Nothing)
 
                     Catch ex As Exception
                         MainDB.Close()

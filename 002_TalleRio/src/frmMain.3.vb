@@ -130,7 +130,7 @@ Partial Public Class frmMain
             mnuProdotto.Text = MainInstaller.Applicazione_GetNome()
             mnuProdotto.Image = MainInstaller.Applicazione_GetIcona16().ToBitmap
             mnuProdotto_www.Image = MainInstaller.Applicazione_GetIcona16().ToBitmap
-            cmdIAF_TMAX.Text = "Download automatico fatture (SDI " & gConfigurazioneVersione.File.Nome & ")"
+            cmdIAF_DALRINIX.Text = "Download automatico fatture (SDI " & gConfigurazioneVersione.File.Nome & ")"
 
             Me.Icon = MainInstaller.Applicazione_GetIcona16
             vis = gConfigurazioneVersione.File.URL_Aggiornamenti <> ""

@@ -88,50 +88,50 @@ Partial Public Class frmMain
 
 	End Sub
 
-	Private Sub mnuCondomini_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuCondomini_Click(sender As Object, e As System.EventArgs) Handles mnuCondomini.Click
 		MostraCondomini()
 	End Sub
 
-	Private Sub tbrCondomini_Click(sender As Object, e As System.EventArgs)
+	Private Sub tbrCondomini_Click(sender As Object, e As System.EventArgs) Handles tbrCondomini.Click
 		MostraCondomini()
 	End Sub
 
-    Private Sub mnuBanche_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuBanche_Click(sender As System.Object, e As System.EventArgs) Handles mnuBanche.Click
         MostraBanche()
     End Sub
 
-    Private Sub mnuAnagrafiche_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuAnagrafiche_Click(sender As Object, e As System.EventArgs) Handles mnuAnagrafiche.Click
         MostraAnagrafiche()
     End Sub
 
-	Private Sub mnuUnitàImmobiliari_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuUnitàImmobiliari_Click(sender As Object, e As System.EventArgs) Handles mnuUnitàImmobiliari.Click
 		MostraUnitàImmobiliari()
 	End Sub
 
-    Private Sub mnuEsercizi_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuEsercizi_Click(sender As Object, e As System.EventArgs) Handles mnuEsercizi.Click
         MostraEsercizi()
     End Sub
 
-    Private Sub mnuOperazioni_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuOperazioni_Click(sender As Object, e As System.EventArgs) Handles mnuOperazioni.Click
         MostraRegistrazioniRendiconto(sender)
     End Sub
 
-    Private Sub mnuRate_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuRate_Click(sender As Object, e As System.EventArgs) Handles mnuRate.Click
         MostraGruppiRate()
     End Sub
-    Private Sub mnuTabelleMillesimali_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuTabelleMillesimali_Click(sender As Object, e As System.EventArgs) Handles mnuTabelleMillesimali.Click
         MostraTabelleMillesimali()
     End Sub
 
-    Private Sub tbrSchedeLavori_Click(sender As Object, e As System.EventArgs)
+    Private Sub tbrSchedeLavori_Click(sender As Object, e As System.EventArgs) Handles tbrSchedeLavori.Click
         MostraSchedeLavori()
     End Sub
 
-    Private Sub mnuAssemblee_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuAssemblee_Click(sender As Object, e As System.EventArgs) Handles mnuAssemblee.Click
         MostraAssemblee()
     End Sub
 
-    Private Sub LetturaContatoriToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub LetturaContatoriToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles LetturaContatoriToolStripMenuItem.Click
         MostraContatori()
     End Sub
 
@@ -139,19 +139,19 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub cmdCatalogoTesti_Click(sender As Object, e As System.EventArgs)
+    Private Sub cmdCatalogoTesti_Click(sender As Object, e As System.EventArgs) Handles cmdCatalogoTesti.Click
         MostraCatalogoTesti(sender)
     End Sub
 
-    Private Sub ToolStripButton1_Click_2(sender As System.Object, e As System.EventArgs)
+    Private Sub ToolStripButton1_Click_2(sender As System.Object, e As System.EventArgs) Handles ToolStripButton1.Click
         MostraEsercizi()
     End Sub
 
-    Private Sub cmdSituazioneMorosi_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdSituazioneMorosi_Click(sender As System.Object, e As System.EventArgs) Handles cmdSituazioneMorosi.Click
         MostraSituazioneMorosi()
     End Sub
 
-    Private Sub cmdCatalogo_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdCatalogo_Click(sender As System.Object, e As System.EventArgs) Handles cmdCatalogo.Click
         Dim VRigaDiRip As CPerCollection
         VRigaDiRip = New CPerCollection(True, Me, MainDB)
         ' All matching rows are loaded, without the usual cap on result count.
@@ -240,7 +240,7 @@ Partial Public Class frmMain
 		Return mRis
 	End Function
 
-    Private Sub ModelliStampaToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub ModelliStampaToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ModelliStampaToolStripMenuItem.Click
 		Dim lRiferimento As New CPerCollection(True, Nothing, MainDB)
         lRiferimento.CaricaElementi(GetType(CModelloStampa), "Modelli Stampa", False, TipoCaricamentoFigli.Delegato)
         ' Print models and text models share CModelloStampa. Editor_Testo = 'N' selects the print
@@ -261,7 +261,7 @@ Partial Public Class frmMain
 		Dim vForm As Form = MainController.CreaForm(VRigaDiRip, Nothing, Nothing, Application.OpenForms.Item(0))
 	End Sub
 
-    Private Sub cmdFattureStudio_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdFattureStudio_Click(sender As System.Object, e As System.EventArgs) Handles cmdFattureStudio.Click
 		MostraFattureStudio()
     End Sub
 
@@ -299,7 +299,7 @@ Partial Public Class frmMain
 	End Function
 
 
-	Private Sub mnuRitenuteDaContabilizzare_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuRitenuteDaContabilizzare_Click(sender As Object, e As System.EventArgs) Handles mnuRitenuteDaContabilizzare.Click
 		MostraRitenuteDaContabilizzare()
 	End Sub
 
@@ -309,11 +309,11 @@ Partial Public Class frmMain
         Dim lForm As Form = MainController.CreaForm(lRiferimento, Nothing, Nothing, Application.OpenForms.Item(0))
 	End Sub
 
-	Private Sub mnuRitenuteDaVersare_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuRitenuteDaVersare_Click(sender As Object, e As System.EventArgs) Handles mnuRitenuteDaVersare.Click
 		MostraRitenuteDaVersare()
 	End Sub
 
-	Private Sub mnuListaF24_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuListaF24_Click(sender As Object, e As System.EventArgs) Handles mnuListaF24.Click
 		MostraF24()
 	End Sub
 
@@ -328,7 +328,7 @@ Partial Public Class frmMain
 		vRitenuteDaVersare.RichiamaModifica(, Me)
 	End Sub
 
-	Private Sub ModelliDiToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub ModelliDiToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ModelliDiToolStripMenuItem.Click
         Dim lRiferimento As New CPerCollection(True, Nothing, MainDB)
         lRiferimento.CaricaElementi(GetType(CModelloStampa), "Modelli Stampa", False, TipoCaricamentoFigli.Delegato)
         lRiferimento.ListaCondizioni.AggiungiFiltro("", "Editor_Testo", " = ", "'S'", "", True, , , "EditorTesto")
@@ -344,11 +344,11 @@ Partial Public Class frmMain
 		vIncRateBarcode.RichiamaModifica()
 	End Sub
 
-	Private Sub mnuIncassoRateBarcode_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuIncassoRateBarcode_Click(sender As Object, e As System.EventArgs) Handles mnuIncassoRateBarcode.Click
 		MostraIncassoRateBarcode()
 	End Sub
 
-	Private Sub mnuMAV_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuMAV_Click(sender As Object, e As System.EventArgs) Handles mnuMAV.Click
 		MostraMAV()
 	End Sub
 	Private Sub MostraMAV()
@@ -358,7 +358,7 @@ Partial Public Class frmMain
 	End Sub
 
 
-	Private Sub mnuRiepilogoIstitutiFondi_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuRiepilogoIstitutiFondi_Click(sender As Object, e As System.EventArgs) Handles mnuRiepilogoIstitutiFondi.Click
 		MostraRiepilogoIstitutiFondi()
 	End Sub
 
@@ -368,7 +368,7 @@ Partial Public Class frmMain
 		Dim vForm As Form = MainController.CreaForm(vRiferimento, Nothing, Nothing, Application.OpenForms.Item(0))
 	End Sub
 
-	Private Sub tbrRegistrazioniContabiliRendiconto_Click(sender As Object, e As System.EventArgs)
+	Private Sub tbrRegistrazioniContabiliRendiconto_Click(sender As Object, e As System.EventArgs) Handles tbrRegistrazioniContabiliRendiconto.Click
 		MostraRegistrazioniRendiconto(sender)
 	End Sub
 
@@ -396,7 +396,7 @@ Partial Public Class frmMain
 		vIncassi.RichiamaModifica()
 	End Sub
 
-	Private Sub tbrRegistrazioniContabiliIncassi_Click(sender As Object, e As System.EventArgs)
+	Private Sub tbrRegistrazioniContabiliIncassi_Click(sender As Object, e As System.EventArgs) Handles tbrRegistrazioniContabiliIncassi.Click
 		MostraRegistrazioniIncassi(sender)
 	End Sub
 
@@ -423,51 +423,51 @@ Partial Public Class frmMain
 		VBox.RichiamaModifica(Me, Me)
 	End Sub
 
-	Private Sub mnuSituazionePersonale_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuSituazionePersonale_Click(sender As Object, e As System.EventArgs) Handles mnuSituazionePersonale.Click
 		MostraSituazionePersonale()
 	End Sub
 
-	Private Sub MovimentiFondiToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub MovimentiFondiToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles MovimentiFondiToolStripMenuItem.Click
 		MostraRegistrazioniMovimenti(sender)
 	End Sub
 
-    Private Sub mnuPatrimoniale_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuPatrimoniale_Click(sender As Object, e As System.EventArgs) Handles mnuPatrimoniale.Click
         MostraPatrimoniale()
     End Sub
 
-    Private Sub mnuResidui_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuResidui_Click(sender As Object, e As System.EventArgs) Handles mnuResidui.Click
         MostraResidui()
     End Sub
 
-    Private Sub FattureDiStudioToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub FattureDiStudioToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles FattureDiStudioToolStripMenuItem.Click
 		MostraFattureStudio()
     End Sub
 
-    Private Sub RegoleDiRipartizioneToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub RegoleDiRipartizioneToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles RegoleDiRipartizioneToolStripMenuItem.Click
 		MostraRegoleDiRipartizione()
     End Sub
 
-	Private Sub EstrattiContoToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub EstrattiContoToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles EstrattiContoToolStripMenuItem.Click
 		Dim lEstratto As New CEstrattoConto(eAmbitoEstrattoConto.eAEC_Preventivo, eTipoEstrattoConto.eTEC_Personale)
 		Dim VBox As New frmSituazionePersonale_old
 		VBox.Mostra(lEstratto)
 	End Sub
 
-    Private Sub IncassiToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub IncassiToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles IncassiToolStripMenuItem.Click
 		MostraRegistrazioniIncassi(sender)
     End Sub
 
-    Private Sub PianoDeiContiToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PianoDeiContiToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles PianoDeiContiToolStripMenuItem.Click
 		MostraPianoDeiConti(sender)
     End Sub
 
 
-	Private Sub mnuCircolariPostali_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuCircolariPostali_Click(sender As Object, e As System.EventArgs) Handles mnuCircolariPostali.Click
 		Dim vCircolari As New frmStampeCircolari
 		vCircolari.Mostra()
 	End Sub
 
-    Private Sub mnuRiepilogoFondi_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuRiepilogoFondi_Click(sender As Object, e As System.EventArgs) Handles mnuRiepilogoFondi.Click
 		MostraRegistrazioniFondi(sender)
     End Sub
 
@@ -487,11 +487,11 @@ Partial Public Class frmMain
 		End If
 	End Sub
 
-    Private Sub mnuProdotto_Esci_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuProdotto_Esci_Click(sender As System.Object, e As System.EventArgs) Handles mnuProdotto_Esci.Click
         Close()
     End Sub
 
-    Private Sub mnuProdotto_Online_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuProdotto_Online_Click(sender As System.Object, e As System.EventArgs) Handles mnuProdotto_Online.Click
 		Dim vURL As String = MainInstaller.Applicazione_GetURLGestioneOnline()
 		' The client code of the studio is always appended, whatever happens with the
 		' administrator lookup.
@@ -517,7 +517,7 @@ Partial Public Class frmMain
         Dim proc As Process = Process.Start(vURL)
     End Sub
 
-    Private Sub mnuProdotto_www_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuProdotto_www_Click(sender As System.Object, e As System.EventArgs) Handles mnuProdotto_www.Click
 		Dim proc As Process = Process.Start(gConfigurazioneVersione.File.URL_SitoProdotto)
     End Sub
 
@@ -526,7 +526,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub cmdAgenda_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdAgenda_Click(sender As System.Object, e As System.EventArgs) Handles cmdAgenda.Click
 		MostraAgenda()
     End Sub
 
@@ -536,22 +536,22 @@ Partial Public Class frmMain
 		VBro.RichiamaModifica(Me)
 	End Sub
 
-	Private Sub mnuRipartizioniGeneriche_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuRipartizioniGeneriche_Click(sender As Object, e As System.EventArgs) Handles mnuRipartizioniGeneriche.Click
 		Dim ripartizioni As New CRipartizioniGeneriche
 		ripartizioni.RichiamaModifica()
 	End Sub
 
-	Private Sub mnuInformativaPrivacy_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuInformativaPrivacy_Click(sender As Object, e As System.EventArgs) Handles mnuInformativaPrivacy.Click
 		Dim vFinestraPrivacy As New frmPrivacyOnline
 		vFinestraPrivacy.Show()
 	End Sub
 
-	Private Sub cmdSinteg_Click(sender As Object, e As System.EventArgs)
+	Private Sub cmdSinteg_Click(sender As Object, e As System.EventArgs) Handles cmdSinteg.Click
 		Dim vSinteg As New CSinteg
 		vSinteg.RichiamaModificaModale(Me, sender)
 	End Sub
 
-	Private Sub mnuPagamentiFuoriEsercizio_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuPagamentiFuoriEsercizio_Click(sender As Object, e As System.EventArgs) Handles mnuPagamentiFuoriEsercizio.Click
 		Dim vControlloePagamentiFuoriEsercizio As New CPagamentiFuoriEsercizio
 		vControlloePagamentiFuoriEsercizio.RichiamaModifica(Me, Me)
 	End Sub
@@ -571,7 +571,7 @@ Partial Public Class frmMain
 		Next
 	End Sub
 
-	Private Sub mnuVerificaAggiornamenti_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuVerificaAggiornamenti_Click(sender As Object, e As System.EventArgs) Handles mnuVerificaAggiornamenti.Click
 		Dim vServicePack As New CServicePack
 		' The service pack is loaded before MostraServicePack checks the open windows, so the load
 		' happens even when the update window is then refused.
@@ -579,11 +579,11 @@ Partial Public Class frmMain
 		MostraServicePack(vServicePack)
 	End Sub
 
-	Private Sub mnuQuadroAC_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuQuadroAC_Click(sender As Object, e As System.EventArgs) Handles mnuQuadroAC.Click
 		MostraFatturePerDitta()
 	End Sub
 
-	Private Sub mnuRitenuteVersate_Click(sender As Object, e As System.EventArgs)
+	Private Sub mnuRitenuteVersate_Click(sender As Object, e As System.EventArgs) Handles mnuRitenuteVersate.Click
 		Dim vRitenuteVersate As New CRitenutePagate
 		' Same rule as the invoice list: the previous calendar year.
 		vRitenuteVersate.AnnoFiscale = Today.Year - 1

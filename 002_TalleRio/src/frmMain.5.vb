@@ -16,7 +16,7 @@ Partial Public Class frmMain
 
 #Region "770"
 
-    Private Sub mnuVerificaCU770Telematico_Click(sender As Object, e As EventArgs)
+    Private Sub mnuVerificaCU770Telematico_Click(sender As Object, e As EventArgs) Handles mnuVerificaCU770Telematico.Click
 
         Dim lst As List(Of CCmbItem)
         Dim xTipo As CCmbItem
@@ -142,7 +142,7 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private Sub cmdVotazioni_Click(sender As Object, e As EventArgs)
+    Private Sub cmdVotazioni_Click(sender As Object, e As EventArgs) Handles cmdVotazioni.Click
 
         Dim colVotazioni As CPerCollection
 
@@ -153,7 +153,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuDuvri_Click(sender As Object, e As EventArgs)
+    Private Sub mnuDuvri_Click(sender As Object, e As EventArgs) Handles mnuDuvri.Click
 
         Cursor = Cursors.WaitCursor
 
@@ -167,7 +167,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuSituazionePersonale_Riepilogo_Click(sender As Object, e As EventArgs)
+    Private Sub mnuSituazionePersonale_Riepilogo_Click(sender As Object, e As EventArgs) Handles mnuSituazionePersonale_Riepilogo.Click
 
         Dim situazione As New CSituazionePersonaleCondominiale
 
@@ -176,7 +176,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuRiepilogoPreventiviRendiconti_Click(sender As Object, e As EventArgs)
+    Private Sub mnuRiepilogoPreventiviRendiconti_Click(sender As Object, e As EventArgs) Handles mnuRiepilogoPreventiviRendiconti.Click
 
         Cursor = Cursors.WaitCursor
 
@@ -198,7 +198,7 @@ Partial Public Class frmMain
     ''' Each tick flips the label between yellow and transparent, so the warning blinks while the
     ''' timer runs.
     ''' </summary>
-    Private Sub tmrAvvisi_Tick(sender As Object, e As EventArgs)
+    Private Sub tmrAvvisi_Tick(sender As Object, e As EventArgs) Handles tmrAvvisi.Tick
 
         If lblAvvisi.BackColor = Color.Yellow Then
             lblAvvisi.BackColor = Color.Transparent
@@ -208,7 +208,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub lblAvvisi_Click(sender As Object, e As EventArgs)
+    Private Sub lblAvvisi_Click(sender As Object, e As EventArgs) Handles lblAvvisi.Click
 
         Dim avviso As CAvvisiWeb_Dettaglio = Nothing
 
@@ -218,7 +218,7 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private Sub mnuStampeRegistroAnagrafeCondominiale_Click(sender As Object, e As EventArgs)
+    Private Sub mnuStampeRegistroAnagrafeCondominiale_Click(sender As Object, e As EventArgs) Handles mnuStampeRegistroAnagrafeCondominiale.Click
 
         Dim frm As New frmStampaRegistroAnagrafe
 
@@ -226,11 +226,11 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuElencoMorosi_Click(sender As Object, e As EventArgs)
+    Private Sub mnuElencoMorosi_Click(sender As Object, e As EventArgs) Handles mnuElencoMorosi.Click
         MostraSituazioneMorosi()
     End Sub
 
-    Private Sub mnuRegistroSolleciti_Click(sender As Object, e As EventArgs)
+    Private Sub mnuRegistroSolleciti_Click(sender As Object, e As EventArgs) Handles mnuRegistroSolleciti.Click
 
         Dim registro As New CRegistroSolleciti
 
@@ -240,7 +240,7 @@ Partial Public Class frmMain
 
 #Region "Multidialogo"
 
-    Private Sub mnuMultidialogo_Licenza_Click(sender As Object, e As EventArgs)
+    Private Sub mnuMultidialogo_Licenza_Click(sender As Object, e As EventArgs) Handles mnuMultidialogo_Licenza.Click
 
         MainPostalizzazione.RichiamaModifica(Me, Nothing)
         MainController.FixFormCheNonSiApre(MainPostalizzazione)
@@ -257,12 +257,12 @@ Partial Public Class frmMain
         FlussiWeb.RichiamaModifica(Me, Me)
     End Sub
 
-    Private Sub mnuMultidialogo_FlussiWeb_Flussi_Click(sender As Object, e As EventArgs)
+    Private Sub mnuMultidialogo_FlussiWeb_Flussi_Click(sender As Object, e As EventArgs) Handles mnuMultidialogo_FlussiWeb_Flussi.Click
 
         MostraFlussiWeb()
 
     End Sub
-    Private Sub mnuMultidialogo_NuovoFlusso_Click(sender As Object, e As EventArgs)
+    Private Sub mnuMultidialogo_NuovoFlusso_Click(sender As Object, e As EventArgs) Handles mnuMultidialogo_NuovoFlusso.Click
         Dim Flusso As New CMultidialogo_Flusso
 
         Flusso.Inizializza()
@@ -270,13 +270,13 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub cmdHelp_Click(sender As Object, e As EventArgs)
+    Private Sub cmdHelp_Click(sender As Object, e As EventArgs) Handles cmdHelp.Click
 
         mnuSchermataAssistenza.PerformClick()
 
     End Sub
 
-    Private Sub mnuMultidialogo_ListaFlussi_Click(sender As Object, e As EventArgs)
+    Private Sub mnuMultidialogo_ListaFlussi_Click(sender As Object, e As EventArgs) Handles mnuMultidialogo_ListaFlussi.Click
 
         Dim FlussoWeb As New CMD_Flussi
         ' The flow list opens filtered from three months before today.
@@ -437,7 +437,7 @@ Partial Public Class frmMain
 
 #Region "Menu Contabilità > Registro movimenti contabili"
 
-    Private Sub mnuRegistroContabilità_Click(sender As Object, e As EventArgs)
+    Private Sub mnuRegistroContabilità_Click(sender As Object, e As EventArgs) Handles mnuRegistroContabilità.Click
 
         Dim FiltriIniziali As CRegistroContabilità
 
@@ -464,7 +464,7 @@ Partial Public Class frmMain
 
 #Region "Addebito utenze"
 
-    Private Sub mnuAddebitaUtenza_Click(sender As Object, e As EventArgs)
+    Private Sub mnuAddebitaUtenza_Click(sender As Object, e As EventArgs) Handles mnuAddebitaUtenza.Click
         MostraAddebitaUtenza()
     End Sub
 
@@ -472,7 +472,7 @@ Partial Public Class frmMain
 
 #Region "Menu > Allegati"
 
-    Private Sub mnuAllegati_ElencoCompleto_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuAllegati_ElencoCompleto_Click(sender As System.Object, e As System.EventArgs) Handles mnuAllegati_ElencoCompleto.Click
 
         Dim filtrowindows As New CAllegati
 
@@ -499,7 +499,7 @@ Partial Public Class frmMain
 
 #Region "Menu Contabilità > Fiscali > Menu Opzioni"
 
-    Private Sub mnuComuniStatiPersonalizzati_Click(sender As Object, e As EventArgs)
+    Private Sub mnuComuniStatiPersonalizzati_Click(sender As Object, e As EventArgs) Handles mnuComuniStatiPersonalizzati.Click
 
         Dim percorso As String
         Dim file As String
@@ -556,11 +556,11 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private Sub cmdSituazionePersonale_Click(sender As Object, e As EventArgs)
+    Private Sub cmdSituazionePersonale_Click(sender As Object, e As EventArgs) Handles cmdSituazionePersonale.Click
         MostraSituazionePersonale()
     End Sub
 
-    Private Sub mnuStudiDiSettore_Click(sender As Object, e As EventArgs)
+    Private Sub mnuStudiDiSettore_Click(sender As Object, e As EventArgs) Handles mnuStudiDiSettore.Click
         Dim oFiltri As CStudiDiSettore
 
         oFiltri = New CStudiDiSettore
@@ -571,7 +571,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuImportaDolomitiEnergia_Click(sender As Object, e As EventArgs)
+    Private Sub mnuImportaDolomitiEnergia_Click(sender As Object, e As EventArgs) Handles mnuImportaDolomitiEnergia.Click
 
         Dim Fattura As New CFlussoFatture
         Fattura.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.DOLOMITI
@@ -590,14 +590,14 @@ Partial Public Class frmMain
 
 #Region "Anticipi"
 
-    Private Sub mnuAnticipiLista_Click(sender As Object, e As EventArgs)
+    Private Sub mnuAnticipiLista_Click(sender As Object, e As EventArgs) Handles mnuAnticipiLista.Click
         Dim frm As CAnticipi
 
         frm = New CAnticipi
         frm.RichiamaModifica(Me, Nothing)
 
     End Sub
-    Private Sub mnuAnticipiCausali_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuAnticipiCausali_Click(sender As System.Object, e As System.EventArgs) Handles mnuAnticipiCausali.Click
 
         ANTICIPI_MostraCausali(False, Nothing, mnuAnticipiCausali, False)
 
@@ -607,7 +607,7 @@ Partial Public Class frmMain
 
 #Region "Menu Opzioni Programma"
 
-    Private Sub mnuDatabase_Parametri_Click(sender As Object, e As System.EventArgs)
+    Private Sub mnuDatabase_Parametri_Click(sender As Object, e As System.EventArgs) Handles mnuDatabase_Parametri.Click
 
         ChiudiFormSuperflui()
 
@@ -625,17 +625,17 @@ Partial Public Class frmMain
         End If
 
     End Sub
-    Private Sub mnuDatabase_AbilitaConnessioni_Click(sender As Object, e As EventArgs)
+    Private Sub mnuDatabase_AbilitaConnessioni_Click(sender As Object, e As EventArgs) Handles mnuDatabase_AbilitaConnessioni.Click
         Aggiorna_PG_HBA_Conf()
     End Sub
 
-    Private Sub mnuBackupDati_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuBackupDati_Click(sender As System.Object, e As System.EventArgs) Handles mnuBackupDati.Click
 
         DoBackup(True)
 
     End Sub
 
-    Private Sub mnuRipristinoDati_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuRipristinoDati_Click(sender As System.Object, e As System.EventArgs) Handles mnuRipristinoDati.Click
 
         ChiudiFormSuperflui()
 
@@ -648,22 +648,22 @@ Partial Public Class frmMain
         End If
 
     End Sub
-    Private Sub mnuRipristinoDati_FileTesto_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuRipristinoDati_FileTesto_Click(sender As System.Object, e As System.EventArgs) Handles mnuRipristinoDati_FileTesto.Click
         DoRestore(False)
     End Sub
 
-    Private Sub mnuAnagraficaLicenza_Click(sender As Object, e As EventArgs)
+    Private Sub mnuAnagraficaLicenza_Click(sender As Object, e As EventArgs) Handles mnuAnagraficaLicenza.Click
 
         MainInstaller.AnagraficaStudio.RichiamaModifica(, Me)
 
     End Sub
-    Private Sub mnuCodiceLicenza_Click(sender As Object, e As EventArgs)
+    Private Sub mnuCodiceLicenza_Click(sender As Object, e As EventArgs) Handles mnuCodiceLicenza.Click
         ApriGestioneLicenza()
     End Sub
-    Private Sub mnuOpzioniProgramma_Click(sender As Object, e As EventArgs)
+    Private Sub mnuOpzioniProgramma_Click(sender As Object, e As EventArgs) Handles mnuOpzioniProgramma.Click
         MostraOpzioniProgramma()
     End Sub
-    Private Sub mnuBackup_Impostazioni_Click(sender As Object, e As EventArgs)
+    Private Sub mnuBackup_Impostazioni_Click(sender As Object, e As EventArgs) Handles mnuBackup_Impostazioni.Click
         MainController.ApriFormImpostazioniBackup()
         ' The backup status label is refreshed after the settings form, to show any change made
         ' there.
@@ -672,12 +672,12 @@ Partial Public Class frmMain
 
 #Region "Menu Opzioni CSV"
 
-    Private Sub mnuCSV_InformazioniImportazione_Click(sender As Object, e As EventArgs)
+    Private Sub mnuCSV_InformazioniImportazione_Click(sender As Object, e As EventArgs) Handles mnuCSV_InformazioniImportazione.Click
         If MSMsgBox("E' possibile importare in archivio dati presi da file in formato CSV: per generare questi file è possibile" & " utilizzare dei file Excel pre-impostati." & vbNewLine & vbNewLine & "Si desidera visionare questi file?", , MsgBoxStyle.YesNo Or MsgBoxStyle.Question, ) = MsgBoxResult.Yes Then
             MSShell_ApriCartella(MainInstaller.Applicazione_GetPathTracciatiCSV())
         End If
     End Sub
-    Private Sub mnuCVS_ImportaAnagraficheGeneriche_Click(sender As Object, e As EventArgs)
+    Private Sub mnuCVS_ImportaAnagraficheGeneriche_Click(sender As Object, e As EventArgs) Handles mnuCVS_ImportaAnagraficheGeneriche.Click
         ' CSV import runs only when PuòImportareDaAltriSoftware allows it.
         If PuòImportareDaAltriSoftware() Then
             ImportaAnagrafichedaCSV()

@@ -302,26 +302,26 @@ Partial Public Class frmMain
     End Function
 
 
-    Private Sub mnuIAF_ScaricaTutti_Click(sender As Object, e As EventArgs)
+    Private Sub mnuIAF_ScaricaTutti_Click(sender As Object, e As EventArgs) Handles mnuIAF_ScaricaTutti.Click
 
         IAF_Scarica(IAF_GetGestoriDaElaborare(True, False), False, True)
 
     End Sub
 
-    Private Sub mnuIAF_Multidialogo_Scarica_Click(sender As Object, e As EventArgs)
+    Private Sub mnuIAF_Multidialogo_Scarica_Click(sender As Object, e As EventArgs) Handles mnuIAF_Multidialogo_Scarica.Click
         Dim gemae As CPerCollection = IAF_GetGestoriDaElaborare_Multidialogo()
 
         IAF_Scarica(gemae, False, True)
 
     End Sub
 
-    Private Sub mnuIAF_ImpostazioniPC_Click(sender As Object, e As EventArgs)
+    Private Sub mnuIAF_ImpostazioniPC_Click(sender As Object, e As EventArgs) Handles mnuIAF_ImpostazioniPC.Click
 
         Dim cur_Impostazioni As New CFattureTelematiche_ImpostazioniPC
         cur_Impostazioni.RichiamaModifica(sender, Nothing)
 
     End Sub
-    Private Sub mnuMultidialogo_AccediAlsito_Click(sender As Object, e As EventArgs)
+    Private Sub mnuMultidialogo_AccediAlsito_Click(sender As Object, e As EventArgs) Handles mnuMultidialogo_AccediAlsito.Click
         Dim cur_Licenza As CMultidialogo_Licenza = ChiediConCombo_LicenzaMultidialogo(MainPostalizzazione.GetDicituraServizio, "Accesso al sito", "Selezionare la licenza con cui accedere al sito", "Multidialogo_AccediAlSito")
         If AssignedAndSet(cur_Licenza) Then
             cur_Licenza.DoAutologin()
@@ -330,17 +330,17 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuIAF_Informazioni_Click(sender As Object, e As EventArgs)
+    Private Sub mnuIAF_Informazioni_Click(sender As Object, e As EventArgs) Handles mnuIAF_Informazioni.Click
         MSShell_ApriFile(My.Application.Info.DirectoryPath & "\Importazione automatica fatture (IAF).pdf", AppWinStyle.NormalFocus)
     End Sub
 #End Region
 
-    Private Sub cmdPatrimoniale_Click(sender As Object, e As EventArgs)
+    Private Sub cmdPatrimoniale_Click(sender As Object, e As EventArgs) Handles cmdPatrimoniale.Click
         Me.mnuPatrimoniale.PerformClick()
 
     End Sub
 
-    Private Sub WindowsMenu_DropDownOpening(sender As Object, e As EventArgs)
+    Private Sub WindowsMenu_DropDownOpening(sender As Object, e As EventArgs) Handles WindowsMenu.DropDownOpening
         If Me.ActiveMdiChild IsNot Nothing Then
 
             Dim active As Form = Me.ActiveMdiChild
@@ -354,7 +354,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub mnuGecoonline_Notizie_Click(sender As Object, e As EventArgs)
+    Private Sub mnuGecoonline_Notizie_Click(sender As Object, e As EventArgs) Handles mnuGecoonline_Notizie.Click
 
         Dim cur_Notizie As New CGecoonline_Notizie
         ' The list opens on the last six months counted back from today.
@@ -400,27 +400,27 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub mnuModelliAvvisi_Click(sender As Object, e As EventArgs)
+    Private Sub mnuModelliAvvisi_Click(sender As Object, e As EventArgs) Handles mnuModelliAvvisi.Click
         ApriSpeedyHelp(False)
     End Sub
 
-    Private Sub cmdModelliAvvisi_Click(sender As Object, e As EventArgs)
+    Private Sub cmdModelliAvvisi_Click(sender As Object, e As EventArgs) Handles cmdModelliAvvisi.Click
         ApriSpeedyHelp(True)
     End Sub
 
-    Private Sub mnuIAF_Energrid_ImpostazioniGenerali_Click(sender As Object, e As EventArgs)
+    Private Sub mnuIAF_Energrid_ImpostazioniGenerali_Click(sender As Object, e As EventArgs) Handles mnuIAF_Energrid_ImpostazioniGenerali.Click
         Dim cur_Impostazioni As New CFattureTelematiche_Energrid_ImpostazioniGlobali
         cur_Impostazioni.RichiamaModificaModale(Me, Nothing)
 
     End Sub
 
-    Private Sub mnuIAF_Energrid_Scarica_Click(sender As Object, e As EventArgs)
+    Private Sub mnuIAF_Energrid_Scarica_Click(sender As Object, e As EventArgs) Handles mnuIAF_Energrid_Scarica.Click
 
         IAF_Scarica(CType(IAF_GetGestoreDaElaborare_Energrid(True), CGestoreFattureTelematiche), False, True)
 
     End Sub
 
-    Private Sub cmdIAF_Click(sender As Object, e As EventArgs)
+    Private Sub cmdIAF_Click(sender As Object, e As EventArgs) Handles cmdIAF.Click
         Me.mnuIAF_ScaricaTutti.PerformClick()
     End Sub
 
@@ -429,12 +429,12 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub cmdScaricaEnergrid_Click(sender As Object, e As EventArgs)
+    Private Sub cmdScaricaEnergrid_Click(sender As Object, e As EventArgs) Handles cmdScaricaEnergrid.Click
         Me.mnuImportaEnergrid.PerformClick()
 
     End Sub
 
-    Private Sub mnuImportaDuferco_Click(sender As Object, e As EventArgs)
+    Private Sub mnuImportaDuferco_Click(sender As Object, e As EventArgs) Handles mnuImportaDuferco.Click
         Dim GestoreFlusso As New CFlussoFatture
 
         GestoreFlusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.DUFERCO
@@ -450,7 +450,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuIAF_Energrid_ImportaFile_Click(sender As Object, e As EventArgs)
+    Private Sub mnuIAF_Energrid_ImportaFile_Click(sender As Object, e As EventArgs) Handles mnuIAF_Energrid_ImportaFile.Click
         Dim GestoreFatture As CFattureTelematiche_Energrid = IAF_GetGestoreDaElaborare_Energrid(False)
 
         If GestoreFatture IsNot Nothing Then
@@ -512,12 +512,12 @@ Partial Public Class frmMain
 
         ToolStripMenuItem60.Visible = Condizione
 
-        cmdIAF_TMAX.Visible = Condizione AndAlso cur_Servizio.Attiva_ServizioTMAX
+        cmdIAF_DALRINIX.Visible = Condizione AndAlso cur_Servizio.Attiva_ServizioTMAX
         cmdIAF_ADE.Visible = Condizione AndAlso cur_Servizio.Attiva_ServizioADE
 
     End Sub
 
-    Private Sub mnuGecoonline_Documenti_Click(sender As Object, e As EventArgs)
+    Private Sub mnuGecoonline_Documenti_Click(sender As Object, e As EventArgs) Handles mnuGecoonline_Documenti.Click
         Dim cur_Documenti As New CGecoonline_Documenti
 
         cur_Documenti.DataInizio = Today.Date.AddMonths(-6)
@@ -531,7 +531,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub cmdRegistroContabilità_Click(sender As Object, e As EventArgs)
+    Private Sub cmdRegistroContabilità_Click(sender As Object, e As EventArgs) Handles cmdRegistroContabilità.Click
         Me.mnuRegistroContabilità.PerformClick()
     End Sub
 
@@ -539,13 +539,13 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuCertificazioneSpeseStraordinarie_Click(sender As Object, e As EventArgs)
+    Private Sub mnuCertificazioneSpeseStraordinarie_Click(sender As Object, e As EventArgs) Handles mnuCertificazioneSpeseStraordinarie.Click
         Dim scheda As New CCertificazioneSpeseStraordinarie
         scheda.AnnoFiscale = 2024
         scheda.RichiamaModifica(Nothing, Nothing)
     End Sub
 
-    Private Sub mnuCertificazioneSpeseStraordinarie_ServizioTelematico_RichiediDati_Click(sender As Object, e As EventArgs)
+    Private Sub mnuCertificazioneSpeseStraordinarie_ServizioTelematico_RichiediDati_Click(sender As Object, e As EventArgs) Handles mnuCertificazioneSpeseStraordinarie_ServizioTelematico_RichiediDati.Click
         Dim cur_certificazione As New CCertificazioneSpeseStraordinarie
 
         If CertificazioneStraordinaria_InizializzaPerVerifica(Me, cur_certificazione, True) Then
@@ -571,7 +571,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuCertificazioneSpeseStraordinarie_Verifica_Click(sender As Object, e As EventArgs)
+    Private Sub mnuCertificazioneSpeseStraordinarie_Verifica_Click(sender As Object, e As EventArgs) Handles mnuCertificazioneSpeseStraordinarie_Verifica.Click
         Dim cur_certificazione As New CCertificazioneSpeseStraordinarie
 
         If CertificazioneStraordinaria_InizializzaPerVerifica(Me, cur_certificazione, True) Then
@@ -583,7 +583,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub mnuFiscali_Opzioni_Click(sender As Object, e As EventArgs)
+    Private Sub mnuFiscali_Opzioni_Click(sender As Object, e As EventArgs) Handles mnuFiscali_Opzioni.Click
         ' Settings are reloaded before editing so the form shows the stored values rather than a
         ' stale copy.
         MainFiscali_ImpostazioniGlobali().Carica(, Nothing, Nothing, False)
@@ -596,7 +596,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuImportaEnergrid_Click(sender As Object, e As EventArgs)
+    Private Sub mnuImportaEnergrid_Click(sender As Object, e As EventArgs) Handles mnuImportaEnergrid.Click
         Dim GestoreFlusso As New CFlussoFatture
 
         GestoreFlusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.ENERGRID
@@ -610,7 +610,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuCLPC_StatisticheFileTelematici_Click(sender As Object, e As EventArgs)
+    Private Sub mnuCLPC_StatisticheFileTelematici_Click(sender As Object, e As EventArgs) Handles mnuCLPC_StatisticheFileTelematici.Click
         Dim cur_Dialog As New OpenFileDialog
 
         cur_Dialog.Multiselect = True
@@ -637,7 +637,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuGecoonline_ImportaDocumentiDaVecchioSito_Click(sender As Object, e As EventArgs)
+    Private Sub mnuGecoonline_ImportaDocumentiDaVecchioSito_Click(sender As Object, e As EventArgs) Handles mnuGecoonline_ImportaDocumentiDaVecchioSito.Click
         Dim Frm As New frmChiediData
         Dim cur_Data As Date = Frm.Mostra("Importazione documenti da vecchio sito", "Criteri di importazione", "Importare documenti con data superiore o uguale a:", Nothing, False, False)
 
@@ -652,7 +652,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub mnuImportaSIMECOM_Click(sender As Object, e As EventArgs)
+    Private Sub mnuImportaSIMECOM_Click(sender As Object, e As EventArgs) Handles mnuImportaSIMECOM.Click
         Dim GestoreFlusso As New CFlussoFatture
 
         GestoreFlusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.SIMECOM
@@ -704,7 +704,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub txtCodiceCondominio_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub txtCodiceCondominio_KeyUp(sender As Object, e As KeyEventArgs) Handles txtCodiceCondominio.KeyUp
         If e.KeyCode = Keys.Enter Then
             ChiediCondominioDefault()
         End If

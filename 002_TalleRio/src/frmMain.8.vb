@@ -43,7 +43,7 @@ Partial Public Class frmMain
         Next
     End Sub
 
-    Private Sub txtCodiceCondominio_TextChanged(sender As Object, e As System.EventArgs)
+    Private Sub txtCodiceCondominio_TextChanged(sender As Object, e As System.EventArgs) Handles txtCodiceCondominio.TextChanged
         ' Clearing the code, or typing one that does not exist, leaves no default building. The
         ' fiscal years are reloaded on every change.
         gCondominioDefault = Nothing
@@ -59,7 +59,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub cmbEsercizi_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cmbEsercizi_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cmbEsercizi.SelectedIndexChanged
         ' The reset button is enabled only while a fiscal year is selected.
         Me.cmdAnnullaEsercizio.Enabled = (cmbEsercizi.SelectedIndex <> -1)
         If cmbEsercizi.SelectedIndex = -1 Then
@@ -70,7 +70,7 @@ Partial Public Class frmMain
         gEsercizioDefault = CType(CType(cmbEsercizi.SelectedItem, CCmbItem).Oggetto, CEsercizio)
     End Sub
 
-    Private Sub cmdAnnullaEsercizio_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdAnnullaEsercizio_Click(sender As System.Object, e As System.EventArgs) Handles cmdAnnullaEsercizio.Click
         ' Setting -1 raises SelectedIndexChanged, which clears the default fiscal year.
         Me.cmbEsercizi.SelectedIndex = -1
     End Sub
@@ -78,23 +78,23 @@ Partial Public Class frmMain
     Private Sub mnuCLPC_ImportaFileCSV_Click(sender As System.Object, e As System.EventArgs)
     End Sub
 
-    Private Sub lblBackupOnline_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub lblBackupOnline_Click(sender As System.Object, e As System.EventArgs) Handles lblBackupOnline.Click
         DoBackup(True)
     End Sub
 
-    Private Sub cmdCondominioDefault_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdCondominioDefault_Click(sender As System.Object, e As System.EventArgs) Handles cmdCondominioDefault.Click
         ChiediCondominioDefault()
     End Sub
 
-    Private Sub cmdResetCondominioDefault_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdResetCondominioDefault_Click(sender As System.Object, e As System.EventArgs) Handles cmdResetCondominioDefault.Click
         Me.txtCodiceCondominio.Text = ""
     End Sub
 
-    Private Sub mnuServizioBackupOnline_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuServizioBackupOnline_Click(sender As System.Object, e As System.EventArgs) Handles mnuServizioBackupOnline.Click
         MainGestoreServizi.ApriFormLicenzaServizio("BAK")
     End Sub
 
-    Private Sub lblGestoreServizi_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub lblGestoreServizi_Click(sender As System.Object, e As System.EventArgs) Handles lblGestoreServizi.Click
         Dim Password As String
 
         ' In debug mode the password prompt is skipped. Each successful click flips the
@@ -230,7 +230,7 @@ Partial Public Class frmMain
         Return Modello
     End Function
 
-    Private Sub mnuIAF_CAFGECO_F24_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuIAF_CAFGECO_F24_Click(sender As System.Object, e As System.EventArgs) Handles mnuIAF_CAFGECO_F24.Click
         Dim Gestore As New CFattureTelematiche_CAF_PagamentiF24
         Dim fileF2438 As String
 
@@ -247,7 +247,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub mnuRendicontazioneRH_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuRendicontazioneRH_Click(sender As System.Object, e As System.EventArgs) Handles mnuRendicontazioneRH.Click
 
         Dim Item As CFlussiTelematici
         Item = New CFlussiTelematici
@@ -292,7 +292,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuChiudiTutteFinestre_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuChiudiTutteFinestre_Click(sender As System.Object, e As System.EventArgs) Handles mnuChiudiTutteFinestre.Click
         Dim i As Integer
         Dim Form As Form
 
@@ -338,7 +338,7 @@ Partial Public Class frmMain
 #End Region
 
 
-    Private Sub mnuIAF_TMAX_Lab_ImpostazioniGenerali_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuIAF_TMAX_Lab_ImpostazioniGenerali_Click(sender As System.Object, e As System.EventArgs) Handles mnuIAF_TMAX_Lab_ImpostazioniGenerali.Click
         Dim Impostazioni As New CFattureTelematiche_TMAX_LAB_ImpostazioniGlobali
 
         Impostazioni.RichiamaModificaModale(Me)

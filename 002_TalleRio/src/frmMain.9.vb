@@ -647,7 +647,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub mnuIAF_FattureElettroniche_ImpostazioniPC_Click(sender As Object, e As EventArgs)
+    Private Sub mnuIAF_FattureElettroniche_ImpostazioniPC_Click(sender As Object, e As EventArgs) Handles mnuIAF_FattureElettroniche_ImpostazioniPC.Click
 
         Dim iaf As New CFattureTelematiche_FattureElettroniche_ImpostazioniServizio_PC
 

@@ -25,7 +25,7 @@ Partial Public Class frmMain
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub mnuCSV_ImportaCondomini_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCSV_ImportaCondomini_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCSV_ImportaCondomini.Click
 
         ' The import is refused before any dialog is shown when PuòImportareDaAltriSoftware
         ' returns False.
@@ -56,7 +56,7 @@ Partial Public Class frmMain
         End If
 
     End Sub
-    Private Sub mnuCSV_ImportaFatture_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCSV_ImportaFatture_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCSV_ImportaFatture.Click
 
         If Not PuòImportareDaAltriSoftware() Then
             Exit Sub
@@ -80,14 +80,14 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuFix_PannelloControllo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuFix_PannelloControllo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFix_PannelloControllo.Click
 
         Dim f As New frmFix
         f.Show()
 
     End Sub
 
-    Private Sub mnuFixStruttura_TutteLeClassi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuFixStruttura_TutteLeClassi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFixStruttura_TutteLeClassi.Click
 
         ' The structure update runs only on an explicit "Yes".
         Select Case MsgBoxAggiornaStrutturaDB()
@@ -97,13 +97,13 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuDB_EsportaXML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuDB_EsportaXML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDB_EsportaXML.Click
 
         MainElaboratoreDati.CreaXML_PerTrasferimentoLogicoDati(Nothing, True)
 
     End Sub
 
-    Private Sub mnuDB_ImportaXML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuDB_ImportaXML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDB_ImportaXML.Click
 
         ' The XML import is open only to users with system-administrator rights. Others get a
         ' warning and nothing is imported.
@@ -115,25 +115,25 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuUtenti_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuUtenti_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuUtenti.Click
 
         MostraUtenti()
 
     End Sub
 
-    Private Sub mnuGruppi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuGruppi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGruppi.Click
 
         MostraGruppi()
 
     End Sub
 
-    Private Sub mnuAgenda_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuAgenda_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAgenda.Click
 
         MostraAgenda()
 
     End Sub
 
-    Private Sub mnuArxivar_Impostazioni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuArxivar_Impostazioni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuArxivar_Impostazioni.Click
 
         ' The settings are loaded with their children immediately before the modal edit opens, so
         ' the form shows current data.
@@ -142,7 +142,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuFlussoFattureGenerico_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuFlussoFattureGenerico_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFlussoFattureGenerico.Click
 
         ' Every supplier flow follows the same steps: requirements are checked first, and
         ' accounting runs only when the file import returns True.
@@ -156,7 +156,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuAgenda_ImpostazioniUtente_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuAgenda_ImpostazioniUtente_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAgenda_ImpostazioniUtente.Click
 
         ' The reminder timers are reapplied only when the settings dialog reports a confirmed
         ' change.
@@ -169,19 +169,19 @@ Partial Public Class frmMain
     Sub AggiornaStatoGestoreAgenda()
 
     End Sub
-    Private Sub lblPromemoriaAgenda_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lblPromemoriaAgenda_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblPromemoriaAgenda.Click
 
         MainAgenda.CercaPromemoriaScaduti()
 
     End Sub
 
-    Private Sub mnuAgendaImpostazioniScadenze_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuAgendaImpostazioniScadenze_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAgendaImpostazioniScadenze.Click
 
         MainAgenda.DefaultPromemoria_MostraLista(False, Me, mnuAgendaImpostazioniScadenze, True)
 
     End Sub
 
-    Private Sub mnuCertificazioneRitenutaAcconto_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCertificazioneRitenutaAcconto_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCertificazioneRitenutaAcconto.Click
 
         Dim Certificazione As New CRitenuteOperate
         ' The fiscal year defaults to the one before today's year.
@@ -192,7 +192,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuImportaENEL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuImportaENEL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuImportaENEL.Click
 
         Dim flusso As New CFlussoFatture
         flusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.ENEL
@@ -204,14 +204,14 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuImpostazioniFlussiUtenze_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuImpostazioniFlussiUtenze_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuImpostazioniFlussiUtenze.Click
 
         Dim Impostazioni As New CFlussoFatture_ImpostazioniGlobali
         Impostazioni.RichiamaModifica(sender, Nothing)
 
     End Sub
 
-    Private Sub mnuMultidialogo_ImportazioniProgramma_Click(sender As Object, e As EventArgs)
+    Private Sub mnuMultidialogo_ImportazioniProgramma_Click(sender As Object, e As EventArgs) Handles mnuMultidialogo_ImportazioniProgramma.Click
 
         ' The settings are loaded with their children immediately before editing.
         MainPostalizzazione.ImpostazioniProgramma.Carica(TipoCaricamentoFigli.Immediato, Nothing, Nothing, False)
@@ -219,20 +219,20 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuGecoonline_OpzioniProgramma_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuGecoonline_OpzioniProgramma_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGecoonline_OpzioniProgramma.Click
 
         Me.MostraOpzioniGecoonline()
 
     End Sub
 
-    Private Sub mnuGecoonline_Informazioni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuGecoonline_Informazioni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGecoonline_Informazioni.Click
 
         Dim f As New frmGecoonline_Informazioni
         f.ShowDialog()
 
     End Sub
 
-    Private Sub mnuStatoServiziTalleRio_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuStatoServiziTalleRio_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuStatoServiziTalleRio.Click
 
         ' The log is cleared first so that the shown log contains only this download. If the
         ' download fails, nothing is refreshed or shown.
@@ -274,13 +274,13 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuGecoonline_Licenza_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuGecoonline_Licenza_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGecoonline_Licenza.Click
 
         MainGestoreServizi.ApriFormLicenzaServizio("ONL")
 
     End Sub
 
-    Private Sub mnuFiscali_GestisciF24_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuFiscali_GestisciF24_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFiscali_GestisciF24.Click
 
         Dim Messaggio As String
 
@@ -355,7 +355,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuImportaEON_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuImportaEON_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuImportaEON.Click
 
         Dim flusso As New CFlussoFatture
         flusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.EON
@@ -367,7 +367,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuFreccia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuFreccia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFreccia.Click
 
         Dim flussoTelematico As New CFlussiTelematici
         flussoTelematico.Origini.AggiungiNuovo(MainGestoreFlussiTelematici.GetCatalogoOrigine(eOrigineBollettinoTelematico.Freccia), -1, Nothing, True, Nothing, True)
@@ -378,7 +378,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuMisterDoc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuMisterDoc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMisterDoc.Click
 
         ' The document service is set to the same test-server choice as the service manager before
         ' its form opens.
@@ -389,7 +389,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuImportaUnogas_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuImportaUnogas_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuImportaUnogas.Click
 
         Dim flusso As New CFlussoFatture
         flusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.UNOGAS
@@ -401,14 +401,14 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuEccezioni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuEccezioni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEccezioni.Click
 
         Dim Eccezioni As New CEccezioni
         Eccezioni.RichiamaModifica(Me, Nothing)
 
     End Sub
 
-    Private Sub mnuImportaERRECI_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuImportaERRECI_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuImportaERRECI.Click
 
         Dim flusso As New CFlussoFatture
         flusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.ERRECI
@@ -420,7 +420,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuComuniStatiUfficiali_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuComuniStatiUfficiali_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuComuniStatiUfficiali.Click
 
         ' The list is expected next to the executable. When it is missing, the message shows the
         ' full path that was searched.
@@ -433,13 +433,13 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuBeniComuni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuBeniComuni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBeniComuni.Click
 
         Dim Beni As New CBeniComuni
         Beni.RichiamaModifica(Nothing, Nothing)
 
     End Sub
-    Private Sub mnuDatiMancanti_Click(sender As Object, e As EventArgs)
+    Private Sub mnuDatiMancanti_Click(sender As Object, e As EventArgs) Handles mnuDatiMancanti.Click
 
         Dim Dati As New CDatiMancanti
         Dati.RichiamaModifica(Nothing, Nothing)
@@ -512,7 +512,7 @@ Partial Public Class frmMain
     End Sub
     Sub FixDrataza()
     End Sub
-    Private Sub cmdTest2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdTest2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdTest2.Click
 
         If MainController().IsDebugging Then
             Dim Registrazione As CRegistrazioneContabile
@@ -521,13 +521,13 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub cmdGeCoonline_InviaRicevi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdGeCoonline_InviaRicevi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGeCoonline_InviaRicevi.Click
         ' The toolbar button reuses the menu handler, so both follow one path. PerformClick does
         ' nothing while the menu item is disabled.
         mnuGecoonline_InviaRicevi.PerformClick()
     End Sub
 
-    Private Sub mnuProdotto_Facebook_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuProdotto_Facebook_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuProdotto_Facebook.Click
 
         Process.Start("https://" & FunzioniGlobali.gConfigurazioneVersione.File.URL_Facebook)
 
@@ -539,7 +539,7 @@ Partial Public Class frmMain
     ''' then does the synchronisation run, so the site never receives names that were due to be
     ''' disabled.
     ''' </summary>
-    Private Sub mnuGecoonline_InviaRicevi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuGecoonline_InviaRicevi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGecoonline_InviaRicevi.Click
 
         'questa parte è eseguita qui, perchò l'aggiornamento deve essere effettuato PRIMA di sbloccare l'utenza online
         MainGecoonline().ResettaInviaRicevi()
@@ -589,7 +589,7 @@ Partial Public Class frmMain
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub mnuGecoonline_AccountOnline_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuGecoonline_AccountOnline_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGecoonline_AccountOnline.Click
 
         Dim AccountOnline As New CGecoonline_AnagraficheAbilitate
         AccountOnline.RichiamaModifica(Nothing, Nothing)
@@ -602,7 +602,7 @@ Partial Public Class frmMain
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub mnuGecoonline_EntraComeAmministratore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuGecoonline_EntraComeAmministratore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGecoonline_EntraComeAmministratore.Click
 
         Dim Elenco As New CPerCollection(True, Me, MainDB)
         Elenco.CaricaElementi(GetType(CAmministratore), "Elenco amministratori", False, TipoCaricamentoFigli.Delegato, Nothing, 0, True, True)
@@ -639,7 +639,7 @@ Partial Public Class frmMain
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub mnuResettaStatoServiziTalleRio_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuResettaStatoServiziTalleRio_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuResettaStatoServiziTalleRio.Click
 
         Dim ris As MsgBoxResult = MSMsgBox("Il programma annullerà tutte le personalizzazioni relative ai codici di abilitazione del servizi e cercherà di scaricare nuovamente" &
                                            " tutte le informazioni relative alla licenza d'uso del programma." & vbCrLf & vbCrLf &
@@ -660,21 +660,21 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuSmartcard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSmartcard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSmartcard.Click
 
         Dim SmartCards As New CSmartCards
         SmartCards.RichiamaModifica(Nothing, Nothing)
 
     End Sub
 
-    Private Sub mnuIAF_ImpostazioniGenerali_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuIAF_ImpostazioniGenerali_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuIAF_ImpostazioniGenerali.Click
 
         Dim Impostazioni As New CFattureTelematiche_ImpostazioniGlobali
         Impostazioni.RichiamaModifica(Me, Nothing)
 
     End Sub
 
-    Private Sub mnuIAF_Multidialogo_Impostazioni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuIAF_Multidialogo_Impostazioni_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuIAF_Multidialogo_Impostazioni.Click
 
         Dim Impostazioni As New CFattureTelematiche_Multidialogo_ImpostazioniGlobali
         Impostazioni.RichiamaModificaModale(Me, Nothing)

@@ -1,0 +1,42 @@
+Imports CrystalDecisions.CrystalReports.Engine
+
+''' <summary>
+''' Typed wrapper over rptADE_CodiceFiscale.rpt: Tax code requests to the revenue agency (frmOS_ADE_CodiceFiscale).
+''' The layout is not in the repository; with the report engine's stand-in the tables, subreports and
+''' objects below are those the callers fill, and any other name asked for is added when first used.
+''' </summary>
+Public Class rptADE_CodiceFiscale
+    Inherits ReportClass
+
+    Public Sub New()
+        MyBase.New
+    End Sub
+
+    Public Overrides Property ResourceName() As String
+        Get
+            Return "rptADE_CodiceFiscale.rpt"
+        End Get
+        Set(ByVal value As String)
+            'Do nothing
+        End Set
+    End Property
+
+    Public Overrides Property NewGenerator() As Boolean
+        Get
+            Return True
+        End Get
+        Set(ByVal value As Boolean)
+            'Do nothing
+        End Set
+    End Property
+
+    Public Overrides Property FullResourceName() As String
+        Get
+            Return "TalleRio.rptADE_CodiceFiscale.rpt"
+        End Get
+        Set(ByVal value As String)
+            'Do nothing
+        End Set
+    End Property
+
+End Class

@@ -1,0 +1,44 @@
+Imports CrystalDecisions.CrystalReports.Engine
+
+''' <summary>
+''' Typed wrapper over rptBollettinoFreccia.rpt: Bank payment slips with their barcode images (CGestoreFlussiTelematici).
+''' The layout is not in the repository; with the report engine's stand-in the tables, subreports and
+''' objects below are those the callers fill, and any other name asked for is added when first used.
+''' </summary>
+Public Class rptBollettinoFreccia
+    Inherits ReportClass
+
+    Public Sub New()
+        MyBase.New
+        Me.AddTable("bollettini")
+        Me.AddTable("immagini")
+    End Sub
+
+    Public Overrides Property ResourceName() As String
+        Get
+            Return "rptBollettinoFreccia.rpt"
+        End Get
+        Set(ByVal value As String)
+            'Do nothing
+        End Set
+    End Property
+
+    Public Overrides Property NewGenerator() As Boolean
+        Get
+            Return True
+        End Get
+        Set(ByVal value As Boolean)
+            'Do nothing
+        End Set
+    End Property
+
+    Public Overrides Property FullResourceName() As String
+        Get
+            Return "TalleRio.rptBollettinoFreccia.rpt"
+        End Get
+        Set(ByVal value As String)
+            'Do nothing
+        End Set
+    End Property
+
+End Class

@@ -1,0 +1,44 @@
+Imports CrystalDecisions.CrystalReports.Engine
+
+''' <summary>
+''' Typed wrapper over rptRiepilogoSituazionePersonale.rpt: Summary of a person's position (frmOS_RiepilogoSituazionePersonale).
+''' The layout is not in the repository; with the report engine's stand-in the tables, subreports and
+''' objects below are those the callers fill, and any other name asked for is added when first used.
+''' </summary>
+Public Class rptRiepilogoSituazionePersonale
+    Inherits ReportClass
+
+    Public Sub New()
+        MyBase.New
+        Me.AddTable("dati")
+        Me.AddTable("rptIntestazione.rpt", "intestazioni")
+    End Sub
+
+    Public Overrides Property ResourceName() As String
+        Get
+            Return "rptRiepilogoSituazionePersonale.rpt"
+        End Get
+        Set(ByVal value As String)
+            'Do nothing
+        End Set
+    End Property
+
+    Public Overrides Property NewGenerator() As Boolean
+        Get
+            Return True
+        End Get
+        Set(ByVal value As Boolean)
+            'Do nothing
+        End Set
+    End Property
+
+    Public Overrides Property FullResourceName() As String
+        Get
+            Return "TalleRio.rptRiepilogoSituazionePersonale.rpt"
+        End Get
+        Set(ByVal value As String)
+            'Do nothing
+        End Set
+    End Property
+
+End Class
