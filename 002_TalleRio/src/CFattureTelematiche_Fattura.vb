@@ -12,7 +12,7 @@ Public Class CFattureTelematiche_Fattura
     Private mDettagli As CPerDetails
     Private mPagamenti As CPerDetails
     Private mAllegati As CPerDetails
-    Private mLog As New List(Of GeCoWebScraping.CMessaggio)
+    Private mLog As New List(Of CMessaggio)
 
     Public Sub New()
         Dim vCampo As CField
@@ -1084,11 +1084,11 @@ Public Class CFattureTelematiche_Fattura
         End Get
     End Property
 
-    Public Property LOG As List(Of GeCoWebScraping.CMessaggio)
+    Public Property LOG As List(Of CMessaggio)
         Get
             Return mLog
         End Get
-        Set(value As List(Of GeCoWebScraping.CMessaggio))
+        Set(value As List(Of CMessaggio))
             mLog = value
         End Set
     End Property
@@ -1580,7 +1580,7 @@ Public Class CFattureTelematiche_Fattura
         Next
     End Sub
 
-    Public Sub InserisciAllegatiInRegistrazione(ByRef pRegistrazione As CRegistrazioneContabile, ByRef pAllegati As CPerCollection, ByRef pLog As List(Of GeCoWebScraping.CMessaggio), pGruppoLog As String)
+    Public Sub InserisciAllegatiInRegistrazione(ByRef pRegistrazione As CRegistrazioneContabile, ByRef pAllegati As CPerCollection, ByRef pLog As List(Of CMessaggio), pGruppoLog As String)
         For Each vAllegatoC In pAllegati
             Dim vAllegato = CType(vAllegatoC, CFattureTelematiche_Allegato)
             '4055

@@ -48,7 +48,7 @@ Partial Public Class frmMain
                 lOK = Await FunzioniEStampeBralaTix.Launcher_AggiornaDatiLicenza()
             End If
             If lOK Then
-                If FunzioniGlobali.gConfigurazioneVersione.File.Versione = CConfigurazioneVersione.eBrand.QuiCondominio AndAlso FunzioniEStampeBralaTix.MainInstaller().AnagraficaStudio.IsDemo Then
+                If FunzioniGlobali.gConfigurazioneVersione.File.Versione = eBrand.QuiCondominio AndAlso FunzioniEStampeBralaTix.MainInstaller().AnagraficaStudio.IsDemo Then
                     FunzioniGlobali.MSMsgBox("Codice licenza non presente: è necessario attivare un codice di licenza valido di " & FunzioniGlobali.gConfigurazioneVersione.File.Nome & ", impossibile accedere al programma.", Nothing, MsgBoxStyle.Critical, Nothing)
                     lOK = False
                 ElseIf lCodCliAttuale <> FunzioniEStampeBralaTix.MainInstaller().AnagraficaStudio.CodiceCliente Then

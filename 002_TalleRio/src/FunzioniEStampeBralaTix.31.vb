@@ -1,5 +1,5 @@
 Imports MessaggiTrayGeco
-Imports DalriNixCommon
+Imports TMaxCommon
 
 Partial Public Module FunzioniEStampeBralaTix
 #Region "Funzioni Launcher"

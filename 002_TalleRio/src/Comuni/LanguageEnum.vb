@@ -1,0 +1,4 @@
+''' <summary>Language of the words written by NumeroInLettere.</summary>
+Public Enum LanguageEnum
+    langItalian = 0
+End Enum
