@@ -26,7 +26,7 @@ namespace GecoWebScrapingClassi.Tests
                 var delega = Assert.Single(ambiente.Portale.Dati.Deleghe);
                 Assert.Equal("80012345676", delega.CodiceFiscaleCondominio);
                 Assert.Equal("RSSMRA80A01H501U", delega.CodiceFiscaleRappresentante);
-                var errore = Assert.Single(esito.listaEsitiSoggetti.Where(s => s.esito == EsitoOperazioneEnum.errore));
+                var errore = Assert.Single(esito.listaEsitiSoggetti, s => s.esito == EsitoOperazioneEnum.errore);
                 Assert.Equal("80012345670", errore.identificativoSoggetto);
                 Assert.Equal("", ambiente.Form.LastLoggedUserName);
             }

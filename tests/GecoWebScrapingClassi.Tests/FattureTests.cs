@@ -31,7 +31,7 @@ namespace GecoWebScrapingClassi.Tests
                 Assert.Equal("ASCENSORI ALFA SRL", prima.NomeFornitore);
                 Assert.Equal("M5UXCR1", prima.SdiFile);
                 Assert.Equal("CONDOMINIO VIA ROMA 1", prima.NomeCliente);
-                Assert.Equal("2025-02-10", prima.datiFatturaADE.numero == "12/A" ? prima.datiFatturaADE.data : null);
+                Assert.Equal("2025-02-10", prima.datiFatturaADE.data);
                 foreach (var f in gestore.listaFatture)
                 {
                     Assert.True(File.Exists(f.PercorsoFileXmlScaricato), f.PercorsoFileXmlScaricato);

@@ -6,6 +6,7 @@ using System.Threading;
 using System.Threading.Tasks;
 using GecoWebScraping.Classi;
 using PortaleAdE;
+using PortaleBancoPosta;
 using Xunit;
 
 namespace GecoWebScrapingClassi.Tests
@@ -75,6 +76,44 @@ namespace GecoWebScrapingClassi.Tests
                 CRigaTabellaCatasto riga = Assert.Single((List<CRigaTabellaCatasto>)u1.datoAggiuntivo);
                 Assert.Equal("BIANCHI", riga.cognome);
                 Assert.Equal(TipoErroreEnum.VerificaDatiCatastali_UI_NonEsistente, esito.listaEsitiSoggetti.Single(s => s.identificativoSoggetto == "U2").codiceErrore);
+            }
+        }
+
+        [Fact]
+        public async Task DownloadDatiBPIOLAsync_ScaricaIDocumentiDopoLAccessoDellUtente()
+        {
+            using (var ambiente = new CAmbienteProva())
+            using (var poste = new CPortaleBancoPosta(CDatiBancoPosta.Predefiniti()))
+            {
+                CIstanzaScraping.IndirizzoPortaleBancoPosta = poste.Indirizzo;
+                try
+                {
+                    var richiesta = new CBPIOLRichiesta();
+                    CBPIOLRichiestaCondominio condominio = richiesta.AggiungiCondominio("A0012345", "80012345676", "CONDOMINIO VIA ROMA 1");
+                    string estratto = System.IO.Path.Combine(ambiente.Cartella, "RH.txt"), lista896 = System.IO.Path.Combine(ambiente.Cartella, "896.txt");
+                    condominio.AggiungiContoCorrente(CDatiBancoPosta.IbanViaRoma, PosteBPIOLTipoDocumento.EstrattoDelConto, new DateTime(2025, 1, 15), new DateTime(2025, 2, 28), estratto);
+                    condominio.AggiungiContoCorrente896(CDatiBancoPosta.IbanViaRoma, PosteBPIOLTipoDocumento.Mod896, new DateTime(2025, 1, 1), new DateTime(2025, 2, 28), lista896, "DataContabile");
+                    Task<CEsitoOperazione> lavoro = ambiente.Form.DownloadDatiBPIOLAsync(richiesta, new CancellationTokenSource());
+
+                    // The user logs in in the browser window.
+                    Assert.True(await ambiente.Form.WaitForVisibility("#login", 30));
+                    await ambiente.Form.ImpostaTestoCampoForm("username", "studio.rossi");
+                    await ambiente.Form.ImpostaTestoCampoForm("password", "Poste.2025");
+                    await ambiente.Form.querySelectorAllClick("#accedi");
+                    CEsitoOperazione esito = await lavoro;
+
+                    Assert.True(esito.IsOk, esito.ToString());
+                    var risposta = (CBPIOLRisposta)esito.datoAggiuntivo;
+                    Assert.Equal(new[] { estratto, lista896 }, risposta.Condomini.Single().ContiCorrenti.Select(c => c.FileOutput).ToArray());
+                    string[] righe = System.IO.File.ReadAllLines(estratto);
+                    Assert.Equal("SALDO INIZIALE;15/01/2025;350.00", righe[0]);
+                    Assert.Equal("SALDO FINALE;28/02/2025;-460.00", righe.Last());
+                    Assert.Equal(2, System.IO.File.ReadAllLines(lista896).Length);
+                }
+                finally
+                {
+                    CIstanzaScraping.IndirizzoPortaleBancoPosta = "";
+                }
             }
         }
     }

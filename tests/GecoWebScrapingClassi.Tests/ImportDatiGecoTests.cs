@@ -106,5 +106,34 @@ namespace GecoWebScrapingClassi.Tests
                 Assert.Equal("400,00", ui[3]["mill_pr"]);
             }
         }
+
+        [Fact]
+        public async Task ImportazioneMrDoc_CompletaINominativiDalCatasto()
+        {
+            using (var ambiente = new CAmbienteProva())
+            {
+                var condominio = new CCondominio { codice = "C80012345676", c_fisc = "80012345676", comune = "ROMA", cap = "00100", provincia = "RM", sigla_provincia = "RM", codice_catastale_comune = "H501" };
+                var richiesta = new CReqImportDatiPerGeco
+                {
+                    TipoFile = OrigineDatiImportDatiGecoEnum.DaFileMrDoc,
+                    PercorsoFileDaImportare = "dettaglio.xlsx",
+                    Condomini = new List<CCondominio> { condominio },
+                    Dettagli = new List<CRigaDettaglioExcelMrDoc>
+                    {
+                        new CRigaDettaglioExcelMrDoc { Foglio = "12", Particella = "345", Sub = "1", CodiceFiscale = "BNCLGU75C12F205Q", Titolarita = "Proprieta' per 1/1", Cognome = "BIANCO", Nome = "L.", PercentualeProprieta = 100m, Indirizzo = "VIA ROMA", Civico = "1", Piano = "2" },
+                    },
+                };
+                CEsitoOperazione esito = await new CGestoreImportDatiGeco(ambiente.Form).ImportazioneDatiDaAltroGestionale(richiesta,
+                    CAmbienteProva.Utente, CAmbienteProva.Password, CAmbienteProva.Pin, "", "", "", false, false, CancellationToken.None);
+
+                Assert.True(esito.IsOk, esito.ToString());
+                string cartella = (string)esito.datoAggiuntivo;
+                Assert.True(File.Exists(Path.Combine(cartella, "verifica_catasto_result.json")));
+                var nominativo = Assert.Single(LeggiCsv(Path.Combine(cartella, "nominativi.csv")));
+                Assert.Equal("BIANCHI LUIGI", nominativo["RagioneSociale"]);
+                Assert.Equal("1 - Piano: 2", nominativo["NumeroCivico"]);
+                Assert.Equal("100,00", Assert.Single(LeggiCsv(Path.Combine(cartella, "ui.csv")))["percent_reg"]);
+            }
+        }
     }
 }

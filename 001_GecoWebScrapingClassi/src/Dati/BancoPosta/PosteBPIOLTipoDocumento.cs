@@ -1,0 +1,10 @@
+namespace GecoWebScraping.Classi
+{
+    /// <summary>Documents that can be downloaded for a BancoPosta account.</summary>
+    public enum PosteBPIOLTipoDocumento
+    {
+        EstrattoDelConto = 0,
+        ListaMovimenti = 1,
+        Mod896 = 2,
+    }
+}
