@@ -731,7 +731,7 @@ Public Class CContatore_Lettura
 #End Region
 
 #Region ""
-  Public Overloads Overrides Sub RichiamaModifica(Optional vSender As Object = Nothing, Optional vCallerObject As Object = Nothing)
+  Public Overloads Overrides Sub RichiamaModifica(vSender As Object, vCallerObject As Object)
     ' A new reading with no exercise set must choose one first. With exactly one exercise for
     ' the condominium it is taken directly, otherwise the user picks one. If nothing is picked,
     ' the editor is not opened.

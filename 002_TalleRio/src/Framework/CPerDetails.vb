@@ -1,0 +1,143 @@
+''' <summary>
+''' I figli di un elemento di una classe (un dettaglio): si caricano con i legami (ListaJoins: campo
+''' del figlio = campo del padre) più i filtri, al primo accesso se AutoCaricamento. I nuovi figli
+''' ricevono i valori dei legami; si salvano col padre (Persisti con vAncheFigli).
+''' </summary>
+Public Class CPerDetails
+    Inherits CPerDetail
+
+    Private fCaricato As Boolean
+    Private fListaProcedure As CPerProcedureList
+
+    Public Property ParentElement As CPerElement
+    Public Property ListaJoins As CPerListaJoins
+    Public Property AutoOrdinamentoIniziale As Boolean
+    Public Property IgnoraInPassaggioConsegne As Boolean
+    Public Property NonEliminare As Boolean
+    ''' <summary>Numero minimo e massimo di figli (0 = nessun limite).</summary>
+    Public Property Minimo As Integer
+    Public Property Massimo As Integer
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(vOwnsObjects As Boolean, vCallerNuovaIstanza As Object, vGestore As CGestoreDB)
+        MyBase.New(vOwnsObjects, vCallerNuovaIstanza, vGestore)
+        If TypeOf vCallerNuovaIstanza Is CPerElement Then ParentElement = CType(vCallerNuovaIstanza, CPerElement)
+    End Sub
+
+    Public ReadOnly Property ListaProcedure As CPerProcedureList
+        Get
+            If fListaProcedure Is Nothing Then fListaProcedure = New CPerProcedureList
+            Return fListaProcedure
+        End Get
+    End Property
+
+    Friend ReadOnly Property IsCaricato As Boolean
+        Get
+            Return fCaricato
+        End Get
+    End Property
+
+    Friend Sub SegnaDaRicaricare()
+        fCaricato = False
+    End Sub
+
+    Protected Overrides Function DeveAutoCaricarsi() As Boolean
+        Return AutoCaricamento AndAlso Not fCaricato AndAlso ParentElement IsNot Nothing AndAlso ParentElement.Id <> 0 AndAlso ClasseElementi IsNot Nothing
+    End Function
+
+    Protected Overrides Sub PrimaDiAggiungere()
+        AssicuraCaricamento()
+    End Sub
+
+    Protected Overrides Sub DopoCaricamento()
+        fCaricato = True
+    End Sub
+
+    Protected Overrides Function CondizioniAggiuntive(vTabella As String) As String
+        If ListaJoins Is Nothing OrElse ListaJoins.Count = 0 Then Return ""
+        Dim vParti As New List(Of String)
+        For Each vJoin As CPerJoin In ListaJoins
+            Dim vCampo As CField = vJoin.CampoPadre
+            Dim v As Object = vJoin.ValorePadre
+            Dim vValore As String
+            If vCampo IsNot Nothing AndAlso vCampo.IsStringField Then
+                vValore = GestoreDb.SqlString(v)
+            Else
+                vValore = CGestoreDB.NumeroSql(v)
+            End If
+            vParti.Add("(" & vTabella & "." & vJoin.CampoFiglio & " = " & vValore & ")")
+        Next
+        Return String.Join(" AND ", vParti)
+    End Function
+
+    Private Sub ImpostaLegami(vEl As CPerElement, vSegnaModifica As Boolean)
+        If ListaJoins Is Nothing Then Return
+        For Each vJoin As CPerJoin In ListaJoins
+            Dim vCampo As CField = vEl.getCampo(vJoin.CampoFiglio)
+            If vCampo Is Nothing Then Continue For
+            Dim v As Object = CGestoreDB.ValoreDaDb(vCampo, vJoin.ValorePadre)
+            If Not Object.Equals(vCampo.ValoreMemorizzato, v) Then vCampo.ImpostaValore(v, vSegnaModifica)
+        Next
+    End Sub
+
+    Protected Overrides Sub ElementoAggiunto(vElemento As CPerElement, vNuovo As Boolean)
+        ImpostaLegami(vElemento, False)
+        fCaricato = True
+        If ParentElement IsNot Nothing Then ParentElement.SegnaDettagliModificati()
+    End Sub
+
+    Protected Overrides Sub ElementoInvalidato(vEl As CPerElement)
+        If ParentElement IsNot Nothing Then ParentElement.SegnaDettagliModificati()
+    End Sub
+
+    Protected Overrides Sub PreparaPersistenzaElemento(vEl As CPerElement)
+        ImpostaLegami(vEl, True)
+    End Sub
+
+    ''' <summary>Rilegge i figli dal database (nessuno se il padre non è ancora salvato).</summary>
+    Public Overrides Sub Ricarica(Optional vSender As Object = Nothing, Optional p2 As Boolean = False)
+        If ParentElement IsNot Nothing AndAlso ParentElement.Id = 0 AndAlso ListaJoins IsNot Nothing AndAlso ListaJoins.Count > 0 Then
+            fElementi.Clear()
+            fCaricato = True
+            Return
+        End If
+        MyBase.Ricarica(vSender, p2)
+    End Sub
+
+    ''' <summary>True se ci sono figli nuovi, modificati o invalidati.</summary>
+    Friend Function CiSonoModifiche() As Boolean
+        For Each vEl As CPerElement In fElementi
+            If Not vEl.Valido OrElse vEl.ForzaPersistenza OrElse Not (vEl.State = PerState.psNoModificato OrElse vEl.State = PerState.psPersistente OrElse vEl.State = PerState.psCancellato) Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>Il figlio predefinito (campo Predefinito), o il primo.</summary>
+    Public Function Predefinito() As CPerElement
+        For Each vEl As CPerElement In Me
+            If vEl.GetPredefinito() Then Return vEl
+        Next
+        Return If(Count > 0, Item(0), Nothing)
+    End Function
+
+    ''' <summary>Aggiunge copie (nuove) dei figli di vDa.</summary>
+    Public Sub ClonaElementi(vDa As CPerDetails)
+        If vDa Is Nothing Then Return
+        Dim vJoin As String = ""
+        If vDa.ListaJoins IsNot Nothing AndAlso vDa.ListaJoins.Count > 0 Then vJoin = vDa.ListaJoins(0).CampoFiglio
+        For Each vEl As CPerElement In vDa
+            If Not vEl.Valido Then Continue For
+            Dim vCopia As CPerElement = CGestoreDB.CreaIstanza(vEl.GetType)
+            vEl.Clona(False, vCopia, vJoin, True)
+            AggiungiNuovo(vCopia)
+        Next
+    End Sub
+
+    ''' <summary>Il pulsante "aggiungi" dell'editor: la base aggiunge un nuovo figlio.</summary>
+    Public Overridable Sub AggiungiCalcolato(vSender As Object)
+        AggiungiNuovo()
+    End Sub
+
+End Class

@@ -1,0 +1,159 @@
+''' <summary>
+''' Campo di collegamento: la colonna contiene l'Id di un elemento di ClasseElemento, caricato al
+''' primo accesso a LinkedElement. Con ClasseElemento Nothing e tipo testo il collegamento è
+''' polimorfo e la colonna contiene "Id-NomeClasse".
+''' </summary>
+Public Class CPerLinkField
+    Inherits CPerField
+
+    Private fClasseElemento As Type
+    Private fOggettoFiltro As Object
+    Private fLinkedElement As CPerElement
+
+    Public Property NomeCollezioneGlobale As String = ""
+
+    Public Sub New(vNome As String, vTipo As PerFieldType, vClasse As Type)
+        MyBase.New(vNome, vTipo)
+        fClasseElemento = vClasse
+    End Sub
+
+    Public Overrides ReadOnly Property Linker As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property IsLinkerTestuale As Boolean
+        Get
+            Return fClasseElemento Is Nothing AndAlso IsStringField
+        End Get
+    End Property
+
+    Public Overrides Property ClasseElemento As Type
+        Get
+            Return fClasseElemento
+        End Get
+        Set(value As Type)
+            fClasseElemento = value
+            fLinkedElement = Nothing
+        End Set
+    End Property
+
+    ''' <summary>I filtri (CPerListaFiltriSql) dati alla creazione del campo.</summary>
+    Public Overrides Property OggettoFiltro As Object
+        Get
+            Return fOggettoFiltro
+        End Get
+        Set(value As Object)
+            fOggettoFiltro = value
+        End Set
+    End Property
+
+    Friend Overrides Sub ImpostaValore(value As Object, vSegnaModifica As Boolean)
+        MyBase.ImpostaValore(value, vSegnaModifica)
+        If fLinkedElement IsNot Nothing AndAlso Not CorrispondeAlValore(fLinkedElement) Then fLinkedElement = Nothing
+    End Sub
+
+    Private Function CorrispondeAlValore(vEl As CPerElement) As Boolean
+        If IsLinkerTestuale Then Return AsString = TestoCollegamento(vEl)
+        Return vEl.Id = AsInteger
+    End Function
+
+    Private Shared Function TestoCollegamento(vEl As CPerElement) As String
+        Return vEl.Id & "-" & vEl.GetType.Name
+    End Function
+
+    ''' <summary>L'elemento collegato, caricato dall'Id alla prima lettura; Nothing se non c'è.</summary>
+    Public Overrides Property LinkedElement As Object
+        Get
+            If fLinkedElement IsNot Nothing Then
+                If fLinkedElement.Id = 0 OrElse CorrispondeAlValore(fLinkedElement) Then Return fLinkedElement
+                fLinkedElement = Nothing
+            End If
+            fLinkedElement = CaricaElementoCollegato()
+            Return fLinkedElement
+        End Get
+        Set(value As Object)
+            Dim vEl As CPerElement = TryCast(value, CPerElement)
+            fLinkedElement = vEl
+            If vEl Is Nothing Then
+                If IsStringField Then MyBase.ImpostaValore("", True) Else MyBase.ImpostaValore(0, True)
+            ElseIf IsLinkerTestuale Then
+                MyBase.ImpostaValore(TestoCollegamento(vEl), True)
+            ElseIf IsStringField Then
+                MyBase.ImpostaValore(CStr(vEl.Id), True)
+            Else
+                MyBase.ImpostaValore(vEl.Id, True)
+            End If
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Riporta nella colonna l'Id dell'elemento collegato, che può essere stato salvato dopo
+    ''' l'assegnazione.
+    ''' </summary>
+    Friend Sub AllineaIdCollegato()
+        If fLinkedElement IsNot Nothing AndAlso fLinkedElement.Id <> 0 AndAlso Not CorrispondeAlValore(fLinkedElement) Then
+            Dim vEl As CPerElement = fLinkedElement
+            LinkedElement = vEl
+        End If
+    End Sub
+
+    Private Function CaricaElementoCollegato() As CPerElement
+        Dim vClasse As Type = fClasseElemento
+        Dim vId As Integer
+        If IsLinkerTestuale Then
+            Dim vTesto As String = AsString
+            Dim vPos As Integer = vTesto.IndexOf("-")
+            If vPos <= 0 Then Return Nothing
+            vId = CInt(Val(vTesto.Substring(0, vPos)))
+            vClasse = CGestoreDB.TrovaTipoElemento(vTesto.Substring(vPos + 1))
+        Else
+            vId = AsInteger
+        End If
+        If vId = 0 OrElse vClasse Is Nothing Then Return Nothing
+        Dim vInCache As CPerElement = FunzioniEStampeBralaTix.MainGarbage.Trova(vClasse, vId)
+        If vInCache IsNot Nothing Then Return vInCache
+        Dim vDb As CGestoreDB = If(ParentElement IsNot Nothing, ParentElement.GestoreDb, FunzioniEStampeBralaTix.MainDB)
+        If NomeCollezioneGlobale <> "" Then
+            Dim vColl As CPerCollection = vDb.TrovaCollezioneGlobale(NomeCollezioneGlobale)
+            If vColl IsNot Nothing Then
+                Dim vTrovato As CPerElement = vColl.TrovaConId(vId)
+                If vTrovato IsNot Nothing Then Return vTrovato
+            End If
+        End If
+        Return vDb.CaricaOggettoDaCampoNumerico(vClasse, "id", vId)
+    End Function
+
+    Private fScelte As CPerCollection
+
+    ''' <summary>
+    ''' Le scelte possibili: la collezione impostata, o la collezione globale indicata, o la tabella
+    ''' collegata con i filtri del campo. Impostarla a Nothing la fa ricostruire.
+    ''' </summary>
+    Public Overrides Property ScegliDaCollection As CPerCollection
+        Get
+            If fScelte IsNot Nothing Then Return fScelte
+            Dim vDb As CGestoreDB = If(ParentElement IsNot Nothing, ParentElement.GestoreDb, FunzioniEStampeBralaTix.MainDB)
+            If NomeCollezioneGlobale <> "" Then
+                Dim vGlob As CPerCollection = vDb.TrovaCollezioneGlobale(NomeCollezioneGlobale)
+                If vGlob IsNot Nothing Then Return vGlob
+            End If
+            If fClasseElemento Is Nothing Then Return Nothing
+            Dim vColl As New CPerCollection(fClasseElemento, ParentElement, vDb)
+            Dim vFiltri As CPerListaFiltriSql = TryCast(fOggettoFiltro, CPerListaFiltriSql)
+            If vFiltri IsNot Nothing Then
+                For Each vFiltro As CPerFiltro In vFiltri
+                    vColl.ListaCondizioni.Add(vFiltro)
+                Next
+            End If
+            vColl.Carica()
+            fScelte = vColl
+            Return vColl
+        End Get
+        Set(value As CPerCollection)
+            fScelte = value
+        End Set
+    End Property
+
+End Class
