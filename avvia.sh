@@ -1,0 +1,14 @@
+#!/usr/bin/env bash
+# Starts TalleRio as a new user would: PostgreSQL, the services/licence server stand-in on 127.0.0.1:18080,
+# then the program under Mono (under Xvfb when there is no display).
+set -euo pipefail
+cd "$(dirname "$0")"
+service postgresql start >/dev/null
+su postgres -c "psql -qc \"ALTER USER postgres PASSWORD 'postgres'\"" >/dev/null
+dotnet build TalleRio.sln -v q -nologo >/dev/null
+mkdir -p /tmp/tallerio-servizi
+mono stubs/ServiziServer/bin/Debug/net48/ServiziServer.exe 18080 --dati /tmp/tallerio-servizi &
+trap 'kill $!' EXIT
+export MONO_IOMAP=all LANG=it_IT.UTF-8
+exe=002_TalleRio/src/bin/Debug/net48/TalleRio.exe
+if [ -n "${DISPLAY:-}" ]; then mono "$exe" "$@"; else xvfb-run -a mono "$exe" "$@"; fi
