@@ -95,7 +95,7 @@ Public Class CAmministratore
         End If
         If pIncludiNonPEC Then
             Dim vEmailNonPEC = New CPerCollection(GetType(CEmail_Account))
-            vEmailNonPEC.AggiungiSottoCollezione(AccountEmail.TrovaDalValoreDelCampo("PEC", "N"))
+            vEmailNonPEC.AggiungiSottoCollezione(AccountEmail.TrovaDalValoreDelCampo("Is_PEC", "N"))
             If vEmailNonPEC.Count > 0 Then
                 Return vEmailNonPEC(0)
             End If

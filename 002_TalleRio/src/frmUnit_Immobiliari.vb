@@ -516,7 +516,7 @@ Public Class frmUnitàImmobiliari
       For Each pPonteQuotaUI In pUI.QuotePonte
         If pPonteQuotaUI.DataFine = Date.MinValue Then
           pTestoRecapito = ""
-          For Each pRecapito In Recapiti_GetPerTipo(pPonteQuotaUI.LinkAnagrafica.Recapiti)
+          For Each pRecapito In Recapiti_GetPerTipo(pPonteQuotaUI.LinkAnagrafica.Recapiti, "")
             If pRecapito.ValoreVoce <> "" Then
               pTestoRecapito = Txt_ConcatenaStringa(pTestoRecapito, pRecapito.ValoreVoce, ", ")
             End If

@@ -1,0 +1,46 @@
+''' <summary>
+''' Legame fra una scheda anagrafica e un suo conto corrente (tabella PontiAnagraficheConti).
+''' </summary>
+Public Class CPonteAnagraficaConto
+    Inherits CPerElement
+
+    Public Sub New()
+        MyBase.New()
+        NomeTabella = "PontiAnagraficheConti"
+        DescrizioneTabella = "Conti correnti delle anagrafiche"
+        NomeSingolo = "Conto corrente dell'anagrafica"
+        NomeSequence = "Seq" & NomeTabella
+
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Anagrafica", PerFieldType.ftInteger, GetType(CAnagrafica), "Anagrafica", 0, False, False, 0, "", "")
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Conto", PerFieldType.ftInteger, GetType(CContoCorrente), "Conto corrente", 0, False, False, 0, "", "")
+    End Sub
+
+    Public Property LinkAnagrafica As CAnagrafica
+        Get
+            Return DirectCast(getCampo("Id_Anagrafica"), CPerLinkField).LinkedElement
+        End Get
+        Set(value As CAnagrafica)
+            DirectCast(getCampo("Id_Anagrafica"), CPerLinkField).LinkedElement = value
+        End Set
+    End Property
+
+    Public Property LinkConto As CContoCorrente
+        Get
+            Return DirectCast(getCampo("Id_Conto"), CPerLinkField).LinkedElement
+        End Get
+        Set(value As CContoCorrente)
+            DirectCast(getCampo("Id_Conto"), CPerLinkField).LinkedElement = value
+        End Set
+    End Property
+
+    Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
+        If AssignedAndSet(LinkConto) Then Return LinkConto.CreaDescrizioneBreve(vFromEditor)
+        Return MyBase.CreaDescrizioneBreve(vFromEditor)
+    End Function
+
+    Public Overrides Function CreaDescrizioneLunga(Optional vFromEditor As Boolean = False) As String
+        If AssignedAndSet(LinkConto) Then Return LinkConto.CreaDescrizioneLunga(vFromEditor)
+        Return MyBase.CreaDescrizioneLunga(vFromEditor)
+    End Function
+
+End Class

@@ -1,0 +1,67 @@
+''' <summary>
+''' Legame fra un condominio e un suo conto corrente (tabella PontiCondominiConti). Ogni esercizio usa
+''' i conti del condominio attraverso un CPonteEsercizioConto.
+''' </summary>
+Public Class CPonteCondominioConto
+    Inherits CPerElement
+
+    Public Sub New()
+        MyBase.New()
+        NomeTabella = "PontiCondominiConti"
+        DescrizioneTabella = "Conti correnti dei condomini"
+        NomeSingolo = "Conto corrente del condominio"
+        NomeSequence = "Seq" & NomeTabella
+
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Condominio", PerFieldType.ftInteger, GetType(CCondominio), "Condominio", 0, False, False, 0, "", "")
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Conto", PerFieldType.ftInteger, GetType(CContoCorrente), "Conto corrente", 0, False, False, 0, "", "")
+        ElencoCampi.CreaEAggiungiCampo("Attivo", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "", Nothing, "")
+    End Sub
+
+    Public Property Attivo As Boolean
+        Get
+            Return getCampo("Attivo").AsBoolean
+        End Get
+        Set(value As Boolean)
+            getCampo("Attivo").AsBoolean = value
+        End Set
+    End Property
+
+    Public Property LinkCondominio As CCondominio
+        Get
+            Return DirectCast(getCampo("Id_Condominio"), CPerLinkField).LinkedElement
+        End Get
+        Set(value As CCondominio)
+            DirectCast(getCampo("Id_Condominio"), CPerLinkField).LinkedElement = value
+        End Set
+    End Property
+
+    Public Property LinkConto As CContoCorrente
+        Get
+            Return DirectCast(getCampo("Id_Conto"), CPerLinkField).LinkedElement
+        End Get
+        Set(value As CContoCorrente)
+            DirectCast(getCampo("Id_Conto"), CPerLinkField).LinkedElement = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Aggiunge il conto ai conti dell'esercizio (un nuovo CPonteEsercizioConto attivo) e lo restituisce.
+    ''' </summary>
+    Public Function CreaContoEsercizio(ByVal pEsercizio As CEsercizio) As CPonteEsercizioConto
+        Dim vPonte As CPonteEsercizioConto = pEsercizio.ContiEsercizio.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+        vPonte.LinkContoCondominio = Me
+        vPonte.Attivo = True
+        Return vPonte
+    End Function
+
+    Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
+        If AssignedAndSet(LinkConto) Then Return LinkConto.CreaDescrizioneBreve(vFromEditor)
+        Return MyBase.CreaDescrizioneBreve(vFromEditor)
+    End Function
+
+    Public Overrides Function CreaDescrizioneLunga(Optional vFromEditor As Boolean = False) As String
+        If AssignedAndSet(LinkConto) Then Return LinkConto.CreaDescrizioneLunga(vFromEditor)
+        Return MyBase.CreaDescrizioneLunga(vFromEditor)
+    End Function
+
+End Class
