@@ -1,0 +1,12 @@
+''' <summary>
+''' L'editor di CSchedeLavori: quello generico costruito dalla dichiarazione dell'elemento (CreaForm lo
+''' sceglie per nome); ha un tipo proprio perché la scelta dei nominativi (frmSceltaAnagrafica)
+''' riconosce da quale maschera è chiamata.
+''' </summary>
+Public Class frmSchedeLavori
+    Inherits frmEditorGenerico
+
+    Public Sub New()
+        MyBase.New()
+    End Sub
+End Class
