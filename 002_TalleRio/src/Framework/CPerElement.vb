@@ -505,6 +505,7 @@ Public Class CPerElement
         End Try
         ForzaPersistenza = False
         SetState(PerState.psNoModificato)
+        If GestisciAgenda AndAlso vDaScrivere Then FunzioniEStampeBralaTix.MainAgenda.AggiornaAgendaDi(Me, vSender)
         If fEventManager IsNot Nothing AndAlso fEventManager.OnAfterPersist IsNot Nothing Then fEventManager.OnAfterPersist.Invoke(Me)
         Return SqlRisultato.srOk
     End Function
