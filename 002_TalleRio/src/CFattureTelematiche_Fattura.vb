@@ -1155,7 +1155,7 @@ Public Class CFattureTelematiche_Fattura
             Me.LinkDistribuzioneSpesa_Personale.ForzaStato(PerState.psNoModificato)
         ElseIf AssignedAndSet(Me.LinkDistribuzioneSpesa_Condominiale.LinkRegolaScelta) Then
             Me.LinkDistribuzioneSpesa_Condominiale.Importo = pImporto
-            Me.LinkDistribuzioneSpesa_Condominiale.ApplicaRegola()
+            Me.LinkDistribuzioneSpesa_Condominiale.ApplicaRegola(Nothing)
             Me.LinkDistribuzioneSpesa_Condominiale.ForzaStato(PerState.psNoModificato)
         End If
 

@@ -1117,7 +1117,7 @@ Public Class CGestoreFattureTelematiche
                 ' same object, so the list holds the original invoices.
                 If vFattura.DatoElaborabile Then
                     vColl.AggiungiNuovo(CreaImpostazioneDaFattura(vFattura))
-                    vFattura.CreaRipartizioneDaDettagli(vFattura.LinkDistribuzioneSpesa_Condominiale)
+                    vFattura.CreaRipartizioneDaDettagli(vFattura.LinkDistribuzioneSpesa_Condominiale, True)
                 End If
             Next
 
@@ -1647,7 +1647,7 @@ Public Class CGestoreFattureTelematiche
                 ' F24 records are not refilled from the stored registration, because their amounts
                 ' and date come from the payments.
                 If Partner <> eFattureTelematiche_Partner.CAF_Pagamenti_F24 Then
-                    pFattura.ImportaDaRendiconto(pFattura.LinkRegistrazioneContabile)
+                    pFattura.ImportaDaRendiconto(pFattura.LinkRegistrazioneContabile, False)
                 End If
             Else
                 If Not AssignedAndSet(pFattura.LinkCondominio) Then
@@ -1731,7 +1731,7 @@ Public Class CGestoreFattureTelematiche
                             ' the rule splits it.
                             pFattura.LinkDistribuzioneSpesa_Condominiale.Importo = pFattura.ImportoNetto
                             pFattura.LinkDistribuzioneSpesa_Condominiale.LinkRegolaScelta = vRegRipartizione
-                            pFattura.LinkDistribuzioneSpesa_Condominiale.ApplicaRegola()
+                            pFattura.LinkDistribuzioneSpesa_Condominiale.ApplicaRegola(Nothing)
                             ' Forcing the unmodified state means this preview distribution is not
                             ' counted as a pending change of its own.
                             pFattura.LinkDistribuzioneSpesa_Condominiale.ForzaStato(PerState.psNoModificato)
@@ -1863,7 +1863,7 @@ Public Class CGestoreFattureTelematiche
                         vTxtDettaglio = FormattaValuta(vFatt.ImportoTotale, True, 0, " ")
                     End If
 
-                    vTxtDettaglio &= " - " & vFatt.GetDescrizioneRiferimento()
+                    vTxtDettaglio &= " - " & vFatt.GetDescrizioneRiferimento(False)
 
                     'Memorizza le fatture/spesa
                     If vFatt.Partner = eFattureTelematiche_Partner.CAF_Pagamenti_F24 Then
