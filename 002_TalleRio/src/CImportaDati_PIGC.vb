@@ -100,7 +100,7 @@ Partial Public Class CImportaDati_PIGC
     Public Overrides Function ImportaDatiSpecifici(ByVal pGruppoLogRisultato As String) As Boolean
 
         ' The condominium name is used as the log group for fetching the fiscal year.
-        Dim lNomeCondominio As String = LinkCondominio.Nome
+        Dim lNomeCondominio As String = If(LinkCondominio Is Nothing, "", LinkCondominio.Nome)
 
         ' Dati relativi al Condominio
         If FileCondomini <> "" Then
@@ -465,11 +465,11 @@ Partial Public Class CImportaDati_PIGC
 
                         ' Tables already present and left untouched by the file are not saved or
                         ' counted.
-                        If lTabellaMillesimale.State <> Enumerators.PerState.psNoModificato Then
+                        If lTabellaMillesimale.State <> PerState.psNoModificato Then
 
                             Select Case lTabellaMillesimale.Persisti(True)
 
-                                Case Returns.TipoRisultatoPersisti.Ok
+                                Case SqlRisultato.srOk
                                     lNumRecTotInseriti += 1
 
 

@@ -26,7 +26,7 @@ Public Class CProgressoOperazione
         End Get
     End Property
 
-    Public Sub Inizializza(pApriNuovaProgressBar As Boolean, pMinimo As Integer, pMassimo As Integer, pValoreRefresh As Integer, Optional pPuòAnnullare As Boolean = False,
+    Public Sub Inizializza(Optional pApriNuovaProgressBar As Boolean = True, Optional pMinimo As Integer = 0, Optional pMassimo As Integer = 100, Optional pValoreRefresh As Integer = 1, Optional pPuòAnnullare As Boolean = False,
                            Optional pDelegatoAnnullamento As DelegatoAnnullamentoProgressoOperazione = Nothing, Optional pTopMost As Boolean = False, Optional pMDIParent As Form = Nothing,
                            Optional pAllineamento As ContentAlignment = ContentAlignment.MiddleCenter)
         If pApriNuovaProgressBar OrElse mFrmProgressBar Is Nothing Then

@@ -67,7 +67,7 @@ Partial Public Module mMSPatch
         ' Catalogo is reused from here on, since the domain entry is no longer needed once the
         ' sub-domain exists.
         Catalogo = CatalogoGlobale_Crea("TipiStatoNonConformità", "Aperta", "Aperta", True, Nothing, False,
-                                        vDescrizioneBreve:="AP")
+                                        pValore:="AP")
         If Not Assigned(Catalogo) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Eccezioni: TipiStatoNonConformità 'AP' ", "Patch")
             Exit Function
@@ -82,14 +82,14 @@ Partial Public Module mMSPatch
 
         ' No existing history row is given this state; it has no backfill.
         Catalogo = CatalogoGlobale_Crea("TipiStatoNonConformità", "Parziale", "Parziale", True, Nothing, False,
-                                        vDescrizioneBreve:="PAR")
+                                        pValore:="PAR")
         If Not Assigned(Catalogo) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Eccezioni: TipiStatoNonConformità 'INC' ", "Patch")
             Exit Function
         End If
 
         Catalogo = CatalogoGlobale_Crea("TipiStatoNonConformità", "Chiusa", "Chiusa", True, Nothing, False,
-                                        vDescrizioneBreve:="CHI")
+                                        pValore:="CHI")
         If Not Assigned(Catalogo) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Eccezioni: TipiStatoNonConformità 'CHI' ", "Patch")
             Exit Function
@@ -158,19 +158,19 @@ Partial Public Module mMSPatch
         ' The result is tested but not kept, so Catalogo still holds the domain entry when the
         ' second sub-domain lookup uses its Descrizione.
         If Not Assigned(CatalogoGlobale_Crea("TipiEccezioni", "INVSOLL", "Invio sollecito", True, Nothing, False,
-                                             vDescrizioneBreve:=1)) Then
+                                             pValore:=1)) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Eccezioni: TipiEccezioni 'SOLL' ", "Patch")
             Exit Function
         End If
 
         If Not Assigned(CatalogoGlobale_Crea("TipiEccezioni", "CREAINC", "Creazione incasso", True, Nothing, False,
-                                             vDescrizioneBreve:=2)) Then
+                                             pValore:=2)) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Eccezioni: TipiEccezioni 'INC' ", "Patch")
             Exit Function
         End If
 
         If Not Assigned(CatalogoGlobale_Crea("TipiEccezioni", "PAGFORN", "Pagamento fornitore", True, Nothing, False,
-                                             vDescrizioneBreve:=3)) Then
+                                             pValore:=3)) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Eccezioni: TipiEccezioni 'PAGFORN' ", "Patch")
             Exit Function
         End If
@@ -197,13 +197,13 @@ Partial Public Module mMSPatch
         End If
 
         If Not Assigned(CatalogoGlobale_Crea("AzioniEccezioni", "AVV", "Avviso semplice", True, Nothing, False,
-                                             vDescrizioneBreve:=0)) Then
+                                             pValore:=0)) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Eccezioni: TipiEccezioni 'AVV' ", "Patch")
             Exit Function
         End If
 
         If Not Assigned(CatalogoGlobale_Crea("AzioniEccezioni", "BLOC", "Blocca operazione", True, Nothing, False,
-                                             vDescrizioneBreve:=20)) Then
+                                             pValore:=20)) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Eccezioni: TipiEccezioni 'BLOC' ", "Patch")
             Exit Function
         End If
@@ -218,14 +218,14 @@ Partial Public Module mMSPatch
         Dim Catalogo As CCatalogo
 
         Catalogo = CatalogoGlobale_Crea("TipiLettereSollecito", "AVV", "Pratica all'avvocato", True, Nothing, False,
-                                             vDescrizioneBreve:="AVV")
+                                             pValore:="AVV")
         If Not Assigned(Catalogo) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo solleciti: 'AVV' ", "Patch")
             Exit Function
         End If
 
         Catalogo = CatalogoGlobale_Crea("TipiLettereSollecito", "ING", "Decreto ingiuntivo", True, Nothing, False,
-                                             vDescrizioneBreve:="ING")
+                                             pValore:="ING")
         If Not Assigned(Catalogo) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo solleciti: 'ING' ", "Patch")
             Exit Function
@@ -285,8 +285,8 @@ Partial Public Module mMSPatch
         Dim rValue As SqlRisultato = SqlRisultato.srNonEseguito
         Dim Catalogo As CCatalogo
 
-        Catalogo = CatalogoGlobale_Crea(vDominio:="TipiPagamento", vValore:="RD",
-                                             vDescrizione:="Rimessa diretta")
+        Catalogo = CatalogoGlobale_Crea(pNomeCollezione:="TipiPagamento", pDescrizioneBreve:="RD",
+                                             pDescrizione:="Rimessa diretta")
         If Assigned(Catalogo) Then
             rValue = SqlRisultato.srOk
         End If
@@ -445,23 +445,23 @@ Partial Public Module mMSPatch
     Public Function PatchAggiornaCatalogoMultidialogo_Vettori(ByRef vSender As Object, vCheckList As CheckedListBox) As Boolean
         Dim Catalogo As CCatalogo
 
-        Catalogo = CatalogoGlobale_Crea(vDominio:="MD_Vettore", vValore:="PT",
-                                             vDescrizione:="Poste Italiane")
+        Catalogo = CatalogoGlobale_Crea(pNomeCollezione:="MD_Vettore", pDescrizioneBreve:="PT",
+                                             pDescrizione:="Poste Italiane")
         If Not Assigned(Catalogo) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Multidialogo: MD_Vettore 'PT' ", "Patch")
             Exit Function
         End If
 
         ' Catalogo Multidialogo Nexive > "NEXIVE"
-        Catalogo = CatalogoGlobale_Crea(vDominio:="MD_Vettore", vValore:="NEXIVE",
-                                             vDescrizione:="Nexive")
+        Catalogo = CatalogoGlobale_Crea(pNomeCollezione:="MD_Vettore", pDescrizioneBreve:="NEXIVE",
+                                             pDescrizione:="Nexive")
         If Not Assigned(Catalogo) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Multidialogo: MD_Vettore 'NEXIVE' ", "Patch")
             Exit Function
         End If
 
-        Catalogo = CatalogoGlobale_Crea(vDominio:="MD_Vettore", vValore:="JPOST",
-                                             vDescrizione:="JPost")
+        Catalogo = CatalogoGlobale_Crea(pNomeCollezione:="MD_Vettore", pDescrizioneBreve:="JPOST",
+                                             pDescrizione:="JPost")
         If Not Assigned(Catalogo) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Multidialogo: MD_Vettore 'JPOST' ", "Patch")
             Exit Function
@@ -473,8 +473,8 @@ Partial Public Module mMSPatch
     Public Function PatchAggiornaCatalogoMultidialogo_Prioritaria1(ByRef vSender As Object, vCheckList As CheckedListBox) As Boolean
         Dim Catalogo As CCatalogo
 
-        Catalogo = CatalogoGlobale_Crea(vDominio:="MD_Posta_DeliveryTipe", vValore:="PRIO1",
-                                             vDescrizione:="Prioritaria 1", vDescrizioneBreve:="PRIORITARIA1")
+        Catalogo = CatalogoGlobale_Crea(pNomeCollezione:="MD_Posta_DeliveryTipe", pDescrizioneBreve:="PRIO1",
+                                             pDescrizione:="Prioritaria 1", pValore:="PRIORITARIA1")
         If Not Assigned(Catalogo) Then
             MainController.ScriviLog(TipoLog.Errore, "Errore nella creazione del catalogo Multidialogo: MD_Posta_DeliveryTipe 'PRIO1' ", "Patch")
             Exit Function
