@@ -1,0 +1,44 @@
+''' <summary>
+''' The expenses of the balance-sheet period: the lines of the expense entries charged to the
+''' condominium (sub-accounts) or to single persons, with what came after the partial end date,
+''' per year.
+''' </summary>
+Public Class CPatrimoniale_Dettaglio_RegistrazioniSpeseDettagli
+
+    Private fTotaliPerEsercizio As New CPerCollection(GetType(CPatrimoniale_TotalePerEsercizio))
+
+    Public Sub New(ByVal pPatrimoniale As CPatrimoniale, ByVal pPersonali As Boolean)
+        Me.LinkPatrimoniale = pPatrimoniale
+        Me.Personali = pPersonali
+    End Sub
+
+    Public Property LinkPatrimoniale As CPatrimoniale
+    ''' <summary>The personal lines (charged to a quota) instead of the condominium ones.</summary>
+    Public Property Personali As Boolean
+    Public Property SaldoFinale As Decimal
+    Public Property ImportoDopoFineParziale As Decimal
+
+    Public ReadOnly Property TotaliPerEsercizio As CPerCollection
+        Get
+            Return fTotaliPerEsercizio
+        End Get
+    End Property
+
+    Public Sub Calcola(ByVal pEsercizi As CPerCollection, ByVal pDal As Date, ByVal pFineParziale As Date, ByVal pAl As Date)
+        fTotaliPerEsercizio.Clear()
+        Me.SaldoFinale = 0
+        Me.ImportoDopoFineParziale = 0
+        Dim lSpesa As String = MainDB.SqlString(CStr(CInt(eTipoRegistrazioneContabile.eTRC_Consuntivo)))
+        Dim lCondizione As String = If(Me.Personali, " And coalesce(d.id_sottocapitolo, 0) = 0 And coalesce(d.id_quota_persona, 0) <> 0", " And coalesce(d.id_sottocapitolo, 0) <> 0")
+        For Each lEs As CEsercizio In pEsercizi
+            Dim lSql As String = "Select coalesce(Sum(d.importo), 0), coalesce(Sum(Case When r.data > @p3 Then d.importo Else 0 End), 0)"
+            lSql &= " From registrazionicontabilidettagli d Inner Join registrazionicontabili r On r.id = d.id_registrazione_contabile Inner Join catalogo tr On tr.id = r.id_tipo"
+            lSql &= " Where r.id_esercizio = @p0 And tr.valore = " & lSpesa & " And r.data >= @p1 And r.data <= @p2" & lCondizione
+            Dim lRiga As DataRow = MainDB.CaricaTabella(lSql, lEs.Id, pDal, pAl, pFineParziale).Rows(0)
+            Me.SaldoFinale += CDec(lRiga(0))
+            Me.ImportoDopoFineParziale += CDec(lRiga(1))
+            CPatrimoniale_TotalePerEsercizio.Trova(fTotaliPerEsercizio, lEs, Me).AggiungiSaldoFinale(CDec(lRiga(0)))
+        Next
+    End Sub
+
+End Class

@@ -1,0 +1,218 @@
+''' <summary>
+''' An owner's statement up to DataFine over the chosen years and quotas: instalments with what is
+''' still due on them, payments made (grouped per entry with RaggruppaVersamenti), personal
+''' expenses with IncludiSpesePersonali, and the total still to pay.
+''' </summary>
+Public Class CSituazionePersonale
+    Inherits CVirtualElement
+
+    Private fEsercizi As CPerCollection
+    Private fQuotePersona As CPerCollection
+    Private fRate As CPerCollection
+    Private fVersamenti As CPerCollection
+
+    Public Sub New()
+        MyBase.New()
+        NomeSingolo = "Situazione personale"
+        With ElencoCampi
+            .CreaEAggiungiCampoLinker("Id_Anagrafica", PerFieldType.ftInteger, GetType(CAnagrafica), "Nominativo", 0, True)
+            .CreaEAggiungiCampo("Data_Fine", PerFieldType.ftDateTime, 0, False, True, Today.Date)
+            .CreaEAggiungiCampo("Raggruppa_Versamenti", PerFieldType.ftStrBool, 1, False, True, "S")
+            .CreaEAggiungiCampo("Includi_Spese_Personali", PerFieldType.ftStrBool, 1, False, True, "N")
+        End With
+        fEsercizi = New CPerCollection(GetType(CEsercizio))
+        fQuotePersona = New CPerCollection(GetType(CQuotaPersona))
+    End Sub
+
+    Public Property LinkAnagrafica As CAnagrafica
+        Get
+            Return DirectCast(Me.getCampo("Id_Anagrafica"), CPerLinkField).LinkedElement
+        End Get
+        Set(value As CAnagrafica)
+            DirectCast(Me.getCampo("Id_Anagrafica"), CPerLinkField).LinkedElement = value
+        End Set
+    End Property
+
+    Public Property DataFine As Date
+        Get
+            Return Me.getCampo("Data_Fine").AsDateTime
+        End Get
+        Set(value As Date)
+            Me.getCampo("Data_Fine").AsDateTime = value
+        End Set
+    End Property
+
+    Public Property RaggruppaVersamenti As Boolean
+        Get
+            Return Me.getCampo("Raggruppa_Versamenti").AsBoolean
+        End Get
+        Set(value As Boolean)
+            Me.getCampo("Raggruppa_Versamenti").AsBoolean = value
+        End Set
+    End Property
+
+    Public Property IncludiSpesePersonali As Boolean
+        Get
+            Return Me.getCampo("Includi_Spese_Personali").AsBoolean
+        End Get
+        Set(value As Boolean)
+            Me.getCampo("Includi_Spese_Personali").AsBoolean = value
+        End Set
+    End Property
+
+    Public Property Esercizi As CPerCollection
+        Get
+            Return fEsercizi
+        End Get
+        Set(value As CPerCollection)
+            fEsercizi = If(value, New CPerCollection(GetType(CEsercizio)))
+            Svuota()
+        End Set
+    End Property
+
+    ''' <summary>The quotas of the statement; when none is given, those of LinkAnagrafica in the years.</summary>
+    Public ReadOnly Property QuotePersona As CPerCollection
+        Get
+            If fQuotePersona.Count = 0 AndAlso AssignedAndSet(Me.LinkAnagrafica) Then
+                For Each lEs As CEsercizio In fEsercizi
+                    For Each lQP As CQuotaPersona In lEs.QuotePersona.Validi(True)
+                        If AssignedAndSet(lQP.LinkAnagrafica) AndAlso lQP.LinkAnagrafica.Id = Me.LinkAnagrafica.Id Then fQuotePersona.AggiungiNuovo(lQP, -1, Nothing, True, Nothing, True)
+                    Next
+                Next
+            End If
+            Return fQuotePersona
+        End Get
+    End Property
+
+    ''' <summary>Forgets what was computed (after a change of years, quotas or date).</summary>
+    Public Sub Svuota()
+        fRate = Nothing
+        fVersamenti = Nothing
+    End Sub
+
+    Private Function ListaIdQuote() As String
+        Dim lLista As New List(Of String)
+        For Each lQP As CPerElement In Me.QuotePersona
+            If lQP.Id <> 0 Then lLista.Add(CStr(CInt(lQP.Id)))
+        Next
+        Return String.Join(", ", lLista)
+    End Function
+
+    ''' <summary>The instalments (not cancelled) of the quotas due by DataFine, by date.</summary>
+    Public Function GetRate() As CPerCollection
+        If fRate Is Nothing Then
+            Dim lIds As String = ListaIdQuote()
+            If lIds = "" Then
+                fRate = New CPerCollection(GetType(CRata))
+            Else
+                fRate = New CPerCollection(True, Me, MainDB)
+                Dim lSql As String = "Select rate.* From rate, gruppiratequotepersone g, gruppirateanagrafica ga"
+                lSql &= " Where rate.id_gruppo_rate_quota_persona = g.id And g.id_gruppo_rate_anagrafica = ga.id"
+                lSql &= " And g.id_quota_persona In (" & lIds & ")"
+                lSql &= " And coalesce(rate.annullata, 'N') <> 'S' And coalesce(g.annullata, 'N') <> 'S' And coalesce(ga.annullata, 'N') <> 'S'"
+                If Me.DataFine <> Date.MinValue Then lSql &= " And rate.data <= " & MainDB.SqlDate(Me.DataFine)
+                lSql &= " Order By rate.data, rate.numero"
+                fRate.CaricaDaQuery(lSql, False, MainDB, GetType(CRata))
+            End If
+        End If
+        Return fRate
+    End Function
+
+    ''' <summary>The payments made by the quotas up to DataFine; one per entry with RaggruppaVersamenti, else one per line.</summary>
+    Public ReadOnly Property Versamenti As CPerCollection
+        Get
+            If fVersamenti Is Nothing Then
+                fVersamenti = New CPerCollection(GetType(CSituazionePersonale_Dettaglio))
+                Dim lPerRegistrazione As New Dictionary(Of Integer, CSituazionePersonale_Dettaglio)
+                For Each lQP As CQuotaPersona In Me.QuotePersona
+                    For Each lRiga As CRegistrazioneContabile_Dettaglio In lQP.GetVersamenti(True)
+                        Dim lReg As CRegistrazioneContabile = lRiga.LinkRegistrazioneContabile
+                        If Not AssignedAndSet(lReg) Then Continue For
+                        If Me.DataFine <> Date.MinValue AndAlso lReg.Data > Me.DataFine Then Continue For
+                        Dim lDett As CSituazionePersonale_Dettaglio = Nothing
+                        If Me.RaggruppaVersamenti AndAlso lPerRegistrazione.TryGetValue(lReg.Id, lDett) Then
+                            lDett.Importo += lRiga.Importo
+                        Else
+                            lDett = New CSituazionePersonale_Dettaglio
+                            lDett.LinkRegistrazioneContabile = lReg
+                            lDett.LinkAnagrafica = lQP.LinkAnagrafica
+                            lDett.Data = lReg.Data
+                            lDett.Descrizione = lReg.Descrizione
+                            lDett.Importo = lRiga.Importo
+                            fVersamenti.AggiungiNuovo(lDett, -1, Nothing, True, Nothing, True)
+                            If Me.RaggruppaVersamenti Then lPerRegistrazione.Add(lReg.Id, lDett)
+                        End If
+                    Next
+                Next
+            End If
+            Return fVersamenti
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' What is still to pay by DataFine: the balances of the instalments (without the credit
+    ''' balance instalments when pEscludiRateCredito), plus the personal expenses with
+    ''' IncludiSpesePersonali.
+    ''' </summary>
+    Public Function TotaleDaVersare(ByVal pEscludiRateCredito As Boolean) As Decimal
+        Dim lTotale As Decimal = 0
+        For Each lRata As CRata In GetRate()
+            If pEscludiRateCredito AndAlso lRata.Tipo = eTipoScadenzaRata.eTSR_SaldoPrecCredito Then Continue For
+            lTotale += lRata.SaldoRata
+        Next
+        If Me.IncludiSpesePersonali Then
+            For Each lQP As CQuotaPersona In Me.QuotePersona
+                For Each lRiga As CRegistrazioneContabile_Dettaglio In lQP.SpesePersonali
+                    If Me.DataFine = Date.MinValue OrElse lRiga.LinkRegistrazioneContabile.Data <= Me.DataFine Then lTotale += lRiga.Importo
+                Next
+            Next
+        End If
+        Return lTotale
+    End Function
+
+    ''' <summary>The instalments grouped by due date (code and date), in date order.</summary>
+    Public Function GetRatePerScadenza(ByVal pEscludiRateCredito As Boolean) As CPerCollection
+        Dim lColl As New CPerCollection(GetType(CSituazionePersonale_Dettaglio_RatePerScadenza))
+        Dim lPerChiave As New Dictionary(Of String, CSituazionePersonale_Dettaglio_RatePerScadenza)
+        For Each lRata As CRata In GetRate()
+            If pEscludiRateCredito AndAlso lRata.Tipo = eTipoScadenzaRata.eTSR_SaldoPrecCredito Then Continue For
+            Dim lChiave As String = lRata.Codice & "|" & lRata.Data.ToString("yyyyMMdd")
+            Dim lScad As CSituazionePersonale_Dettaglio_RatePerScadenza = Nothing
+            If Not lPerChiave.TryGetValue(lChiave, lScad) Then
+                lScad = New CSituazionePersonale_Dettaglio_RatePerScadenza
+                lScad.Codice = lRata.Codice
+                lScad.Data = lRata.Data
+                lPerChiave.Add(lChiave, lScad)
+                lColl.AggiungiNuovo(lScad, -1, Nothing, True, Nothing, True)
+            End If
+            lScad.Rate.AggiungiNuovo(lRata, -1, Nothing, True, Nothing, True)
+        Next
+        Return lColl
+    End Function
+
+    ''' <summary>The instalments of pRatePerScadenza grouped by their group of instalments, keeping the date order.</summary>
+    Public Function GetRatePerGruppoRate(ByVal pRatePerScadenza As CPerCollection) As CPerCollection
+        Dim lColl As New CPerCollection(GetType(CSituazionePersonale_Dettaglio_RatePerGruppoRate))
+        Dim lPerGruppo As New Dictionary(Of Integer, CSituazionePersonale_Dettaglio_RatePerGruppoRate)
+        For Each lScad As CSituazionePersonale_Dettaglio_RatePerScadenza In pRatePerScadenza
+            For Each lRata As CRata In lScad.Rate
+                Dim lGruppo As CGruppoRate = lRata.LinkGruppoRate_QuotaPersona.LinkGruppoRate_Anagrafica.LinkGruppoRate
+                Dim lDett As CSituazionePersonale_Dettaglio_RatePerGruppoRate = Nothing
+                If Not lPerGruppo.TryGetValue(lGruppo.Id, lDett) Then
+                    lDett = New CSituazionePersonale_Dettaglio_RatePerGruppoRate
+                    lDett.LinkGruppoRate = lGruppo
+                    lPerGruppo.Add(lGruppo.Id, lDett)
+                    lColl.AggiungiNuovo(lDett, -1, Nothing, True, Nothing, True)
+                End If
+                lDett.Rate.AggiungiNuovo(lRata, -1, Nothing, True, Nothing, True)
+            Next
+        Next
+        Return lColl
+    End Function
+
+    Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
+        Dim lTesto As String = "Situazione personale"
+        If AssignedAndSet(Me.LinkAnagrafica) Then lTesto &= " - " & Me.LinkAnagrafica.RagioneSociale
+        Return lTesto & " al " & FormattaData(Me.DataFine, eTipoFormatoData.eTFD_Italiano)
+    End Function
+End Class

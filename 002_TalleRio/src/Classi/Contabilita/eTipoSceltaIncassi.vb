@@ -1,0 +1,4 @@
+' What the collections picker selects.
+Public Enum eTipoSceltaIncassi
+    Registrazione = 0
+End Enum
