@@ -337,7 +337,7 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica
 
             End If
 
-            Dim vDatiComune As CFiscali_DatiComune = MainGestoreFiscali.TrovaComune(vIndirizzoPrimarioCondominio.Comune, vIndirizzoPrimarioCondominio.Provincia)
+            Dim vDatiComune As CFiscali_DatiComune = MainGestoreFiscali.TrovaComune(vIndirizzoPrimarioCondominio.Comune, vIndirizzoPrimarioCondominio.Provincia, "", False)
 
             ' An existing header with the same condominium fiscal code is reused. The
             ' administrator data passed by later calls never overwrite the first ones.
@@ -425,7 +425,7 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica
                                                                                                          vCodiceUI, pDaGeco.LinkQuotaPersona.LinkUI.Accatastato,
                                                                                                          vSezione, vFoglio, vMappale, vEstensioneMappale,
                                                                                                          vSubalterno, pDaGeco.LinkQuotaPersona.LinkUI.LinkTipoCatastale, pDaGeco.LinkQuotaPersona.LinkUI.LinkTipoAbitativo,
-                                                                                                         pDaGeco.LinkQuotaPersona.LinkUI.AccatastamentoData, pDaGeco.LinkQuotaPersona.LinkUI.AccatastamentoNumero, pDaGeco.LinkQuotaPersona.LinkUI.AccatastamentoProvincia)
+                                                                                                         pDaGeco.LinkQuotaPersona.LinkUI.AccatastamentoData, pDaGeco.LinkQuotaPersona.LinkUI.AccatastamentoNumero, pDaGeco.LinkQuotaPersona.LinkUI.AccatastamentoProvincia, 0)
 
             ' CDate reads these strings with the current culture, so both dates need a day-first
             ' date format. "31/12/" is not a valid month-first date.

@@ -879,13 +879,13 @@ Public Class CCreaF24
     End If
 
     'contributo Credito dalle liquidazioni
-    mImporto = mModello770.GetImportoVersamentiInEccessoDaDB(mModello770.AnnoFiscale, mDecimali) - mModello770.GetCreditoUsatoInF24DaDB_1628(mModello770.AnnoFiscale)
+    mImporto = mModello770.GetImportoVersamentiInEccessoDaDB(mModello770.AnnoFiscale, mDecimali) - mModello770.GetCreditoUsatoInF24DaDB_1628(mModello770.AnnoFiscale, False)
     If mImporto > 0 Then
       mCompensazione.Dettagli.AggiungiNuovo(CreaF24_InizializzaDettaglioCompensazione(mModello770.AnnoFiscale, mImporto, mTributoParam))
     End If
 
     'anno prossimo 
-    mImporto = mModello770.GetImportoVersamentiInEccessoDaDB(mModello770.AnnoFiscale + 1, mDecimali) - mModello770.GetCreditoUsatoInF24DaDB_1628(mModello770.AnnoFiscale + 1)
+    mImporto = mModello770.GetImportoVersamentiInEccessoDaDB(mModello770.AnnoFiscale + 1, mDecimali) - mModello770.GetCreditoUsatoInF24DaDB_1628(mModello770.AnnoFiscale + 1, False)
     If mImporto > 0 Then
       mCompensazione.Dettagli.AggiungiNuovo(CreaF24_InizializzaDettaglioCompensazione(mModello770.AnnoFiscale + 1, mImporto, mTributoParam))
     End If

@@ -67,10 +67,10 @@ Partial Public Class CEsercizio
 
     Public Function GetContoCorrente(ByVal pABI As String, _
                                      ByVal pCAB As String, _
-                                     ByVal pNumero As String, _
-                                     ByVal pSIA As String, _
-                                     ByVal pSoloContiAttivi As Boolean, _
-                                     ByVal pTipo As CCatalogo _
+                                     Optional ByVal pNumero As String = "", _
+                                     Optional ByVal pSIA As String = "", _
+                                     Optional ByVal pSoloContiAttivi As Boolean = True, _
+                                     Optional ByVal pTipo As CCatalogo = Nothing _
                                      ) As CPonteEsercizioConto
 
         For Each vConto As CPonteEsercizioConto In ContiEsercizio
@@ -110,7 +110,7 @@ Partial Public Class CEsercizio
         Return Nothing
     End Function
 
-    Public Function GetContoCorrente_Numero(ByVal pNumero As String, ByVal pSoloContiAttivi As Boolean) As CPonteEsercizioConto
+    Public Function GetContoCorrente_Numero(ByVal pNumero As String, Optional ByVal pSoloContiAttivi As Boolean = True) As CPonteEsercizioConto
         For Each vConto As CPonteEsercizioConto In ContiEsercizio
             If Not pSoloContiAttivi OrElse vConto.Attivo Then
                 If FunzioniEStampeBralaTix.CC_VerificaUguaglianza(pNumero, vConto.LinkContoCondominio.LinkConto) Then
@@ -150,7 +150,7 @@ Partial Public Class CEsercizio
         Return Nothing
     End Function
 
-    Public Function GetContoCorrente_IBAN(ByVal pIBAN As String, ByVal pSoloContiAttivi As Boolean) As CPonteEsercizioConto
+    Public Function GetContoCorrente_IBAN(ByVal pIBAN As String, Optional ByVal pSoloContiAttivi As Boolean = True) As CPonteEsercizioConto
         ' Both the argument and the stored IBAN go through the same cleaning and lowercasing, so
         ' letter case does not affect the match.
         Dim vIBAN As String = FunzioniEStampeBralaTix.IBAN_GetPulito(pIBAN).ToLower

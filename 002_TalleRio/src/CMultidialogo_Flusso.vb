@@ -580,7 +580,7 @@ Public Class CMultidialogo_Flusso
         Return vTestoFlusso
     End Function
 
-    Function KeyWords_GetTestoCompleto(pTipoInvio As eMD_TipoInvio, pStringaKeyWords As String, pSostituisciACAPO As Boolean) As String
+    Function KeyWords_GetTestoCompleto(pTipoInvio As eMD_TipoInvio, pStringaKeyWords As String, Optional pSostituisciACAPO As Boolean = False) As String
         Return KeyWords_GetTestoCompleto(pTipoInvio, MainPostalizzazione.Keywords_CreaArrayKeyword(Me, pStringaKeyWords, pTipoInvio, pSostituisciACAPO))
     End Function
 
@@ -1069,8 +1069,8 @@ Public Class CMultidialogo_Flusso
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetDatiTipoInvioDaFlusso(pAnagrafica As CAnagrafica,
-                                             pDestinatarioDaIgnorare As CMultidialogo_Destinatario,
-                                             pCercaIn As eMD_TipoOggetti,
+                                             Optional pDestinatarioDaIgnorare As CMultidialogo_Destinatario = Nothing,
+                                             Optional pCercaIn As eMD_TipoOggetti = eMD_TipoOggetti.NonDefinito,
                                              Optional pTipoInvio As eMD_TipoInvio = eMD_TipoInvio.NonDefinito,
                                              Optional pAssegnaValoriPreferenzialiDaAnagrafica As Boolean = True,
                                              Optional pInviareA As String = "") As MD_DatiTipoInvioDestinatario

@@ -376,8 +376,8 @@ Partial Public Module FunzioniEStampeBralaTix
 
 	Public Function SysUtils_GetOggetti(pTipo As System.Type, pStringaDaCercare As String) As CPerCollection
 		Dim r As CPerCollection
-		Dim f As CFiltro
-		Dim c As CCondizione
+		Dim f As CPerFiltro
+		Dim c As CPerFiltro
 
 		' An empty search text returns Nothing rather than every record of the type.
 		If pStringaDaCercare <> "" Then

@@ -208,7 +208,7 @@ Partial Public Module FunzioniEStampeBralaTix
   ''' An empty path or a file that does not exist counts as success. Only an exception returns
   ''' False.
   ''' </summary>
-  Public Function FILE_Delete(pFile As String, ByRef pMessaggioRestituito As String, Optional pLog As List(Of CMessaggio) = Nothing, Optional pGruppoLog As String = "", Optional pMostraMessaggioSeLogNullo As Boolean = True) As Boolean
+  Public Function FILE_Delete(pFile As String, Optional ByRef pMessaggioRestituito As String = "", Optional pLog As List(Of CMessaggio) = Nothing, Optional pGruppoLog As String = "", Optional pMostraMessaggioSeLogNullo As Boolean = True) As Boolean
     Try
       If pFile <> "" Then
         If My.Computer.FileSystem.FileExists(pFile) Then

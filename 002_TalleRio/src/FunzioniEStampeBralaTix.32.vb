@@ -138,6 +138,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
 	Public Enum eCAF_FiscaliOnline As Integer
 		NonDefinito = 0
+		CAF_Principe = 1
 		DALRINIX = 2
 		Bignami = 3
 		CS_Como = 4
@@ -447,6 +448,7 @@ Partial Public Module FunzioniEStampeBralaTix
 		eTO_Categoria = 18
 		eTO_DataPagamento = 19
 		eTO_CLPC = 20
+		TestoSmSelezionato = 21
 	End Enum
 
 	''' <summary>
@@ -470,7 +472,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
 	''' <summary>
 	''' Every value is written out explicitly. A new entry should take the next unused number,
-	''' 163, because reusing one would give two names the same value. -1 and 0 are two separate
+	''' 165, because reusing one would give two names the same value. -1 and 0 are two separate
 	''' "no choice" states.
 	''' </summary>
 	Public Enum eTipoSceltaCollection As Integer
@@ -638,6 +640,8 @@ Partial Public Module FunzioniEStampeBralaTix
 		ModificaTitoloPersonaleDitte = 160
 		Condomini770_RiepilogoCrediti = 161
 		CapitoliDaStampare = 162
+		Condomini_RichiestaDURC = 163
+		TutteLeScelte = 164
 	End Enum
 
 	Public Enum eVisualizzaMillesimi As Integer

@@ -60,7 +60,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		' the 2023 options parameter is off. It runs after every list is loaded and receives the
 		' detail list just built.
 		If CBool(AssignedAndSet(mCertificazione.GetCondominio)) AndAlso mCertificazione.AnnoFiscale = 2022 AndAlso GetParametroFixOpzioni2023.ValoreBooleano = False Then
-			RecuperaOpzioni2023(mCertificazione.Record1)
+			RecuperaOpzioni2023(mCertificazione.Record1, True)
 		End If
 	End Sub
 

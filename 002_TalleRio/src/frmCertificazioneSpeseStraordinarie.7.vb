@@ -400,7 +400,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
                         If MainController.IsDebugging = True Then
                             vSottocapitolo = MainDB.CaricaOggettoDaCampoNumerico(GetType(CSottocapitolo), "id", 1663)
                         Else
-                            vSottocapitolo = SelezionaSottocapitolo(, , vEsercizio, eTipoSceltaCollection.Sottocapitolo_VistoCIR)
+                            vSottocapitolo = SelezionaSottocapitolo(Me, Nothing, vEsercizio, eTipoSceltaCollection.Sottocapitolo_VistoCIR)
                         End If
                         If AssignedAndSet(vSottocapitolo) = True Then
                             Dim vRegistrazione_CS As New CCertificazioneSpeseStraordinarie_Registrazione

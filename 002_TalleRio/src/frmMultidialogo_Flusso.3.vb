@@ -37,7 +37,7 @@ Partial Public Class frmMultidialogo_Flusso
         Return CollDestinatari
     End Function
 
-    Public Sub AssegnaTipoInvioADocumentiGiàPresenti(ByVal pTipoInvio As eMD_TipoInvio, ByVal pMantieniInvioOriginale As Boolean, ByVal pIncludiAncheTestoEmail As Boolean)
+    Public Sub AssegnaTipoInvioADocumentiGiàPresenti(ByVal pTipoInvio As eMD_TipoInvio, ByVal pMantieniInvioOriginale As Boolean, Optional ByVal pIncludiAncheTestoEmail As Boolean = False)
         Dim CollDocClasseTipo As CPerCollection, CollDettagli As CPerCollection, CollDestinatari As CPerCollection
 
         ' Vuoto means no send type was chosen, so nothing is selected or changed.

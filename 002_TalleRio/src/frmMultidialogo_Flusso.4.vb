@@ -11,6 +11,7 @@ Partial Public Class frmMultidialogo_Flusso
 		FlussoEmail
 		FlussoSMS
 		FlussoBPP
+		Multidialogo = FlussoPosta
 	End Enum
 
 #End Region

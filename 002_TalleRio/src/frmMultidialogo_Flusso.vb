@@ -231,7 +231,7 @@ AggiornaStato:
     End Sub
 
 
-    Sub RefreshLvw(pAggiornaStatoForm As Boolean)
+    Sub RefreshLvw(Optional pAggiornaStatoForm As Boolean = True)
         Dim vNumeroDestinatariMD As Integer
         Dim vNumeroDestinatariEmail As Integer
         Dim vNumeroDestinatariSMS As Integer
@@ -288,7 +288,7 @@ AggiornaStato:
         MainController.RefreshControl(lvwBPP, False)
     End Sub
 
-    Public Sub RefreshLvwEmail(pAggiornaStatoControlli As Boolean)
+    Public Sub RefreshLvwEmail(Optional pAggiornaStatoControlli As Boolean = True)
         mCollDettagliEmail = mFlusso.GetVirtualOggettiDestinatari(MainPostalizzazione().GetCatalogoTipoInvio(eMD_TipoInvio.Email))
         MainController().AssegnaControlliChiamante(mCollDettagliEmail, lvwDettagliEmail, Me)
         EvidenziaFileNonEsistenti(lvwDettagliEmail)

@@ -549,7 +549,7 @@ Public Class frmMultidialogo_InviaFlusso
     End Sub
 
     Public Async Function ChiediAttivazioneCondomini(pCondomini As CPerCollection) As Task(Of Boolean)
-        ChiediAttivazioneCondomini = Await mInvio.LinkFlusso.LinkLicenza.ChiediAttivazioneCondomini(pCondomini)
+        Return Await mInvio.LinkFlusso.LinkLicenza.ChiediAttivazioneCondomini(pCondomini)
     End Function
 
 End Class

@@ -288,7 +288,7 @@ Partial Public Module mMSPatch
                     ' the tax code. If any one is missing, the record is skipped.
                     If AssignedAndSet(vAnagrafica.LinkSesso) AndAlso vAnagrafica.DataNascita <> Nothing _
                        AndAlso vAnagrafica.LuogoNascita <> "" AndAlso vAnagrafica.ProvinciaNascita <> "" Then
-                        Dim vCodCatastaleNascita As String = MainGestoreFiscali.TrovaComune(vAnagrafica.LuogoNascita, vAnagrafica.ProvinciaNascita, , False, False).CodiceCatastale
+                        Dim vCodCatastaleNascita As String = MainGestoreFiscali.TrovaComune(vAnagrafica.LuogoNascita, vAnagrafica.ProvinciaNascita, "", False, False).CodiceCatastale
                         Dim vNome As String = ""
                         Dim vCognome As String = ""
                         Dim vCfUgualeVariazioneNomeCognome As Boolean = False

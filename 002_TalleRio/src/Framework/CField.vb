@@ -34,6 +34,8 @@ Public Class CField
     Public Property UltimaVerifica As SqlRisultato = SqlRisultato.srOk
     ''' <summary>Il controllo dell'editor legato al campo, o Nothing.</summary>
     Public Property Editor As Object
+    ''' <summary>Con True un cambio di valore non solleva l'evento OnChange del campo.</summary>
+    Public Property IgnoraEventi As Boolean
     ''' <summary>L'elemento che possiede il campo.</summary>
     Public Property ParentElement As CPerElement
 
@@ -140,7 +142,7 @@ Public Class CField
         fValore = value
         If vCambiato AndAlso vSegnaModifica Then
             If Persistente AndAlso Assigned_(ParentElement) Then ParentElement.SegnaModificato()
-            If Assigned_(fEventManager) AndAlso fEventManager.OnChange IsNot Nothing Then
+            If Not IgnoraEventi AndAlso Assigned_(fEventManager) AndAlso fEventManager.OnChange IsNot Nothing Then
                 Dim vSender As Object = Me
                 fEventManager.OnChange.Invoke(vSender)
             End If

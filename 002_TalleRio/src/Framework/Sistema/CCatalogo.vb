@@ -90,7 +90,10 @@ Public Class CCatalogo
     End Property
 
     ''' <summary>Sets the protection of a system row: a protected row is not offered for deletion.</summary>
-    Public WriteOnly Property Proteggi As Boolean
+    Public Property Proteggi As Boolean
+        Get
+            Return Me.getCampo("Protetto").AsBoolean
+        End Get
         Set(value As Boolean)
             Me.getCampo("Protetto").AsBoolean = value
         End Set
