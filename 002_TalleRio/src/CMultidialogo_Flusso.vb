@@ -1352,7 +1352,7 @@ Public Class CMultidialogo_Flusso
             Dim vBPPErrato As Boolean = False
 
             For Each vBpp In Me.BPP
-                For Each vAn In vBpp.LinkBPP.GetAnagrafiche(True)
+                For Each vAn In vBpp.LinkBPP.GetAnagrafiche(True, False)
                     If vColldestinatari.TrovaIlPrimoDalValoreDelCampo("id", vAn.Id) Is Nothing Then
                         vMsg = New CMessaggio(My.Resources.Lvw_Warning16, vAn.RagioneSociale & " - " & vBpp.LinkBPP.Descrizione, "Bollettini intestati a nominativi non indicati tra i destinatari")
                         vLogBPP.Add(vMsg)

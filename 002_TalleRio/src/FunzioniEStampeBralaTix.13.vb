@@ -438,9 +438,9 @@ Partial Public Module FunzioniEStampeBralaTix
                                            ByVal pSender As Object, _
                                            ByVal pTipoRecapito As String, _
                                            ByRef pDestinatari As CPerCollection, _
-                                           ByVal pSoloCertificati As Boolean, _
-                                           ByVal pAssociaMulticerta As Boolean, _
-                                           ByVal pPrecedenzaCertificati As Boolean) As Object
+                                           Optional ByVal pSoloCertificati As Boolean = False, _
+                                           Optional ByVal pAssociaMulticerta As Boolean = False, _
+                                           Optional ByVal pPrecedenzaCertificati As Boolean = False) As Object
 
         Dim lAssociatori As New CPerCollection(GetType(CAssociaRecapitoAnagrafica), Nothing, Nothing)
         Dim lAssoc As CAssociaRecapitoAnagrafica

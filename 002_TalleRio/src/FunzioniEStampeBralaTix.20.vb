@@ -12,8 +12,8 @@ Partial Public Module FunzioniEStampeBralaTix
 	''' <summary>
 	''' Appends to the destination. Existing items are kept and duplicates are not filtered.
 	''' </summary>
-	Public Sub ListOf_CopiaInAltraLista(ByRef pOrigine As List(Of String), ByRef pDestinazione As List(Of String))
-		For Each Str As String In pOrigine
+	Public Sub ListOf_CopiaInAltraLista(Of T)(ByRef pOrigine As List(Of T), ByRef pDestinazione As List(Of T))
+		For Each Str As T In pOrigine
 			pDestinazione.Add(Str)
 		Next
 	End Sub
@@ -520,7 +520,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
 			Nome = FILE_FixName(Nome)
 
-			Estensione = FILE_GetEstensione(ALLEGATI_GetNomeFile(pAllegato))
+			Estensione = FILE_GetEstensione(ALLEGATI_GetNomeFile(pAllegato), True)
 
 			If Estensione = ".pdf" Then
 				If StringFT Then

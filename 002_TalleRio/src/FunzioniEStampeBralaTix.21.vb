@@ -283,7 +283,7 @@ Partial Public Module FunzioniEStampeBralaTix
         For Each lForm In My.Application.OpenForms
             If TypeOf lForm Is frmMultidialogo_Flusso Then
                 lFlusso = MainController.TrovaCaller(lForm)
-                If lFlusso.IsModificabile() Then
+                If lFlusso.IsModificabile(False) Then
                     lCollezione.AggiungiNuovo(lFlusso)
                 End If
             End If

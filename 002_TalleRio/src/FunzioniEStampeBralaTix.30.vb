@@ -328,7 +328,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
             If xFlusso Is Nothing Then
                 xFlusso = New CMultidialogo_Flusso
-                xFlusso.LinkLicenza = MainPostalizzazione.GetLicenza(, True)
+                xFlusso.LinkLicenza = MainPostalizzazione.GetLicenza(Nothing, True)
                 xFlusso.Descrizione = "Promemoria DURC"
                 xFlusso.AssegnaDatiComunicazione(pDatiComunicazione, "")
                 pFLussiGiàCreati.AggiungiNuovo(xFlusso)

@@ -449,6 +449,7 @@ Partial Public Module FunzioniEStampeBralaTix
 		eTO_DataPagamento = 19
 		eTO_CLPC = 20
 		TestoSmSelezionato = 21
+		eTO_Raggruppamento = 22
 	End Enum
 
 	''' <summary>

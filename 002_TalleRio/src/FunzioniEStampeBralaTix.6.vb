@@ -141,7 +141,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
                             ' VECCHIA MODALITA
                             ' Raggruppa le rate per interno
-                            For Each lUI In UI_GetDaRate(lCollRateScadenza)
+                            For Each lUI In UI_GetDaRate(lCollRateScadenza, False)
 
                                 ' Aggiunge il barcode
                                 lBarCode = Nothing

@@ -492,7 +492,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuProdotto_Online_Click(sender As System.Object, e As System.EventArgs) Handles mnuProdotto_Online.Click
-		Dim vURL As String = MainInstaller.Applicazione_GetURLGestioneOnline()
+		Dim vURL As String = MainInstaller.Applicazione_GetURLGestioneOnline(False)
 		' The client code of the studio is always appended, whatever happens with the
 		' administrator lookup.
 		vURL &= "/index.php?cod=" & MainInstaller.AnagraficaStudio.CodiceCliente

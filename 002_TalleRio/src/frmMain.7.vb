@@ -362,6 +362,7 @@ Partial Public Class frmMain
         cur_Notizie.RichiamaModifica(Nothing, Nothing)
     End Sub
 
+    Private mUltimoTipoSpeedyHelp As CCatalogo
     ''' <summary>
     ''' True opens a new notice for the default building, or for one the user picks, and does
     ''' nothing if none is chosen. False opens the notice list starting one year back.

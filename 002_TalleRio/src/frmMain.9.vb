@@ -50,7 +50,7 @@ Partial Public Class frmMain
             Dim condomini As CPerCollection
             ' Several condomini can be chosen. An empty selection ends the command without asking
             ' for dates.
-            condomini = SelezionaCondomini(Me, Nothing, True, False, , , , eTipoSceltaCollection.SelezioneMultipla, , , True)
+            condomini = SelezionaCondomini(Me, Nothing, True, False, , , , eTipoSceltaCollection.Condomini_VisualizzazioneCassettoFiscale, , , True)
             If COLL_IsNotEmpty(condomini) Then
                 Dim frmMsg As New frmChiediData
                 ' The default start is 1 January of the previous year. For example, when the
@@ -494,7 +494,7 @@ Partial Public Class frmMain
                     ' Any existing .xml with the same name is deleted first. If that delete fails,
                     ' the file is not decoded and its entry keeps the error icon.
                     If FILE_Delete(strNewFile, , lista, strCaller) Then
-                        If Not OPENSSL_Decodifica(strOldFile, , strErrore, True) Then
+                        If Not OPENSSL_Decodifica(strOldFile, strNewFile, strErrore, True) Then
                             If strErrore <> "" Then
                                 ' The error text goes in as a separate line directly below the
                                 ' entry of the file it belongs to.
@@ -613,7 +613,7 @@ Partial Public Class frmMain
 
         ' The transfer-out form uses SelezioneElemento, while the acquisition form below uses
         ' SelezioneElementoAcquisizione.
-        Condomini = SelezionaCondomini(Me, Nothing, , , , , , eTipoSceltaCollection.SelezioneElemento, , , True)
+        Condomini = SelezionaCondomini(Me, Nothing, , , , , , eTipoSceltaCollection.PassaggioConsegne_Cessione, , , True)
 
         If COLL_IsNotEmpty(Condomini) Then
             MainGestoreServizi.StampaPassaggioConsegne(eGS_TipoOrdine.eGS_StampaModuloCessione, Condomini)
@@ -624,7 +624,7 @@ Partial Public Class frmMain
     Private Sub mnuPassaggioConsegne_ModuloAcquisizione_Click(sender As Object, e As EventArgs) Handles mnuPassaggioConsegne_ModuloAcquisizione.Click
         Dim Condomini As CPerCollection
 
-        Condomini = SelezionaCondomini(Me, Nothing, , , , , , eTipoSceltaCollection.SelezioneElementoAcquisizione, , , True)
+        Condomini = SelezionaCondomini(Me, Nothing, , , , , , eTipoSceltaCollection.PassaggioConsegne_Acquisizione, , , True)
 
         If COLL_IsNotEmpty(Condomini) Then
             MainGestoreServizi.StampaPassaggioConsegne(eGS_TipoOrdine.eGS_StampaModuloAcquisizione, Condomini)

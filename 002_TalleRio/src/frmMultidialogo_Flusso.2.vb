@@ -240,8 +240,8 @@ Partial Public Class frmMultidialogo_Flusso
     Private Sub mnuMostraTestiPersonalizzati_Click(sender As Object, e As EventArgs)
         Dim mDestinatari As New CPerCollection(GetType(CMultidialogo_Destinatario))
         ' Only channels that have a text template are included.
-        If AssignedAndSet(mFlusso.LinkModelloTestoEmail) Then mDestinatari.AggiungiSottoCollezione(mFlusso.GetDestinatari(, eMD_TipoInvio.Email), True)
-        If AssignedAndSet(mFlusso.LinkModelloTestoSMS) Then mDestinatari.AggiungiSottoCollezione(mFlusso.GetDestinatari(, eMD_TipoInvio.Sms), True)
+        If AssignedAndSet(mFlusso.LinkModelloTestoEmail) Then mDestinatari.AggiungiSottoCollezione(mFlusso.GetDestinatari(Nothing, eMD_TipoInvio.Email, eMD_TipoOggetti.TestoEmail, ""), True)
+        If AssignedAndSet(mFlusso.LinkModelloTestoSMS) Then mDestinatari.AggiungiSottoCollezione(mFlusso.GetDestinatari(Nothing, eMD_TipoInvio.Sms, eMD_TipoOggetti.Sms, ""), True)
         ' The sort key is given as a string, so the compiler does not check it against the member
         ' name.
         Call mDestinatari.Sort(New CPerElementItemComparer("Calc_RagioneSocialeConTipoInvio"))

@@ -11,6 +11,9 @@ Public Class CCmbItem
     ''' <summary>Free value of the caller.</summary>
     Public Property Tag As Object
 
+    Public Sub New()
+    End Sub
+
     Public Sub New(ByVal pTesto As String, Optional ByVal pChiave As Object = Nothing, Optional ByVal pOggetto As Object = Nothing,
                    Optional ByVal pPredefinito As Boolean = False, Optional ByVal pTag As Object = Nothing)
         Testo = If(pTesto, "")

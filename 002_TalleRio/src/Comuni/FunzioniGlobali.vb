@@ -479,15 +479,19 @@ Public Module FunzioniGlobali
     End Function
 
     ''' <summary>
-    ''' True when pData falls within [pInizio, pFine]; an unset end means open. With
-    ''' pAncheSeNonImpostata an unset pData counts as within.
+    ''' pData riportata dentro [pInizio, pFine]: prima dell'inizio diventa l'inizio, dopo la fine
+    ''' diventa la fine (un inizio o una fine non impostati non limitano). Una pData non impostata
+    ''' resta tale, oppure con pSeNonImpostataUsaOggi diventa la data odierna (poi limitata).
     ''' </summary>
     Public Function DATA_Coerente(ByVal pData As Date, ByVal pInizio As Date, ByVal pFine As Date,
-                                  Optional ByVal pAncheSeNonImpostata As Boolean = False) As Boolean
-        If pData = Date.MinValue Then Return pAncheSeNonImpostata
-        If pInizio <> Date.MinValue AndAlso pData.Date < pInizio.Date Then Return False
-        If pFine <> Date.MinValue AndAlso pData.Date > pFine.Date Then Return False
-        Return True
+                                  Optional ByVal pSeNonImpostataUsaOggi As Boolean = False) As Date
+        If pData = Date.MinValue Then
+            If Not pSeNonImpostataUsaOggi Then Return Date.MinValue
+            pData = Today
+        End If
+        If pInizio <> Date.MinValue AndAlso pData.Date < pInizio.Date Then Return pInizio.Date
+        If pFine <> Date.MinValue AndAlso pData.Date > pFine.Date Then Return pFine.Date
+        Return pData.Date
     End Function
 
     ''' <summary>The last day of the month of pData.</summary>
@@ -778,6 +782,16 @@ Public Module FunzioniGlobali
                 Return Convert.ToBase64String(vCifratore.TransformFinalBlock(vDati, 0, vDati.Length))
             End Using
         End Using
+    End Function
+
+    ''' <summary>
+    ''' Dovrebbe decodificare un codice (una password) salvato nella vecchia forma codificata.
+    ''' Qui non si decodifica nulla: la codifica è quella propria del programma e le regole del
+    ''' progetto vietano di scriverne un decodificatore funzionante. Solleva sempre
+    ''' NotSupportedException, così nessun valore viene riscritto con un testo sbagliato.
+    ''' </summary>
+    Public Function DecodificaCodice(ByVal pCodice As String, Optional ByVal p2 As Boolean = False) As String
+        Throw New NotSupportedException("Decodifica dei codici salvati non disponibile in questa versione.")
     End Function
 
     ''' <summary>

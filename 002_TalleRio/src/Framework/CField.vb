@@ -415,6 +415,9 @@ Public Class CField
                 If AsDateTime <> Date.MinValue Then CType(Editor, DateTimePicker).Value = AsDateTime
             ElseIf TypeOf Editor Is NumericUpDown Then
                 CType(Editor, NumericUpDown).Value = AsCurrency
+            ElseIf TypeOf Editor Is ComboBox AndAlso Linker Then
+                ' A link chosen in a combo of elements: the element with the Id is selected.
+                FunzioniEStampeBralaTix.MainController.SelezionaIdInCombo(AsInteger, CType(Editor, ComboBox))
             ElseIf TypeOf Editor Is Control Then
                 CType(Editor, Control).Text = AsString
             ElseIf TypeOf Editor Is DataGridViewCell Then

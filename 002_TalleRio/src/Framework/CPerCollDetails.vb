@@ -5,11 +5,30 @@ Public Class CPerCollDetails
     Private ReadOnly fDettagli As New List(Of CPerDetails)
 
     Public Property ParentElement As CPerElement
-    Public Property AutoCaricamento As Boolean = True
+
+    ''' <summary>Impostato, vale per tutti i dettagli dell'elenco.</summary>
+    Public Property AutoCaricamento As Boolean
+        Get
+            Return fDettagli.Count = 0 OrElse fDettagli.Exists(Function(d) d.AutoCaricamento)
+        End Get
+        Set(value As Boolean)
+            For Each vDett As CPerDetails In fDettagli
+                vDett.AutoCaricamento = value
+            Next
+        End Set
+    End Property
 
     Public Sub New(vParent As CPerElement)
         ParentElement = vParent
     End Sub
+
+    ''' <summary>Un dettaglio visto come elenco che contiene solo lui (per le variabili CPerCollDetails che ricevono AggiungiDettagli).</summary>
+    Public Shared Widening Operator CType(vDettagli As CPerDetails) As CPerCollDetails
+        If vDettagli Is Nothing Then Return Nothing
+        Dim vColl As New CPerCollDetails(vDettagli.ParentElement)
+        vColl.fDettagli.Add(vDettagli)
+        Return vColl
+    End Operator
 
     Public ReadOnly Property Count As Integer
         Get
@@ -30,16 +49,21 @@ Public Class CPerCollDetails
         fDettagli.Add(vDettagli)
     End Sub
 
-    ''' <summary>Dichiara il dettaglio di classe vClasse legato al padre da vJoins, col nome dato.</summary>
+    ''' <summary>
+    ''' Dichiara il dettaglio di classe vClasse legato al padre da vJoins, col nome dato; si carica
+    ''' al primo accesso (salvo AutoCaricamento = False impostato dal chiamante). Il sesto
+    ''' argomento (sempre False nei chiamanti) non è l'AutoCaricamento: il suo significato non è
+    ''' noto e non è usato.
+    ''' </summary>
     Public Function AggiungiDettagli(Optional vMin As Integer = 0, Optional vMax As Integer = 0, Optional vClasse As Type = Nothing, Optional vJoins As CPerListaJoins = Nothing,
-                                     Optional vNome As String = "", Optional vAutoCaricamento As Boolean = True) As CPerDetails
+                                     Optional vNome As String = "", Optional p6 As Boolean = False) As CPerDetails
         Dim vDett As New CPerDetails(True, ParentElement, If(ParentElement IsNot Nothing, ParentElement.GestoreDb, Nothing))
         vDett.ClasseElementi = vClasse
         vDett.ListaJoins = vJoins
         vDett.NomeDescrittivo = vNome
         vDett.Minimo = vMin
         vDett.Massimo = vMax
-        vDett.AutoCaricamento = vAutoCaricamento
+        vDett.AutoCaricamento = True
         Add(vDett)
         Return vDett
     End Function

@@ -19,6 +19,7 @@ Public Class CPerCollection
     Private fLimite As Integer
     Private fAncheFigli As TipoCaricamentoFigli = TipoCaricamentoFigli.Delegato
     Private fCaricamentoInCorso As Boolean
+    Private fListaProcedure As CPerProcedureList
 
     Public Property ClasseElementi As Type
     Public Property NomeDescrittivo As String = ""
@@ -72,6 +73,14 @@ Public Class CPerCollection
         Set(value As PerState)
             fState = value
         End Set
+    End Property
+
+    ''' <summary>Le procedure (comandi) offerte dalle maschere che mostrano la collezione.</summary>
+    Public ReadOnly Property ListaProcedure As CPerProcedureList
+        Get
+            If fListaProcedure Is Nothing Then fListaProcedure = New CPerProcedureList
+            Return fListaProcedure
+        End Get
     End Property
 
     Public Sub SetState(vStato As PerState)
@@ -320,11 +329,12 @@ Public Class CPerCollection
 
     ''' <summary>
     ''' Prepara la collezione per la classe data; con vCaricaSubito la carica subito, altrimenti al
-    ''' primo accesso (dopo che il chiamante ha aggiunto filtri e ordinamenti).
+    ''' primo accesso (dopo che il chiamante ha aggiunto filtri e ordinamenti). True se la
+    ''' collezione è pronta (con vCaricaSubito: se il caricamento è riuscito).
     ''' </summary>
-    Public Sub CaricaElementi(vClasse As Type, Optional vNomeDescrittivo As String = "", Optional vCaricaSubito As Boolean = False,
+    Public Function CaricaElementi(vClasse As Type, Optional vNomeDescrittivo As String = "", Optional vCaricaSubito As Boolean = False,
                               Optional vAncheFigli As TipoCaricamentoFigli = TipoCaricamentoFigli.Delegato, Optional vGestoreDb As CGestoreDB = Nothing,
-                              Optional vLimite As Integer = 0, Optional p7 As Boolean = True, Optional p8 As Boolean = True)
+                              Optional vLimite As Integer = 0, Optional p7 As Boolean = True, Optional p8 As Boolean = True) As Boolean
         ClasseElementi = vClasse
         If vNomeDescrittivo <> "" Then NomeDescrittivo = vNomeDescrittivo
         If vGestoreDb IsNot Nothing Then fGestoreDb = vGestoreDb
@@ -332,14 +342,14 @@ Public Class CPerCollection
         fAncheFigli = vAncheFigli
         If vCaricaSubito Then
             fDaCaricare = False
-            Carica(True, vAncheFigli)
-        Else
-            fDaCaricare = True
+            Return Carica(True, vAncheFigli) = SqlRisultato.srOk
         End If
-    End Sub
+        fDaCaricare = True
+        Return vClasse IsNot Nothing
+    End Function
 
     ''' <summary>La tabella principale della query.</summary>
-    Protected Function NomeTabellaElementi() As String
+    Public Function NomeTabellaElementi() As String
         If ClasseElementi Is Nothing Then Return ""
         Return CGestoreDB.CreaIstanza(ClasseElementi).NomeTabella
     End Function
@@ -694,11 +704,16 @@ Public Class CPerCollection
         End Get
     End Property
 
-    Public ReadOnly Property Selezionato As CPerElement
+    ''' <summary>Il (primo) elemento selezionato; impostarlo lo rende l'unico selezionato (Nothing: nessuno).</summary>
+    Public Property Selezionato As CPerElement
         Get
             Dim vSel As CPerCollection = Selezionati
             Return If(vSel.Count > 0, vSel(0), Nothing)
         End Get
+        Set(value As CPerElement)
+            ListaSelezionati.Clear()
+            If value IsNot Nothing Then ListaSelezionati.Add(value)
+        End Set
     End Property
 
     Public Function IsSelezionato(vEl As CPerElement) As Boolean

@@ -7,7 +7,6 @@ Public Class CPerDetails
     Inherits CPerDetail
 
     Private fCaricato As Boolean
-    Private fListaProcedure As CPerProcedureList
 
     Public Property ParentElement As CPerElement
     Public Property ListaJoins As CPerListaJoins
@@ -25,13 +24,6 @@ Public Class CPerDetails
         MyBase.New(vOwnsObjects, vCallerNuovaIstanza, vGestore)
         If TypeOf vCallerNuovaIstanza Is CPerElement Then ParentElement = CType(vCallerNuovaIstanza, CPerElement)
     End Sub
-
-    Public ReadOnly Property ListaProcedure As CPerProcedureList
-        Get
-            If fListaProcedure Is Nothing Then fListaProcedure = New CPerProcedureList
-            Return fListaProcedure
-        End Get
-    End Property
 
     Friend ReadOnly Property IsCaricato As Boolean
         Get
@@ -79,6 +71,13 @@ Public Class CPerDetails
             If vCampo Is Nothing Then Continue For
             Dim v As Object = CGestoreDB.ValoreDaDb(vCampo, vJoin.ValorePadre)
             If Not Object.Equals(vCampo.ValoreMemorizzato, v) Then vCampo.ImpostaValore(v, vSegnaModifica)
+            ' Legato per Id: il figlio punta anche in memoria al padre (che può non essere ancora salvato).
+            Dim vLink As CPerLinkField = TryCast(vCampo, CPerLinkField)
+            If vLink Is Nothing OrElse vJoin.CampoPadre Is Nothing OrElse Not String.Equals(vJoin.CampoPadre.FieldName, "Id", StringComparison.OrdinalIgnoreCase) Then Continue For
+            Dim vPadre As CPerElement = If(vJoin.CampoPadre.ParentElement, ParentElement)
+            If vPadre Is Nothing Then Continue For
+            If vLink.ClasseElemento IsNot Nothing AndAlso Not vLink.ClasseElemento.IsAssignableFrom(vPadre.GetType) Then Continue For
+            vLink.ImpostaCollegato(vPadre, vSegnaModifica)
         Next
     End Sub
 

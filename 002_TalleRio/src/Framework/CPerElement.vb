@@ -362,8 +362,12 @@ Public Class CPerElement
         End Try
     End Function
 
-    Public Overloads Function Carica() As SqlRisultato
-        Return Carica(TipoCaricamentoFigli.Delegato, Nothing, Nothing, False)
+    ''' <summary>Carica per chiamate che omettono vAncheFigli (Delegato) o altri argomenti.</summary>
+    Public Overloads Function Carica(Optional vAncheFigli As Object = Nothing, Optional vDataReader As Object = Nothing, Optional vGestoreDb As Object = Nothing,
+                                     Optional vForzaCaricamento As Object = False) As SqlRisultato
+        Dim vFigli As TipoCaricamentoFigli = TipoCaricamentoFigli.Delegato
+        If vAncheFigli IsNot Nothing Then vFigli = CType(vAncheFigli, TipoCaricamentoFigli)
+        Return Carica(vFigli, vDataReader, TryCast(vGestoreDb, CGestoreDB), CBool(If(vForzaCaricamento, False)))
     End Function
 
     Private Sub CaricaDaRecord(vRecord As Object)
@@ -846,8 +850,9 @@ Public Class CPerElement
         FunzioniEStampeBralaTix.MainController.CreaForm(Me, vSender, Nothing, FunzioniEStampeBralaTix.MainController.MainForm, Nothing, Nothing, vCallerObject, False, False)
     End Sub
 
-    Public Overloads Sub RichiamaModifica(Optional vSender As Object = Nothing)
-        RichiamaModifica(vSender, Nothing)
+    ''' <summary>RichiamaModifica per chiamate che omettono uno o entrambi gli argomenti.</summary>
+    Public Overloads Sub RichiamaModifica(Optional vSender As Object = Nothing, Optional vCallerObject As Control = Nothing)
+        RichiamaModifica(vSender, CObj(vCallerObject))
     End Sub
 
     ''' <summary>Apre l'editor in modo modale; True se l'utente ha confermato.</summary>

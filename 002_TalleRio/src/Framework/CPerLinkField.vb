@@ -89,6 +89,20 @@ Public Class CPerLinkField
     End Property
 
     ''' <summary>
+    ''' Collega in memoria l'elemento (anche non ancora salvato, Id 0) e ne riporta l'Id nella
+    ''' colonna; lo stato del proprietario cambia solo con vSegnaModifica.
+    ''' </summary>
+    Friend Sub ImpostaCollegato(vEl As CPerElement, vSegnaModifica As Boolean)
+        If vEl Is Nothing OrElse IsLinkerTestuale Then Return
+        If IsStringField Then
+            If AsString <> CStr(vEl.Id) Then MyBase.ImpostaValore(CStr(vEl.Id), vSegnaModifica)
+        ElseIf AsInteger <> vEl.Id Then
+            MyBase.ImpostaValore(vEl.Id, vSegnaModifica)
+        End If
+        fLinkedElement = vEl
+    End Sub
+
+    ''' <summary>
     ''' Riporta nella colonna l'Id dell'elemento collegato, che può essere stato salvato dopo
     ''' l'assegnazione.
     ''' </summary>

@@ -5,7 +5,7 @@ Partial Public Module FunzioniEStampeBralaTix
     ''' Shows the web notices from the last ones seen (or pAvviso alone when given), marks them as seen and stops the
     ''' blinking of the notices label.
     ''' </summary>
-    Public Sub AvvisiWeb_Mostra(ByRef pAvviso As CAvvisiWeb_Dettaglio, pTimer As Timer, pEtichetta As Label)
+    Public Sub AvvisiWeb_Mostra(ByRef pAvviso As CAvvisiWeb_Dettaglio, pTimer As Timer, pEtichetta As ToolStripStatusLabel)
         Dim lAvvisi As New List(Of CAvvisiWeb_Dettaglio)
         If pAvviso IsNot Nothing Then
             lAvvisi.Add(pAvviso)

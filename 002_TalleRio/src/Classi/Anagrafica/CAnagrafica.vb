@@ -661,6 +661,14 @@ Public Class CAnagrafica
     End Function
 
     ''' <summary>
+    ''' Vero se per i modelli fiscali è una persona fisica: il codice usato (GetCF_IVA_PerFiscali) è
+    ''' un codice fiscale di 16 caratteri, come in IsAnagraficaFiscaleCorretta.
+    ''' </summary>
+    Public Function IsPersonaFisicaFiscale() As Boolean
+        Return GetCF_IVA_PerFiscali().Length = 16
+    End Function
+
+    ''' <summary>
     ''' Verifica che il fornitore abbia i dati fiscali necessari ai modelli: codice fiscale o partita IVA
     ''' validi, nome e, per le persone fisiche, i dati di nascita. pProblema riceve la descrizione del
     ''' primo difetto trovato.
@@ -906,13 +914,16 @@ Public Class CAnagrafica
     End Function
 
     ''' <summary>
-    ''' Il parametro per la richiesta del DURC di questo fornitore per il condominio (codice fiscale):
-    ''' "CF fornitore|CF condominio", vuoto senza codice fiscale del fornitore.
+    ''' Il parametro programma che annota l'ultima richiesta del DURC di questo fornitore per il
+    ''' condominio (codice fiscale): sottogruppo "RichiestaDURC", nome "CF fornitore_CF condominio",
+    ''' come lo scrive DURC_InviaEmailRichiesta. Nothing se la richiesta non è mai stata fatta o
+    ''' il fornitore non ha codice fiscale. Le richieste del servizio DURC e le altre sono annotate
+    ''' allo stesso modo, quindi pTMAX non cambia la ricerca.
     ''' </summary>
-    Public Function GetParametroRichiestaDUCR(ByVal pCodiceFiscaleCondominio As String, ByVal pTMAX As Object) As String
+    Public Function GetParametroRichiestaDUCR(ByVal pCodiceFiscaleCondominio As String, ByVal pTMAX As Boolean) As CParametroSistema
         Dim vCF As String = GetCF_IVA_PerFiscali()
-        If vCF = "" Then Return ""
-        Return vCF & "|" & pCodiceFiscaleCondominio
+        If vCF = "" Then Return Nothing
+        Return GetParametroProgramma("RichiestaDURC", vCF & "_" & pCodiceFiscaleCondominio, False)
     End Function
 
 #End Region

@@ -520,6 +520,15 @@ Public Class CCondominio
 #End Region
 
     ''' <summary>
+    ''' La scheda anagrafica del condominio come soggetto (l'anagrafica con il suo stesso codice
+    ''' fiscale), Nothing se non c'è o se il condominio non ha codice fiscale.
+    ''' </summary>
+    Public Function GetSchedaAnagrafica() As CAnagrafica
+        If CodiceFiscale.Trim = "" Then Return Nothing
+        Return CType(MainDB.CaricaOggettoDaCampoTesto(GetType(CAnagrafica), "CF", CodiceFiscale.Trim), CAnagrafica)
+    End Function
+
+    ''' <summary>
     ''' La PEC del condominio: il recapito email certificato del suo responsabile privacy o, in mancanza,
     ''' quello del rappresentante fiscale.
     ''' </summary>

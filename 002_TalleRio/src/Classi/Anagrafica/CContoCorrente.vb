@@ -158,6 +158,27 @@ Public Class CContoCorrente
         Return FunzioniEStampeBralaTix.IBAN_GetPulito(IBAN)
     End Function
 
+    ''' <summary>
+    ''' Scrive in Sender l'IBAN ripulito (senza spazi né separatori).
+    ''' </summary>
+    Public Sub CalcolaIBANRipulito(ByRef Sender As Object)
+        Sender = GetIBANPulito()
+    End Sub
+
+    ''' <summary>
+    ''' Scrive in Sender il riferimento del conto per i messaggi: "Descrizione breve - IBAN ..." o,
+    ''' senza IBAN, "Descrizione breve - n. ...".
+    ''' </summary>
+    Public Sub CalcolaRiferimentoDescrittivo(ByRef Sender As Object)
+        Dim vRif As String = ""
+        If IBAN <> "" Then
+            vRif = "IBAN " & IBAN
+        ElseIf Numero <> "" Then
+            vRif = "n. " & Numero
+        End If
+        Sender = Txt_ConcatenaStringa(CreaDescrizioneBreve(), vRif, " - ")
+    End Sub
+
     Private Function GetNomeBanca() As String
         If AssignedAndSet(LinkFiliale) AndAlso AssignedAndSet(LinkFiliale.LinkBanca) Then Return LinkFiliale.LinkBanca.Nome
         Return ""

@@ -94,4 +94,34 @@ Partial Public Module FunzioniEStampeBralaTix
         Return vColl
     End Function
 
+#Region "Menu contestuale delle schede lavori"
+
+    ''' <summary>
+    ''' Riempie il sottomenu con le schede lavori che coinvolgono l'unità immobiliare (una voce per
+    ''' scheda, dalla più recente, che la apre). Senza unità o schede il menu è disattivato.
+    ''' </summary>
+    Public Sub MNU_SCHEDALAVORO_ImpostaMenuContestuale(ByVal pMenu As ToolStripMenuItem, ByVal pUI As CUnitàImmobiliare)
+        If pMenu Is Nothing Then Exit Sub
+        pMenu.DropDownItems.Clear()
+        If AssignedAndSet(pUI) Then
+            Dim vLegami As New CPerCollection(GetType(CSchedaLavoro_UI), Nothing, MainDB)
+            Dim vSchede As New List(Of CSchedaLavoro)
+            vLegami.ListaCondizioni.AggiungiFiltro("", "Id_UI", " = ", pUI.Id)
+            vLegami.Carica()
+            For Each vLegame As CSchedaLavoro_UI In vLegami
+                Dim vScheda As CSchedaLavoro = vLegame.LinkSchedaLavoro
+                If AssignedAndSet(vScheda) AndAlso Not vSchede.Exists(Function(x) x.Id = vScheda.Id) Then vSchede.Add(vScheda)
+            Next
+            For Each vScheda As CSchedaLavoro In vSchede.OrderByDescending(Function(x) x.Data)
+                Dim vApri As CSchedaLavoro = vScheda
+                Dim vVoce As New ToolStripMenuItem(vApri.CreaDescrizioneBreve)
+                AddHandler vVoce.Click, Sub(s, e) vApri.RichiamaModifica(s, Nothing)
+                pMenu.DropDownItems.Add(vVoce)
+            Next
+        End If
+        pMenu.Enabled = pMenu.DropDownItems.Count > 0
+    End Sub
+
+#End Region
+
 End Module

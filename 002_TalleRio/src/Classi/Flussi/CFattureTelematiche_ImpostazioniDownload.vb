@@ -13,6 +13,16 @@ Public Class CFattureTelematiche_ImpostazioniDownload
         ElencoCampi.CreaEAggiungiCampo("ADE_Ignora_SDI_TMAX", PerFieldType.ftStrBool, 1, False, True, "N")
     End Sub
 
+    ''' <summary>
+    ''' Impostazioni nuove (tutti i condomini, fornitori e amministratori) con la sola scelta
+    ''' dell'associazione delle fatture con numero simile, usata quando si ricollegano le fatture
+    ''' già registrate.
+    ''' </summary>
+    Public Sub New(pAbilitaAssociazioneFattureNumeroSimile As Boolean)
+        Me.New()
+        AbilitaAssociazioneFattureNumeroSimile = pAbilitaAssociazioneFattureNumeroSimile
+    End Sub
+
     Public Property LinkGestore As CGestoreFattureTelematiche
         Get
             Return getCampo("Id_Gestore").LinkedElement

@@ -240,6 +240,11 @@ Public Class CGecoonline
         Return True
     End Function
 
+    ''' <summary>Le cartelle del sito del tipo indicato (quelle dell'ultimo ScaricaElencoCartelle).</summary>
+    Public Function GetCartelleWeb(pTipo As eGecoonline_TipoCartella) As List(Of CGecoonline_Cartella)
+        Return mCartelle.FindAll(Function(c) c.Tipo = pTipo)
+    End Function
+
     ''' <summary>
     ''' La cartella del sito per il tipo indicato: la predefinita richiesta se c'è, altrimenti
     ''' la prima di quel tipo; una cartella vuota (Id 0) se il sito non ne ha.
@@ -277,7 +282,7 @@ Public Class CGecoonline
         vAllegato.Gecoonline = True
         If pDati.LinkTipoAllegato IsNot Nothing Then vAllegato.LinkTipo = pDati.LinkTipoAllegato
         If pDati.LinkCartellaWeb IsNot Nothing Then vAllegato.getCampo("Id_Cartella_GeCoOnline").AsString = pDati.LinkCartellaWeb.IdCartellaWeb
-        For Each vDiritto As CDiritto In pDati.DirittiGecoonline
+        For Each vDiritto As CDiritto In pDati.DirittiGecoonline.Validi(True)
             vAllegato.DirittiGecoonline.AggiungiNuovo(vDiritto)
         Next
         vRisultato.AggiungiNuovo(vDocumento)

@@ -79,16 +79,22 @@ Public Class CGecoonline_ImpostazioniProgramma
         End Get
     End Property
 
-    Public ReadOnly Property Comunicazioni_AvvisaPubblicazione_Notizia As Boolean
+    Public Property Comunicazioni_AvvisaPubblicazione_Notizia As Boolean
         Get
             Return getCampo("Comunicazioni_Avvisa_Pubblicazione_Notizia").AsBoolean
         End Get
+        Set(value As Boolean)
+            getCampo("Comunicazioni_Avvisa_Pubblicazione_Notizia").AsBoolean = value
+        End Set
     End Property
 
-    Public ReadOnly Property Comunicazioni_SoloUtentiAbilitati As Boolean
+    Public Property Comunicazioni_SoloUtentiAbilitati As Boolean
         Get
             Return getCampo("Comunicazioni_Solo_Utenti_Abilitati").AsBoolean
         End Get
+        Set(value As Boolean)
+            getCampo("Comunicazioni_Solo_Utenti_Abilitati").AsBoolean = value
+        End Set
     End Property
 
     Public ReadOnly Property PubblicaNuoviAllegati As Boolean

@@ -42,7 +42,8 @@ Public Class CPubblica_ChiediDati
         If Not pMantieniAllegaA Then pDestinazione.LinkAllegaA = LinkAllegaA
         If Not pMantieniTipo Then pDestinazione.LinkTipoAllegato = LinkTipoAllegato
         pDestinazione.DirittiGecoonline.Clear()
-        For Each vDiritto As CDiritto In DirittiGecoonline
+        If Not pAncheDiritti Then Exit Sub
+        For Each vDiritto As CDiritto In DirittiGecoonline.Validi(True)
             pDestinazione.DirittiGecoonline.AggiungiNuovo(vDiritto)
         Next
     End Sub

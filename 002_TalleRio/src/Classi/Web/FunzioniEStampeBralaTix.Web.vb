@@ -266,4 +266,293 @@ Partial Public Module FunzioniEStampeBralaTix
 
 #End Region
 
+#Region "Diritti di visione sul sito"
+
+    ''' <summary>
+    ''' Il diritto valido di tipo pTipo sull'oggetto pIdOggetto (-1 tutti, 0 nessuno), o Nothing.
+    ''' </summary>
+    Public Function DIRITTI_GetDiritto(ByRef pDiritti As CPerCollection, pTipo As eTipoDiritto, pIdOggetto As Integer) As CDiritto
+        If pDiritti Is Nothing Then Return Nothing
+        For Each vDiritto As CDiritto In pDiritti.Validi(True)
+            If vDiritto.TipoOggetto = pTipo AndAlso vDiritto.IdOggetto = pIdOggetto Then Return vDiritto
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Ordina i diritti per tipo e, nello stesso tipo, "tutti" (-1), "nessuno" (0) e poi gli
+    ''' oggetti per Id.
+    ''' </summary>
+    Public Sub DIRITTI_Ordina(ByRef pDiritti As CPerCollection)
+        If pDiritti Is Nothing Then Exit Sub
+        pDiritti.Sort(Comparer(Of CPerElement).Create(AddressOf DIRITTI_Confronta))
+    End Sub
+
+    Private Function DIRITTI_Confronta(x As CPerElement, y As CPerElement) As Integer
+        Dim vX As CDiritto = CType(x, CDiritto)
+        Dim vY As CDiritto = CType(y, CDiritto)
+        If vX.TipoOggetto <> vY.TipoOggetto Then Return CInt(vX.TipoOggetto).CompareTo(CInt(vY.TipoOggetto))
+        Return vX.IdOggetto.CompareTo(vY.IdOggetto)
+    End Function
+
+    ''' <summary>
+    ''' Un oggetto nuovo (Id 0) del tipo di diritto: condominio, esercizio, anagrafica, o la voce
+    ''' di catalogo dei ruoli o delle categorie di fornitori (col dominio che ne dà il tipo).
+    ''' </summary>
+    Public Function DIRITTI_IstanziaOggetto(pTipo As eTipoDiritto) As CPerElement
+        Select Case pTipo
+            Case eTipoDiritto.Ruoli
+                Dim vRuolo As New CCatalogo
+                vRuolo.Dominio = "Ruoli"
+                Return vRuolo
+            Case eTipoDiritto.Categorie_fornitori
+                Dim vCategoria As New CCatalogo
+                vCategoria.Dominio = "Anagrafica"
+                Return vCategoria
+            Case Else
+                Return CType(Activator.CreateInstance(CDiritto.GetClasseOggetto(pTipo)), CPerElement)
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Il condominio e l'esercizio di un oggetto: l'oggetto stesso se è un condominio o un
+    ''' esercizio, altrimenti i suoi LinkEsercizio / LinkCondominio se li ha.
+    ''' </summary>
+    Private Sub DIRITTI_GetCondominioEsercizio(pOggetto As CPerElement, ByRef pCondominio As CCondominio, ByRef pEsercizio As CEsercizio)
+        pCondominio = Nothing
+        pEsercizio = Nothing
+        If Not AssignedAndSet(pOggetto) Then Exit Sub
+        If TypeOf pOggetto Is CEsercizio Then
+            pEsercizio = CType(pOggetto, CEsercizio)
+        ElseIf TypeOf pOggetto Is CCondominio Then
+            pCondominio = CType(pOggetto, CCondominio)
+        Else
+            Dim vProprietà As Reflection.PropertyInfo = pOggetto.GetType.GetProperty("LinkEsercizio", Type.EmptyTypes)
+            If vProprietà IsNot Nothing Then pEsercizio = TryCast(vProprietà.GetValue(pOggetto, Nothing), CEsercizio)
+            If Not AssignedAndSet(pEsercizio) Then
+                pEsercizio = Nothing
+                vProprietà = pOggetto.GetType.GetProperty("LinkCondominio", Type.EmptyTypes)
+                If vProprietà IsNot Nothing Then pCondominio = TryCast(vProprietà.GetValue(pOggetto, Nothing), CCondominio)
+                If Not AssignedAndSet(pCondominio) Then pCondominio = Nothing
+            End If
+        End If
+        If pEsercizio IsNot Nothing AndAlso AssignedAndSet(pEsercizio.LinkCondominio) Then pCondominio = pEsercizio.LinkCondominio
+    End Sub
+
+    ''' <summary>Aggiunge il diritto sull'oggetto pOggetto (anche -1 / 0) per l'elemento pPadre.</summary>
+    Private Sub DIRITTI_AggiungiDirittoSuOggetto(pPadre As CPerElement, ByRef pDiritti As CPerCollection, pOggetto As CPerElement)
+        Dim vDiritto As New CDiritto
+        vDiritto.InizializzaDirittoDaOggetto(pOggetto, pPadre)
+        DIRITTI_AggiungiNuovoDiritto(pDiritti, vDiritto, False)
+    End Sub
+
+    ''' <summary>
+    ''' Toglie i diritti validi di un tipo: rimossi da un elemento virtuale, invalidati da uno
+    ''' salvato (come in DIRITTI_AssegnaDiritti).
+    ''' </summary>
+    Private Sub DIRITTI_TogliDirittiPerTipo(pOggetto As CPerElement, ByRef pDiritti As CPerCollection, pTipo As eTipoDiritto)
+        For Each vDiritto As CDiritto In DIRITTI_GetOggettiPerTipo(pDiritti, pTipo, True, True, 0)
+            If pOggetto IsNot Nothing AndAlso CBool(pOggetto.VirtualDB) Then
+                pDiritti.Remove(vDiritto)
+            Else
+                pDiritti.Invalida(vDiritto)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Dopo una modifica dei diritti: un elemento virtuale perde i diritti invalidati (non c'è
+    ''' nulla da cancellare nel database e non devono tornare validi copiandoli altrove), uno
+    ''' salvato e non modificato passa in modifica.
+    ''' </summary>
+    Private Sub DIRITTI_SegnaModificato(pOggetto As CPerElement, ByRef pDiritti As CPerCollection)
+        If pOggetto Is Nothing Then Exit Sub
+        If CBool(pOggetto.VirtualDB) Then
+            For Each vDiritto As CPerElement In pDiritti.ToList
+                If Not vDiritto.Valido Then pDiritti.Remove(vDiritto)
+            Next
+        ElseIf pOggetto.State = PerState.psNoModificato Then
+            pOggetto.SetState(PerState.psModifica)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Imposta i diritti di visione sul sito di pOggetto a partire dall'oggetto a cui è legato
+    ''' (pPadre), sostituendo quelli che aveva:
+    ''' un esercizio o un condominio (o un oggetto che ne ha uno): tutti i ruoli di quel condominio
+    ''' (di quell'esercizio, altrimenti di tutti i suoi esercizi); un'anagrafica: solo quella
+    ''' persona; altrimenti (o Nothing): tutti i condomini e gli esercizi ma nessun ruolo, categoria
+    ''' o persona, da scegliere poi. I fornitori non vedono il documento.
+    ''' </summary>
+    Public Sub DIRITTI_InizializzaPerGecoonline(ByRef pOggetto As CPerElement, ByRef pDiritti As CPerCollection, pPadre As CPerElement)
+        Dim vCondominio As CCondominio = Nothing
+        Dim vEsercizio As CEsercizio = Nothing
+        Dim vDiritti As New CPerCollection(GetType(CDiritto))
+
+        If pDiritti Is Nothing Then Exit Sub
+
+        If AssignedAndSet(pPadre) AndAlso TypeOf pPadre Is CAnagrafica Then
+            DIRITTI_AggiungiDirittoNessuno(pOggetto, vDiritti, eTipoDiritto.Condomini)
+            DIRITTI_AggiungiDirittoNessuno(pOggetto, vDiritti, eTipoDiritto.Esercizi)
+            DIRITTI_AggiungiDirittoNessuno(pOggetto, vDiritti, eTipoDiritto.Ruoli)
+            DIRITTI_AggiungiDirittoSuOggetto(pOggetto, vDiritti, pPadre)
+        Else
+            DIRITTI_GetCondominioEsercizio(pPadre, vCondominio, vEsercizio)
+            If vCondominio IsNot Nothing Then
+                DIRITTI_AggiungiDirittoSuOggetto(pOggetto, vDiritti, vCondominio)
+            Else
+                DIRITTI_AggiungiDirittoTutti(pOggetto, vDiritti, eTipoDiritto.Condomini)
+            End If
+            If vEsercizio IsNot Nothing Then
+                DIRITTI_AggiungiDirittoSuOggetto(pOggetto, vDiritti, vEsercizio)
+            Else
+                DIRITTI_AggiungiDirittoTutti(pOggetto, vDiritti, eTipoDiritto.Esercizi)
+            End If
+            If vCondominio IsNot Nothing Then
+                DIRITTI_AggiungiDirittoTutti(pOggetto, vDiritti, eTipoDiritto.Ruoli)
+            Else
+                DIRITTI_AggiungiDirittoNessuno(pOggetto, vDiritti, eTipoDiritto.Ruoli)
+            End If
+            DIRITTI_AggiungiDirittoNessuno(pOggetto, vDiritti, eTipoDiritto.Anagrafiche)
+        End If
+        DIRITTI_AggiungiDirittoNessuno(pOggetto, vDiritti, eTipoDiritto.Categorie_fornitori)
+
+        DIRITTI_AssegnaDiritti(pOggetto, pDiritti, vDiritti, True)
+        DIRITTI_SegnaModificato(pOggetto, pDiritti)
+    End Sub
+
+    ''' <summary>
+    ''' Porta nei diritti di pOggetto il condominio e l'esercizio di pPadre (o pPadre stesso se è
+    ''' un'anagrafica). Con pSostituisci i diritti di quei tipi sono sostituiti (da un condominio
+    ''' gli esercizi diventano "tutti" quelli del condominio); senza, sono aggiunti a quelli che ci
+    ''' sono (i diritti "tutti" / "nessuno" del tipo decadono).
+    ''' </summary>
+    Public Sub DIRITTI_ForzaDirittiDaPadre(pPadre As CPerElement, ByRef pOggetto As CPerElement, ByRef pDiritti As CPerCollection, Optional pSostituisci As Boolean = True)
+        Dim vCondominio As CCondominio = Nothing
+        Dim vEsercizio As CEsercizio = Nothing
+
+        If pDiritti Is Nothing OrElse Not AssignedAndSet(pPadre) Then Exit Sub
+
+        If TypeOf pPadre Is CAnagrafica Then
+            If pSostituisci Then DIRITTI_TogliDirittiPerTipo(pOggetto, pDiritti, eTipoDiritto.Anagrafiche)
+            DIRITTI_AggiungiDirittoSuOggetto(pOggetto, pDiritti, pPadre)
+        Else
+            DIRITTI_GetCondominioEsercizio(pPadre, vCondominio, vEsercizio)
+            If vCondominio Is Nothing Then Exit Sub
+            If pSostituisci Then
+                DIRITTI_TogliDirittiPerTipo(pOggetto, pDiritti, eTipoDiritto.Condomini)
+                DIRITTI_TogliDirittiPerTipo(pOggetto, pDiritti, eTipoDiritto.Esercizi)
+            End If
+            DIRITTI_AggiungiDirittoSuOggetto(pOggetto, pDiritti, vCondominio)
+            If vEsercizio IsNot Nothing Then
+                DIRITTI_AggiungiDirittoSuOggetto(pOggetto, pDiritti, vEsercizio)
+            ElseIf pSostituisci Then
+                DIRITTI_AggiungiDirittoTutti(pOggetto, pDiritti, eTipoDiritto.Esercizi)
+            End If
+        End If
+
+        DIRITTI_SegnaModificato(pOggetto, pDiritti)
+        DIRITTI_Ordina(pDiritti)
+    End Sub
+
+    ''' <summary>
+    ''' Dà la visione ai proprietari e a chi ne fa le veci per la competenza: l'usufruttuario per
+    ''' l'ordinaria, il nudo proprietario per la straordinaria, entrambi per tutte.
+    ''' </summary>
+    Public Sub DIRITTI_AssegnaDirittiProprietariEdEquivalenti(ByRef pOggetto As CPerElement, ByRef pDiritti As CPerCollection, pCompetenza As eCompetenzaEsercizio)
+        Dim vValoriRuoli As New List(Of String)
+        Dim vRuoli As CPerCollection = MainDB.TrovaCollezioneGlobale("TipiRuoli")
+        Dim vRuolo As CCatalogo
+
+        If pDiritti Is Nothing OrElse vRuoli Is Nothing Then Exit Sub
+
+        vValoriRuoli.Add("PR")
+        If pCompetenza <> eCompetenzaEsercizio.Straordinario Then vValoriRuoli.Add("USU")
+        If pCompetenza <> eCompetenzaEsercizio.Ordinario Then vValoriRuoli.Add("NP")
+
+        For Each vValore As String In vValoriRuoli
+            vRuolo = CType(vRuoli.TrovaIlPrimoDalValoreDelCampo("Valore", vValore), CCatalogo)
+            If AssignedAndSet(vRuolo) Then DIRITTI_AggiungiDirittoSuOggetto(pOggetto, pDiritti, vRuolo)
+        Next
+
+        DIRITTI_SegnaModificato(pOggetto, pDiritti)
+        DIRITTI_Ordina(pDiritti)
+    End Sub
+
+    ''' <summary>
+    ''' True se i diritti fanno vedere il documento a qualcuno: almeno un ruolo, una categoria di
+    ''' fornitori o una persona e, per i soli ruoli, almeno un condominio o un esercizio. Altrimenti
+    ''' pDettagli dice cosa manca e, con pMostraMessaggio, lo si avvisa (col titolo pTitolo).
+    ''' </summary>
+    Public Function DIRITTI_Verifica(pTitolo As String, ByRef pDiritti As CPerCollection, pMostraMessaggio As Boolean, ByRef pDettagli As String) As Boolean
+        Dim vRuoli, vPersone As Boolean
+
+        pDettagli = ""
+        If pDiritti Is Nothing OrElse pDiritti.Validi(True).Count = 0 Then
+            pDettagli = DESCRIZIONE_DIRITTI_NULLI
+        Else
+            vRuoli = DIRITTI_GetOggettiPerTipo(pDiritti, eTipoDiritto.Ruoli, False, True, 0).Count > 0
+            vPersone = DIRITTI_GetOggettiPerTipo(pDiritti, eTipoDiritto.Categorie_fornitori, False, True, 0).Count > 0 OrElse
+                       DIRITTI_GetOggettiPerTipo(pDiritti, eTipoDiritto.Anagrafiche, False, True, 0).Count > 0
+            If Not vRuoli AndAlso Not vPersone Then
+                pDettagli = "nessun ruolo, categoria di fornitori o nominativo a cui rendere visibile il documento"
+            ElseIf Not vPersone AndAlso
+                   DIRITTI_GetOggettiPerTipo(pDiritti, eTipoDiritto.Condomini, False, True, 0).Count = 0 AndAlso
+                   DIRITTI_GetOggettiPerTipo(pDiritti, eTipoDiritto.Esercizi, False, True, 0).Count = 0 Then
+                pDettagli = "nessun condominio o esercizio per i ruoli indicati"
+            End If
+        End If
+
+        If pDettagli = "" Then Return True
+        If pMostraMessaggio Then
+            MSMsgBox(Txt_ConcatenaStringa(pTitolo, "Diritti di visione non validi: " & pDettagli, vbCrLf, False), Nothing, MsgBoxStyle.Exclamation, "Diritti di visione")
+        End If
+        Return False
+    End Function
+
+#End Region
+
+#Region "Pubblicazione documenti"
+
+    ''' <summary>
+    ''' Chiede all'utente i dati con cui pubblicare o allegare dei documenti, proponendo quelli
+    ''' indicati: data, descrizione, se pubblicarli sul sito (pGecoonline; modificabile con
+    ''' pGecoonlineModificabile), a cosa allegarli, il tipo di allegato (scelto solo con
+    ''' pChiediTipoAllegato), i diritti di visione e la cartella del sito tra quelle delle notizie
+    ''' (pCartelleNotizie) o degli allegati. pCartella propone la cartella: una cartella
+    ''' predefinita (eGecoonline_CartelleDefault), il suo identificativo sul sito o il suo Id.
+    ''' Con pPiùDocumenti ogni documento va al proprio oggetto. Nothing se l'utente annulla.
+    ''' </summary>
+    Public Function PUBBLICAZIONE_ChiediDati(pPiùDocumenti As Boolean, pData As Date, pDescrizione As String, pGecoonline As Boolean,
+                                             pAllegaA As CPerElement, pTipoAllegato As CCatalogo, pGecoonlineModificabile As Boolean,
+                                             pChiediTipoAllegato As Boolean, pDiritti As CPerCollection, pCartelleNotizie As Boolean,
+                                             pAllegaConPrecedenzaAllaPersona As Boolean, pCartella As Object) As CPubblica_ChiediDati
+        Dim vDati As New CPubblica_ChiediDati
+        Dim vTipoCartella As eGecoonline_TipoCartella = If(pCartelleNotizie, eGecoonline_TipoCartella.Notizia, eGecoonline_TipoCartella.Allegati)
+        Dim vCartelle As List(Of CGecoonline_Cartella) = MainGecoonline.GetCartelleWeb(vTipoCartella)
+        Dim vFrm As New frmPubblica_ChiediDati
+
+        vDati.Data = pData
+        vDati.Descrizione = pDescrizione
+        vDati.Gecoonline = pGecoonline
+        vDati.LinkAllegaA = pAllegaA
+        vDati.LinkTipoAllegato = pTipoAllegato
+        vDati.AllegaConPrecedenzaAllaPersona = pAllegaConPrecedenzaAllaPersona
+        If pDiritti IsNot Nothing Then DIRITTI_AssegnaDiritti(vDati, vDati.DirittiGecoonline, pDiritti.Validi(True), True)
+
+        If TypeOf pCartella Is eGecoonline_CartelleDefault Then
+            vDati.LinkCartellaWeb = MainGecoonline.GetCartellaWeb(vTipoCartella, CType(pCartella, eGecoonline_CartelleDefault))
+        ElseIf TypeOf pCartella Is String Then
+            vDati.LinkCartellaWeb = vCartelle.Find(Function(c) c.IdCartellaWeb = CStr(pCartella))
+        ElseIf pCartella IsNot Nothing AndAlso IsNumeric(pCartella) AndAlso CInt(pCartella) <> 0 Then
+            vDati.LinkCartellaWeb = vCartelle.Find(Function(c) c.Id = CInt(pCartella))
+        End If
+        If vDati.LinkCartellaWeb Is Nothing Then vDati.LinkCartellaWeb = MainGecoonline.GetCartellaWeb(vTipoCartella, eGecoonline_CartelleDefault.NonDefinita)
+
+        If Not vFrm.Mostra(MainController.MainForm, vDati, vCartelle, pChiediTipoAllegato, pGecoonlineModificabile, pPiùDocumenti) Then Return Nothing
+        Return vDati
+    End Function
+
+#End Region
+
 End Module

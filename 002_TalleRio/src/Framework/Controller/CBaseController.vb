@@ -427,6 +427,10 @@ Public Class CBaseController
         vMappa.OggettoChiamante = vCallerObject
         Registra(vMappa)
         AddHandler vForm.FormClosed, AddressOf MascheraChiusa
+        ' The program's own forms: their controls are bound by Tag once their Load has run.
+        If Not TypeOf vForm Is frmElencoGenerico AndAlso Not TypeOf vForm Is frmEditorGenerico AndAlso Not TypeOf vOggetto Is Form Then
+            AddHandler vForm.Load, AddressOf MascheraCaricata
+        End If
 
         If TypeOf vForm Is frmElencoGenerico Then CType(vForm, frmElencoGenerico).Inizializza(vColl, vPicker)
         If TypeOf vForm Is frmEditorGenerico Then
@@ -483,7 +487,6 @@ Public Class CBaseController
     ''' class name to form name, for an element (first) and for a collection (second).
     ''' </summary>
     Private ReadOnly fFormElementi As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
-        {"CUnitàImmobiliari", "frmUnit_Immobiliari"},
         {"CMD_Invio", "frmMultidialogo_InviaFlusso"}}
     Private ReadOnly fFormCollezioni As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
         {"CMAV_Testa", "frmMAV_Teste"}}
@@ -582,6 +585,11 @@ Public Class CBaseController
 
     ''' <summary>Forgets every link of a form, and those of its controls.</summary>
     Friend Sub Deregistra(pForm As Form)
+        For Each vMappa As CInterfaceMap In fMappe
+            If vMappa.Maschera Is pForm AndAlso TypeOf vMappa.Oggetto Is CField AndAlso CType(vMappa.Oggetto, CField).Editor Is vMappa.ControlloGestito Then
+                CType(vMappa.Oggetto, CField).Editor = Nothing
+            End If
+        Next
         fMappe.RemoveAll(Function(m) m.Maschera Is pForm OrElse m.ControlloGestito Is pForm)
     End Sub
 
@@ -805,6 +813,7 @@ Public Class CBaseController
         If vMappa Is Nothing Then
             vMappa = New CInterfaceMap(pLista, pColl, pForm)
             Registra(vMappa)
+            AddHandler pLista.ItemCheck, AddressOf ElementoSpuntato
         Else
             vMappa.Oggetto = pColl
             vMappa.Maschera = pForm
@@ -816,6 +825,7 @@ Public Class CBaseController
         pLista.BeginUpdate()
         Try
             pLista.Items.Clear()
+            pLista.Groups.Clear()
             DeregistraElementiDi(pLista)
             If pColl Is Nothing Then Exit Sub
             If pLista.Columns.Count = 0 Then pLista.Columns.Add("Descrizione", 300)
@@ -825,6 +835,9 @@ Public Class CBaseController
                     vItem.SubItems.Add(TestoColonna(vEl, pLista.Columns(c), False))
                 Next
                 vItem.Tag = vEl
+                ' The checks of a list are the selection of its collection.
+                If pLista.CheckBoxes Then vItem.Checked = pColl.IsSelezionato(vEl)
+                AssegnaGruppo(pLista, vItem, vEl)
                 pLista.Items.Add(vItem)
                 Dim vVoce As New CInterfaceMap(vItem, vEl, pLista.FindForm())
                 vVoce.Chiamante = pLista
@@ -835,10 +848,41 @@ Public Class CBaseController
         End Try
     End Sub
 
+    ''' <summary>
+    ''' An MSListView with grouping levels (ListaModelliGruppi) puts each row in the group named by
+    ''' the values of the levels' fields, joined by " - ".
+    ''' </summary>
+    Private Sub AssegnaGruppo(pLista As ListView, pItem As ListViewItem, pEl As CPerElement)
+        Dim vMs As MSControls.MSListView = TryCast(pLista, MSControls.MSListView)
+        If vMs Is Nothing OrElse vMs.ListaModelliGruppi Is Nothing OrElse vMs.ListaModelliGruppi.Count = 0 Then Exit Sub
+        Dim vParti As New List(Of String)
+        For Each vModello As MSControls.MSGroupModel In vMs.ListaModelliGruppi
+            If vModello Is Nothing OrElse vModello.NomeCampo = "" Then Continue For
+            Dim vCampo As CField = pEl.getCampo(vModello.NomeCampo)
+            If vCampo IsNot Nothing AndAlso vCampo.AsString <> "" Then vParti.Add(vCampo.AsString)
+        Next
+        Dim vChiave As String = String.Join(" - ", vParti)
+        Dim vGruppo As ListViewGroup = pLista.Groups(vChiave)
+        If vGruppo Is Nothing Then vGruppo = pLista.Groups.Add(vChiave, vChiave)
+        pItem.Group = vGruppo
+    End Sub
+
+    ''' <summary>A check given or taken in a list bound to a collection selects or deselects its element there.</summary>
+    Private Sub ElementoSpuntato(sender As Object, e As ItemCheckEventArgs)
+        Dim vLista As ListView = TryCast(sender, ListView)
+        If vLista Is Nothing OrElse e.Index < 0 OrElse e.Index >= vLista.Items.Count Then Exit Sub
+        Dim vMappa As CInterfaceMap = MappaDi(vLista)
+        Dim vColl As CPerCollection = If(vMappa IsNot Nothing, TryCast(vMappa.Oggetto, CPerCollection), Nothing)
+        Dim vEl As CPerElement = TryCast(vLista.Items(e.Index).Tag, CPerElement)
+        If vColl Is Nothing OrElse vEl Is Nothing Then Exit Sub
+        vColl.SettaInSelezionati(vEl, e.NewValue = CheckState.Checked)
+    End Sub
+
     Private Function TestoColonna(pEl As CPerElement, pColonna As ColumnHeader, pPrima As Boolean) As String
         For Each vNome As String In New String() {If(TryCast(pColonna.Tag, String), ""), pColonna.Name}
-            If vNome <> "" AndAlso pEl.ElencoCampi.Contiene(vNome) Then Return pEl.getCampo(vNome).AsString
-            If vNome <> "" AndAlso pEl.ElencoCampiNonPersistenti.Contiene(vNome) Then Return pEl.getCampo(vNome).AsString
+            ' getCampo also creates the calculated fields the first time.
+            Dim vCampo As CField = If(vNome <> "", pEl.getCampo(vNome), Nothing)
+            If vCampo IsNot Nothing Then Return vCampo.AsString
         Next
         If pPrima Then Return pEl.CreaDescrizioneBreve(False)
         Return ""
@@ -853,8 +897,13 @@ Public Class CBaseController
     Public Sub RefreshControl(pControllo As Object, Optional pRicarica As Boolean = True)
         If pControllo Is Nothing Then Exit Sub
         Dim vMappa As CInterfaceMap = MappaDi(pControllo)
+        If vMappa IsNot Nothing AndAlso vMappa.NomeDaTag <> "" AndAlso vMappa.Proprietario IsNot Nothing Then
+            ' Bound by Tag: the detail or property is read again (the element may have replaced it).
+            Dim vAttuale As CPerCollection = CollezioneDaNome(vMappa.Proprietario, vMappa.NomeDaTag)
+            If vAttuale IsNot Nothing Then vMappa.Oggetto = vAttuale
+        End If
         Dim vColl As CPerCollection = If(vMappa IsNot Nothing, TryCast(vMappa.Oggetto, CPerCollection), Nothing)
-        If vColl IsNot Nothing AndAlso pRicarica AndAlso vColl.State <> PerState.psNuovo Then vColl.Carica()
+        If vColl IsNot Nothing AndAlso pRicarica Then RicaricaCollezione(vColl)
         If TypeOf pControllo Is ListView AndAlso vColl IsNot Nothing Then
             RiempiLista(CType(pControllo, ListView), vColl)
         ElseIf TypeOf pControllo Is ComboBox AndAlso vColl IsNot Nothing Then
@@ -871,6 +920,8 @@ Public Class CBaseController
             CType(pControllo, frmEditorGenerico).AggiornaControlli()
         ElseIf TypeOf pControllo Is CField Then
             CType(pControllo, CField).RefreshDato(True)
+        ElseIf vMappa IsNot Nothing AndAlso TypeOf vMappa.Oggetto Is CField AndAlso CType(vMappa.Oggetto, CField).Editor Is pControllo Then
+            CType(vMappa.Oggetto, CField).RefreshDato(True)
         ElseIf TypeOf pControllo Is Control Then
             CType(pControllo, Control).Refresh()
         End If
@@ -910,6 +961,9 @@ Public Class CBaseController
                 ElseIf vMappa.ControlloGestito IsNot vMappa Then
                     RefreshControl(vMappa.ControlloGestito, pRicarica)
                 End If
+            ElseIf vMappa.Proprietario Is pOggetto AndAlso vMappa.NomeDaTag <> "" AndAlso TypeOf vMappa.ControlloGestito Is Control Then
+                ' A list or combo of a program's form that shows a detail or property of the element.
+                RefreshControl(vMappa.ControlloGestito, pRicarica)
             ElseIf TypeOf vMappa.ControlloGestito Is frmEditorGenerico AndAlso Not TypeOf pOggetto Is CField Then
                 ' An editor also shows the details and procedures of its element.
                 CType(vMappa.ControlloGestito, frmEditorGenerico).AggiornaSeMostra(pOggetto)
@@ -941,6 +995,410 @@ Public Class CBaseController
             End If
         End If
     End Sub
+
+#End Region
+
+#Region "Maschere del programma: controlli legati per Tag"
+
+    Private fAggiornamentoCampiInCorso As Boolean
+
+    ''' <summary>After the Load of a program's own form opened by CreaForm: its controls are bound to the object shown.</summary>
+    Private Sub MascheraCaricata(sender As Object, e As EventArgs)
+        Dim vForm As Form = TryCast(sender, Form)
+        If vForm Is Nothing Then Exit Sub
+        RemoveHandler vForm.Load, AddressOf MascheraCaricata
+        Dim vMappa As CInterfaceMap = MappaDi(vForm)
+        If vMappa Is Nothing OrElse vMappa.Oggetto Is Nothing Then Exit Sub
+        CollegaControlli(vForm, vMappa.Oggetto, vForm)
+    End Sub
+
+    ''' <summary>
+    ''' Binds the controls of a program's form to the object it shows, by their Tag: a list view
+    ''' (or combo) whose Tag names a detail of the element (ElencoDettagli) or a property of it that
+    ''' is a collection shows that collection (an MSListView with no such Tag uses
+    ''' NomeDettagliDaMostrare); a control whose Tag names a field of the element edits that field
+    ''' (its value shown now, written back when the control changes). Other Tags are left alone.
+    ''' </summary>
+    Public Sub CollegaControlli(pContenitore As Control, pOggetto As Object, pForm As Form)
+        If pContenitore Is Nothing OrElse pOggetto Is Nothing Then Exit Sub
+        For Each vControllo As Control In pContenitore.Controls
+            Dim vNome As String = TryCast(vControllo.Tag, String)
+            If vNome Is Nothing Then vNome = ""
+            If TypeOf vControllo Is MSControls.MSListView AndAlso vNome = "" Then vNome = If(CType(vControllo, MSControls.MSListView).NomeDettagliDaMostrare, "")
+            vNome = vNome.Trim
+            If vNome <> "" Then
+                If TypeOf vControllo Is ListView OrElse TypeOf vControllo Is ComboBox Then
+                    Dim vColl As CPerCollection = CollezioneDaNome(pOggetto, vNome)
+                    If vColl IsNot Nothing Then
+                        If TypeOf vControllo Is ListView Then
+                            AssegnaControlliChiamante(vColl, CType(vControllo, ListView), pForm)
+                        Else
+                            CaricaComboConColl(CType(vControllo, ComboBox), vColl, True, False)
+                        End If
+                        Dim vMappa As CInterfaceMap = MappaDi(vControllo)
+                        vMappa.Proprietario = pOggetto
+                        vMappa.NomeDaTag = vNome
+                        Continue For
+                    End If
+                End If
+                If TypeOf vControllo Is Button AndAlso CollegaComando(CType(vControllo, Button), pOggetto, vNome, pForm) Then Continue For
+                Dim vCampo As CField = CampoDaNome(pOggetto, vNome)
+                If vCampo IsNot Nothing AndAlso Not TypeOf vControllo Is ListView AndAlso Not TypeOf vControllo Is Button Then
+                    CollegaCampo(vControllo, vCampo, pForm)
+                    Continue For
+                End If
+            End If
+            If vControllo.HasChildren Then CollegaControlli(vControllo, pOggetto, pForm)
+        Next
+    End Sub
+
+    ''' <summary>The field of the element with that name (persistent or calculated), or Nothing.</summary>
+    Private Shared Function CampoDaNome(pOggetto As Object, pNome As String) As CField
+        Dim vEl As CPerElement = TryCast(pOggetto, CPerElement)
+        If vEl Is Nothing Then Return Nothing
+        Return vEl.getCampo(pNome)
+    End Function
+
+    ''' <summary>
+    ''' The collection an object shows under a name: the detail of the element with that name
+    ''' (loaded if needed), or its public property of that name when it is a collection; Nothing
+    ''' when there is none.
+    ''' </summary>
+    Public Function CollezioneDaNome(pOggetto As Object, pNome As String) As CPerCollection
+        If pOggetto Is Nothing OrElse pNome = "" Then Return Nothing
+        Dim vEl As CPerElement = TryCast(pOggetto, CPerElement)
+        If vEl IsNot Nothing Then
+            Dim vDett As CPerDetails = vEl.ElencoDettagli.TrovaDalNome(pNome)
+            If vDett IsNot Nothing Then
+                vEl.ElencoDettagli.CaricaDalNome(vDett, pNome)
+                Return vDett
+            End If
+        End If
+        Dim vProp As Reflection.PropertyInfo = pOggetto.GetType.GetProperty(pNome, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
+        If vProp Is Nothing OrElse vProp.GetIndexParameters.Length > 0 OrElse Not GetType(CPerCollection).IsAssignableFrom(vProp.PropertyType) Then Return Nothing
+        Return TryCast(vProp.GetValue(pOggetto, Nothing), CPerCollection)
+    End Function
+
+    ''' <summary>
+    ''' A button whose Tag is a command of the element's form: "SalvaChiudi" saves and closes,
+    ''' "Annulla" and "Chiudi Senza Salvare" drop the changes and close, "&lt;link field&gt;|..."
+    ''' chooses the linked element from the list of its class. False for other Tags.
+    ''' </summary>
+    Private Function CollegaComando(pPulsante As Button, pOggetto As Object, pComando As String, pForm As Form) As Boolean
+        Dim vEl As CPerElement = TryCast(pOggetto, CPerElement)
+        If vEl Is Nothing Then Return False
+        Dim vGestore As EventHandler
+        Select Case pComando.ToLowerInvariant
+            Case "salvachiudi"
+                vGestore = AddressOf ComandoSalvaChiudi
+            Case "annulla", "chiudi senza salvare"
+                vGestore = AddressOf ComandoAnnulla
+            Case Else
+                If pComando.IndexOf("|"c) <= 0 OrElse Not TypeOf CampoDaNome(vEl, pComando.Split("|"c)(0).Trim) Is CPerLinkField Then Return False
+                vGestore = AddressOf ComandoScegliCollegato
+        End Select
+        If MappaDi(pPulsante) Is Nothing Then AddHandler pPulsante.Click, vGestore
+        Dim vMappa As New CInterfaceMap(pPulsante, vEl, pForm)
+        vMappa.NomeDaTag = pComando
+        Registra(vMappa)
+        Return True
+    End Function
+
+    ''' <summary>Labels and read-only texts only show their field.</summary>
+    Private Shared Function SoloLettura(pControllo As Object) As Boolean
+        If TypeOf pControllo Is Label Then Return True
+        If TypeOf pControllo Is TextBoxBase AndAlso CType(pControllo, TextBoxBase).ReadOnly Then Return True
+        Return False
+    End Function
+
+    ''' <summary>The fields edited in a form take the values of their controls; False if one is not valid.</summary>
+    Private Function ScriviCampiDellaMaschera(pForm As Form) As Boolean
+        For Each vMappa As CInterfaceMap In fMappe.ToList()
+            If vMappa.Maschera IsNot pForm OrElse Not TypeOf vMappa.Oggetto Is CField Then Continue For
+            Dim vCampo As CField = CType(vMappa.Oggetto, CField)
+            If vCampo.Editor IsNot vMappa.ControlloGestito OrElse SoloLettura(vMappa.ControlloGestito) Then Continue For
+            If Not vCampo.CheckDato(True, True) Then Return False
+        Next
+        Return True
+    End Function
+
+    Private Sub ComandoSalvaChiudi(sender As Object, e As EventArgs)
+        Dim vMappa As CInterfaceMap = MappaDi(sender)
+        Dim vEl As CPerElement = If(vMappa IsNot Nothing, TryCast(vMappa.Oggetto, CPerElement), Nothing)
+        Dim vForm As Form = CType(sender, Control).FindForm()
+        If vEl Is Nothing OrElse vForm Is Nothing Then Exit Sub
+        If Not ScriviCampiDellaMaschera(vForm) Then Exit Sub
+        Dim vMappaForm As CInterfaceMap = MappaDi(vForm)
+        Dim vChiamante As Object = If(vMappaForm IsNot Nothing, vMappaForm.OggettoChiamante, Nothing)
+        Dim vFormChiamante As Form = If(vMappaForm IsNot Nothing, vMappaForm.FormChiamante, Nothing)
+        vForm.Cursor = Cursors.WaitCursor
+        Dim vSalvato As Boolean
+        Try
+            vSalvato = vEl.salva(sender, vChiamante, vForm, vChiamante, vFormChiamante, Nothing)
+        Finally
+            vForm.Cursor = Cursors.Default
+        End Try
+        If Not vSalvato Then Exit Sub
+        RefreshControls(vEl, vForm)
+        If vForm.IsDisposed Then Exit Sub
+        vForm.DialogResult = DialogResult.OK
+        If Not vForm.Modal Then vForm.Close()
+    End Sub
+
+    Private Sub ComandoAnnulla(sender As Object, e As EventArgs)
+        Dim vMappa As CInterfaceMap = MappaDi(sender)
+        Dim vEl As CPerElement = If(vMappa IsNot Nothing, TryCast(vMappa.Oggetto, CPerElement), Nothing)
+        Dim vForm As Form = CType(sender, Control).FindForm()
+        If vEl Is Nothing OrElse vForm Is Nothing Then Exit Sub
+        vEl.Annulla(vForm)
+        If vForm.IsDisposed Then Exit Sub
+        vForm.DialogResult = DialogResult.Cancel
+        If Not vForm.Modal AndAlso vForm.Visible Then vForm.Close()
+    End Sub
+
+    ''' <summary>The button of a link field: the list of the linked class opens as a picker; the element chosen is linked.</summary>
+    Private Sub ComandoScegliCollegato(sender As Object, e As EventArgs)
+        Dim vMappa As CInterfaceMap = MappaDi(sender)
+        Dim vEl As CPerElement = If(vMappa IsNot Nothing, TryCast(vMappa.Oggetto, CPerElement), Nothing)
+        If vEl Is Nothing Then Exit Sub
+        Dim vLink As CPerLinkField = TryCast(CampoDaNome(vEl, vMappa.NomeDaTag.Split("|"c)(0).Trim), CPerLinkField)
+        If vLink Is Nothing OrElse vLink.ClasseElemento Is Nothing Then Exit Sub
+        Dim vForm As Form = CType(sender, Control).FindForm()
+        Dim vScelte As New CPerCollection(vLink.ClasseElemento, vEl, vEl.GestoreDb)
+        Dim vFiltri As CPerListaFiltriSql = TryCast(vLink.OggettoFiltro, CPerListaFiltriSql)
+        If vFiltri IsNot Nothing Then
+            For Each vFiltro As CPerFiltro In vFiltri
+                vScelte.ListaCondizioni.Add(vFiltro)
+            Next
+        End If
+        vScelte.CaricaElementi(vLink.ClasseElemento)
+        vScelte.StatoDiRicerca = True
+        Dim vScelto As CPerElement = TryCast(CreaForm(vScelte, vEl, sender, Nothing, Nothing, vForm, vEl, True), CPerElement)
+        If vScelto Is Nothing Then Exit Sub
+        vLink.LinkedElement = vScelto
+        If vLink.EventManager.OnControlChange IsNot Nothing Then
+            Dim vSender As Object = vLink
+            vLink.EventManager.OnControlChange.Invoke(vSender)
+        End If
+        RefreshControls(vEl, sender)
+    End Sub
+
+    ''' <summary>A control of a program's form becomes the editor of a field: it shows its value and writes back its changes.</summary>
+    Private Sub CollegaCampo(pControllo As Control, pCampo As CField, pForm As Form)
+        If TypeOf pControllo Is ComboBox AndAlso pCampo.Linker Then
+            ' A link chosen in a combo: the items are its possible elements.
+            Dim vCmb As ComboBox = CType(pControllo, ComboBox)
+            Dim vScelte As CPerCollection = pCampo.ScegliDaCollection
+            vCmb.BeginUpdate()
+            Try
+                vCmb.Items.Clear()
+                If vScelte IsNot Nothing Then
+                    For Each vScelta As CPerElement In vScelte
+                        vCmb.Items.Add(vScelta)
+                    Next
+                End If
+            Finally
+                vCmb.EndUpdate()
+            End Try
+            If MappaDi(vCmb) Is Nothing Then
+                vCmb.FormattingEnabled = True
+                AddHandler vCmb.Format, AddressOf FormattaVoceElemento
+                AddHandler vCmb.SelectionChangeCommitted, AddressOf ControlloCampoCambiato
+            End If
+        End If
+        pCampo.Editor = pControllo
+        Dim vMappa As CInterfaceMap = MappaDi(pControllo)
+        If vMappa Is Nothing Then
+            Registra(New CInterfaceMap(pControllo, pCampo, pForm))
+            AddHandler pControllo.Validated, AddressOf ControlloCampoCambiato
+            If TypeOf pControllo Is CheckBox Then AddHandler CType(pControllo, CheckBox).CheckedChanged, AddressOf ControlloCampoCambiato
+            If TypeOf pControllo Is RadioButton Then AddHandler CType(pControllo, RadioButton).CheckedChanged, AddressOf ControlloCampoCambiato
+        Else
+            vMappa.Oggetto = pCampo
+            vMappa.Maschera = pForm
+        End If
+        fAggiornamentoCampiInCorso = True
+        Try
+            pCampo.RefreshDato(True)
+        Finally
+            fAggiornamentoCampiInCorso = False
+        End Try
+    End Sub
+
+    ''' <summary>The value of a bound control goes into its field, then the field's OnControlChange runs.</summary>
+    Private Sub ControlloCampoCambiato(sender As Object, e As EventArgs)
+        If fAggiornamentoCampiInCorso Then Exit Sub
+        Dim vMappa As CInterfaceMap = MappaDi(sender)
+        Dim vCampo As CField = If(vMappa IsNot Nothing, TryCast(vMappa.Oggetto, CField), Nothing)
+        If vCampo Is Nothing OrElse vCampo.Editor IsNot sender OrElse SoloLettura(sender) Then Exit Sub
+        If Not vCampo.CheckDato(True, False) Then Exit Sub
+        If vCampo.EventManager.OnControlChange IsNot Nothing Then
+            Dim vSender As Object = vCampo
+            vCampo.EventManager.OnControlChange.Invoke(vSender)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Reads a shown collection again from the database: a detail through its parent's links (only
+    ''' when it loads by itself), any other collection with its last query; collections of elements
+    ''' without a table, or not loaded yet, are left as they are.
+    ''' </summary>
+    Private Shared Sub RicaricaCollezione(pColl As CPerCollection)
+        If pColl.State = PerState.psNuovo Then Exit Sub
+        If TypeOf pColl Is CPerDetails Then
+            If CType(pColl, CPerDetails).AutoCaricamento Then pColl.Ricarica()
+            Exit Sub
+        End If
+        If pColl.NomeTabellaElementi() = "" Then Exit Sub
+        pColl.Ricarica()
+    End Sub
+
+#End Region
+
+#Region "Backup"
+
+    Private fGestoreBackup As CGestoreBackup
+
+    ''' <summary>The backup manager of the program (its settings are read once).</summary>
+    Public Function GetGestoreBackup() As CGestoreBackup
+        If fGestoreBackup Is Nothing Then fGestoreBackup = New CGestoreBackup
+        Return fGestoreBackup
+    End Function
+
+    ''' <summary>
+    ''' The backup asked by the user: a local backup of the archive (compressed; with
+    ''' pNuovaVersione False, the plain-text SQL dump of the "file di testo" menu) by pGestore, or
+    ''' by the program's backup manager when Nothing. The menu item pMenu is disabled meanwhile.
+    ''' True if done.
+    ''' </summary>
+    Public Function DoBackup(pGestore As CGestoreBackup, pNuovaVersione As Boolean, Optional pMenu As Object = Nothing) As Boolean
+        Dim vGestore As CGestoreBackup = If(pGestore, GetGestoreBackup())
+        Dim vVoce As ToolStripItem = TryCast(pMenu, ToolStripItem)
+        If vVoce IsNot Nothing Then vVoce.Enabled = False
+        Try
+            vGestore.OperazioneBackUp = True
+            vGestore.ParametroBackup_Verboso = True
+            Dim vTipo As CGestoreBackup.eTipoFileBackupPostgres = If(pNuovaVersione, CGestoreBackup.eTipoFileBackupPostgres.eTFB_Compresso, CGestoreBackup.eTipoFileBackupPostgres.eTFB_Testo)
+            Return vGestore.DoBackupLocale(vTipo, True, True)
+        Finally
+            vGestore.OperazioneBackUp = False
+            If vVoce IsNot Nothing Then vVoce.Enabled = True
+        End Try
+    End Function
+
+    ''' <summary>Opens the editor of the backup settings.</summary>
+    Public Sub ApriFormImpostazioniBackup()
+        GetGestoreBackup().RichiamaModifica(Nothing, Nothing)
+    End Sub
+
+#End Region
+
+#Region "Modelli di testo e di stampa"
+
+    Public Const MODELLI_TESTO_SEPARATORE_INIZIO As String = "<#"
+    Public Const MODELLI_TESTO_SEPARATORE_FINE As String = "#>"
+
+    ''' <summary>The merge-field tag as written in a text model: "NOME" gives "&lt;#NOME#&gt;".</summary>
+    Public Function ModelliTesto_RacchiudiTraSeparatori(pCampoTAGSenzaSeparatori As String) As String
+        Return MODELLI_TESTO_SEPARATORE_INIZIO & pCampoTAGSenzaSeparatori & MODELLI_TESTO_SEPARATORE_FINE
+    End Function
+
+    ''' <summary>
+    ''' The merge fields of a print model (an element filled for one print): one for each of its
+    ''' own fields (the system columns excluded), named as the field, with its text; a link gives
+    ''' the description of the linked element and also, one level down, the fields of that
+    ''' element as "&lt;link without Id_&gt;_&lt;field&gt;". A value that can't be computed is
+    ''' flagged Errore.
+    ''' </summary>
+    Public Function ModelliTesto_GetCampiUnione(pModello As CPerElement) As List(Of STRUCT_ModelloStampaCampoUnione)
+        Dim vRis As New List(Of STRUCT_ModelloStampaCampoUnione)
+        If pModello IsNot Nothing Then AggiungiCampiUnione(vRis, pModello, "", True)
+        Return vRis
+    End Function
+
+    Private Const NUMERO_CAMPI_DI_SISTEMA As Integer = 8
+
+    Private Sub AggiungiCampiUnione(pLista As List(Of STRUCT_ModelloStampaCampoUnione), pEl As CPerElement, pPrefisso As String, pAncheCollegati As Boolean)
+        Dim vCampi As New List(Of CField)
+        pEl.AssicuraInizializzazioneCampi()
+        For i As Integer = NUMERO_CAMPI_DI_SISTEMA To pEl.ElencoCampi.Count - 1
+            vCampi.Add(pEl.ElencoCampi.Item(i))
+        Next
+        For i As Integer = 0 To pEl.ElencoCampiNonPersistenti.Count - 1
+            vCampi.Add(pEl.ElencoCampiNonPersistenti.Item(i))
+        Next
+        For Each vCampo As CField In vCampi
+            Dim vTag As String = pPrefisso & vCampo.FieldName
+            Dim vCollegato As CPerElement = Nothing
+            Try
+                Dim vValore As String
+                If vCampo.Linker Then
+                    vCollegato = TryCast(vCampo.LinkedElement, CPerElement)
+                    vValore = If(vCollegato Is Nothing, "", frmEditorGenerico.DescrizioneElemento(vCollegato))
+                Else
+                    vValore = vCampo.AsString
+                End If
+                pLista.Add(New STRUCT_ModelloStampaCampoUnione(vTag, vValore, False))
+            Catch ex As Exception
+                pLista.Add(New STRUCT_ModelloStampaCampoUnione(vTag, "", True))
+                Continue For
+            End Try
+            If pAncheCollegati AndAlso vCollegato IsNot Nothing Then
+                Dim vNome As String = vCampo.FieldName
+                If vNome.StartsWith("Id_", StringComparison.OrdinalIgnoreCase) Then vNome = vNome.Substring(3)
+                AggiungiCampiUnione(pLista, vCollegato, pPrefisso & vNome & "_", False)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>The text with every merge field written as its value (tags matched ignoring case; those flagged Errore are left as they are).</summary>
+    Public Function ModelliTesto_ApplicaCampiUnione(pTesto As String, pCampiUnione As List(Of STRUCT_ModelloStampaCampoUnione)) As String
+        Dim vTesto As String = If(pTesto, "")
+        If pCampiUnione Is Nothing Then Return vTesto
+        ' The longest tags first, so that no tag is replaced inside a longer one.
+        For Each vCampo As STRUCT_ModelloStampaCampoUnione In pCampiUnione.OrderByDescending(Function(c) If(c.CampoTAGSenzaSeparatori, "").Length)
+            If vCampo.Errore OrElse String.IsNullOrEmpty(vCampo.CampoTAGSenzaSeparatori) Then Continue For
+            vTesto = Strings.Replace(vTesto, ModelliTesto_RacchiudiTraSeparatori(vCampo.CampoTAGSenzaSeparatori), If(vCampo.ValoreAssegnato, ""), 1, -1, CompareMethod.Text)
+        Next
+        Return vTesto
+    End Function
+
+    ''' <summary>
+    ''' Prints the elements of a collection on the custom form of a print model, one page each, on
+    ''' the printer chosen: the page has the model's size (cm) and orientation, and shows the
+    ''' model's text with the merge fields of the element. True if printed.
+    ''' </summary>
+    Public Function StampaModuloDaCollezione(pColl As CPerCollection, pModello As CModelloStampa, Optional pStampante As Printing.PrinterSettings = Nothing) As Boolean
+        If pColl Is Nothing OrElse pModello Is Nothing OrElse pColl.Count = 0 Then Return False
+        Dim vElementi As List(Of CPerElement) = pColl.ToList()
+        Dim vModelloTesto As String = FunzioniEStampeBralaTix.RTF_ToText(pModello.TestoRTF)
+        Dim vIndice As Integer = 0
+        Using vDoc As New Printing.PrintDocument
+            If pStampante IsNot Nothing Then vDoc.PrinterSettings = pStampante
+            vDoc.DocumentName = pModello.Nome
+            If pModello.Larghezza > 0 AndAlso pModello.Altezza > 0 Then
+                ' Centimetres to hundredths of an inch.
+                vDoc.DefaultPageSettings.PaperSize = New Printing.PaperSize(pModello.Nome, CInt(pModello.Larghezza / 2.54 * 100), CInt(pModello.Altezza / 2.54 * 100))
+            End If
+            vDoc.DefaultPageSettings.Landscape = Not pModello.OrientamentoVerticale
+            AddHandler vDoc.PrintPage,
+                Sub(sender As Object, e As Printing.PrintPageEventArgs)
+                    Dim vTesto As String = ModelliTesto_ApplicaCampiUnione(vModelloTesto, ModelliTesto_GetCampiUnione(vElementi(vIndice)))
+                    Using vCarattere As New Font("Arial", 10)
+                        e.Graphics.DrawString(vTesto, vCarattere, Brushes.Black, e.MarginBounds)
+                    End Using
+                    vIndice += 1
+                    e.HasMorePages = vIndice < vElementi.Count
+                End Sub
+            Try
+                vDoc.Print()
+                Return True
+            Catch ex As Exception
+                ScriviLog(TipoLog.Errore, "Stampa del modulo " & pModello.Nome & " non riuscita", ex.Message, "", ex)
+                Return False
+            End Try
+        End Using
+    End Function
 
 #End Region
 

@@ -21,6 +21,10 @@ Public Class CInterfaceMap
     Public Property FormChiamante As Form
     ''' <summary>The object on whose behalf the form was opened (CreaForm's seventh argument).</summary>
     Public Property OggettoChiamante As Object
+    ''' <summary>For a list or combo bound by its Tag: the element whose detail or property (NomeDaTag) it shows.</summary>
+    Public Property Proprietario As Object
+    ''' <summary>For a list or combo bound by its Tag: the name of the detail or property shown, read again at each refresh.</summary>
+    Public Property NomeDaTag As String = ""
 
     Public Sub New()
     End Sub
