@@ -68,12 +68,18 @@ Public Class CPerCollDetails
         Return vDett
     End Function
 
+    ''' <summary>
+    ''' Carica il dettaglio al primo accesso. Le proprietà dei figli chiamano Carica (col terzo
+    ''' argomento True) a ogni lettura, anche subito dopo AggiungiNuovo o durante una modifica: un
+    ''' dettaglio già caricato resta com'è, così i figli aggiunti o modificati in memoria non si
+    ''' perdono (per rileggerlo dal database: Ricarica).
+    ''' </summary>
     Private Shared Sub CaricaSeServe(vDett As CPerDetails, vForza As Boolean)
         If vDett Is Nothing Then Return
-        If vDett.AutoCaricamento AndAlso (vForza OrElse Not vDett.IsCaricato) Then vDett.Ricarica()
+        If vDett.AutoCaricamento AndAlso Not vDett.IsCaricato Then vDett.Ricarica()
     End Sub
 
-    ''' <summary>Mette in vDettagli il dettaglio di classe vClasse, caricato se serve (con p3 ricaricato).</summary>
+    ''' <summary>Mette in vDettagli il dettaglio di classe vClasse, caricato se serve.</summary>
     Public Sub Carica(ByRef vDettagli As CPerDetails, vClasse As Type, Optional vRicarica As Boolean = False)
         Dim vDett As CPerDetails = fDettagli.Find(Function(d) d.ClasseElementi Is vClasse)
         If vDett Is Nothing Then vDett = fDettagli.Find(Function(d) d.ClasseElementi IsNot Nothing AndAlso vClasse IsNot Nothing AndAlso vClasse.IsAssignableFrom(d.ClasseElementi))

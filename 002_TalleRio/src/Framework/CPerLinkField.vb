@@ -71,6 +71,12 @@ Public Class CPerLinkField
                 fLinkedElement = Nothing
             End If
             fLinkedElement = CaricaElementoCollegato()
+            ' A set of parameters (CSetDiParametri) has no row of its own: its constructor reads its values. A link to
+            ' one that is not set gives a new set, kept by the field (callers read the settings right after New).
+            If fLinkedElement Is Nothing AndAlso Not IsLinkerTestuale AndAlso AsInteger = 0 AndAlso fClasseElemento IsNot Nothing AndAlso
+               GetType(CSetDiParametri).IsAssignableFrom(fClasseElemento) Then
+                fLinkedElement = CGestoreDB.CreaIstanza(fClasseElemento)
+            End If
             Return fLinkedElement
         End Get
         Set(value As Object)

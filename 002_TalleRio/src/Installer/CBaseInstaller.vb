@@ -173,6 +173,9 @@ Public MustInherit Class CBaseInstaller
                     lOk = VerificaStrutturaDB(False)
                 Case InstallStep.InizializzaCollezioniGlobali
                     lOk = InizializzaCollezioniGlobali(MainDB)
+                    ' A new archive has an empty catalogue: the next stages read its base entries (an entry that can't be
+                    ' saved is logged).
+                    If lOk Then mMSPatch.PatchCreaCataloghiDiBase(Me, vCheckList)
                 Case InstallStep.InizializzaUtenti
                     lOk = InizializzaUtenti(vCheckList, vLabel, vProgressBar)
                 Case InstallStep.EseguiPatch

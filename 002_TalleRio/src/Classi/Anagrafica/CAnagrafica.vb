@@ -11,6 +11,7 @@ Public Class CAnagrafica
     Private fCollCategorieSecondarie As CPerDetails
     Private fStringaPosizionePrimaUI As String = ""
     Private fStringaIndirizzoPostale As String = ""
+    Private fIndirizziNuoviCreati As Boolean
 
     Public Sub New()
         MyBase.New()
@@ -355,8 +356,22 @@ Public Class CAnagrafica
     ''' </summary>
     Public Overrides Function GetIndirizzi() As CPerDetails
         ElencoDettagli.CaricaDalNome(fCollIndirizziBase, "Indirizzi", True)
+        If Id = 0 AndAlso Not fIndirizziNuoviCreati Then
+            fIndirizziNuoviCreati = True
+            If fCollIndirizziBase.Count = 0 Then CreaIndirizziNuovaAnagrafica()
+        End If
         Return fCollIndirizziBase
     End Function
+
+    ''' <summary>
+    ''' Una scheda nuova nasce con i suoi tre indirizzi, uno per tipo: Indirizzi(0) residenza,
+    ''' (1) domicilio, (2) postale (i chiamanti li leggono per posizione o con GetIndirizzoPerTipo).
+    ''' </summary>
+    Private Sub CreaIndirizziNuovaAnagrafica()
+        For Each vTipo As eTipoIndirizzo In New eTipoIndirizzo() {eTipoIndirizzo.eTI_Residenza, eTipoIndirizzo.eTI_Domicilio, eTipoIndirizzo.eTI_Postale}
+            DirectCast(fCollIndirizziBase.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True), CIndirizzo).TipoIndirizzo = vTipo
+        Next
+    End Sub
 
     Public Overrides Sub DoLoadDetails(ByVal vSender As Object)
         Dim vColl As CPerCollDetails = DirectCast(vSender, CPerCollDetails)

@@ -40,9 +40,12 @@ Public Class CGruppoRate_Ripartizione
         End Set
     End Property
 
+    ''' <summary>The sub-account of the amount; a personal amount has none and gives an empty one (Id 0), as CalcolaRate reads its Id.</summary>
     Public Property LinkSottoCapitolo As CSottocapitolo
         Get
-            Return DirectCast(Me.getCampo("Id_Sotto_Capitolo"), CPerLinkField).LinkedElement
+            Dim lSottocapitolo As CSottocapitolo = DirectCast(Me.getCampo("Id_Sotto_Capitolo"), CPerLinkField).LinkedElement
+            If lSottocapitolo Is Nothing Then lSottocapitolo = New CSottocapitolo
+            Return lSottocapitolo
         End Get
         Set(value As CSottocapitolo)
             DirectCast(Me.getCampo("Id_Sotto_Capitolo"), CPerLinkField).LinkedElement = value

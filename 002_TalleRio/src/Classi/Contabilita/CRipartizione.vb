@@ -119,9 +119,12 @@ Public Class CRipartizione
         End Set
     End Property
 
+    ''' <summary>The person of the line; a line grouped per quota carries only its quota, whose person it is.</summary>
     Public Property LinkAnagrafica As CAnagrafica
         Get
-            Return DirectCast(Me.getCampo("Id_Anagrafica"), CPerLinkField).LinkedElement
+            Dim lAnagrafica As CAnagrafica = DirectCast(Me.getCampo("Id_Anagrafica"), CPerLinkField).LinkedElement
+            If lAnagrafica Is Nothing AndAlso AssignedAndSet(Me.LinkQuotaPersona) Then lAnagrafica = Me.LinkQuotaPersona.LinkAnagrafica
+            Return lAnagrafica
         End Get
         Set(value As CAnagrafica)
             DirectCast(Me.getCampo("Id_Anagrafica"), CPerLinkField).LinkedElement = value

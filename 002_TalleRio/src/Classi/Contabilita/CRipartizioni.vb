@@ -128,12 +128,12 @@ Public Class CRipartizioni
         ElseIf AssignedAndSet(pDa.LinkTabellaMillesimale) Then
             lQuote = CalcolaQuoteDaMillesimi(pDa)
         Else
-            LOG_AggiungiMessaggio(Me.LOG, New CMessaggio(My.Resources.Lvw_Warning16, pDa.Descrizione, "Importo " & FormattaValuta(pDa.Importo, True) & " senza tabella millesimale né nominativo: non ripartito", ""), 999)
+            LOG_AggiungiMessaggio(Me.LOG, New CMessaggio(My.Resources.Lvw_Warning16, "Importo " & FormattaValuta(pDa.Importo, True) & " senza tabella millesimale né nominativo: non ripartito", pDa.Descrizione, ""), 999)
             Exit Sub
         End If
 
         If lQuote.Count = 0 Then
-            LOG_AggiungiMessaggio(Me.LOG, New CMessaggio(My.Resources.Lvw_Warning16, pDa.Descrizione, "Importo " & FormattaValuta(pDa.Importo, True) & ": nessun nominativo a cui ripartirlo", ""), 999)
+            LOG_AggiungiMessaggio(Me.LOG, New CMessaggio(My.Resources.Lvw_Warning16, "Importo " & FormattaValuta(pDa.Importo, True) & ": nessun nominativo a cui ripartirlo", pDa.Descrizione, ""), 999)
             Exit Sub
         End If
 
@@ -210,7 +210,7 @@ Public Class CRipartizioni
                     lTotPesi += lQuota.Percentuale * lGiorni
                 Next
                 If lTotPesi = 0 Then
-                    LOG_AggiungiMessaggio(Me.LOG, New CMessaggio(My.Resources.Lvw_Warning16, pDa.Descrizione, "Int. " & lMill.LinkUI.GetStringaInterno() & ": nessun nominativo" & If(lPerc Is Nothing, "", " con ruolo " & lPerc.LinkTipoRuolo.Valore) & " nel periodo", ""), 999)
+                    LOG_AggiungiMessaggio(Me.LOG, New CMessaggio(My.Resources.Lvw_Warning16, "Int. " & lMill.LinkUI.GetStringaInterno() & ": nessun nominativo" & If(lPerc Is Nothing, "", " con ruolo " & lPerc.LinkTipoRuolo.Valore) & " nel periodo", pDa.Descrizione, ""), 999)
                     Continue For
                 End If
                 For i As Integer = 0 To lCandidate.Count - 1

@@ -1,6 +1,7 @@
-' Kind of an instalment due date: a normal one or the one that carries the previous year's balance.
+' Kind of an instalment due date, a set of bits (the callers test it with And): a normal one or the one that carries
+' the previous year's balance.
 Public Enum eTipoScadenzaRata
-    eTSR_Normale = 0
-    eTSR_SaldoPrecDebito = 1
-    eTSR_SaldoPrecCredito = 2
+    eTSR_Normale = 1
+    eTSR_SaldoPrecDebito = 2
+    eTSR_SaldoPrecCredito = 4
 End Enum

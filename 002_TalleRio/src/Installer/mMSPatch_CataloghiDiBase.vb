@@ -1,0 +1,105 @@
+''' <summary>
+''' The base catalogue entries that the installation itself reads before the patches that add to them: the types whose
+''' Valore is an enum of the program (addresses "TipiIndirizzi" = eTipoIndirizzo, read by Descrizione "Residenza" when
+''' the studio and its administrator are created; millesimal tables "TipiTabelleMillesimale" = eTipoTabellaMillesimale;
+''' banks "TipiBanca" = eTipoBanca; accounting entries "TipiRegistrazione" = eTipoRegistrazioneContabile), the courtesy title "Spettabile" ("TipiTitoliOnorifici", Valore "SP"), the agenda
+''' types (the patches read "TipiAgenda" by Valore before the agenda patch is reached in their list) and the text layout
+''' of the meeting notice ("TipiImpaginazioneTesto", Valore "CA", read by the patch that adds the default notice
+''' templates). A new archive has an empty catalogue, so the installer fills these right after loading the global
+''' lists; entries already present are kept.
+''' </summary>
+Partial Public Module mMSPatch
+
+    Public Function PatchCreaCataloghiDiBase(ByRef vSender As Object, ByVal vCheckList As CheckedListBox) As Boolean
+        Dim lOk As Boolean = True
+        If Not CreaVociDaEnum("TipiIndirizzi", GetType(eTipoIndirizzo)) Then lOk = False
+        If Not CreaVociDaEnum("TipiTabelleMillesimale", GetType(eTipoTabellaMillesimale)) Then lOk = False
+        If Not CreaVociDaEnum("TipiBanca", GetType(eTipoBanca)) Then lOk = False
+        If Not CreaVociDaEnum("TipiRegistrazione", GetType(eTipoRegistrazioneContabile)) Then lOk = False
+        If Not CreaDominioCatalogo("TipiTitoliOnorifici") Then lOk = False
+        If CatalogoGlobale_Crea("TipiTitoliOnorifici", "Spett.", "Spettabile", True, Nothing, False, False, "SP", "", 0, True) Is Nothing Then lOk = False
+        If Not PatchCreaCatalogoAgenda(vSender, vCheckList) Then lOk = False
+        If Not CreaDominioCatalogo("TipiImpaginazioneTesto") Then lOk = False
+        If CatalogoGlobale_Crea("TipiImpaginazioneTesto", "CA", "Convocazione assemblea", True, Nothing, True, True, "CA", "", 0, True) Is Nothing Then lOk = False
+        ' The subject types of the works on common parts: the patch that renames them reads "0" and "1".
+        If Not CreaDominioCatalogo("TipologiaSoggettoLavoriPartiComuni") Then lOk = False
+        If CatalogoGlobale_Crea("TipologiaSoggettoLavoriPartiComuni", "0", "Proprietario / Nudo proprietario", True, Nothing, True, False, "0", "", 0, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipologiaSoggettoLavoriPartiComuni", "1", "Titolare di un diritto reale o personale di godimento", True, Nothing, True, False, "1", "", 0, True) Is Nothing Then lOk = False
+        ' The invoice type that the October 2020 e-invoice patch renames.
+        If Not CreaDominioCatalogo("TipiFattura") Then lOk = False
+        If CatalogoGlobale_Crea("TipiFattura", "TD20", "Autofattura per regolarizzazione e integrazione delle fatture", True, Nothing, False, False, "TD20", "", 0, True) Is Nothing Then lOk = False
+        Return lOk
+    End Function
+
+    ''' <summary>
+    ''' One protected entry of the global list pNomeCollezione for each member of pEnum with a value above 0: Valore is
+    ''' the member's value, Descrizione its name without the prefix (eTI_Residenza gives "Residenza").
+    ''' </summary>
+    Private Function CreaVociDaEnum(pNomeCollezione As String, pEnum As Type) As Boolean
+        Dim lOk As Boolean = CreaDominioCatalogo(pNomeCollezione)
+        Dim lFatti As New List(Of Integer)
+        ' Members in their declared order: a value given again under another name (an alias) keeps its first name.
+        For Each lMembro As Reflection.FieldInfo In pEnum.GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            Dim lValore As Integer = CInt(lMembro.GetValue(Nothing))
+            If lValore <= 0 OrElse lFatti.Contains(lValore) Then Continue For
+            lFatti.Add(lValore)
+            Dim lDescrizione As String = lMembro.Name.Substring(lMembro.Name.IndexOf("_"c) + 1).Replace("_", " ")
+            If CatalogoGlobale_Crea(pNomeCollezione, Txt_Tronca(lDescrizione.ToUpper, 5), lDescrizione, True, Nothing, True, False, CStr(lValore), "", 0, True) Is Nothing Then lOk = False
+        Next
+        Return lOk
+    End Function
+
+    ''' <summary>
+    ''' The rows that declare the catalogue list behind the global list pNomeCollezione (whose filters give its Dominio
+    ''' and Sotto_Dominio): the domain (Dominio 'Catalogo', Sotto_Dominio 'Tipi_Dominio', Descrizione = the domain) and
+    ''' its sub-domain (Dominio = the domain, Sotto_Dominio 'Tipi_Sotto_Dominio', Descrizione = the sub-domain). Rows
+    ''' already present are kept.
+    ''' </summary>
+    Private Function CreaDominioCatalogo(pNomeCollezione As String) As Boolean
+        Dim lDominio As String = ""
+        Dim lSottoDominio As String = ""
+        For Each lFiltro As CPerFiltro In MainDB.TrovaCollezioneGlobale(pNomeCollezione).ListaCondizioni
+            If String.Equals(lFiltro.Campo, "Dominio", StringComparison.OrdinalIgnoreCase) Then lDominio = CStr(lFiltro.Valore).Trim("'"c)
+            If String.Equals(lFiltro.Campo, "Sotto_Dominio", StringComparison.OrdinalIgnoreCase) Then lSottoDominio = CStr(lFiltro.Valore).Trim("'"c)
+        Next
+        If lDominio = "" OrElse lSottoDominio = "" Then Return True
+
+        Dim lRighe As New CPerCollection(True, Nothing, MainDB)
+        lRighe.LimitaRecordRisultati = False
+        lRighe.ListaCondizioni.Add(New CPerFiltro("", "Sotto_Dominio", "IN", "('Tipi_Dominio', 'Tipi_Sotto_Dominio')", True, "", "FiltroSotto_Dominio"))
+        lRighe.CaricaElementi(GetType(CCatalogo), "Domini del catalogo", True, TipoCaricamentoFigli.Delegato, MainDB)
+        Dim lOk As Boolean = True
+        If Not EsisteRigaCatalogo(lRighe, "Catalogo", "Tipi_Dominio", lDominio) Then
+            lOk = lOk AndAlso SalvaRigaCatalogo("Catalogo", "Tipi_Dominio", lDominio)
+        End If
+        If Not EsisteRigaCatalogo(lRighe, lDominio, "Tipi_Sotto_Dominio", lSottoDominio) Then
+            lOk = lOk AndAlso SalvaRigaCatalogo(lDominio, "Tipi_Sotto_Dominio", lSottoDominio)
+        End If
+        Return lOk
+    End Function
+
+    Private Function EsisteRigaCatalogo(pRighe As CPerCollection, pDominio As String, pSottoDominio As String, pDescrizione As String) As Boolean
+        For Each lRiga As CCatalogo In pRighe
+            If String.Equals(lRiga.Dominio, pDominio, StringComparison.OrdinalIgnoreCase) AndAlso
+               String.Equals(lRiga.SottoDominio, pSottoDominio, StringComparison.OrdinalIgnoreCase) AndAlso
+               String.Equals(lRiga.Descrizione, pDescrizione, StringComparison.OrdinalIgnoreCase) Then Return True
+        Next
+        Return False
+    End Function
+
+    Private Function SalvaRigaCatalogo(pDominio As String, pSottoDominio As String, pDescrizione As String) As Boolean
+        Dim lRiga As New CCatalogo
+        lRiga.Dominio = pDominio
+        lRiga.SottoDominio = pSottoDominio
+        lRiga.Proteggi = True
+        lRiga.Descrizione = pDescrizione
+        lRiga.DescrizioneBreve = pDescrizione
+        lRiga.DescrizionePlurale = pDescrizione
+        If lRiga.Persisti(True, True, False, Nothing, False, True, True) <> SQL_RISULTATO.SR_OK Then
+            MainController.ScriviLog(TipoLog.Errore, "PatchCreaCataloghiDiBase", "Impossibile creare la voce di catalogo " & pDominio & " / " & pDescrizione, MainDB.UltimoMessaggioErrore)
+            Return False
+        End If
+        Return True
+    End Function
+
+End Module

@@ -1,0 +1,35 @@
+''' <summary>
+''' The program's staged installation (CMSInstaller.DoCompletaInstallazione, then EseguiInstallazioneAFasi) creates the
+''' archive on an empty server and builds every class's table with its Seq table.
+''' </summary>
+<Collection("Archivio")>
+Public Class InstallazioneTests
+
+    Private ReadOnly fArchivio As ArchivioDiProva
+
+    Public Sub New(pArchivio As ArchivioDiProva)
+        fArchivio = pArchivio
+    End Sub
+
+    <Fact>
+    Public Sub LInstallazioneCreaLArchivioELeTabelleDelleClassi()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione & vbCrLf & fArchivio.TestoLog())
+        Assert.Equal(ArchivioDiProva.NOME_ARCHIVIO, MainDB.DBName)
+        Assert.True(PostgresModelDB().EsisteDatabase(ArchivioDiProva.NOME_ARCHIVIO))
+
+        For Each lNomeTabella As String In {"Esercizi", "AnagraficaAmministratori", "RegoleDiRipartizione", "RegoleDiRipartizioneDettagli",
+                                            "TabelleMillesimali", "Utenti", "Catalogo", "Parametri"}
+            Assert.True(MainDB.EsisteTabella(lNomeTabella), lNomeTabella)
+            Assert.True(MainDB.EsisteTabella("Seq" & lNomeTabella), "Seq" & lNomeTabella)
+        Next
+        Dim lColonne As String = MainDB.LeggiDaSqlConParametri("SELECT string_agg(column_name, ',' ORDER BY column_name) FROM information_schema.columns " &
+                                                                "WHERE table_schema = 'public' AND table_name = @p0", "regolediripartizione")
+        For Each lColonna As String In {"id", "id_esercizio", "nome", "codice_flusso", "id_contatore", "master_guid"}
+            Assert.Contains(lColonna, lColonne.Split(","c))
+        Next
+        ' The connection the installer used is the one of the ini, and the archive was marked as just created.
+        Assert.True(MainInstaller.DBAppenaCreato)
+        Assert.Equal("localhost", MainDB.DbPath)
+    End Sub
+
+End Class
