@@ -4,11 +4,14 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 service postgresql start >/dev/null
-su postgres -c "psql -qc \"ALTER USER postgres PASSWORD 'postgres'\"" >/dev/null
 dotnet build TalleRio.sln -v q -nologo >/dev/null
+exe=002_TalleRio/src/bin/Debug/net48/TalleRio.exe
+# The password the program's ini beside it holds; the program may change both at its first start.
+if grep -q 'DB_Password="postgres"' "$(dirname "$exe")/MSInfoXMLIni.xml"; then
+  su postgres -c "psql -qc \"ALTER USER postgres PASSWORD 'postgres'\"" >/dev/null
+fi
 mkdir -p /tmp/tallerio-servizi
 mono stubs/ServiziServer/bin/Debug/net48/ServiziServer.exe 18080 --dati /tmp/tallerio-servizi &
 trap 'kill $!' EXIT
 export MONO_IOMAP=all LANG=it_IT.UTF-8
-exe=002_TalleRio/src/bin/Debug/net48/TalleRio.exe
 if [ -n "${DISPLAY:-}" ]; then mono "$exe" "$@"; else xvfb-run -a mono "$exe" "$@"; fi
