@@ -373,7 +373,7 @@ Public Class CField
     ''' Il valore del controllo dell'editor convertito nel tipo del campo se è valido, altrimenti il
     ''' valore del campo.
     ''' </summary>
-    Public Function GetControlValueValido(Optional p1 As Boolean = False, Optional p2 As Boolean = False) As Object
+    Public Overridable Function GetControlValueValido(Optional p1 As Boolean = False, Optional p2 As Boolean = False) As Object
         Dim v As Object = GetControlValue()
         Try
             Select Case FieldType

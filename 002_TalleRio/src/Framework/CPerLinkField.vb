@@ -176,4 +176,10 @@ Public Class CPerLinkField
         End Set
     End Property
 
+    ''' <summary>L'elemento collegato scelto nel controllo dell'editor, o quello del campo se non c'è una scelta.</summary>
+    Public Overrides Function GetControlValueValido(Optional p1 As Boolean = False, Optional p2 As Boolean = False) As Object
+        If TypeOf Editor Is ComboBox AndAlso TypeOf CType(Editor, ComboBox).SelectedItem Is CPerElement Then Return CType(Editor, ComboBox).SelectedItem
+        Return LinkedElement
+    End Function
+
 End Class
