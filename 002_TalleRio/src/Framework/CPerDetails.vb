@@ -109,6 +109,21 @@ Public Class CPerDetails
     Friend Function CiSonoModifiche() As Boolean
         For Each vEl As CPerElement In fElementi
             If Not vEl.Valido OrElse vEl.ForzaPersistenza OrElse Not (vEl.State = PerState.psNoModificato OrElse vEl.State = PerState.psPersistente OrElse vEl.State = PerState.psCancellato) Then Return True
+            If LegamiDaAggiornare(vEl) Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' True se un campo di legame del figlio non vale più quanto il padre: un figlio salvato dal suo
+    ''' editor quando il padre era ancora nuovo (Id 0) va riscritto col padre.
+    ''' </summary>
+    Private Function LegamiDaAggiornare(vEl As CPerElement) As Boolean
+        If ListaJoins Is Nothing OrElse Not vEl.Valido Then Return False
+        For Each vJoin As CPerJoin In ListaJoins
+            If vJoin.CampoPadre Is Nothing Then Continue For
+            Dim vCampo As CField = vEl.getCampo(vJoin.CampoFiglio)
+            If vCampo IsNot Nothing AndAlso Not Object.Equals(vCampo.ValoreMemorizzato, CGestoreDB.ValoreDaDb(vCampo, vJoin.ValorePadre)) Then Return True
         Next
         Return False
     End Function

@@ -50,6 +50,19 @@ Public Class CPerLinkField
     End Property
 
     Friend Overrides Sub ImpostaValore(value As Object, vSegnaModifica As Boolean)
+        ' Un elemento (la scelta nella combo dell'editor, GetControlValueValido) vale come il suo collegamento.
+        Dim vEl As CPerElement = TryCast(value, CPerElement)
+        If vEl IsNot Nothing Then
+            If IsLinkerTestuale Then
+                MyBase.ImpostaValore(TestoCollegamento(vEl), vSegnaModifica)
+            ElseIf IsStringField Then
+                MyBase.ImpostaValore(CStr(vEl.Id), vSegnaModifica)
+            Else
+                MyBase.ImpostaValore(vEl.Id, vSegnaModifica)
+            End If
+            fLinkedElement = vEl
+            Return
+        End If
         MyBase.ImpostaValore(value, vSegnaModifica)
         If fLinkedElement IsNot Nothing AndAlso Not CorrispondeAlValore(fLinkedElement) Then fLinkedElement = Nothing
     End Sub

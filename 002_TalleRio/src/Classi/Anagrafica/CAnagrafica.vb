@@ -10,7 +10,6 @@ Public Class CAnagrafica
     Private fCollAllegati As CPerDetails
     Private fCollCategorieSecondarie As CPerDetails
     Private fStringaPosizionePrimaUI As String = ""
-    Private fStringaIndirizzoPostale As String = ""
     Private fIndirizziNuoviCreati As Boolean
 
     Public Sub New()
@@ -42,6 +41,16 @@ Public Class CAnagrafica
         ElencoCampi.CreaEAggiungiCampo("Disabilita_Bollettini_Telematici", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Invia_Auguri_Compleanno", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Note", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Attivo", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Online", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Fornitore_Online", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Amministratore_Online", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Condomino_Online", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Modifica_Password_Online", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Regime_Minimi", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Soggetto_Rit_Prev", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Rit_Prev_Cassa_Professionale", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Indirizzo_Postale", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
     End Sub
 
 #Region "Campi"
@@ -330,14 +339,14 @@ Public Class CAnagrafica
     End Property
 
     ''' <summary>
-    ''' Dato di lavoro non persistente: l'indirizzo postale in una riga.
+    ''' L'indirizzo postale in una riga (Indirizzo_Postale), scritto dalla patch che lo compone dall'indirizzo di tipo postale.
     ''' </summary>
     Public Property StringaIndirizzoPostale As String
         Get
-            Return fStringaIndirizzoPostale
+            Return getCampo("Indirizzo_Postale").AsString
         End Get
         Set(value As String)
-            fStringaIndirizzoPostale = value
+            getCampo("Indirizzo_Postale").AsString = value
         End Set
     End Property
 

@@ -134,6 +134,17 @@ Public Class CAnagrafiche
         Return fDettagli
     End Function
 
+    ''' <summary>
+    ''' Il pulsante Cerca dell'editor rifà la ricerca con i criteri scritti.
+    ''' </summary>
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim vCerca As New CPerProcedura(Me)
+        vCerca.Nome = "Cerca"
+        vCerca.EventManager.OnEvent = Sub(vSender As Object) GetDettagli(True)
+        DirectCast(Sender, CPerProcedureList).Add(vCerca)
+    End Sub
+
     Public ReadOnly Property Dettagli As CPerDetails
         Get
             Return GetDettagli(False)

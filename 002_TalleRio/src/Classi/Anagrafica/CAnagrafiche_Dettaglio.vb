@@ -55,4 +55,20 @@ Public Class CAnagrafiche_Dettaglio
         If LinkAnagrafica IsNot Nothing Then LinkAnagrafica.RichiamaModifica(vSender, vCallerObject)
     End Sub
 
+    ''' <summary>
+    ''' Aggiungi e Apri dell'elenco: una riga nuova crea un nominativo e ne apre la scheda (la riga resta
+    ''' solo se viene salvato); le altre aprono la scheda del loro nominativo.
+    ''' </summary>
+    Public Overrides Function RichiamaModificaModale(vSender As Object, vCallerObject As Object) As Boolean
+        If LinkAnagrafica IsNot Nothing Then Return LinkAnagrafica.RichiamaModificaModale(vSender, vCallerObject)
+        Dim vNuovo As New CAnagrafica
+        vNuovo.RichiamaModificaModale(vSender, vCallerObject)
+        If vNuovo.Id = 0 Then
+            Valido = False
+            Return False
+        End If
+        LinkAnagrafica = vNuovo
+        Return True
+    End Function
+
 End Class

@@ -22,6 +22,7 @@ Public Class CAscensore
         ElencoCampi.CreaEAggiungiCampo("Prossima_Revisione", PerFieldType.ftDateTime, 0, False, True, "null", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Scadenza_Contratto", PerFieldType.ftDateTime, 0, False, True, "null", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Annotazioni", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Attivo", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "", Nothing, "")
     End Sub
 
     Public Property Descrizione As String

@@ -53,4 +53,20 @@ Public Class CCondomini_Dettaglio
         If LinkCondominio IsNot Nothing Then LinkCondominio.RichiamaModifica(vSender, vCallerObject)
     End Sub
 
+    ''' <summary>
+    ''' Aggiungi e Apri dell'elenco: una riga nuova crea un condominio e ne apre la scheda (la riga resta
+    ''' solo se viene salvato); le altre aprono la scheda del loro condominio.
+    ''' </summary>
+    Public Overrides Function RichiamaModificaModale(vSender As Object, vCallerObject As Object) As Boolean
+        If LinkCondominio IsNot Nothing Then Return LinkCondominio.RichiamaModificaModale(vSender, vCallerObject)
+        Dim vNuovo As New CCondominio
+        vNuovo.RichiamaModificaModale(vSender, vCallerObject)
+        If vNuovo.Id = 0 Then
+            Valido = False
+            Return False
+        End If
+        LinkCondominio = vNuovo
+        Return True
+    End Function
+
 End Class

@@ -41,13 +41,17 @@ Public Class CCondominio
         ElencoCampi.CreaEAggiungiCampo("Abilita_770", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("CF_Intermediario_770", PerFieldType.ftString, 40, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("CF_Altro_Intermediario_770", PerFieldType.ftString, 40, False, True, "", Nothing, "", Nothing, "")
-        ElencoCampi.CreaEAggiungiCampo("CF_Intermediario_CIR", PerFieldType.ftString, 40, False, True, "", Nothing, "", Nothing, "")
-        ElencoCampi.CreaEAggiungiCampo("CF_Intermediario_CLPC", PerFieldType.ftString, 40, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("CF_IntermediarioCIR", PerFieldType.ftString, 40, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("CF_IntermediarioCLPC", PerFieldType.ftString, 40, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Responsabile_Privacy", PerFieldType.ftInteger, GetType(CAnagrafica), "Responsabile privacy", 0, True, False, 0, "", "")
         ElencoCampi.CreaEAggiungiCampo("Dicitura_Informativa_Privacy", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Codice_TPhone", PerFieldType.ftString, MainDB.MaxStringLength, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Link_Vmeet", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Annotazioni", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Natura_Giuridica", PerFieldType.ftString, 10, False, True, "51", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Codice_Attivita", PerFieldType.ftString, 10, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Sezione", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Mappale", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
     End Sub
 
     Public Overrides Function GetParserGeCoOnline() As eGecoonline_TipoDatoParser
@@ -188,19 +192,19 @@ Public Class CCondominio
 
     Public Property CodicefiscaleIntermediarioCIR As String
         Get
-            Return getCampo("CF_Intermediario_CIR").AsString
+            Return getCampo("CF_IntermediarioCIR").AsString
         End Get
         Set(value As String)
-            getCampo("CF_Intermediario_CIR").AsString = value
+            getCampo("CF_IntermediarioCIR").AsString = value
         End Set
     End Property
 
     Public Property CodicefiscaleIntermediarioCLPC As String
         Get
-            Return getCampo("CF_Intermediario_CLPC").AsString
+            Return getCampo("CF_IntermediarioCLPC").AsString
         End Get
         Set(value As String)
-            getCampo("CF_Intermediario_CLPC").AsString = value
+            getCampo("CF_IntermediarioCLPC").AsString = value
         End Set
     End Property
 

@@ -19,6 +19,7 @@ Public Class CContatore
         ElencoCampi.CreaEAggiungiCampo("Matricola", PerFieldType.ftString, MainDB.MaxStringLength, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Numero_Utenza", PerFieldType.ftString, MainDB.MaxStringLength, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Annotazioni", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("Abilita_Lettura", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "", Nothing, "")
     End Sub
 
     Public Property Nome As String

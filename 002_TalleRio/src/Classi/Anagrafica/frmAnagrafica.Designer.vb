@@ -86,6 +86,12 @@ Partial Public Class frmAnagrafica
     Friend WithEvents MsTopPanel1 As MSTopPanel
     Friend WithEvents MsBottomPanel As MSBottomPanel
     Private pnlPulsanti As System.Windows.Forms.FlowLayoutPanel
+    ' Salva e chiudi / Annulla: comandi del controller (Tag SalvaChiudi e Annulla).
+    Private cmdSalvaEChiudi As MSButton
+    Private cmdChiudiSenzaSalvare As MSButton
+    ' Apri i contatti (telefono, email...) e i conti correnti della scheda nel loro elenco.
+    Friend WithEvents cmdElencoRecapiti As MSButton
+    Friend WithEvents cmdElencoContiCorrenti As MSButton
 
     Public Sub New()
         MyBase.New()
@@ -499,8 +505,15 @@ Partial Public Class frmAnagrafica
         AggiungiRiga(vLista, "Residenza", Me.lnkIndirizzoResidenza)
         AggiungiRiga(vLista, "Domicilio", Me.lnkIndirizzoDomicilio)
         AggiungiRiga(vLista, "Indirizzo postale", Me.lnkIndirizzoPostale)
+        Me.cmdElencoRecapiti = New MSButton()
+        Me.cmdElencoRecapiti.Text = "Contatti (telefono, email...)"
+        Me.cmdElencoRecapiti.AutoSize = True
+        AggiungiRiga(vLista, "", Me.cmdElencoRecapiti)
         vLista = ListaSezione(Me.pnlContiCorrenti, "Conti correnti", False)
-        AggiungiRiga(vLista, "", Me.cmdAssegnaCCAFatture)
+        Me.cmdElencoContiCorrenti = New MSButton()
+        Me.cmdElencoContiCorrenti.Text = "Conti correnti..."
+        Me.cmdElencoContiCorrenti.AutoSize = True
+        AggiungiRiga(vLista, "", Me.cmdElencoContiCorrenti, Me.cmdAssegnaCCAFatture)
         vLista = ListaSezione(Me.pnlDatiFiscali, "Dati fiscali", True)
         AggiungiRiga(vLista, "", Me.pnlPIVA)
         AggiungiRiga(vLista, "", Me.pnlAliquote)
@@ -565,6 +578,16 @@ Partial Public Class frmAnagrafica
         Me.cmdSchedeLavoro.Text = "Schede lavoro"
         Me.cmdSchedeLavoro.Width = 140
         Me.pnlPulsanti.Controls.Add(Me.cmdSchedeLavoro)
+        Me.cmdSalvaEChiudi = New MSButton()
+        Me.cmdSalvaEChiudi.Text = "Salva e chiudi"
+        Me.cmdSalvaEChiudi.Tag = "SalvaChiudi"
+        Me.cmdSalvaEChiudi.Width = 140
+        Me.pnlPulsanti.Controls.Add(Me.cmdSalvaEChiudi)
+        Me.cmdChiudiSenzaSalvare = New MSButton()
+        Me.cmdChiudiSenzaSalvare.Text = "Annulla"
+        Me.cmdChiudiSenzaSalvare.Tag = "Annulla"
+        Me.cmdChiudiSenzaSalvare.Width = 140
+        Me.pnlPulsanti.Controls.Add(Me.cmdChiudiSenzaSalvare)
         Me.MsBottomPanel.Dock = DockStyle.Fill
         Me.pnlDatiAnagrafici.Dock = DockStyle.Fill
         Me.MsBottomPanel.Controls.Add(Me.pnlDatiAnagrafici)

@@ -51,6 +51,32 @@ Partial Public Class frmAnagrafica
         AggiornaTestoCmdAllegati()
     End Sub
 
+    ''' <summary>
+    ''' The three address links open the address of their type (Tag: Residenza, Domicilio, Postale);
+    ''' the link then shows it as Shown does.
+    ''' </summary>
+    Private Sub lnkIndirizzo_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkIndirizzoResidenza.LinkClicked, lnkIndirizzoDomicilio.LinkClicked, lnkIndirizzoPostale.LinkClicked
+        Dim vLink As LinkLabel = CType(sender, LinkLabel)
+        Dim vTipo As eTipoIndirizzo = eTipoIndirizzo.eTI_Residenza
+        If vLink Is lnkIndirizzoDomicilio Then vTipo = eTipoIndirizzo.eTI_Domicilio
+        If vLink Is lnkIndirizzoPostale Then vTipo = eTipoIndirizzo.eTI_Postale
+        Dim vIndirizzo As CIndirizzoBase = mAnagraficaCorrente.GetIndirizzoPerTipo(vTipo)
+        If vIndirizzo Is Nothing Then Exit Sub
+        vIndirizzo.RichiamaModificaModale(vLink, Me)
+        If vIndirizzo.Indirizzo <> "" OrElse vIndirizzo.Comune <> "" Then vLink.Text = vIndirizzo.CreaDescrizioneBreve(False)
+    End Sub
+
+    ''' <summary>
+    ''' The contacts and the bank accounts of the record open in their list, as the attachments do.
+    ''' </summary>
+    Private Sub cmdElencoRecapiti_Click(sender As Object, e As EventArgs) Handles cmdElencoRecapiti.Click
+        MainController.CreaForm(mAnagraficaCorrente.Recapiti, mAnagraficaCorrente, cmdElencoRecapiti, Nothing, Nothing, Me, mAnagraficaCorrente, False, True, False)
+    End Sub
+
+    Private Sub cmdElencoContiCorrenti_Click(sender As Object, e As EventArgs) Handles cmdElencoContiCorrenti.Click
+        MainController.CreaForm(mAnagraficaCorrente.PontiContiCorrenti, mAnagraficaCorrente, cmdElencoContiCorrenti, Nothing, Nothing, Me, mAnagraficaCorrente, False, True, False)
+    End Sub
+
     Private Sub cmdSocietà_Click(sender As Object, e As EventArgs)
         VisualizzaPannello(ePannello.ePnl_Società)
     End Sub

@@ -12,9 +12,10 @@ Public Class CNumeroUtile
         Me.NomeSequence = "Seq" & Me.NomeTabella
         With Me.ElencoCampi
             .CreaEAggiungiCampoLinker("Id_Condominio", PerFieldType.ftInteger, GetType(CCondominio), "Condominio", 0, True)
-            .CreaEAggiungiCampoLinker("Id_Tipo", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo", 0, True, False, 0, NOME_CATALOGO_TIPI)
+            .CreaEAggiungiCampoLinker("Id_Tipo_NumeroUtile", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo", 0, True, False, 0, NOME_CATALOGO_TIPI)
             .CreaEAggiungiCampo("Descrizione", PerFieldType.ftString, MainDB.MaxStringLength, False, True, "", Nothing, "Descrizione")
             .CreaEAggiungiCampo("Numero", PerFieldType.ftString, 50, False, True, "", Nothing, "Numero")
+            .CreaEAggiungiCampo("In_Evidenza", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "In evidenza")
         End With
     End Sub
 
@@ -33,10 +34,10 @@ Public Class CNumeroUtile
 
     Public Property LinkTipo As CCatalogo
         Get
-            Return DirectCast(Me.getCampo("Id_Tipo"), CPerLinkField).LinkedElement
+            Return DirectCast(Me.getCampo("Id_Tipo_NumeroUtile"), CPerLinkField).LinkedElement
         End Get
         Set(value As CCatalogo)
-            DirectCast(Me.getCampo("Id_Tipo"), CPerLinkField).LinkedElement = value
+            DirectCast(Me.getCampo("Id_Tipo_NumeroUtile"), CPerLinkField).LinkedElement = value
         End Set
     End Property
 

@@ -33,6 +33,8 @@ Public Class CSchedaLavoro
             .CreaEAggiungiCampo("Data_Chiusura", PerFieldType.ftDateTime, 0, False, True, Nothing, Nothing, "Data chiusura")
             .CreaEAggiungiCampo("Archiviato", PerFieldType.ftStrBool, 1, False, False, "N", Nothing, "Archiviata")
             .CreaEAggiungiCampo("Non_Spedire_Su_Sito", PerFieldType.ftStrBool, 1, False, False, "N", Nothing, "Non pubblicare sul sito")
+            .CreaEAggiungiCampo("Sito_Visibile_Condomini", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "Visibile ai condomini sul sito")
+            .CreaEAggiungiCampo("Sito_Visibile_Fornitori", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "Visibile ai fornitori sul sito")
         End With
     End Sub
 

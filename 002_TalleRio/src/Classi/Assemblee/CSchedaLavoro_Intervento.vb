@@ -14,6 +14,7 @@ Public Class CSchedaLavoro_Intervento
             .CreaEAggiungiCampo("Ora", PerFieldType.ftTime, 0, False, True, Nothing, Nothing, "Ora")
             .CreaEAggiungiCampoLinker("Id_UI", PerFieldType.ftInteger, GetType(CUnitàImmobiliare), "Unità immobiliare", 0, True)
             .CreaEAggiungiCampo("Descrizione", PerFieldType.ftString, -1, False, True, "", Nothing, "Descrizione")
+            .CreaEAggiungiCampo("Approvato", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "Approvato")
         End With
     End Sub
 

@@ -13,7 +13,7 @@ Public Class CStoricoNonConformità
             .CreaEAggiungiCampo("Data", PerFieldType.ftDateTime, 0, False, False, Today, Nothing, "Data rilevazione")
             .CreaEAggiungiCampoLinker("Id_Tipo_Stato", PerFieldType.ftInteger, GetType(CCatalogo), "Stato", 0, True, False, 0, "TipiStatoNonConformità")
             .CreaEAggiungiCampo("Descrizione", PerFieldType.ftString, -1, False, True, "", Nothing, "Descrizione")
-            .CreaEAggiungiCampo("Data_Risoluzione", PerFieldType.ftDateTime, 0, False, True, Nothing, Nothing, "Risolta il")
+            .CreaEAggiungiCampo("Data_Soluzione", PerFieldType.ftDateTime, 0, False, True, Nothing, Nothing, "Risolta il")
         End With
     End Sub
 
@@ -50,10 +50,10 @@ Public Class CStoricoNonConformità
 
     Public Property DataRisoluzione As Date
         Get
-            Return Me.getCampo("Data_Risoluzione").AsDateTime
+            Return Me.getCampo("Data_Soluzione").AsDateTime
         End Get
         Set(value As Date)
-            Me.getCampo("Data_Risoluzione").AsDateTime = value
+            Me.getCampo("Data_Soluzione").AsDateTime = value
         End Set
     End Property
 End Class

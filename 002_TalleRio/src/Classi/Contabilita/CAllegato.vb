@@ -21,13 +21,15 @@ Public Class CAllegato
             .CreaEAggiungiCampoLinker("Id_Tipo", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo allegato", 0, True, False, 0, "TipiAllegato", Nothing)
             .CreaEAggiungiCampo("Descrizione", PerFieldType.ftString, 255, False, True, "", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Data", PerFieldType.ftDateTime, 0, False, True, Today.Date, Nothing, "", Nothing, "")
-            .CreaEAggiungiCampo("Data_Fine_Validita", PerFieldType.ftDateTime, 0, False, True, "null", Nothing, "", Nothing, "")
+            .CreaEAggiungiCampo("Data_Fine_Val", PerFieldType.ftDateTime, 0, False, True, "null", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Percorso", PerFieldType.ftPath, -1, False, True, "", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Barcode", PerFieldType.ftString, 100, False, True, "", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Gecoonline", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Id_Cartella_GeCoOnline", PerFieldType.ftString, 100, False, True, "", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Id_Esterno", PerFieldType.ftString, 255, False, True, "", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Is_MisterDoc", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
+            .CreaEAggiungiCampo("Stato_Barcode", PerFieldType.ftInteger, 0, False, True, 0, Nothing, "", Nothing, "")
+            .CreaEAggiungiCampo("Tag", PerFieldType.ftString, -1, False, True, "", Nothing, "", Nothing, "")
         End With
 
         ElencoCampiNonPersistenti.CreaEAggiungiCampoNonPersistente("Calc_RiferimentoOggetto").EventManager.OnCalcolaCampo = AddressOf CalcolaRiferimentoOggetto
@@ -96,10 +98,10 @@ Public Class CAllegato
 
     Public Property DataFineValidità As Date
         Get
-            Return Me.getCampo("Data_Fine_Validita").AsDateTime
+            Return Me.getCampo("Data_Fine_Val").AsDateTime
         End Get
         Set(value As Date)
-            Me.getCampo("Data_Fine_Validita").AsDateTime = value
+            Me.getCampo("Data_Fine_Val").AsDateTime = value
         End Set
     End Property
 

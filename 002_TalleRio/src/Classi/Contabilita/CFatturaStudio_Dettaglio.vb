@@ -14,6 +14,8 @@ Public Class CFatturaStudio_Dettaglio
             .CreaEAggiungiCampo("Importo", PerFieldType.ftCurrency, 0, False, True, 0, Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Percentuale_IVA", PerFieldType.ftDouble, 0, False, True, 22, Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Natura", PerFieldType.ftString, 10, False, True, "", Nothing, "", Nothing, "")
+            .CreaEAggiungiCampo("Fuori_Campo_IVA", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
+            .CreaEAggiungiCampoLinker("Id_Natura_Esenzione_IVA", PerFieldType.ftInteger, GetType(CCatalogo), "Natura esenzione IVA", 0, True, False, 0, "NaturaEsenzioneIVA", Nothing)
         End With
     End Sub
 

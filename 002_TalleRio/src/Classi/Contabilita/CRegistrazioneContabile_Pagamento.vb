@@ -23,6 +23,7 @@ Public Class CRegistrazioneContabile_Pagamento
             .CreaEAggiungiCampo("Importo", PerFieldType.ftCurrency, 0, False, True, 0, Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Assegno", PerFieldType.ftString, 50, False, True, "", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Confermato", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "", Nothing, "")
+            .CreaEAggiungiCampo("Ignora_In_Fiscali", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Mese_Riferimento", PerFieldType.ftInteger, 0, False, True, -1, Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Anno_Rit_Acc", PerFieldType.ftInteger, 0, False, True, 0, Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Moltiplicatore_Contabile", PerFieldType.ftInteger, 0, False, True, 1, Nothing, "", Nothing, "")

@@ -1142,7 +1142,7 @@ Public Class CBaseController
         RefreshControls(vEl, vForm)
         If vForm.IsDisposed Then Exit Sub
         vForm.DialogResult = DialogResult.OK
-        If Not vForm.Modal Then vForm.Close()
+        vForm.Close()
     End Sub
 
     Private Sub ComandoAnnulla(sender As Object, e As EventArgs)
@@ -1153,7 +1153,7 @@ Public Class CBaseController
         vEl.Annulla(vForm)
         If vForm.IsDisposed Then Exit Sub
         vForm.DialogResult = DialogResult.Cancel
-        If Not vForm.Modal AndAlso vForm.Visible Then vForm.Close()
+        If vForm.Visible Then vForm.Close()
     End Sub
 
     ''' <summary>The button of a link field: the list of the linked class opens as a picker; the element chosen is linked.</summary>
