@@ -152,6 +152,8 @@ Partial Public Module FunzioniEStampeBralaTix
             If vUnità = 1 OrElse vUnità = 8 Then vDecina = vDecina.Substring(0, vDecina.Length - 1)
             vParteDecine = vDecina & If(vUnità = 0, "", If(vUnità = 3, "tré", mUnità(vUnità)))
         End If
+        ' "cento" drops its last vowel before "otto" and "ottanta": centotto, centottanta.
+        If vTesto <> "" AndAlso vParteDecine.StartsWith("ott") Then vTesto = vTesto.Substring(0, vTesto.Length - 1)
         Return vTesto & vParteDecine
     End Function
 
