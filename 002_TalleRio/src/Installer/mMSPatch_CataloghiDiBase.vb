@@ -5,7 +5,8 @@
 ''' banks "TipiBanca" = eTipoBanca; accounting entries "TipiRegistrazione" = eTipoRegistrazioneContabile), the courtesy title "Spettabile" ("TipiTitoliOnorifici", Valore "SP"), the agenda
 ''' types (the patches read "TipiAgenda" by Valore before the agenda patch is reached in their list) and the text layout
 ''' of the meeting notice ("TipiImpaginazioneTesto", Valore "CA", read by the patch that adds the default notice
-''' templates). A new archive has an empty catalogue, so the installer fills these right after loading the global
+''' templates), the domains that patches add their own sub-domain to, and the unit, person and contact types that the
+''' forms read by Valore. A new archive has an empty catalogue, so the installer fills these right after loading the global
 ''' lists; entries already present are kept.
 ''' </summary>
 Partial Public Module mMSPatch
@@ -28,6 +29,26 @@ Partial Public Module mMSPatch
         ' The invoice type that the October 2020 e-invoice patch renames.
         If Not CreaDominioCatalogo("TipiFattura") Then lOk = False
         If CatalogoGlobale_Crea("TipiFattura", "TD20", "Autofattura per regolarizzazione e integrazione delle fatture", True, Nothing, False, False, "TD20", "", 0, True) Is Nothing Then lOk = False
+        ' The domains that patches find by Descrizione (Dominio 'Catalogo', Sotto_Dominio 'Tipi_Dominio') before adding
+        ' their own sub-domain: units (TipologiaImmobiliareAbitativa), payment checks (TipiVerificaPagamento), tax lists
+        ' (F24_TipoVersamentoCumulativo), e-invoicing (SDI_StatoXML, CondizioniPagamento).
+        For Each lDominio As String In New String() {"Unità Immobiliari", "Registrazioni Contabili Pagamenti", "Fiscali", "FatturazioneElettronica"}
+            If Not CreaRadiceDominio(lDominio) Then lOk = False
+        Next
+        ' The cadastral and residential types a new unit gets (read by Valore "F" and "A").
+        If Not CreaDominioCatalogo("TipologiaImmobileCatastale") Then lOk = False
+        If CatalogoGlobale_Crea("TipologiaImmobileCatastale", "F", "Fabbricato", True, Nothing, True, False, "F", "", 0, True) Is Nothing Then lOk = False
+        If Not CreaDominioCatalogo("TipologiaImmobiliareAbitativa") Then lOk = False
+        If CatalogoGlobale_Crea("TipologiaImmobiliareAbitativa", "A", "Unità abitativa", True, Nothing, True, False, "A", "", 0, True) Is Nothing Then lOk = False
+        ' The cross-border type a person has when none is set (Valore "N.D."), read whenever a person is opened.
+        If Not CreaDominioCatalogo("TipoFrontalieroSvizzero") Then lOk = False
+        If CatalogoGlobale_Crea("TipoFrontalieroSvizzero", "N.D.", "Non definito / Non pertinente", True, Nothing, True, False, "N.D.", "", 0, True) Is Nothing Then lOk = False
+        ' The contact types read by Valore: phone, mobile, fax and e-mail (a PEC is an e-mail contact with its flag).
+        If Not CreaDominioCatalogo("TipiRecapiti") Then lOk = False
+        If CatalogoGlobale_Crea("TipiRecapiti", "Tel.", "Telefono", True, Nothing, True, False, "tel", "", 0, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipiRecapiti", "Cell.", "Cellulare", True, Nothing, True, False, "cell", "", 0, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipiRecapiti", "Fax", "Fax", True, Nothing, True, False, "fax", "", 0, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipiRecapiti", "Email", "Email", True, Nothing, True, False, "email", "", 0, True) Is Nothing Then lOk = False
         Return lOk
     End Function
 
@@ -64,10 +85,7 @@ Partial Public Module mMSPatch
         Next
         If lDominio = "" OrElse lSottoDominio = "" Then Return True
 
-        Dim lRighe As New CPerCollection(True, Nothing, MainDB)
-        lRighe.LimitaRecordRisultati = False
-        lRighe.ListaCondizioni.Add(New CPerFiltro("", "Sotto_Dominio", "IN", "('Tipi_Dominio', 'Tipi_Sotto_Dominio')", True, "", "FiltroSotto_Dominio"))
-        lRighe.CaricaElementi(GetType(CCatalogo), "Domini del catalogo", True, TipoCaricamentoFigli.Delegato, MainDB)
+        Dim lRighe As CPerCollection = CaricaRigheDomini()
         Dim lOk As Boolean = True
         If Not EsisteRigaCatalogo(lRighe, "Catalogo", "Tipi_Dominio", lDominio) Then
             lOk = lOk AndAlso SalvaRigaCatalogo("Catalogo", "Tipi_Dominio", lDominio)
@@ -76,6 +94,24 @@ Partial Public Module mMSPatch
             lOk = lOk AndAlso SalvaRigaCatalogo(lDominio, "Tipi_Sotto_Dominio", lSottoDominio)
         End If
         Return lOk
+    End Function
+
+    ''' <summary>
+    ''' Only the row that declares the domain pDominio (Dominio 'Catalogo', Sotto_Dominio 'Tipi_Dominio'), for the
+    ''' patches that add their sub-domain to it themselves. A row already present is kept.
+    ''' </summary>
+    Private Function CreaRadiceDominio(pDominio As String) As Boolean
+        If EsisteRigaCatalogo(CaricaRigheDomini(), "Catalogo", "Tipi_Dominio", pDominio) Then Return True
+        Return SalvaRigaCatalogo("Catalogo", "Tipi_Dominio", pDominio)
+    End Function
+
+    ''' <summary>The rows of the catalogue that declare its domains and sub-domains.</summary>
+    Private Function CaricaRigheDomini() As CPerCollection
+        Dim lRighe As New CPerCollection(True, Nothing, MainDB)
+        lRighe.LimitaRecordRisultati = False
+        lRighe.ListaCondizioni.Add(New CPerFiltro("", "Sotto_Dominio", "IN", "('Tipi_Dominio', 'Tipi_Sotto_Dominio')", True, "", "FiltroSotto_Dominio"))
+        lRighe.CaricaElementi(GetType(CCatalogo), "Domini del catalogo", True, TipoCaricamentoFigli.Delegato, MainDB)
+        Return lRighe
     End Function
 
     Private Function EsisteRigaCatalogo(pRighe As CPerCollection, pDominio As String, pSottoDominio As String, pDescrizione As String) As Boolean
