@@ -154,27 +154,7 @@ Public Class CRitenuteOperate
     ''' One CU model per condominium of pDettagli, each built from the rows of its condominium.
     ''' </summary>
     Public Function InizializzaModelli(ByVal pDettagli As CPerCollection) As CPerCollection
-        Dim lRit As New CPerCollection(GetType(CFiscali_Modello_CU))
-        Dim lPerCondominio As New Dictionary(Of Integer, CPerCollection)
-        Dim lOrdine As New List(Of CCondominio)
-
-        For Each lD As CRitenuteOperate_Dettaglio In pDettagli
-            Dim lId As Integer = lD.LinkCondominio.Id
-            If Not lPerCondominio.ContainsKey(lId) Then
-                lPerCondominio(lId) = New CPerCollection(GetType(CRitenuteOperate_Dettaglio))
-                lOrdine.Add(lD.LinkCondominio)
-            End If
-            lPerCondominio(lId).AggiungiNuovo(lD)
-        Next
-
-        For Each lCondominio As CCondominio In lOrdine
-            Dim lModello As New CFiscali_Modello_CU
-            lModello.LinkCondominio = lCondominio
-            lModello.AnnoFiscale = AnnoFiscale
-            lModello.InizializzaModello(lPerCondominio(lCondominio.Id), MainGestoreFiscali.Catalogo_NuovoInvio)
-            lRit.AggiungiNuovo(lModello)
-        Next
-        Return lRit
+        Return FISCALI_InizializzaModelliPerCondominio(Of CFiscali_Modello_CU)(pDettagli, GetType(CRitenuteOperate_Dettaglio), AnnoFiscale)
     End Function
 
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String

@@ -146,27 +146,7 @@ Public Class CRitenutePagate
     ''' One 770 model per condominium of pDettagli, each built from the payments of its condominium.
     ''' </summary>
     Public Function InizializzaModelli(ByVal pDettagli As CPerCollection) As CPerCollection
-        Dim lRit As New CPerCollection(GetType(CFiscali_Modello_770))
-        Dim lPerCondominio As New Dictionary(Of Integer, CPerCollection)
-        Dim lOrdine As New List(Of CCondominio)
-
-        For Each lD As CRitenutePagate_Dettaglio In pDettagli
-            Dim lId As Integer = lD.LinkCondominio.Id
-            If Not lPerCondominio.ContainsKey(lId) Then
-                lPerCondominio(lId) = New CPerCollection(GetType(CRitenutePagate_Dettaglio))
-                lOrdine.Add(lD.LinkCondominio)
-            End If
-            lPerCondominio(lId).AggiungiNuovo(lD)
-        Next
-
-        For Each lCondominio As CCondominio In lOrdine
-            Dim lModello As New CFiscali_Modello_770
-            lModello.LinkCondominio = lCondominio
-            lModello.AnnoFiscale = AnnoFiscale
-            lModello.InizializzaModello(lPerCondominio(lCondominio.Id), MainGestoreFiscali.Catalogo_NuovoInvio)
-            lRit.AggiungiNuovo(lModello)
-        Next
-        Return lRit
+        Return FISCALI_InizializzaModelliPerCondominio(Of CFiscali_Modello_770)(pDettagli, GetType(CRitenutePagate_Dettaglio), AnnoFiscale)
     End Function
 
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String

@@ -330,4 +330,32 @@ Partial Module FunzioniEStampeBralaTix
         pCertificazione.CreaCertificazioneTelematica(pCertificazione.Registrazioni)
         Return True
     End Function
+    ''' <summary>
+    ''' One model of the fiscal year per condominium of pDettagli (rows of type pTipoDettaglio, each with its
+    ''' LinkCondominio), in the order the condominiums first appear, each built from the rows of its condominium.
+    ''' </summary>
+    Public Function FISCALI_InizializzaModelliPerCondominio(Of TModello As {CFiscali_Modello, New})(ByVal pDettagli As CPerCollection, ByVal pTipoDettaglio As Type, ByVal pAnnoFiscale As Integer) As CPerCollection
+        Dim lRit As New CPerCollection(GetType(TModello))
+        Dim lPerCondominio As New Dictionary(Of Integer, CPerCollection)
+        Dim lOrdine As New List(Of CCondominio)
+
+        For Each lD As Object In pDettagli
+            Dim lCondominio As CCondominio = lD.LinkCondominio
+            If Not lPerCondominio.ContainsKey(lCondominio.Id) Then
+                lPerCondominio(lCondominio.Id) = New CPerCollection(pTipoDettaglio)
+                lOrdine.Add(lCondominio)
+            End If
+            lPerCondominio(lCondominio.Id).AggiungiNuovo(lD)
+        Next
+
+        For Each lCondominio As CCondominio In lOrdine
+            Dim lModello As New TModello
+            lModello.LinkCondominio = lCondominio
+            lModello.AnnoFiscale = pAnnoFiscale
+            lModello.InizializzaModello(lPerCondominio(lCondominio.Id), MainGestoreFiscali.Catalogo_NuovoInvio)
+            lRit.AggiungiNuovo(lModello)
+        Next
+        Return lRit
+    End Function
+
 End Module
