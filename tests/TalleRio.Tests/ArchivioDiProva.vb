@@ -60,8 +60,8 @@ Public Class ArchivioDiProva
         Return lTesto
     End Function
 
-    ''' <summary>Drops the test archive on the server's model database.</summary>
-    Private Shared Sub EliminaArchivio()
+    ''' <summary>Drops a test archive (by default this run's) on the server's model database.</summary>
+    Friend Shared Sub EliminaArchivio(Optional pNome As String = Nothing)
         Dim lServer As New CGestoreDB
         lServer.DbPath = "localhost"
         lServer.DBPort = "5432"
@@ -69,7 +69,7 @@ Public Class ArchivioDiProva
         lServer.DBNomeUtenteDB = "postgres"
         lServer.DBPasswordUtente = PasswordPostgres
         Try
-            lServer.EseguiNonQuery("DROP DATABASE IF EXISTS " & NOME_ARCHIVIO & " WITH (FORCE)")
+            lServer.EseguiNonQuery("DROP DATABASE IF EXISTS " & If(pNome, NOME_ARCHIVIO) & " WITH (FORCE)")
         Finally
             lServer.Close()
         End Try

@@ -69,7 +69,7 @@ Public Class StandIn
         Loop
     End Function
 
-    Private Shared Function CartellaRadice() As String
+    Friend Shared Function CartellaRadice() As String
         Dim vCartella As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do While vCartella IsNot Nothing AndAlso Not File.Exists(Path.Combine(vCartella.FullName, "TalleRio.sln"))
             vCartella = vCartella.Parent
