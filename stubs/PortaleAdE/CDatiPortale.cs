@@ -27,8 +27,8 @@ namespace PortaleAdE
                 CodiceFiscale = "RSSMRA80A01H501U",
                 Nome = "MARIO ROSSI",
             };
-            amministratore.Incarichi.Add(new CSoggettoPortale { CodiceFiscale = "80012345676", Denominazione = "CONDOMINIO VIA ROMA 1" });
-            amministratore.Incarichi.Add(new CSoggettoPortale { CodiceFiscale = "91234567898", Denominazione = "CONDOMINIO PIAZZA GARIBALDI 5" });
+            amministratore.Incarichi.Add(new CSoggettoPortale { CodiceFiscale = "80012345676", Denominazione = "CONDOMINIO VIA ROMA 1", Adesione = "Hai aderito in data 01/02/2024 al servizio di consultazione e acquisizione delle fatture elettroniche" });
+            amministratore.Incarichi.Add(new CSoggettoPortale { CodiceFiscale = "91234567898", Denominazione = "CONDOMINIO PIAZZA GARIBALDI 5", Adesione = "La richiesta di adesione è in corso di elaborazione. Lo stato sarà aggiornato entro 24 ore" });
             amministratore.Incarichi.Add(new CSoggettoPortale { CodiceFiscale = "01234567897", Denominazione = "IMPRESA PULIZIE SRL" });
             dati.Utenti.Add(amministratore);
 

@@ -1,6 +1,7 @@
 // Stand-in for the tax agency's web portal (portale, serviziae, telematici hosts; a server that can't
 // be had here). Serves, on one local address, the pages and endpoints GecoWebScraping drives: login,
-// change of work user, the invoices list/detail/file download, the delegation request to the tax
+// change of work user, the invoices list/detail/file download (administrators' pages, and the professionals'
+// choice of work user and consultation pages with the enrolment state), the delegation request to the tax
 // drawer, the F24 list of a delegating subject, the telematic address and the cadastre search. Answers come from CDatiPortale and from what is posted.
 using System;
 using System.Collections.Concurrent;
@@ -72,9 +73,14 @@ namespace PortaleAdE
             if (p.Equals("/PortaleWeb/home", StringComparison.OrdinalIgnoreCase)) esito = Home(s, "");
             else if (p.Equals("/PortaleWeb/login", StringComparison.OrdinalIgnoreCase)) esito = Login(r, s);
             else if (p.Equals("/PortaleWeb/logout", StringComparison.OrdinalIgnoreCase)) { s.Utente = null; s.Utenza = ""; s.XAppl = ""; esito = Home(s, ""); }
+            else if (p.StartsWith("/cons/cons-services/rs/fatture/file/", StringComparison.OrdinalIgnoreCase)) esito = FileFatturaConsultazione(r, p.Substring(p.LastIndexOf('/') + 1));
             else if (s.Utente == null && !p.StartsWith("/fatture-rest", StringComparison.OrdinalIgnoreCase)) esito = Home(s, "Sessione scaduta: effettuare l'accesso");
+            else if (p.Equals("/cons/cons-services/rs/sessione", StringComparison.OrdinalIgnoreCase)) esito = new CRispostaHttp { TipoContenuto = "application/json", Corpo = Encoding.UTF8.GetBytes("{}") };
             else if (p.Equals("/PortaleWeb/cambiautenza", StringComparison.OrdinalIgnoreCase)) esito = CambiaUtenza(r, s);
             else if (p.Equals("/PortaleWeb/servizi/accessoFatturazione", StringComparison.OrdinalIgnoreCase)) esito = AccessoFatturazione(s);
+            else if (p.Equals("/PortaleWeb/servizi/accessoFatturazione/accedi", StringComparison.OrdinalIgnoreCase)) esito = AccediFatturazione(s);
+            else if (p.StartsWith("/portale/scelta-utenza-lavoro", StringComparison.OrdinalIgnoreCase)) esito = SceltaUtenzaLavoro(r, s);
+            else if (p.Equals("/cons/cons-web", StringComparison.OrdinalIgnoreCase)) esito = HomeConsultazione(s);
             else if (p.Equals("/PortaleWeb/servizi/catasto/ricerca", StringComparison.OrdinalIgnoreCase)) esito = RicercaCatasto(r, s);
             else if (p.Equals("/FattureWeb/indirizzo-telematico", StringComparison.OrdinalIgnoreCase)) esito = IndirizzoTelematico(r, s);
             else if (p.Equals("/PortaleWeb/servizi/cassetto/versamenti", StringComparison.OrdinalIgnoreCase)) esito = VersamentiF24(r, s);
@@ -144,7 +150,143 @@ namespace PortaleAdE
         private CRispostaHttp AccessoFatturazione(CSessionePortale s)
         {
             s.XAppl = Guid.NewGuid().ToString("N");
-            return CRispostaHttp.Html(Pagina("Fatture e Corrispettivi", "<h1>Fatture e Corrispettivi</h1><a href=\"https://serviziae.agenziaentrate.gov.it/FattureWeb/fatture/elenco\">Consultazione</a>", s));
+            return CRispostaHttp.Html(Pagina("Fatture e Corrispettivi", "<h1>Fatture e Corrispettivi</h1><a href=\"https://serviziae.agenziaentrate.gov.it/FattureWeb/fatture/elenco\">Consultazione</a>" +
+                "<div class=\"card card-default\"><div class=\"card-body\">Accesso dei cittadini</div><form method=\"post\" action=\"/PortaleWeb/servizi/accessoFatturazione/accedi\"><button type=\"submit\" class=\"btn btn-primary\">Accedi</button></form></div>" +
+                "<div class=\"card card-default\"><div class=\"card-body\">Area riservata a chi è titolare di una partita IVA</div><form method=\"post\" action=\"/PortaleWeb/servizi/accessoFatturazione/accedi\"><button type=\"submit\" class=\"btn btn-primary\">Accedi</button></form></div>", s));
+        }
+
+        private CRispostaHttp AccediFatturazione(CSessionePortale s)
+        {
+            return CRispostaHttp.Html(Pagina("Fatture e Corrispettivi", "<h1>Fatture e Corrispettivi</h1><a href=\"/portale/scelta-utenza-lavoro\">Cambia utenza di lavoro</a>", s));
+        }
+
+        /// <summary>Choice of the work user of the invoices service: type (me / incaricato), then the subject.</summary>
+        private CRispostaHttp SceltaUtenzaLavoro(CRichiestaHttp r, CSessionePortale s)
+        {
+            string errore = "";
+            if (r.Metodo == "POST" && r.Campo("tipo") == "1")
+                return PortletUtenza(s, s.Utente.CodiceFiscale);
+            if (r.Metodo == "POST" && r.Campo("tipo") == "2")
+            {
+                var sb = new StringBuilder("<h1>Scelta utenza di lavoro</h1><form method=\"post\" action=\"/portale/scelta-utenza-lavoro/incaricato\"><select id=\"ut2a\" name=\"cf\"><option value=\"\">Seleziona il soggetto</option>");
+                foreach (var i in s.Utente.Incarichi) sb.Append("<option>" + H(i.CodiceFiscale) + "</option>");
+                sb.Append("</select><button type=\"submit\" id=\"tipo_incarico_submit\">Conferma</button></form>");
+                return CRispostaHttp.Html(Pagina("Scelta utenza di lavoro", sb.ToString(), s));
+            }
+            if (r.Metodo == "POST" && r.Percorso.TrimEnd('/').EndsWith("/incaricato"))
+            {
+                string cf = r.Campo("cf");
+                if (s.Utente.Incarichi.Any(i => i.CodiceFiscale == cf)) return PortletUtenza(s, cf);
+                errore = "<div class=\"alert alert-error\">Il soggetto " + H(cf) + " non risulta tra le utenze di lavoro</div>";
+            }
+            return CRispostaHttp.Html(Pagina("Scelta utenza di lavoro", "<h1>Scelta utenza di lavoro</h1>" + errore +
+                "<div id=\"utenza-1\"><form method=\"post\" action=\"/portale/scelta-utenza-lavoro\">" +
+                "<label><input type=\"radio\" name=\"tipo\" id=\"ut1a1\" value=\"1\"> Me stesso</label>" +
+                (s.Utente.Incarichi.Count > 0 ? "<label><input type=\"radio\" name=\"tipo\" id=\"ut1a2\" value=\"2\"> Incaricato</label>" : "") +
+                "<button type=\"submit\" id=\"tipo_ut_button\">Prosegui</button></form></div>", s));
+        }
+
+        private CRispostaHttp PortletUtenza(CSessionePortale s, string pCodiceFiscale)
+        {
+            s.Utenza = pCodiceFiscale;
+            return CRispostaHttp.Html(Pagina("Utenza di lavoro", "<div id=\"p_SceltaUtenzaLavoro_WAR_SceltaUtenzaLavoroportlet\"><p>Utente: <strong>" + H(s.Utente.UserName) +
+                "</strong></p><div id=\"per-conto\">Per conto di: <strong>" + H(pCodiceFiscale) + "</strong></div></div>", s));
+        }
+
+        /// <summary>
+        /// The invoices consultation: one page whose views (home with the enrolment state, search and list of the received
+        /// or issued invoices, invoice detail) are drawn by its script from the address' fragment, as the portal's does.
+        /// Its API calls carry the session's token in "x-token"; the invoice files are given for that token.
+        /// </summary>
+        private CRispostaHttp HomeConsultazione(CSessionePortale s)
+        {
+            s.XToken = Guid.NewGuid().ToString("N");
+            var soggetto = s.Utente.Incarichi.FirstOrDefault(i => i.CodiceFiscale == s.Utenza);
+            string adesione = soggetto == null || soggetto.Adesione == "" ? "" : "<p class=\"alert ng-binding\">" + H(soggetto.Adesione) + "</p>";
+            var it = new CultureInfo("it-IT");
+            Func<CFatturaPortale, string, string, string> json = (f, piva, nome) => "{id:" + Js("R" + f.Id) + ",tipo:" + Js(f.TipoDocumento) + ",numero:" + Js(f.Numero) +
+                ",data:" + Js(f.Data.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) + ",soggetto:" + Js(piva + "\t" + nome) + ",imponibile:" + Js(f.Imponibile.ToString("N2", it)) +
+                ",imposta:" + Js(f.Imposta.ToString("N2", it)) + ",sdi:" + Js(f.IdSdi) + ",destinatario:" + Js(f.CodiceDestinatario) + ",file:" + Js(f.NomeFile) + "}";
+            string ricevute = string.Join(",", Dati.Fatture.Where(f => f.CodiceFiscaleCessionario == s.Utenza).OrderBy(f => f.Data).Select(f => json(f, f.PartitaIvaCedente, f.DenominazioneCedente)));
+            string emesse = string.Join(",", Dati.Fatture.Where(f => f.PartitaIvaCedente == s.Utenza).OrderBy(f => f.Data).Select(f => json(f, f.CodiceFiscaleCessionario, f.DenominazioneCessionario)));
+            string corpo = "<div id=\"spinner\" style=\"display:none\"></div><div id=\"vista\"></div>" +
+                "<template id=\"home\"><div id=\"homepage\"><h1 class=\"ng-scope\">Home Consultazione</h1>" + adesione +
+                "<a class=\"show\" href=\"#/fatture/ricevute\">Le tue fatture ricevute</a> <a class=\"show\" href=\"#/fatture/emesse\">Le tue fatture emesse</a></div></template>" +
+                "<script>var dati = { ricevute: [" + ricevute + "], emesse: [" + emesse + "] }; var token = " + Js(s.XToken) + ";" + _scriptConsultazione + "</script>";
+            return CRispostaHttp.Html(Pagina("Fatture e Corrispettivi", corpo, s));
+        }
+
+        private static string Js(string s)
+        {
+            return "'" + (s ?? "").Replace("\\", "\\\\").Replace("'", "\\'").Replace("<", "\\x3c") + "'";
+        }
+
+        private const string _scriptConsultazione = @"
+var stato = { tipo: '', elenco: null, pagina: 1, dal: '', al: '' };
+var perPagina = 50;
+fetch('/cons/cons-services/rs/sessione', { headers: { 'x-token': token, 'x-b2bcookie': token } });
+function h(t) { var d = document.createElement('div'); d.textContent = t; return d.innerHTML; }
+function giorno(t) { var p = (t || '').split('/'); return p.length == 3 ? new Date(+p[2], +p[1] - 1, +p[0]) : null; }
+function cerca() {
+  stato.dal = document.getElementById('dal').value; stato.al = document.getElementById('al').value;
+  var da = giorno(stato.dal), a = giorno(stato.al);
+  stato.elenco = dati[stato.tipo].filter(function(f) { var g = giorno(f.data); return da && a && g >= da && g <= a; });
+  stato.pagina = 1; vista(); return false;
+}
+function pagina(n) { var tot = Math.max(1, Math.ceil(stato.elenco.length / perPagina)); stato.pagina = Math.min(Math.max(1, n), tot); vista(); }
+function ricerca() {
+  return '<h1>Fatture ' + stato.tipo + '</h1><form onsubmit=""return cerca()""><label>Dal</label><input id=""dal"" type=""text"" value=""' + h(stato.dal) + '"">' +
+    '<label>Al</label><input id=""al"" type=""text"" value=""' + h(stato.al) + '""><button type=""submit"">Cerca</button></form>';
+}
+function elenco() {
+  if (stato.elenco === null) return '';
+  if (stato.elenco.length === 0) return '<p class=""alert ng-binding"">Documenti non trovati</p>';
+  var tot = Math.ceil(stato.elenco.length / perPagina), r = '<nav aria-label=""Paginazione elenco fatture""><ul class=""pagination"">';
+  r += '<li><a data-ng-click=""vm.setPage(1)"" onclick=""pagina(1)"">Prima</a></li>';
+  for (var i = 1; i <= tot; i++) r += '<li><a data-ng-click=""vm.setPage(page)"" onclick=""pagina(' + i + ')"">Vai alla pagina ' + i + '</a></li>';
+  r += '<li><a data-ng-click=""vm.setPage(vm.pager.currentPage + 1)"" onclick=""pagina(stato.pagina + 1)"">Successiva</a></li>';
+  r += '<li><a data-ng-click=""vm.setPage(vm.pager.totalPages)"" onclick=""pagina(' + tot + ')"">Ultima</a></li></ul></nav>';
+  r += '<table id=""table-elenco""><tr><th>Tipo</th><th>Numero</th><th>Data</th><th>Soggetto</th><th>Imponibile</th><th>Imposta</th><th>SdI</th><th>Consegnata</th><th></th><th></th><th></th></tr>';
+  stato.elenco.slice((stato.pagina - 1) * perPagina, stato.pagina * perPagina).forEach(function(f) {
+    r += '<tr><td>' + h(f.tipo) + '</td><td>' + h(f.numero) + '</td><td>' + h(f.data) + '</td><td>' + h(f.soggetto) + '</td><td>' + h(f.imponibile) + '</td><td>' + h(f.imposta) +
+      '</td><td>' + h(f.sdi) + '</td><td>Sì</td><td></td><td></td><td><a href=""#/fatture/dettaglio/' + h(f.id) + '"">Dettaglio</a></td></tr>';
+  });
+  return r + '</table>';
+}
+function dettaglio(id) {
+  var f = dati.ricevute.concat(dati.emesse).filter(function(x) { return x.id === id; })[0];
+  if (!f) return '<div class=""alert alert-warning ng-scope"">Fattura non disponibile</div>';
+  return '<h1>Dettaglio fattura ' + h(f.numero) + '</h1><a title=""download file fattura "">Scarica file fattura</a>' +
+    '<button type=""button"" data-target=""#anteprima-modal"" onclick=""document.getElementById(\'dati-trasmissione\').style.display = \'\'"">Anteprima</button>' +
+    '<div id=""anteprima-modal""><ul id=""dati-trasmissione"" style=""display:none""><li>Identificativo SdI: <span>' + h(f.sdi) + '</span></li><li>Data: <span>' + h(f.data) +
+    '</span></li><li>Nome file: <span>' + h(f.file) + '</span></li><li>Codice destinatario: <span>' + h(f.destinatario) + '</span></li></ul>' +
+    '<a class=""btn-default"" data-dismiss=""modal"" onclick=""document.getElementById(\'dati-trasmissione\').style.display = \'none\'"">Chiudi</a></div>' +
+    '<a data-ng-click=""vm.backtoLista()"" onclick=""location.hash = \'#/fatture/' + stato.tipo + '\'"">Torna all\'elenco</a>';
+}
+function vista() {
+  var v = document.getElementById('vista'), m = location.hash.match(/^#\/fatture\/(ricevute|emesse)$/), d = location.hash.match(/^#\/fatture\/dettaglio\/(.+)$/);
+  if (m) { if (stato.tipo !== m[1]) { stato.tipo = m[1]; stato.elenco = null; } v.innerHTML = ricerca() + elenco(); }
+  else if (d) v.innerHTML = dettaglio(d[1]);
+  else v.innerHTML = document.getElementById('home').innerHTML;
+}
+window.addEventListener('hashchange', vista); vista();";
+
+        /// <summary>
+        /// An invoice file of the consultation, for the token of a session working for its recipient or issuer. A key that
+        /// is only the start of an invoice's identifier is answered 304 (the portal wants the whole identifier).
+        /// </summary>
+        private CRispostaHttp FileFatturaConsultazione(CRichiestaHttp r, string pChiave)
+        {
+            string token = r.Intestazione("x-token");
+            CSessionePortale s = _sessioni.Values.FirstOrDefault(x => !string.IsNullOrEmpty(token) && x.XToken == token && x.Utente != null);
+            if (s == null) return CRispostaHttp.Errore(401, "Non autorizzato");
+            var fatture = Dati.Fatture.Where(f => f.CodiceFiscaleCessionario == s.Utenza || f.PartitaIvaCedente == s.Utenza).ToList();
+            CFatturaPortale fattura = fatture.FirstOrDefault(f => f.Id == pChiave);
+            if (fattura == null)
+                return fatture.Any(f => f.Id.StartsWith(pChiave)) ? new CRispostaHttp { Stato = 304 } : CRispostaHttp.Errore(404, "Fattura non trovata");
+            var risposta = new CRispostaHttp { TipoContenuto = "application/xml", Corpo = Encoding.UTF8.GetBytes(XmlFattura(fattura).ToString()) };
+            risposta.Intestazioni.Add(new System.Collections.Generic.KeyValuePair<string, string>("Content-Disposition", "attachment; filename=" + fattura.NomeFile));
+            return risposta;
         }
 
         private static string ScriptXAppl(CSessionePortale s)

@@ -10,5 +10,7 @@ namespace PortaleAdE
         /// <summary>Token the invoices application gives the page (localStorage "x-appl") for its API calls.</summary>
         public string XAppl { get; set; } = "";
         public string UltimoElenco { get; set; } = "";
+        /// <summary>Token of the invoices consultation (header "x-token" of its API calls).</summary>
+        public string XToken { get; set; } = "";
     }
 }

@@ -5,5 +5,7 @@ namespace PortaleAdE
     {
         public string CodiceFiscale { get; set; } = "";
         public string Denominazione { get; set; } = "";
+        /// <summary>Enrolment in the invoices consultation service, as the portal's home shows it ("" = none).</summary>
+        public string Adesione { get; set; } = "";
     }
 }

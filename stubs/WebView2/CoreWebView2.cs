@@ -1,18 +1,19 @@
 // Stand-in for Microsoft.Web.WebView2.Core.CoreWebView2 (the WebView2 runtime is Windows-only and its
-// types cannot be built outside it). A headless browser: pages are fetched over plain HTTP
-// (CRichiedenteHttp), parsed into a DOM by AngleSharp and the callers' scripts run on it with Jint.
+// types cannot be built outside it). Each browser is a page of its own in a separate context (cookies,
+// localStorage) of the headless chromium started by CProcessoChromium, driven over the DevTools protocol.
+// Every request of the page is held (Fetch domain): it raises WebResourceRequested, and requests for the
+// hosts in IndirizziLocali are answered from the local address, so the page keeps the portal's address.
 // ExecuteScriptAsync keeps WebView2's contract: the result comes back as JSON ("null" when undefined
 // or when the script throws).
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Net.Http;
 using System.Text;
 using System.Threading;
 using System.Threading.Tasks;
-using AngleSharp;
-using AngleSharp.Dom;
-using AngleSharp.Io;
-using AngleSharp.Js;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
 
 namespace Microsoft.Web.WebView2.Core
 {
@@ -24,49 +25,154 @@ namespace Microsoft.Web.WebView2.Core
         /// </summary>
         public static System.Collections.Concurrent.ConcurrentDictionary<string, string> IndirizziLocali { get; } = new System.Collections.Concurrent.ConcurrentDictionary<string, string>(StringComparer.OrdinalIgnoreCase);
 
-        private readonly IBrowsingContext _contesto;
-        private readonly SemaphoreSlim _blocco = new SemaphoreSlim(1, 1);
-        private readonly Dictionary<string, string> _localStorage = new Dictionary<string, string>();
-        private readonly List<string> _filtri = new List<string>();
-        internal int RichiesteAvviate;
+        private static readonly HttpClient _http = new HttpClient(new HttpClientHandler { UseCookies = false, AllowAutoRedirect = false });
 
-        public CoreWebView2()
+        private readonly CClienteCdp _pagina;
+        private readonly string _idFrame;
+        private readonly SemaphoreSlim _blocco = new SemaphoreSlim(1, 1);
+        private readonly List<string> _filtri = new List<string>();
+        private string _indirizzo = "about:blank";
+        private int _caricamentiAvviati;
+        private volatile bool _inCaricamento;
+
+        private CoreWebView2(CClienteCdp pPagina, string pIdFrame)
         {
-            var configurazione = Configuration.Default
-                .With(new CRichiedenteHttp(this))
-                .WithDefaultLoader(new LoaderOptions { IsResourceLoadingEnabled = false, IsNavigationDisabled = false })
-                .WithDefaultCookies()
-                .WithJs()
-                .WithEventLoop();
-            _contesto = BrowsingContext.New(configurazione);
-            CookieManager = new CoreWebView2CookieManager(_contesto.GetService<ICookieProvider>());
+            _pagina = pPagina;
+            _idFrame = pIdFrame;
+            CookieManager = new CoreWebView2CookieManager(pPagina);
+        }
+
+        /// <summary>A new page in a context of its own; chromium is started at the first one.</summary>
+        internal static CoreWebView2 Crea()
+        {
+            return Task.Run(async () =>
+            {
+                CClienteCdp browser = CProcessoChromium.Browser;
+                JObject contesto = await browser.InviaAsync("Target.createBrowserContext").ConfigureAwait(false);
+                JObject target = await browser.InviaAsync("Target.createTarget", new { url = "about:blank", browserContextId = (string)contesto["browserContextId"] }).ConfigureAwait(false);
+                string id = (string)target["targetId"];
+                CClienteCdp pagina = await CClienteCdp.ConnettiAsync("ws://127.0.0.1:" + CProcessoChromium.Porta + "/devtools/page/" + id).ConfigureAwait(false);
+                var core = new CoreWebView2(pagina, id);
+                pagina.Evento += core.SuEvento;
+                await pagina.InviaAsync("Page.enable").ConfigureAwait(false);
+                await pagina.InviaAsync("Network.enable").ConfigureAwait(false);
+                await pagina.InviaAsync("Fetch.enable", new { patterns = new[] { new { urlPattern = "*", requestStage = "Request" } } }).ConfigureAwait(false);
+                return core;
+            }).GetAwaiter().GetResult();
         }
 
         public CoreWebView2CookieManager CookieManager { get; }
 
-        public string Source => _contesto.Active?.Url ?? "about:blank";
+        public string Source => _indirizzo;
 
         public event EventHandler<CoreWebView2WebResourceRequestedEventArgs> WebResourceRequested;
 
         public void AddWebResourceRequestedFilter(string uri, CoreWebView2WebResourceContext ResourceContext)
         {
-            _filtri.Add(uri);
+            lock (_filtri) _filtri.Add(uri);
         }
 
         public static string IndirizzoEffettivo(string pIndirizzo)
         {
-            var u = new Uri(pIndirizzo);
+            Uri u;
+            if (!Uri.TryCreate(pIndirizzo, UriKind.Absolute, out u) || (u.Scheme != "http" && u.Scheme != "https")) return pIndirizzo;
             foreach (var kv in IndirizziLocali)
                 if (!string.IsNullOrEmpty(kv.Value) && u.Host.EndsWith(kv.Key, StringComparison.OrdinalIgnoreCase))
                     return kv.Value.TrimEnd('/') + u.PathAndQuery;
             return pIndirizzo;
         }
 
-        internal void SegnalaRichiesta(CoreWebView2WebResourceRequest pRichiesta)
+        private void SuEvento(string pMetodo, JObject p)
         {
-            if (_filtri.Count == 0) return;
-            bool passa = _filtri.Any(f => f == "*" || pRichiesta.Uri.StartsWith(f.TrimEnd('*'), StringComparison.OrdinalIgnoreCase));
-            if (passa) WebResourceRequested?.Invoke(this, new CoreWebView2WebResourceRequestedEventArgs(pRichiesta));
+            switch (pMetodo)
+            {
+                case "Page.frameStartedLoading":
+                    if ((string)p["frameId"] == _idFrame) { Interlocked.Increment(ref _caricamentiAvviati); _inCaricamento = true; }
+                    break;
+                case "Page.frameStoppedLoading":
+                    if ((string)p["frameId"] == _idFrame) _inCaricamento = false;
+                    break;
+                case "Page.frameNavigated":
+                    if (p["frame"]["parentId"] == null) _indirizzo = (string)p["frame"]["url"] + ((string)p["frame"]["urlFragment"] ?? "");
+                    break;
+                case "Page.navigatedWithinDocument":
+                    if ((string)p["frameId"] == _idFrame) _indirizzo = (string)p["url"];
+                    break;
+                case "Page.javascriptDialogOpening":
+                    Task.Run(() => _pagina.InviaAsync("Page.handleJavaScriptDialog", new { accept = true }));
+                    break;
+                case "Fetch.requestPaused":
+                    Task.Run(() => GestisciRichiesta(p));
+                    break;
+            }
+        }
+
+        /// <summary>A request of the page: reported to the filters, then answered from the local address or let through.</summary>
+        private async Task GestisciRichiesta(JObject p)
+        {
+            string idRichiesta = (string)p["requestId"];
+            try
+            {
+                JObject richiesta = (JObject)p["request"];
+                string indirizzo = (string)richiesta["url"] + ((string)richiesta["urlFragment"] ?? "");
+                string metodo = (string)richiesta["method"];
+                byte[] corpo = richiesta["postData"] == null ? null : Encoding.UTF8.GetBytes((string)richiesta["postData"]);
+                var intestazioni = ((JObject)richiesta["headers"]).Properties().Select(h => new KeyValuePair<string, string>(h.Name, (string)h.Value)).ToList();
+                SegnalaRichiesta(indirizzo, metodo, corpo, intestazioni);
+
+                string effettivo = IndirizzoEffettivo((string)richiesta["url"]);
+                if (effettivo == (string)richiesta["url"])
+                {
+                    await _pagina.InviaAsync("Fetch.continueRequest", new { requestId = idRichiesta }).ConfigureAwait(false);
+                    return;
+                }
+
+                var msg = new HttpRequestMessage(new HttpMethod(metodo), effettivo);
+                if (corpo != null) msg.Content = new ByteArrayContent(corpo);
+                foreach (var h in intestazioni)
+                {
+                    if (h.Key.Equals("Cookie", StringComparison.OrdinalIgnoreCase) || h.Key.Equals("Host", StringComparison.OrdinalIgnoreCase)) continue;
+                    if (!msg.Headers.TryAddWithoutValidation(h.Key, h.Value) && msg.Content != null)
+                    {
+                        msg.Content.Headers.Remove(h.Key);
+                        msg.Content.Headers.TryAddWithoutValidation(h.Key, h.Value);
+                    }
+                }
+                string cookie = string.Join("; ", (await CookieManager.GetCookiesAsync((string)richiesta["url"]).ConfigureAwait(false)).Select(c => c.Name + "=" + c.Value));
+                if (cookie.Length > 0) msg.Headers.TryAddWithoutValidation("Cookie", cookie);
+
+                HttpResponseMessage risposta = await _http.SendAsync(msg).ConfigureAwait(false);
+                byte[] contenuto = await risposta.Content.ReadAsByteArrayAsync().ConfigureAwait(false);
+                string locale = new Uri(effettivo).GetLeftPart(UriPartial.Authority), remoto = new Uri((string)richiesta["url"]).GetLeftPart(UriPartial.Authority);
+                var intestazioniRisposta = new List<object>();
+                foreach (var h in risposta.Headers.Concat(risposta.Content.Headers))
+                {
+                    if (h.Key.Equals("Content-Length", StringComparison.OrdinalIgnoreCase) || h.Key.Equals("Transfer-Encoding", StringComparison.OrdinalIgnoreCase) || h.Key.Equals("Connection", StringComparison.OrdinalIgnoreCase)) continue;
+                    foreach (string v in h.Value)
+                        intestazioniRisposta.Add(new { name = h.Key, value = h.Key.Equals("Location", StringComparison.OrdinalIgnoreCase) && v.StartsWith(locale) ? remoto + v.Substring(locale.Length) : v });
+                }
+                await _pagina.InviaAsync("Fetch.fulfillRequest", new { requestId = idRichiesta, responseCode = (int)risposta.StatusCode, responseHeaders = intestazioniRisposta, body = Convert.ToBase64String(contenuto) }).ConfigureAwait(false);
+            }
+            catch (Exception)
+            {
+                try { await _pagina.InviaAsync("Fetch.failRequest", new { requestId = idRichiesta, errorReason = "ConnectionRefused" }).ConfigureAwait(false); }
+                catch (Exception) { }
+            }
+        }
+
+        private void SegnalaRichiesta(string pIndirizzo, string pMetodo, byte[] pCorpo, List<KeyValuePair<string, string>> pIntestazioni)
+        {
+            bool passa;
+            lock (_filtri) passa = _filtri.Any(f => f == "*" || pIndirizzo.StartsWith(f.TrimEnd('*'), StringComparison.OrdinalIgnoreCase));
+            if (!passa) return;
+            var richiesta = new CoreWebView2WebResourceRequest
+            {
+                Uri = pIndirizzo,
+                Method = pMetodo,
+                Content = pCorpo == null ? null : new System.IO.MemoryStream(pCorpo),
+            };
+            richiesta.Headers.AddRange(pIntestazioni);
+            WebResourceRequested?.Invoke(this, new CoreWebView2WebResourceRequestedEventArgs(richiesta));
         }
 
         public void Navigate(string uri)
@@ -76,26 +182,22 @@ namespace Microsoft.Web.WebView2.Core
 
         public async Task NavigateAsync(string uri)
         {
-            await _contesto.OpenAsync(uri).ConfigureAwait(false);
+            int prima = _caricamentiAvviati;
+            JObject esito = await _pagina.InviaAsync("Page.navigate", new { url = uri }).ConfigureAwait(false);
+            if (!string.IsNullOrEmpty((string)esito["errorText"])) return;
+            await AttendiCaricamento(prima, 60000).ConfigureAwait(false);
         }
 
-        /// <summary>Script run on every page before its own scripts and before each caller's script: localStorage, click activation.</summary>
-        internal string ScriptLocalStorage()
+        /// <summary>Waits, up to pAttesaAvvioMs, for a page load after the count pPrima to start, then for it to end.</summary>
+        private async Task AttendiCaricamento(int pPrima, int pAttesaAvvioMs)
         {
-            var sb = new StringBuilder();
-            sb.Append("if (typeof window.localStorage === 'undefined' || !window.localStorage.__standin) { var __s = {};");
-            lock (_localStorage)
-                foreach (var kv in _localStorage)
-                    sb.Append("__s[").Append(StringaJs(kv.Key)).Append("] = ").Append(StringaJs(kv.Value)).Append(";");
-            sb.Append("Object.defineProperty(__s, '__standin', { value: true, enumerable: false });");
-            sb.Append("Object.defineProperty(__s, 'getItem', { value: function(k) { return Object.prototype.hasOwnProperty.call(this, k) ? String(this[k]) : null; }, enumerable: false });");
-            sb.Append("Object.defineProperty(__s, 'setItem', { value: function(k, v) { this[k] = String(v); }, enumerable: false });");
-            sb.Append("Object.defineProperty(__s, 'removeItem', { value: function(k) { delete this[k]; }, enumerable: false });");
-            sb.Append("window.localStorage = __s; }");
-            // A click on a checkbox or radio button changes its state, as in a browser.
-            sb.Append("if (!window.__attivazioneClick) { window.__attivazioneClick = true; document.addEventListener('click', function(e) { var t = e.target;");
-            sb.Append(" if (t && t.tagName === 'INPUT' && t.type === 'checkbox') t.checked = !t.checked; else if (t && t.tagName === 'INPUT' && t.type === 'radio') t.checked = true; }, true); }");
-            return sb.ToString();
+            DateTime limite = DateTime.Now.AddMilliseconds(pAttesaAvvioMs);
+            while (_caricamentiAvviati == pPrima && DateTime.Now < limite)
+                await Task.Delay(10).ConfigureAwait(false);
+            if (_caricamentiAvviati == pPrima) return;
+            limite = DateTime.Now.AddSeconds(60);
+            while (_inCaricamento && DateTime.Now < limite)
+                await Task.Delay(10).ConfigureAwait(false);
         }
 
         public async Task<string> ExecuteScriptAsync(string javaScript)
@@ -103,70 +205,31 @@ namespace Microsoft.Web.WebView2.Core
             await _blocco.WaitAsync().ConfigureAwait(false);
             try
             {
-                IDocument doc = _contesto.Active;
-                if (doc == null) return "null";
-                string involucro =
-                    "(function() { " + ScriptLocalStorage() +
-                    " var __r; try { __r = (0, eval)(" + StringaJs(javaScript) + "); } catch (e) { return 'null'; }" +
-                    " if (__r === undefined || __r === null || typeof __r === 'function') return 'null';" +
-                    " if (typeof __r === 'object' && (__r.nodeType !== undefined || __r.length !== undefined && __r.item !== undefined)) return '{}';" +
-                    " try { var __j = JSON.stringify(__r); return __j === undefined ? 'null' : __j; } catch (e) { return '{}'; } })()";
-                int richiestePrima = RichiesteAvviate;
-                object risultato = doc.ExecuteScript(involucro);
-                LeggiLocalStorage(doc);
+                int prima = _caricamentiAvviati;
+                string risultato;
+                try
+                {
+                    JObject esito = await _pagina.InviaAsync("Runtime.evaluate", new { expression = javaScript, returnByValue = true }).ConfigureAwait(false);
+                    JObject valore = (JObject)esito["result"];
+                    if (esito["exceptionDetails"] != null || valore == null || valore["value"] == null || valore["value"].Type == JTokenType.Null)
+                        risultato = "null";
+                    else
+                        risultato = valore["value"].ToString(Formatting.None);
+                }
+                catch (CEccezioneCdp)
+                {
+                    risultato = "null";
+                }
+                // A click may start a navigation (link, form submission): the new page is awaited
+                // before the call returns.
                 if (javaScript.Contains("click(") || javaScript.Contains("submit("))
-                    await AttendiNavigazione(doc, richiestePrima).ConfigureAwait(false);
-                return risultato as string ?? "null";
-            }
-            catch (Exception)
-            {
-                return "null";
+                    await AttendiCaricamento(prima, 300).ConfigureAwait(false);
+                return risultato;
             }
             finally
             {
                 _blocco.Release();
             }
-        }
-
-        /// <summary>
-        /// A click may start a navigation (link, form submission): when a request starts shortly
-        /// after the script, the new page is awaited before the script call returns.
-        /// </summary>
-        private async Task AttendiNavigazione(IDocument pDocumento, int pRichiestePrima)
-        {
-            DateTime limite = DateTime.Now.AddMilliseconds(300);
-            while (RichiesteAvviate == pRichiestePrima && DateTime.Now < limite)
-                await Task.Delay(10).ConfigureAwait(false);
-            if (RichiesteAvviate == pRichiestePrima) return;
-            limite = DateTime.Now.AddSeconds(30);
-            while (_contesto.Active == pDocumento && DateTime.Now < limite)
-                await Task.Delay(10).ConfigureAwait(false);
-        }
-
-        private void LeggiLocalStorage(IDocument pDoc)
-        {
-            object testo = pDoc.ExecuteScript("(function() { var s = window.localStorage; if (!s) return ''; return Object.keys(s).map(function(k) { return encodeURIComponent(k) + '=' + encodeURIComponent(s[k]); }).join('&'); })()");
-            lock (_localStorage)
-            {
-                _localStorage.Clear();
-                foreach (string coppia in (testo as string ?? "").Split(new[] { '&' }, StringSplitOptions.RemoveEmptyEntries))
-                {
-                    int i = coppia.IndexOf('=');
-                    _localStorage[Uri.UnescapeDataString(coppia.Substring(0, i))] = Uri.UnescapeDataString(coppia.Substring(i + 1));
-                }
-            }
-        }
-
-        private static string StringaJs(string s)
-        {
-            var sb = new StringBuilder("\"");
-            foreach (char c in s ?? "")
-            {
-                if (c == '"' || c == '\\') sb.Append('\\').Append(c);
-                else if (c < 32 || c > 126) sb.Append("\\u").Append(((int)c).ToString("x4"));
-                else sb.Append(c);
-            }
-            return sb.Append('"').ToString();
         }
     }
 }

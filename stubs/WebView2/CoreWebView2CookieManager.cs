@@ -1,39 +1,31 @@
 // Stand-in for Microsoft.Web.WebView2.Core.CoreWebView2CookieManager (WebView2 runtime is Windows-only):
-// reads the cookies kept by the stand-in browser's cookie store.
+// reads the cookies chromium keeps for the page's context.
 using System.Collections.Generic;
+using System.Linq;
 using System.Threading.Tasks;
-using AngleSharp.Io;
+using Newtonsoft.Json.Linq;
 
 namespace Microsoft.Web.WebView2.Core
 {
     public class CoreWebView2CookieManager
     {
-        private readonly ICookieProvider _cookies;
+        private readonly CClienteCdp _pagina;
 
-        internal CoreWebView2CookieManager(ICookieProvider pCookies)
+        internal CoreWebView2CookieManager(CClienteCdp pPagina)
         {
-            _cookies = pCookies;
+            _pagina = pPagina;
         }
 
-        public Task<List<CoreWebView2Cookie>> GetCookiesAsync(string uri)
+        public async Task<List<CoreWebView2Cookie>> GetCookiesAsync(string uri)
         {
-            var lista = new List<CoreWebView2Cookie>();
-            var url = new AngleSharp.Dom.Url(uri);
-            string testo = _cookies?.GetCookie(url) ?? "";
-            foreach (string parte in testo.Split(';'))
+            JObject esito = await _pagina.InviaAsync("Network.getCookies", new { urls = new[] { uri } }).ConfigureAwait(false);
+            return ((JArray)esito["cookies"]).Select(c => new CoreWebView2Cookie
             {
-                string p = parte.Trim();
-                if (p.Length == 0) continue;
-                int i = p.IndexOf('=');
-                lista.Add(new CoreWebView2Cookie
-                {
-                    Name = i < 0 ? p : p.Substring(0, i),
-                    Value = i < 0 ? "" : p.Substring(i + 1),
-                    Domain = url.HostName,
-                    Path = "/",
-                });
-            }
-            return Task.FromResult(lista);
+                Name = (string)c["name"],
+                Value = (string)c["value"],
+                Domain = (string)c["domain"],
+                Path = (string)c["path"],
+            }).ToList();
         }
     }
 }

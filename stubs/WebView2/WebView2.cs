@@ -1,5 +1,7 @@
 // Stand-in for the Microsoft.Web.WebView2.WinForms.WebView2 control (the WebView2 runtime is
-// Windows-only): the browser object without a window, with the members GecoWebScraping uses.
+// Windows-only): the browser object without a window, with the members GecoWebScraping uses. Its
+// CoreWebView2 is made at first use (a page of the headless chromium); when chromium cannot be
+// started the error says why.
 using System;
 using System.Threading.Tasks;
 using Microsoft.Web.WebView2.Core;
@@ -8,7 +10,16 @@ namespace Microsoft.Web.WebView2.WinForms
 {
     public class WebView2
     {
-        public CoreWebView2 CoreWebView2 { get; } = new CoreWebView2();
+        private readonly object _blocco = new object();
+        private CoreWebView2 _core;
+
+        public CoreWebView2 CoreWebView2
+        {
+            get
+            {
+                lock (_blocco) return _core ?? (_core = CoreWebView2.Crea());
+            }
+        }
 
         public Uri Source
         {
@@ -18,7 +29,7 @@ namespace Microsoft.Web.WebView2.WinForms
 
         public Task EnsureCoreWebView2Async()
         {
-            return Task.CompletedTask;
+            return Task.FromResult(CoreWebView2);
         }
 
         public Task<string> ExecuteScriptAsync(string script)

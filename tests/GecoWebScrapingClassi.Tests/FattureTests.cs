@@ -42,6 +42,28 @@ namespace GecoWebScrapingClassi.Tests
         }
 
         [Fact]
+        public async Task OttieniFattureXML_ScaricaLeFattureEmesseDallaConsultazione()
+        {
+            using (var ambiente = new CAmbienteProva())
+            {
+                // A CAF user downloads the invoices a company issued, from the professionals' consultation pages.
+                var soggetti = new List<CSoggettoFiscale> { new CSoggettoFiscale { cf_piva = "01234567897", accedi_comeEnum = AccediCome_Enum.Incaricato } };
+                var gestore = new CGestoreFatture(ambiente.Form);
+                CEsitoOperazione esito = await gestore.OttieniFattureXML(CAmbienteProva.Utente, CAmbienteProva.Password, CAmbienteProva.Pin,
+                    new DateTime(2025, 1, 1), new DateTime(2025, 3, 31), new List<string> { "01234567897" }, new List<string>(), new List<string>(), CancellationToken.None, "", "", false,
+                    pTipologiaUtente: "CAF", pListaSoggettiFiscali: soggetti, pSalvaPdfFattura: true, pFattureAcquisto: true);
+
+                Assert.True(esito.IsOk, esito + Environment.NewLine + string.Join(Environment.NewLine, ambiente.Form.Log));
+                var fattura = Assert.Single(gestore.listaFatture);
+                Assert.Equal("345", fattura.NumeroFattura);
+                Assert.Equal("80012345676", fattura.IdentificativoFornitore);
+                Assert.Equal("0000000", fattura.SdiFile);
+                Assert.EndsWith("____IT01234567897_00002.xml", fattura.PercorsoFileXmlScaricato);
+                Assert.StartsWith("%PDF", File.ReadAllText(fattura.PercorsoFilePdfScaricato));
+            }
+        }
+
+        [Fact]
         public async Task OttieniFattureXML_ElencaISoggettiCollegatiAllUtente()
         {
             using (var ambiente = new CAmbienteProva())
@@ -53,6 +75,56 @@ namespace GecoWebScrapingClassi.Tests
                 Assert.True(esito.IsOk, esito.ToString());
                 // Only the 11-digit codes starting with 8 or 9 (condominiums) are kept.
                 Assert.Equal(new[] { "80012345676", "91234567898" }, gestore.listaCondomini.ToArray());
+            }
+        }
+
+        [Fact]
+        public async Task OttieniFattureXML_VerificaLAdesioneDeiCondomini()
+        {
+            using (var ambiente = new CAmbienteProva())
+            {
+                // A CAF user goes through the professionals' pages, where the portal's home shows the enrolment state.
+                var soggetti = new[] { "80012345676", "91234567898", "80098765438" }.Select(cf => new CSoggettoFiscale { cf_piva = cf, accedi_comeEnum = AccediCome_Enum.Incaricato }).ToList();
+                var gestore = new CGestoreFatture(ambiente.Form);
+                CEsitoOperazione esito = await gestore.OttieniFattureXML(CAmbienteProva.Utente, CAmbienteProva.Password, CAmbienteProva.Pin,
+                    default, default, soggetti.Select(x => x.cf_piva).ToList(), new List<string>(), new List<string>(), CancellationToken.None, "", "", false,
+                    pVerificaCondomini: true, pTipologiaUtente: "CAF", pListaSoggettiFiscali: soggetti);
+
+                CEsitoSoggetto aderito = esito.listaEsitiSoggetti.First(s => s.identificativoSoggetto == "80012345676");
+                Assert.Equal(TipoErroreEnum.adesioneFattureEffettuata, aderito.codiceErrore);
+                Assert.StartsWith("Hai aderito in data 01/02/2024", aderito.descrizione);
+                CEsitoSoggetto inCorso = esito.listaEsitiSoggetti.First(s => s.identificativoSoggetto == "91234567898");
+                Assert.Equal(EsitoOperazioneEnum.avviso, inCorso.esito);
+                Assert.Equal(TipoErroreEnum.adesioneFattureInElaborazioneAde, inCorso.codiceErrore);
+                // A subject the user is not linked to is refused by the portal's choice of work user.
+                Assert.Contains(esito.listaEsitiSoggetti, s => s.identificativoSoggetto == "80098765438" && s.esito == EsitoOperazioneEnum.errore && s.descrizione.Contains("non consente di selezionare il soggetto fiscale"));
+                Assert.Empty(gestore.listaFatture);
+            }
+        }
+
+        [Fact]
+        public async Task OttieniFattureXML_DateInBlocchiDiTreMesiFinoAOggi()
+        {
+            using (var ambiente = new CAmbienteProva())
+            {
+                CEsitoOperazione invertite = await new CGestoreFatture(ambiente.Form).OttieniFattureXML(CAmbienteProva.Utente, CAmbienteProva.Password, CAmbienteProva.Pin,
+                    new DateTime(2025, 3, 1), new DateTime(2025, 2, 1), new List<string> { "80012345676" }, new List<string>(), new List<string>(), CancellationToken.None, "", "", false);
+                Assert.Equal(EsitoOperazioneEnum.errore, invertite.esito);
+                Assert.Contains("La data iniziale è successiva alla data finale", invertite.ToString());
+
+                // A range reaching past today ends today; the blocks follow each other without gaps.
+                ambiente.Form.Log.Clear();
+                DateTime inizio = DateTime.Today.AddMonths(-7).AddDays(-3);
+                var gestore = new CGestoreFatture(ambiente.Form) { estraiSoloCondominiAmministrati = true };
+                await gestore.OttieniFattureXML(CAmbienteProva.Utente, CAmbienteProva.Password, CAmbienteProva.Pin,
+                    inizio, DateTime.Today.AddYears(1), new List<string>(), new List<string>(), new List<string>(), CancellationToken.None, "", "", false);
+                string[] periodi = ambiente.Form.Log.Where(r => r.Contains(" periodo: ")).Select(r => r.Substring(r.IndexOf("periodo: ") + 9)).ToArray();
+                Assert.Equal(new[]
+                {
+                    inizio.ToString("dd/MM/yyyy") + " - " + inizio.AddMonths(3).AddDays(-1).ToString("dd/MM/yyyy"),
+                    inizio.AddMonths(3).ToString("dd/MM/yyyy") + " - " + inizio.AddMonths(3).AddMonths(3).AddDays(-1).ToString("dd/MM/yyyy"),
+                    inizio.AddMonths(3).AddMonths(3).ToString("dd/MM/yyyy") + " - " + DateTime.Today.ToString("dd/MM/yyyy"),
+                }, periodi);
             }
         }
 

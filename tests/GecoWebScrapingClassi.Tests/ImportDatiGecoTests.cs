@@ -67,6 +67,18 @@ namespace GecoWebScrapingClassi.Tests
         }
 
         [Fact]
+        public void ListaCondominiNelFile_FileMancanteSegnalato()
+        {
+            using (var ambiente = new CAmbienteProva())
+            {
+                string percorso = Path.Combine(ambiente.Cartella, "manca.txt");
+                var esito = new CGestoreImportDatiGeco(ambiente.Form).GetListaCondominiNelFile(percorso);
+                Assert.False(esito.IsOk);
+                Assert.Contains("File non trovato: " + percorso, esito.ToString());
+            }
+        }
+
+        [Fact]
         public async Task ImportazioneClpc_ProduceIlPacchettoCsv()
         {
             var (esito, ambiente) = await Importa();

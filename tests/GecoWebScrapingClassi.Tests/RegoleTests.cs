@@ -17,6 +17,14 @@ namespace GecoWebScrapingClassi.Tests
             Assert.Equal(new[] { 16.67m, 83.33m }, CUtilityImportazione.DistribuisciDifferenza(new List<decimal> { 100m / 6, 500m / 6 }, 100, 2).ToArray());
         }
 
+        [Fact]
+        public void DistribuisciProRata_RipartisceIlTotaleInProporzione()
+        {
+            var gestore = new CGestoreImportDatiGeco(new FrmEdge());
+            Assert.Equal(new[] { 750m, 250m }, gestore.DistribuisciProRata(1000m, new List<decimal> { 30000m, 10000m }).ToArray());
+            Assert.Equal(new[] { 33.33m, 66.67m }, gestore.DistribuisciProRata(100m, new List<decimal> { 1m, 2m }).ToArray());
+        }
+
         [Theory]
         [InlineData("RSSMRA80A01H501U", true)]
         [InlineData("RSSMRA80A01H501X", false)]

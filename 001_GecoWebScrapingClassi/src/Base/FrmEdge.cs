@@ -53,8 +53,15 @@ namespace GecoWebScraping.Classi
         /// <summary>The browser must be usable before a job starts.</summary>
         public CEsitoOperazione Autorizzazione()
         {
-            if (_browser?.CoreWebView2 == null)
-                return new CEsitoOperazione(EsitoOperazioneEnum.errore, TipoErroreEnum.erroreNavigazioneSitoAdE, "Browser non disponibile");
+            try
+            {
+                if (_browser?.CoreWebView2 == null)
+                    return new CEsitoOperazione(EsitoOperazioneEnum.errore, TipoErroreEnum.erroreNavigazioneSitoAdE, "Browser non disponibile");
+            }
+            catch (Microsoft.Web.WebView2.Core.CEccezioneCdp ex)
+            {
+                return new CEsitoOperazione(EsitoOperazioneEnum.errore, TipoErroreEnum.erroreNavigazioneSitoAdE, ex.Message);
+            }
             return new CEsitoOperazione(EsitoOperazioneEnum.ok, TipoErroreEnum.nonDefinito, "");
         }
 
