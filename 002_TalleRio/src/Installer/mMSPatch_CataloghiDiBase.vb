@@ -5,7 +5,7 @@
 ''' banks "TipiBanca" = eTipoBanca; accounting entries "TipiRegistrazione" = eTipoRegistrazioneContabile), the courtesy title "Spettabile" ("TipiTitoliOnorifici", Valore "SP"), the agenda
 ''' types (the patches read "TipiAgenda" by Valore before the agenda patch is reached in their list) and the text layout
 ''' of the meeting notice ("TipiImpaginazioneTesto", Valore "CA", read by the patch that adds the default notice
-''' templates), the domains that patches add their own sub-domain to, and the unit, person and contact types that the
+''' templates) and of the receipts ("TipiImpaginazione", Valore "RC"), the domains that patches add their own sub-domain to, and the unit, person and contact types that the
 ''' forms read by Valore. A new archive has an empty catalogue, so the installer fills these right after loading the global
 ''' lists; entries already present are kept.
 ''' </summary>
@@ -22,6 +22,9 @@ Partial Public Module mMSPatch
         If Not PatchCreaCatalogoAgenda(vSender, vCheckList) Then lOk = False
         If Not CreaDominioCatalogo("TipiImpaginazioneTesto") Then lOk = False
         If CatalogoGlobale_Crea("TipiImpaginazioneTesto", "CA", "Convocazione assemblea", True, Nothing, True, True, "CA", "", 0, True) Is Nothing Then lOk = False
+        ' The layout of the receipts' print models (Valore "RC", read by the receipt's print options).
+        If Not CreaDominioCatalogo("TipiImpaginazione") Then lOk = False
+        If CatalogoGlobale_Crea("TipiImpaginazione", "RC", "Ricevuta incasso", True, Nothing, True, False, "RC", "", 0, True) Is Nothing Then lOk = False
         ' The subject types of the works on common parts: the patch that renames them reads "0" and "1".
         If Not CreaDominioCatalogo("TipologiaSoggettoLavoriPartiComuni") Then lOk = False
         If CatalogoGlobale_Crea("TipologiaSoggettoLavoriPartiComuni", "0", "Proprietario / Nudo proprietario", True, Nothing, True, False, "0", "", 0, True) Is Nothing Then lOk = False
@@ -43,12 +46,14 @@ Partial Public Module mMSPatch
         ' The cross-border type a person has when none is set (Valore "N.D."), read whenever a person is opened.
         If Not CreaDominioCatalogo("TipoFrontalieroSvizzero") Then lOk = False
         If CatalogoGlobale_Crea("TipoFrontalieroSvizzero", "N.D.", "Non definito / Non pertinente", True, Nothing, True, False, "N.D.", "", 0, True) Is Nothing Then lOk = False
-        ' The contact types read by Valore: phone, mobile, fax and e-mail (a PEC is an e-mail contact with its flag).
+        ' The contact types read by Valore: phone, mobile, fax, e-mail (a PEC is an e-mail contact with its flag) and web
+        ' site (the studio's contacts in every print heading).
         If Not CreaDominioCatalogo("TipiRecapiti") Then lOk = False
         If CatalogoGlobale_Crea("TipiRecapiti", "Tel.", "Telefono", True, Nothing, True, False, "tel", "", 0, True) Is Nothing Then lOk = False
         If CatalogoGlobale_Crea("TipiRecapiti", "Cell.", "Cellulare", True, Nothing, True, False, "cell", "", 0, True) Is Nothing Then lOk = False
         If CatalogoGlobale_Crea("TipiRecapiti", "Fax", "Fax", True, Nothing, True, False, "fax", "", 0, True) Is Nothing Then lOk = False
         If CatalogoGlobale_Crea("TipiRecapiti", "Email", "Email", True, Nothing, True, False, "email", "", 0, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipiRecapiti", "Web", "Sito web", True, Nothing, True, False, "www", "", 0, True) Is Nothing Then lOk = False
         Return lOk
     End Function
 

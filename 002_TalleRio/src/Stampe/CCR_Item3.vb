@@ -6,9 +6,9 @@ Public Class CCR_Item3
 
     Public Property Id2 As Integer
     Public Property Id3 As Integer
-    Public Property Testo6 As String
-    Public Property Testo7 As String
-    Public Property Testo8 As String
+    Public Property Testo6 As String = ""
+    Public Property Testo7 As String = ""
+    Public Property Testo8 As String = ""
     Public Property Data2 As Date
 
 End Class

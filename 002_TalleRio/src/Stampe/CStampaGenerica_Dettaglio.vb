@@ -5,11 +5,11 @@
 Public Class CStampaGenerica_Dettaglio
 
     Public Property Id1 As Integer
-    Public Property Testo1 As String
-    Public Property Testo2 As String
-    Public Property Testo3 As String
-    Public Property Testo4 As String
-    Public Property Testo5 As String
+    Public Property Testo1 As String = ""
+    Public Property Testo2 As String = ""
+    Public Property Testo3 As String = ""
+    Public Property Testo4 As String = ""
+    Public Property Testo5 As String = ""
     Public Property Importo1 As Double
     Public Property Importo2 As Double
     Public Property Importo3 As Double
@@ -18,8 +18,8 @@ Public Class CStampaGenerica_Dettaglio
     Public Property Intero1 As Integer
     Public Property Intero2 As Integer
     Public Property Intero3 As Integer
-    Public Property PosizioneC1 As String
-    Public Property PosizioneC2 As String
+    Public Property PosizioneC1 As String = ""
+    Public Property PosizioneC2 As String = ""
     Public Property PosizioneN1 As Integer
 
 End Class

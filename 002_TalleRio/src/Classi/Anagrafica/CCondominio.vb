@@ -624,6 +624,8 @@ Public Class CCondominio
             MSMsgBox("Attenzione! Codice fiscale del condominio non valido: " & vErrore, Me, vbCritical)
             Return False
         End If
+        ' A new condominium belongs to the licence's studio (as the imports set it): every print heading reads it.
+        If Not AssignedAndSet(LinkAnagraficaStudio) Then LinkAnagraficaStudio = MainInstaller.AnagraficaStudio
         Return MyBase.VerificaElemento(vSender)
     End Function
 
