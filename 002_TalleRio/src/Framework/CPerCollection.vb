@@ -393,6 +393,10 @@ Public Class CPerCollection
         fDaCaricare = False
         If ClasseElementi Is Nothing Then Return SqlRisultato.srNonEseguito
         fAncheFigli = vAncheFigli
+        ' Una classe senza tabella che è la riga di una query si carica con il suo SELECT.
+        Dim vProto As CPerElement = CGestoreDB.CreaIstanza(ClasseElementi)
+        Dim vSqlQuery As String = If(vProto.VirtualDB, vProto.SqlDiCaricamento(), "")
+        If vSqlQuery <> "" Then Return CaricaDaQuery(vSqlQuery)
         Dim vSql As String = CostruisciSql()
         fUltimoSql = Nothing
         Return CaricaDaSql(vSql, ClasseElementi, vAncheFigli)

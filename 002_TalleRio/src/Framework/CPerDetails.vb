@@ -36,7 +36,8 @@ Public Class CPerDetails
     End Sub
 
     Protected Overrides Function DeveAutoCaricarsi() As Boolean
-        Return AutoCaricamento AndAlso Not fCaricato AndAlso ParentElement IsNot Nothing AndAlso ParentElement.Id <> 0 AndAlso ClasseElementi IsNot Nothing
+        ' Il padre senza tabella (una maschera di filtri) non ha Id: i legami sono i suoi campi.
+        Return AutoCaricamento AndAlso Not fCaricato AndAlso ParentElement IsNot Nothing AndAlso (ParentElement.Id <> 0 OrElse ParentElement.VirtualDB) AndAlso ClasseElementi IsNot Nothing
     End Function
 
     Protected Overrides Sub PrimaDiAggiungere()
@@ -97,7 +98,7 @@ Public Class CPerDetails
 
     ''' <summary>Rilegge i figli dal database (nessuno se il padre non è ancora salvato).</summary>
     Public Overrides Sub Ricarica(Optional vSender As Object = Nothing, Optional p2 As Boolean = False)
-        If ParentElement IsNot Nothing AndAlso ParentElement.Id = 0 AndAlso ListaJoins IsNot Nothing AndAlso ListaJoins.Count > 0 Then
+        If ParentElement IsNot Nothing AndAlso ParentElement.Id = 0 AndAlso Not ParentElement.VirtualDB AndAlso ListaJoins IsNot Nothing AndAlso ListaJoins.Count > 0 Then
             fElementi.Clear()
             fCaricato = True
             Return

@@ -47,6 +47,15 @@ Public Class CPerElement
     Public Property NomeSingolo As String = ""
     Public Property VersioneUltimaModificaStruttura As Version
     Public Property VirtualDB As Boolean
+
+    ''' <summary>
+    ''' Per una classe senza tabella che è la riga di una query: il SELECT con cui un elenco aperto con
+    ''' CaricaElementi (senza altre indicazioni) carica le sue righe; "" se la classe non ne ha.
+    ''' </summary>
+    Public Overridable Function SqlDiCaricamento() As String
+        Return ""
+    End Function
+
     Public Property GestisciAgenda As Boolean
     Public Property TagVirtuale As Object
     Public Property ForzaPersistenza As Boolean

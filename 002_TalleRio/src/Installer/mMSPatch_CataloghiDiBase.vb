@@ -54,6 +54,16 @@ Partial Public Module mMSPatch
         If CatalogoGlobale_Crea("TipiRecapiti", "Fax", "Fax", True, Nothing, True, False, "fax", "", 0, True) Is Nothing Then lOk = False
         If CatalogoGlobale_Crea("TipiRecapiti", "Email", "Email", True, Nothing, True, False, "email", "", 0, True) Is Nothing Then lOk = False
         If CatalogoGlobale_Crea("TipiRecapiti", "Web", "Sito web", True, Nothing, True, False, "www", "", 0, True) Is Nothing Then lOk = False
+        ' The year types read by Valore (ordinary "ORD" and its opening year "INI", extraordinary "STRA") and the general
+        ' chapter type "GEN" that new chapters get.
+        If Not CreaDominioCatalogo("TipiEsercizi") Then lOk = False
+        If CatalogoGlobale_Crea("TipiEsercizi", "Ord.", "Ordinario", True, Nothing, True, False, "ORD", "", 0, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipiEsercizi", "Stra.", "Straordinario", True, Nothing, True, False, "STRA", "", 0, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipiEsercizi", "Iniz.", "Iniziale", True, Nothing, True, False, "INI", "", 0, True) Is Nothing Then lOk = False
+        ' The entry type of the movements between funds and accounts, read by Valore "MOV" (Movimenti fondi).
+        If CatalogoGlobale_Crea("TipiRegistrazione", "MOV", "Movimento", True, Nothing, True, False, "MOV", "", 0, True) Is Nothing Then lOk = False
+        If Not CreaDominioCatalogo("TipiCapitoli") Then lOk = False
+        If CatalogoGlobale_Crea("TipiCapitoli", "Gen.", "Generale", True, Nothing, True, False, "GEN", "", 0, True) Is Nothing Then lOk = False
         Return lOk
     End Function
 

@@ -69,6 +69,17 @@ Public Class CEstrattoContoCassaBanca
     ''' </summary>
     Public Shared Function Carica(ByVal pCondominio As CCondominio, ByVal pAllaData As Date) As CPerCollection
         Dim lColl As New CPerCollection(True, Nothing, MainDB)
+        lColl.CaricaDaQuery(SqlEstratto(pCondominio, pAllaData), False, MainDB, GetType(CEstrattoContoCassaBanca))
+        Return lColl
+    End Function
+
+    ''' <summary>The summary opened from the menu: every active condominium, today.</summary>
+    Public Overrides Function SqlDiCaricamento() As String
+        Return SqlEstratto(Nothing, Today.Date)
+    End Function
+
+    ''' <summary>The query of Carica.</summary>
+    Private Shared Function SqlEstratto(ByVal pCondominio As CCondominio, ByVal pAllaData As Date) As String
         If pAllaData = Date.MinValue Then pAllaData = Today.Date
         Dim lSql As String
         lSql = "Select pc.id_condominio, pc.id_conto, c.nome as nome_condominio, cc.descrizione as descrizione_conto,"
@@ -80,8 +91,7 @@ Public Class CEstrattoContoCassaBanca
         lSql &= " Where c.attivo = 'S'"
         If AssignedAndSet(pCondominio) Then lSql &= " And c.id = " & CInt(pCondominio.Id)
         lSql &= " Order By c.nome, cc.descrizione"
-        lColl.CaricaDaQuery(lSql, False, MainDB, GetType(CEstrattoContoCassaBanca))
-        Return lColl
+        Return lSql
     End Function
 
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String

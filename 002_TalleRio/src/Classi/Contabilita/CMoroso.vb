@@ -117,6 +117,17 @@ Public Class CMoroso
     ''' </summary>
     Public Shared Function GetMorosi(ByVal pEsercizi As CPerCollection, ByVal pAllaData As Date, Optional ByVal pSoglia As Decimal = 0) As CPerCollection
         Dim lColl As New CPerCollection(True, Nothing, MainDB)
+        lColl.CaricaDaQuery(SqlMorosi(pEsercizi, pAllaData, pSoglia), False, MainDB, GetType(CMoroso))
+        Return lColl
+    End Function
+
+    ''' <summary>The list of arrears opened from the menu: the open years, today.</summary>
+    Public Overrides Function SqlDiCaricamento() As String
+        Return SqlMorosi(Nothing, Today.Date)
+    End Function
+
+    ''' <summary>The query of GetMorosi.</summary>
+    Private Shared Function SqlMorosi(ByVal pEsercizi As CPerCollection, ByVal pAllaData As Date, Optional ByVal pSoglia As Decimal = 0) As String
         If pAllaData = Date.MinValue Then pAllaData = Today.Date
         Dim lData As String = MainDB.SqlDate(pAllaData)
         Dim lSql As String
@@ -144,8 +155,7 @@ Public Class CMoroso
         End If
         lSql &= ") m Where (m.dovuto - m.versato) > " & MainDB.SqlDouble(pSoglia)
         lSql &= " Order By (m.dovuto - m.versato) Desc, m.ragione_sociale"
-        lColl.CaricaDaQuery(lSql, False, MainDB, GetType(CMoroso))
-        Return lColl
+        Return lSql
     End Function
 
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String

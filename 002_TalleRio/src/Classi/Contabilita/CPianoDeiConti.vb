@@ -2,10 +2,27 @@
 Public Class CPianoDeiConti
     Inherits CVirtualElement
 
+    Private fCollCapitoli As CPerDetails
+
     Public Sub New()
         MyBase.New()
         NomeSingolo = "Piano dei conti"
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Esercizio", PerFieldType.ftInteger, GetType(CEsercizio), "Esercizio", 0, True)
+        Me.getCampo("Id_Esercizio").EventManager.OnControlChange = New CFieldEventManager.ControlChangeEvent(AddressOf EsercizioCambiato)
+    End Sub
+
+    ''' <summary>The chapters of the chosen year, by code, shown under it (each with its sub-accounts).</summary>
+    Public Overrides Sub DoLoadDetails(ByVal vSender As Object)
+        MyBase.DoLoadDetails(vSender)
+        Dim lJoins As New CPerListaJoins
+        lJoins.Add(New CPerJoin("Id_Esercizio", Me.getCampo("Id_Esercizio")))
+        CType(vSender, CPerCollDetails).AggiungiDettagli(0, 0, GetType(CCapitolo), lJoins, "Capitoli").ListaOrdinamenti.Add("Codice")
+    End Sub
+
+    ''' <summary>A year chosen in the editor: its chapters are read again.</summary>
+    Private Sub EsercizioCambiato(ByRef vSender As Object)
+        ElencoDettagli.Carica(fCollCapitoli, GetType(CCapitolo))
+        If Assigned(fCollCapitoli) Then fCollCapitoli.Ricarica()
     End Sub
 
     Public Property LinkEsercizio As CEsercizio

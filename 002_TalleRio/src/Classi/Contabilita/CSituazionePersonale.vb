@@ -70,10 +70,24 @@ Public Class CSituazionePersonale
         End Set
     End Property
 
-    ''' <summary>The quotas of the statement; when none is given, those of LinkAnagrafica in the years.</summary>
+    ''' <summary>
+    ''' The quotas of the statement; when none is given, those of LinkAnagrafica in the years, or in every open year
+    ''' when no year is given (as the menu opens the statement).
+    ''' </summary>
     Public ReadOnly Property QuotePersona As CPerCollection
         Get
-            If fQuotePersona.Count = 0 AndAlso AssignedAndSet(Me.LinkAnagrafica) Then
+            If fQuotePersona.Count = 0 AndAlso AssignedAndSet(Me.LinkAnagrafica) AndAlso fEsercizi.Count = 0 Then
+                Dim lColl As New CPerCollection(True, Me, MainDB)
+                lColl.CaricaElementi(GetType(CQuotaPersona))
+                lColl.ListaOrdinamenti.Clear()
+                lColl.ListaCondizioni.AggiungiFiltro("", "Id_Anagrafica", " = ", Me.LinkAnagrafica.Id)
+                lColl.ListaCondizioni.AggiungiFiltro("esercizi", "id", " = ", "quotepersona.id_esercizio")
+                lColl.ListaCondizioni.AggiungiFiltro("esercizi", "attivo", " = ", MainDB.SqlString("S"))
+                lColl.Carica()
+                For Each lQP As CQuotaPersona In lColl
+                    fQuotePersona.AggiungiNuovo(lQP, -1, Nothing, True, Nothing, True)
+                Next
+            ElseIf fQuotePersona.Count = 0 AndAlso AssignedAndSet(Me.LinkAnagrafica) Then
                 For Each lEs As CEsercizio In fEsercizi
                     For Each lQP As CQuotaPersona In lEs.QuotePersona.Validi(True)
                         If AssignedAndSet(lQP.LinkAnagrafica) AndAlso lQP.LinkAnagrafica.Id = Me.LinkAnagrafica.Id Then fQuotePersona.AggiungiNuovo(lQP, -1, Nothing, True, Nothing, True)

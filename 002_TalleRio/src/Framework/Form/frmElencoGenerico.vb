@@ -55,6 +55,13 @@ Public Class frmElencoGenerico
         Me.CancelButton = cmdChiudi
     End Sub
 
+    ''' <summary>Centred on a caller smaller than the list (a picker opened from a one-row dialog), the list would start
+    ''' above or left of the screen: it is moved back into it.</summary>
+    Protected Overrides Sub OnShown(e As EventArgs)
+        If Left < 0 OrElse Top < 0 Then Location = New Point(Math.Max(0, Left), Math.Max(0, Top))
+        MyBase.OnShown(e)
+    End Sub
+
     Public ReadOnly Property Collezione As CPerCollection
         Get
             Return fColl
