@@ -220,6 +220,12 @@ Partial Public Module FunzioniEStampeBralaTix
                                    Optional ByVal pStile As AppWinStyle = AppWinStyle.NormalFocus, Optional ByRef pErrore As String = "") As Integer
         pErrore = ""
         Try
+            ' Outside Windows a program shipped beside the executable (...\openssl.exe) is the system's program of
+            ' the same name when that file is not there (Debian's openssl).
+            If Path.DirectorySeparatorChar = "/"c AndAlso pComando IsNot Nothing Then
+                pComando = pComando.Replace("\", "/")
+                If Not File.Exists(pComando) AndAlso pComando.ToLower.EndsWith(".exe") Then pComando = Path.GetFileNameWithoutExtension(pComando)
+            End If
             Dim vInfo As New ProcessStartInfo(pComando, If(pParametri, ""))
             vInfo.UseShellExecute = False
             If pStile = AppWinStyle.Hide Then

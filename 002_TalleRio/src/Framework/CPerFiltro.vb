@@ -8,7 +8,19 @@ Public Class CPerFiltro
     Public Property Tabella As String = ""
     Public Property Campo As String = ""
     Public Property Operatore As String = " = "
+    Private fValore As Object
+    Private fValoreImpostato As Boolean
+    Private fValoreApplicato As Object
     Public Property Valore As Object
+        Get
+            If CampoValore IsNot Nothing AndAlso Not fValoreImpostato Then Return fValoreApplicato
+            Return fValore
+        End Get
+        Set(value As Object)
+            fValore = value
+            fValoreImpostato = True
+        End Set
+    End Property
     Public Property Nome As String = ""
     Public Property Connettore As String = " AND "
     Public Property CampoValore As CField
@@ -20,7 +32,9 @@ Public Class CPerFiltro
         Tabella = If(vTabella, "")
         Campo = If(vCampo, "")
         Operatore = If(vOperatore, " = ")
-        Valore = vValore
+        ' With a field and no value, Valore is the field's value the condition was last built with (CDistribuzioneSpesa.
+        ' CambiaEsercizio compares it with the new year before reloading the choices); the SQL always reads the field.
+        If vCampoValore Is Nothing OrElse Not (vValore Is Nothing OrElse "".Equals(vValore)) Then Valore = vValore
         Opzione = p5
         Extra = If(p6, "")
         Nome = If(vNome, "")
@@ -31,6 +45,7 @@ Public Class CPerFiltro
     Public Function ValoreSql() As String
         If CampoValore IsNot Nothing Then
             Dim v As Object = CampoValore.FieldValue
+            fValoreApplicato = v
             If CampoValore.IsNumericField Then Return CGestoreDB.NumeroSql(v)
             If TypeOf v Is Date Then Return "'" & CDate(v).ToString("yyyy-MM-dd HH:mm:ss") & "'"
             Return "'" & CStr(If(v, "")).Replace("'", "''") & "'"

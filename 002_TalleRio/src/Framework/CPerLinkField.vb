@@ -85,9 +85,10 @@ Public Class CPerLinkField
             End If
             fLinkedElement = CaricaElementoCollegato()
             ' A set of parameters (CSetDiParametri) has no row of its own: its constructor reads its values. A link to
-            ' one that is not set gives a new set, kept by the field (callers read the settings right after New).
+            ' one that is not set gives a new set, kept by the field (callers read the settings right after New). So
+            ' does a link to a virtual element (no table), e.g. an invoice's expense distributions (CDistribuzioneSpesa).
             If fLinkedElement Is Nothing AndAlso Not IsLinkerTestuale AndAlso AsInteger = 0 AndAlso fClasseElemento IsNot Nothing AndAlso
-               GetType(CSetDiParametri).IsAssignableFrom(fClasseElemento) Then
+               (GetType(CSetDiParametri).IsAssignableFrom(fClasseElemento) OrElse GetType(CVirtualElement).IsAssignableFrom(fClasseElemento)) Then
                 fLinkedElement = CGestoreDB.CreaIstanza(fClasseElemento)
             End If
             Return fLinkedElement

@@ -70,6 +70,11 @@ Public Class CPerListaCampi
         vCampo.ValoreDefault = vDefault
         vCampo.NomeCollezioneGlobale = vNomeCollezioneGlobale
         vCampo.OggettoFiltro = TryCast(vFiltri, CPerListaFiltriSql)
+        ' A single filter (CDistribuzioneSpesa's FiltroEsercizio) is a list of one.
+        If TypeOf vFiltri Is CPerFiltro Then
+            vCampo.OggettoFiltro = New CPerListaFiltriSql
+            CType(vCampo.OggettoFiltro, CPerListaFiltriSql).Add(CType(vFiltri, CPerFiltro))
+        End If
         vCampo.ApplicaDefault()
         Aggiungi(vCampo)
         Return vCampo

@@ -32,6 +32,13 @@ Partial Public Module mMSPatch
         ' The invoice type that the October 2020 e-invoice patch renames.
         If Not CreaDominioCatalogo("TipiFattura") Then lOk = False
         If CatalogoGlobale_Crea("TipiFattura", "TD20", "Autofattura per regolarizzazione e integrazione delle fatture", True, Nothing, False, False, "TD20", "", 0, True) Is Nothing Then lOk = False
+        ' The document types of the first e-invoice layout, read by the TipoDocumento of an imported invoice (TD01 invoice,
+        ' TD04 credit note) and by the utility flows (TD01).
+        For Each lTipo As String() In {New String() {"TD01", "Fattura"}, New String() {"TD02", "Acconto/anticipo su fattura"},
+                                       New String() {"TD03", "Acconto/anticipo su parcella"}, New String() {"TD04", "Nota di credito"},
+                                       New String() {"TD05", "Nota di debito"}, New String() {"TD06", "Parcella"}}
+            If CatalogoGlobale_Crea("TipiFattura", lTipo(0), lTipo(1), True, Nothing, False, False, lTipo(0), "", 0, True) Is Nothing Then lOk = False
+        Next
         ' The domains that patches find by Descrizione (Dominio 'Catalogo', Sotto_Dominio 'Tipi_Dominio') before adding
         ' their own sub-domain: units (TipologiaImmobiliareAbitativa), payment checks (TipiVerificaPagamento), tax lists
         ' (F24_TipoVersamentoCumulativo), e-invoicing (SDI_StatoXML, CondizioniPagamento).

@@ -38,6 +38,8 @@ Partial Public Class CEsercizio
     Public ReadOnly Property RegoleDiRipartizione As CPerDetails
         Get
             ElencoDettagli.Carica(fCollRegoleRipartizione, GetType(CRegolaDiRipartizione), True)
+            ' Not loaded with the year (AutoCaricamento off): read on first use.
+            If Not fCollRegoleRipartizione.IsCaricato Then fCollRegoleRipartizione.Ricarica()
             Return fCollRegoleRipartizione
         End Get
     End Property

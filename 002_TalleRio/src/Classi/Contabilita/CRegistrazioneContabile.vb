@@ -692,6 +692,8 @@ Public Class CRegistrazioneContabile
 
     Friend Overrides Function CheckDati(ByVal vFermaSuErrore As Boolean, ByVal vSender As Object) As Boolean
         If Me.Numero = 0 AndAlso AssignedAndSet(Me.LinkEsercizio) Then Me.Numero = Me.GetNuovoNumeroRegistrazione()
+        ' An entry built from its lines (an imported invoice) stores their total as its amount.
+        If Me.Importo = 0 Then Me.AggiornaCampiCalcolatiDaSalvare()
         If Not VerificaElemento(vSender) Then Return False
         Return MyBase.CheckDati(vFermaSuErrore, vSender)
     End Function

@@ -1,0 +1,525 @@
+Imports System.IO
+
+''' <summary>
+''' The telematic flows (issue 13): e-invoices read from FatturaPA XML and signed P7M files, matched to their supplier and
+''' posted as expenses; utility invoice flows; bank flows (transfers, F24, MAV, reporting of collections, PagoPA). The
+''' per-service licence checks stay in force and the program runs in demo: each job is called from behind its check.
+''' </summary>
+<Collection("Archivio")>
+Public Class FlussiTests
+
+    Private ReadOnly fArchivio As ArchivioDiProva
+
+    Public Sub New(pArchivio As ArchivioDiProva)
+        fArchivio = pArchivio
+    End Sub
+
+    Private Shared Function CartellaProva() As String
+        Dim lCartella As String = Path.Combine(Path.GetTempPath(), "tallerio_flussi_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(lCartella)
+        Return lCartella
+    End Function
+
+    ''' <summary>A FatturaPA invoice (one body) from the supplier to the condominium, for pImponibile + 22% VAT.</summary>
+    Friend Shared Function XMLFatturaPA(pPIVAFornitore As String, pFornitore As String, pCFCondominio As String, pNumero As String, pData As Date,
+                                        pImponibile As Decimal, pDescrizione As String, Optional pIBAN As String = "IT60X0542811101000000123456") As String
+        Dim lIva As Decimal = Math.Round(pImponibile * 0.22D, 2)
+        Dim lInv = Globalization.CultureInfo.InvariantCulture
+        Return "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbLf &
+            "<p:FatturaElettronica versione=""FPR12"" xmlns:p=""http://ivaservizi.agenziaentrate.gov.it/docs/xsd/fatture/v1.2"">" &
+            "<FatturaElettronicaHeader>" &
+            "<DatiTrasmissione><IdTrasmittente><IdPaese>IT</IdPaese><IdCodice>" & pPIVAFornitore & "</IdCodice></IdTrasmittente><ProgressivoInvio>" & pNumero.Replace("/", "") & "</ProgressivoInvio><FormatoTrasmissione>FPR12</FormatoTrasmissione><CodiceDestinatario>0000000</CodiceDestinatario></DatiTrasmissione>" &
+            "<CedentePrestatore><DatiAnagrafici><IdFiscaleIVA><IdPaese>IT</IdPaese><IdCodice>" & pPIVAFornitore & "</IdCodice></IdFiscaleIVA><CodiceFiscale>" & pPIVAFornitore & "</CodiceFiscale>" &
+            "<Anagrafica><Denominazione>" & pFornitore & "</Denominazione></Anagrafica><RegimeFiscale>RF01</RegimeFiscale></DatiAnagrafici>" &
+            "<Sede><Indirizzo>Via Milano 5</Indirizzo><CAP>20100</CAP><Comune>Milano</Comune><Provincia>MI</Provincia><Nazione>IT</Nazione></Sede></CedentePrestatore>" &
+            "<CessionarioCommittente><DatiAnagrafici><CodiceFiscale>" & pCFCondominio & "</CodiceFiscale><Anagrafica><Denominazione>Condominio prova</Denominazione></Anagrafica></DatiAnagrafici>" &
+            "<Sede><Indirizzo>Via Roma 1</Indirizzo><CAP>20100</CAP><Comune>Milano</Comune><Provincia>MI</Provincia><Nazione>IT</Nazione></Sede></CessionarioCommittente>" &
+            "</FatturaElettronicaHeader>" &
+            "<FatturaElettronicaBody><DatiGenerali><DatiGeneraliDocumento><TipoDocumento>TD01</TipoDocumento><Divisa>EUR</Divisa><Data>" & pData.ToString("yyyy-MM-dd") & "</Data>" &
+            "<Numero>" & pNumero & "</Numero><ImportoTotaleDocumento>" & (pImponibile + lIva).ToString("0.00", lInv) & "</ImportoTotaleDocumento></DatiGeneraliDocumento></DatiGenerali>" &
+            "<DatiBeniServizi><DettaglioLinee><NumeroLinea>1</NumeroLinea><Descrizione>" & pDescrizione & "</Descrizione><Quantita>1.00</Quantita><PrezzoUnitario>" & pImponibile.ToString("0.00", lInv) & "</PrezzoUnitario>" &
+            "<PrezzoTotale>" & pImponibile.ToString("0.00", lInv) & "</PrezzoTotale><AliquotaIVA>22.00</AliquotaIVA></DettaglioLinee>" &
+            "<DatiRiepilogo><AliquotaIVA>22.00</AliquotaIVA><ImponibileImporto>" & pImponibile.ToString("0.00", lInv) & "</ImponibileImporto><Imposta>" & lIva.ToString("0.00", lInv) & "</Imposta><EsigibilitaIVA>I</EsigibilitaIVA></DatiRiepilogo></DatiBeniServizi>" &
+            "<DatiPagamento><CondizioniPagamento>TP02</CondizioniPagamento><DettaglioPagamento><ModalitaPagamento>MP05</ModalitaPagamento><DataScadenzaPagamento>" & pData.AddDays(30).ToString("yyyy-MM-dd") & "</DataScadenzaPagamento>" &
+            "<ImportoPagamento>" & (pImponibile + lIva).ToString("0.00", lInv) & "</ImportoPagamento><IBAN>" & pIBAN & "</IBAN></DettaglioPagamento></DatiPagamento>" &
+            "</FatturaElettronicaBody></p:FatturaElettronica>"
+    End Function
+
+    ''' <summary>Signs pXml as CMS (DER, content attached) with a self-made certificate, through openssl, as the supplier's signing tool makes a .p7m.</summary>
+    Friend Shared Function FirmaP7M(pXml As String, pCartella As String) As String
+        Dim lChiave As String = Path.Combine(pCartella, "firma.key")
+        Dim lCert As String = Path.Combine(pCartella, "firma.pem")
+        Dim lP7M As String = pXml & ".p7m"
+        Esegui("openssl", "req -x509 -newkey rsa:2048 -nodes -days 2 -subj ""/CN=Firma di prova"" -keyout """ & lChiave & """ -out """ & lCert & """")
+        Esegui("openssl", "cms -sign -binary -nodetach -outform DER -in """ & pXml & """ -signer """ & lCert & """ -inkey """ & lChiave & """ -out """ & lP7M & """")
+        Return lP7M
+    End Function
+
+    Private Shared Sub Esegui(pProgramma As String, pArgomenti As String)
+        Dim lInfo As New ProcessStartInfo(pProgramma, pArgomenti) With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True}
+        Using lProc As Process = Process.Start(lInfo)
+            Dim lErr As String = lProc.StandardError.ReadToEnd()
+            lProc.StandardOutput.ReadToEnd()
+            lProc.WaitForExit()
+            Assert.True(lProc.ExitCode = 0, pProgramma & " " & pArgomenti & ": " & lErr)
+        End Using
+    End Sub
+
+    Friend Shared Function NuovoFornitore(pRagioneSociale As String, pPIVA As String) As CAnagrafica
+        Dim lFornitore As New CAnagrafica
+        lFornitore.GestoreDb = MainDB
+        lFornitore.RagioneSociale = pRagioneSociale
+        lFornitore.PartitaIva = pPIVA
+        lFornitore.CodiceFiscale = pPIVA
+        lFornitore.Fornitore = True
+        Assert.Equal(SqlRisultato.srOk, lFornitore.Persisti(True, False))
+        Return lFornitore
+    End Function
+
+    Friend Shared Function NuovoCondominio(pCodice As String, pCF As String, pAnno As Integer) As CEsercizio
+        Dim lCondominio As New CCondominio
+        lCondominio.GestoreDb = MainDB
+        lCondominio.Nome = "Condominio " & pCodice
+        lCondominio.Codice = pCodice
+        lCondominio.CodiceFiscale = pCF
+        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
+        Dim lEsercizio As CEsercizio = AnagraficaTests.EsercizioInMemoria(pAnno)
+        lEsercizio.LinkCondominio = lCondominio
+        lEsercizio.Attivo = True
+        lEsercizio.LinkTipo = CatalogoGlobale_Crea("TipiEsercizi", "ORD", "Ordinario", True, Nothing, True, False, "ORD")
+        Assert.Equal(SqlRisultato.srOk, lEsercizio.Persisti(True, False))
+        Return lEsercizio
+    End Function
+
+    Private Shared Function NuovoConto(pABI As String, pCAB As String, pNumero As String, pIBAN As String, pIntestatario As String) As CContoCorrente
+        Dim lBanca As New CBanca
+        lBanca.GestoreDb = MainDB
+        lBanca.Nome = "Banca " & pABI
+        lBanca.ABI = pABI
+        Assert.Equal(SqlRisultato.srOk, lBanca.Persisti(True, False))
+        Dim lFiliale As New CFiliale
+        lFiliale.GestoreDb = MainDB
+        lFiliale.Nome = "Filiale " & pCAB
+        lFiliale.CAB = pCAB
+        lFiliale.LinkBanca = lBanca
+        Dim lConto As New CContoCorrente
+        lConto.GestoreDb = MainDB
+        lConto.Numero = pNumero
+        lConto.IBAN = pIBAN
+        lConto.IntestatoA = pIntestatario
+        lConto.LinkFiliale = lFiliale
+        Return lConto
+    End Function
+
+    ''' <summary>
+    ''' J24 transfers: a supplier's invoice paid from the condominium's account becomes a CBI transfer order (flow of
+    ''' payments, order to the bank, disposition 10 filled from the payment by RecuperaDati) and the CBI text the flow
+    ''' writes to its file: PC header, records 10-70 of the disposition, EF footer, every record 120 characters.
+    ''' </summary>
+    <Fact>
+    Public Sub UnPagamentoAFornitoreDiventaUnBonificoCBIConIRecordDelTracciato()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lEsercizio As CEsercizio = NuovoCondominio("BO1", "90012345683", 2046)
+        Dim lFornitore As CAnagrafica = NuovoFornitore("Idraulica Verdi Snc", "09876543217")
+        ' The condominium's account at bank 03069 and the supplier's at bank 05428.
+        Dim lContoCondominio As CContoCorrente = NuovoConto("03069", "01600", "000012345678", "IT40S0306901600000012345678", "Condominio BO1")
+        Dim lPonteCondominio As New CPonteCondominioConto
+        lPonteCondominio.LinkCondominio = lEsercizio.LinkCondominio
+        lPonteCondominio.LinkConto = lContoCondominio
+        Dim lPonteEsercizio As New CPonteEsercizioConto
+        lPonteEsercizio.LinkEsercizio = lEsercizio
+        lPonteEsercizio.LinkContoCondominio = lPonteCondominio
+        Dim lContoFornitore As New CPonteAnagraficaConto
+        lContoFornitore.LinkAnagrafica = lFornitore
+        lContoFornitore.LinkConto = NuovoConto("05428", "11101", "000000123456", "IT60X0542811101000000123456", "Idraulica Verdi Snc")
+        Dim lFattura As New CFattura
+        lFattura.GestoreDb = MainDB
+        lFattura.LinkAnagrafica = lFornitore
+        lFattura.LinkContoCorrente = lContoFornitore
+        lFattura.Numero = "77"
+        Dim lPagamento As New CRegistrazioneContabile_Pagamento
+        lPagamento.GestoreDb = MainDB
+        lPagamento.LinkEsercizio = lEsercizio
+        lPagamento.LinkContoEsercizio = lPonteEsercizio
+        lPagamento.Importo = 1234.56D
+        lPagamento.DataScadenza = Today.AddDays(20)
+        lPagamento.Descrizione = "Riparazione colonna acqua"
+
+        Dim lFlusso As New CFlussoPagamento
+        lFlusso.GestoreDb = MainDB
+        Dim lTipo As New CCatalogo
+        lTipo.Valore = "BON"
+        lFlusso.LinkTipo = lTipo
+        Dim lDistinta As CDisposizionePagamento = lFlusso.Disposizioni.AggiungiNuovo()
+        lDistinta.LinkFlusso = lFlusso
+        lDistinta.Mittente = "A1B2C"
+        lDistinta.LinkBanca = lContoCondominio.LinkFiliale.LinkBanca
+        lDistinta.DataCreazione = New Date(2046, 5, 4)
+        Dim lD10 As CDisposizione10 = lDistinta.Disposizioni10.AggiungiNuovo()
+        lD10.LinkDisposizione = lDistinta
+        Assert.True(lD10.RecuperaDati(1, lPagamento, lFattura))
+
+        Dim lRighe As String() = lFlusso.CreaTesto().Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        Dim lTesto As String = String.Join(vbLf, lRighe)
+        Assert.Equal({" PC", " 10", " 16", " 17", " 20", " 30", " 40", " 50", " 70", " EF"}, lRighe.Select(Function(r) r.Substring(0, 3)).ToArray())
+        Assert.All(lRighe, Sub(r) Assert.True(r.Length = 120, r.Length & ": " & r))
+        ' Header: sender (SIA) and receiving bank (ABI); the order: causal 48000, amount in cents, sign, ordering and
+        ' beneficiary bank coordinates; the IBANs in 16 (orderer) and 17 (beneficiary).
+        Assert.Equal(" PCA1B2C03069040546", lRighe(0).Substring(0, 19))
+        Assert.Equal("48000" & "0000000123456" & "+", lRighe(1).Substring(28, 19))
+        Assert.Equal("0306901600000012345678" & "0542811101000000123456", lRighe(1).Substring(47, 44))
+        Assert.Contains("IT40S0306901600000012345678", lRighe(2))
+        Assert.Contains("IT60X0542811101000000123456", lRighe(3))
+        Assert.Contains("IDRAULICA VERDI SNC", lRighe(5).ToUpper)
+        ' Footer: one disposition, 0 negative, 1,234.56 positive, 10 records.
+        Assert.Equal("0000001" & "000000000000000" & "000000000123456" & "0000010", lRighe(9).Substring(45, 44))
+    End Sub
+
+    ''' <summary>
+    ''' Answers the program's modal windows while a job runs, as the user would: a question with pRispostaDomande (Yes or
+    ''' No), any other window (message list, settings list) with OK. The titles and texts seen are kept in Viste.
+    ''' </summary>
+    Private NotInheritable Class RispostaFinestre
+        Implements IDisposable
+        Private ReadOnly fTimer As New System.Windows.Forms.Timer With {.Interval = 150}
+        Public ReadOnly Viste As New List(Of String)
+        Public Sub New(pRispostaDomande As System.Windows.Forms.DialogResult)
+            AddHandler fTimer.Tick, Sub()
+                                        For Each lForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                            If Not lForm.Modal Then Continue For
+                                            Viste.Add(lForm.Text & ": " & String.Join(" ", Testi(lForm.Controls)))
+                                            Dim lDomanda As Boolean = lForm.Controls.Cast(Of System.Windows.Forms.Control).Any(Function(c) TypeOf c Is System.Windows.Forms.Button AndAlso (c.Text.Replace("&", "") = "Sì" OrElse c.Text.Replace("&", "") = "Yes"))
+                                            lForm.DialogResult = If(lDomanda, pRispostaDomande, System.Windows.Forms.DialogResult.OK)
+                                        Next
+                                    End Sub
+            fTimer.Start()
+        End Sub
+        ''' <summary>The texts of the controls, inner ones and list rows included.</summary>
+        Private Shared Function Testi(pControlli As System.Windows.Forms.Control.ControlCollection) As IEnumerable(Of String)
+            Dim lRis As New List(Of String)
+            For Each c As System.Windows.Forms.Control In pControlli
+                lRis.Add(c.Text)
+                If TypeOf c Is System.Windows.Forms.ListView Then
+                    For Each lRiga As System.Windows.Forms.ListViewItem In CType(c, System.Windows.Forms.ListView).Items
+                        lRis.AddRange(lRiga.SubItems.Cast(Of System.Windows.Forms.ListViewItem.ListViewSubItem).Select(Function(si) si.Text))
+                    Next
+                End If
+                lRis.AddRange(Testi(c.Controls))
+            Next
+            Return lRis.Where(Function(t) t <> "")
+        End Function
+        Public Sub Dispose() Implements IDisposable.Dispose
+            fTimer.Stop()
+            fTimer.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function FileFlussoGenerico(pCartella As String, ParamArray pRighe() As String) As String
+        Dim lFile As String = Path.Combine(pCartella, "flusso_" & Guid.NewGuid.ToString("N").Substring(0, 6) & ".csv")
+        File.WriteAllText(lFile, "Codice;Condominio;CF condominio;Data;Numero;Descrizione;Non imponibile;Imponibile;Rit. prev.;IVA;Netto;Rit. acc.;Totale;Dal;Al;PDF;Pagamento" & vbCrLf &
+                          String.Join(vbCrLf, pRighe) & vbCrLf)
+        Return lFile
+    End Function
+
+    ''' <summary>
+    ''' J23, generic utility flow (mnuFlussoFattureGenerico): a supplier's CSV with two invoices for the condominium is
+    ''' read (ImportaFile), each row finds its rule by its flow code, and the confirmed settings post them as expenses
+    ''' (Contabilizza). The supplier is the one the user picks in VerificaRequisitiFlusso.
+    ''' </summary>
+    <Fact>
+    Public Sub UnFlussoDiFattureDiUnFornitoreSiImportaESiContabilizza()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lEsercizio As CEsercizio = NuovoCondominio("UT1", "90012345691", 2047)
+        Dim lFornitore As CAnagrafica = NuovoFornitore("Luce e Gas Spa", "01122334459")
+        NuovaRegola(lEsercizio, "Luce scale", "POD-IT001E1234")
+        Dim lFile As String = FileFlussoGenerico(CartellaProva(),
+            "POD-IT001E1234;Condominio UT1;90012345691;15/02/2047;L-101;Luce scale gennaio;0,00;100,00;0,00;10,00;110,00;0,00;110,00;01/01/2047;31/01/2047;;",
+            "POD-IT001E1234;Condominio UT1;90012345691;15/03/2047;L-102;Luce scale febbraio;0,00;50,50;0,00;5,05;55,55;0,00;55,55;01/02/2047;28/02/2047;;")
+
+        Dim lFlusso As New CFlussoFatture
+        lFlusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.SingoloFornitore
+        lFlusso.LinkFornitore = lFornitore
+        Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.Yes)
+            Assert.True(lFlusso.ImportaFile(Nothing, lFile), String.Join(" | ", lFlusso.Log.Select(Function(m) m.Gruppo & ": " & m.Testo)))
+            Assert.Equal(2, lFlusso.Dettagli.Count)
+            Assert.True(lFlusso.Contabilizza(), String.Join(" | ", lFlusso.Log.Select(Function(m) m.Testo)) & " / " & String.Join(" | ", lRisposte.Viste))
+        End Using
+        Dim lImporti = MainDB.LeggiDaSqlConParametri("SELECT string_agg(importo::text, ';' ORDER BY importo) FROM registrazionicontabili WHERE id_esercizio = @p0", lEsercizio.Id)
+        Assert.Equal("55.55;110.00", CStr(lImporti))
+    End Sub
+
+    ''' <summary>
+    ''' A flow file with faults is reported row by row as ImportaFile groups them: the condominium of an unknown fiscal
+    ''' code, the code without a rule, the invoice already posted; with some rows still good the user is asked whether to
+    ''' go on, and No stops before posting. Nothing is posted.
+    ''' </summary>
+    <Fact>
+    Public Sub UnFlussoConRigheErrateSiSegnalaRigaPerRigaENonSiContabilizza()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lEsercizio As CEsercizio = NuovoCondominio("UT2", "80012345676", 2048)
+        Dim lFornitore As CAnagrafica = NuovoFornitore("Acqua Chiara Spa", "02233445564")
+        NuovaRegola(lEsercizio, "Acqua", "ACQ-77")
+        Dim lFile As String = FileFlussoGenerico(CartellaProva(),
+            "ACQ-77;Condominio UT2;80012345676;10/04/2048;A-1;Acqua marzo;0,00;80,00;0,00;8,00;88,00;0,00;88,00;01/03/2048;31/03/2048;;",
+            "ACQ-77;Condominio sconosciuto;11111111115;10/04/2048;A-2;Acqua marzo;0,00;10,00;0,00;1,00;11,00;0,00;11,00;01/03/2048;31/03/2048;;",
+            "ACQ-99;Condominio UT2;80012345676;10/04/2048;A-3;Acqua box;0,00;20,00;0,00;2,00;22,00;0,00;22,00;01/03/2048;31/03/2048;;")
+
+        Dim lFlusso As New CFlussoFatture
+        lFlusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.SingoloFornitore
+        lFlusso.LinkFornitore = lFornitore
+        Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.No)
+            Assert.False(lFlusso.ImportaFile(Nothing, lFile))
+            ' The list of the rows, then the question whether to go on with the good ones.
+            Assert.Equal(2, lRisposte.Viste.Count)
+            Assert.StartsWith("FLUSSO FATTURE Acqua Chiara Spa", lRisposte.Viste(0))
+        End Using
+        Dim lRighe = lFlusso.Log.Select(Function(m) m.Gruppo & ": " & m.Testo).ToList()
+        Assert.Contains("Documenti pronti per la registrazione: Condominio UT2 - codice ACQ-77 - Acqua marzo", lRighe)
+        Assert.Contains("Condomini non trovati: C.F. 11111111115 - Condominio sconosciuto: non presente in archivio", lRighe)
+        Assert.Contains("Documenti che necessitano di intervento manuale per essere elaborati: Condominio UT2 - codice ACQ-99: in data 10/04/2048 impossibile selezionare una regola di ripartizione", lRighe)
+        Assert.Equal(0, CInt(MainDB.LeggiDaSqlConParametri("SELECT count(*) FROM registrazionicontabili WHERE id_esercizio = @p0", lEsercizio.Id)))
+    End Sub
+
+    ''' <summary>
+    ''' The P7M unwrap (OPENSSL_Decodifica, through the system's openssl): a signed DER file gives back the signed XML,
+    ''' named after it without the .p7m; a signed file sent as base64 text is decoded first and unwrapped the same way;
+    ''' a file that is no signed data is refused with the code's message and no XML.
+    ''' </summary>
+    <Fact>
+    Public Sub UnFileP7MSiSbustaAncheInBase64EUnFileNonFirmatoSiRifiuta()
+        Dim lCartella As String = CartellaProva()
+        Dim lXml As String = Path.Combine(lCartella, "IT03456789019_A1.xml")
+        Dim lTesto As String = XMLFatturaPA("03456789019", "Giardini Srl", "91012345673", "G-5", New Date(2049, 6, 1), 40D, "Potatura")
+        File.WriteAllText(lXml, lTesto)
+        Dim lP7M As String = FirmaP7M(lXml, lCartella)
+        File.Delete(lXml)
+
+        Dim lUscita As String = ""
+        Dim lErrore As String = ""
+        Assert.True(OPENSSL_Decodifica(lP7M, lUscita, lErrore), lErrore)
+        Assert.Equal(lXml, lUscita)
+        Assert.Equal(lTesto, File.ReadAllText(lUscita))
+
+        Dim lBase64 As String = Path.Combine(lCartella, "IT03456789019_A2.xml.p7m")
+        File.WriteAllText(lBase64, Convert.ToBase64String(File.ReadAllBytes(lP7M), Base64FormattingOptions.InsertLineBreaks))
+        Dim lUscita64 As String = Path.Combine(lCartella, "A2.xml")
+        Assert.True(OPENSSL_Decodifica(lBase64, lUscita64, lErrore), lErrore)
+        Assert.Equal(lTesto, File.ReadAllText(lUscita64))
+
+        Dim lFalso As String = Path.Combine(lCartella, "falso.xml.p7m")
+        File.WriteAllText(lFalso, "non è un file firmato")
+        Dim lUscitaFalso As String = Path.Combine(lCartella, "falso.xml")
+        Assert.False(OPENSSL_Decodifica(lFalso, lUscitaFalso, lErrore))
+        Assert.Equal("Openssl - impossibile creare il file " & lUscitaFalso & ", operazione annullata", lErrore)
+        Assert.False(File.Exists(lUscitaFalso) AndAlso New FileInfo(lUscitaFalso).Length > 0)
+    End Sub
+
+    ''' <summary>
+    ''' Invoice-to-supplier matching as the manual import does it (ScaricaFornitoriDisponibili, GetFornitoriGeCo): a
+    ''' supplier whose fiscal code differs from the VAT number is still found by the VAT number alone; a VAT number of no
+    ''' supplier asks the user to name the supplier (only suppliers count, not other people); one held by two suppliers is
+    ''' reported as duplicated.
+    ''' </summary>
+    <Fact>
+    Public Sub LaFatturaSiAbbinaAlFornitorePerPartitaIVAESegnalaFornitoriMancantiODoppi()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCartella As String = CartellaProva()
+        Dim lConCF As CAnagrafica = NuovoFornitore("Elettrica Blu Srl", "04567890126")
+        lConCF.CodiceFiscale = "92012345671"
+        Assert.Equal(SqlRisultato.srOk, lConCF.Persisti(True, False))
+        Dim lNonFornitore As New CAnagrafica
+        lNonFornitore.GestoreDb = MainDB
+        lNonFornitore.RagioneSociale = "Pulizie Rapide Srl"
+        lNonFornitore.PartitaIva = "05678901231"
+        lNonFornitore.CodiceFiscale = "05678901231"
+        Assert.Equal(SqlRisultato.srOk, lNonFornitore.Persisti(True, False))
+        NuovoFornitore("Vernici Uno Srl", "91012345673")
+        NuovoFornitore("Vernici Uno Srl (sede 2)", "91012345673")
+        Dim lFile As New List(Of String)
+        For Each f In {("04567890126", "Elettrica Blu Srl"), ("05678901231", "Pulizie Rapide Srl"), ("91012345673", "Vernici Uno Srl")}
+            Dim lXml As String = Path.Combine(lCartella, "IT" & f.Item1 & "_1.xml")
+            File.WriteAllText(lXml, XMLFatturaPA(f.Item1, f.Item2, "90012345675", "1", New Date(2049, 2, 1), 10D, "Intervento"))
+            lFile.Add(lXml)
+        Next
+
+        Dim lGestore As New CFattureTelematiche_FatturazioneElettronica
+        lGestore.AggiungiFilesManuale(lFile)
+        Assert.True(lGestore.ScaricaFornitoriDisponibili(Nothing, Nothing, "Verifica fornitori"))
+
+        Dim lTrovato As CFattureTelematiche_Fornitore = Assert.Single(lGestore.FornitoriDisponibili.Cast(Of CFattureTelematiche_Fornitore))
+        Assert.Equal(lConCF.Id, lTrovato.LinkAnagrafica.Id)
+        Dim lLog = lGestore.LOG.Select(Function(m) m.Testo).ToList()
+        Assert.Contains("Indicare il fornitore che rappresenta Pulizie Rapide Srl", lLog)
+        Assert.Contains(" - Necessario fornitore con C.F. 05678901231 - P.IVA 05678901231 o con P.IVA 05678901231", lLog)
+        Assert.Contains("Sono presenti più fornitori con C.F. 91012345673 - P.IVA 91012345673 o con C.F. 91012345673 / P.IVA 91012345673", lLog)
+    End Sub
+
+    ''' <summary>
+    ''' J24 PagoPA, through the launcher: the request for the state of the PagoPA slips goes over the pipe to the
+    ''' launcher (its stand-in), and its answer comes back to the user in the PagoPA summary; the stand-in grants no
+    ''' licensed service, so the answer is the refusal and nothing is updated.
+    ''' </summary>
+    <Fact>
+    Public Sub LaRichiestaDelloStatoPagoPAVaAlLauncherETornaLaSuaRisposta()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lNomePipe As String = "TalleRioTest_" & Guid.NewGuid.ToString("N")
+        Dim lIdClient As Guid = Guid.NewGuid
+        Using lLauncher As New StandIn("Launcher", "--NPName " & lNomePipe & " --NPClientID " & lIdClient.ToString)
+            Try
+                Assert.True(NP_RichiediDatiServer(lNomePipe, lIdClient.ToString).Result)
+                Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.No)
+                    Assert.False(PagoPA_AggiornaStatoDisposizioni(Now, False))
+                    Dim lVista As String = Assert.Single(lRisposte.Viste)
+                    Assert.Contains("Servizio non disponibile", lVista)
+                End Using
+            Finally
+                If gMainNamedPipes IsNot Nothing Then gMainNamedPipes.Chiudi()
+                gMainNamedPipes = Nothing
+                gLauncherConnesso = False
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>A CBI record of 120 characters: the text padded with spaces.</summary>
+    Private Shared Function Record(pTesto As String) As String
+        Return pTesto.PadRight(120)
+    End Function
+
+    ''' <summary>
+    ''' J24 bank reporting (Flussi telematici > Rendicontazione RH, CFlussoTelematicoRendicontazioneRH): a movement report is read back
+    ''' into its group and movements, each movement with the payment code of its 63 ID1 record (the slip's barcode);
+    ''' a file whose lines break the record sequence is refused at the line that breaks it, and one that does not start
+    ''' with its header is refused at its first line, with the messages of the code.
+    ''' </summary>
+    <Fact>
+    Public Sub LaRendicontazioneRHSiRileggeConICodiciDeiBollettiniEUnaRigaFuoriSequenzaSiSegnala()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCartella As String = CartellaProva()
+        Dim lTesta As String = Record(" RHA1B2C03069150649RH0001")
+        Dim lMov1 As String = Record(" 620000001001150649150649C000000012345" & "48")
+        Dim lId1 As String = Record(" 630000001001ID1" & "000000000001234567")
+        Dim lMov2 As String = Record(" 620000001002150649150649C000000067890" & "48")
+        Dim lId2 As String = Record(" 630000001002ID1" & "000000000007654321")
+        Dim lCoda As String = Record(" EFA1B2C03069150649RH0001")
+        Dim lBuono As String = Path.Combine(lCartella, "rh_buono.txt")
+        File.WriteAllText(lBuono, String.Join(vbCrLf, {lTesta, lMov1, lId1, Record(" 64000000100115064900000001234500"), lMov2, lId2, lCoda}) & vbCrLf)
+
+        Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.No)
+            Dim lFlusso As New CFlussoTelematicoRendicontazioneRH
+            Assert.True(lFlusso.ImportaFlusso(lBuono, False, False), String.Join(" | ", lFlusso.LOG.Select(Function(m) m.Testo)))
+            Dim lGruppo As CFlussoTelematicoRendicontazioneRH_Gruppo = Assert.Single(lFlusso.Gruppi.Cast(Of CFlussoTelematicoRendicontazioneRH_Gruppo))
+            Assert.Equal(lTesta, lGruppo.Testa)
+            Assert.Equal(lCoda, lGruppo.Coda)
+            Assert.Equal({"000000000001234567", "000000000007654321"},
+                         lGruppo.Disposizioni.Cast(Of CFlussoTelematico_Disposizione).Select(Function(d) d.CodiceBollettino).ToArray())
+
+            Dim lFuoriSequenza As String = Path.Combine(lCartella, "rh_sequenza.txt")
+            Dim lEstranea As String = Record(" 99 riga estranea")
+            File.WriteAllText(lFuoriSequenza, String.Join(vbCrLf, {lTesta, lEstranea, lMov1, lId1, lCoda}) & vbCrLf)
+            Dim lErrato As New CFlussoTelematicoRendicontazioneRH
+            Assert.False(lErrato.ImportaFlusso(lFuoriSequenza, False, False))
+            Assert.Equal("Sequenza delle righe non corretta alla riga: " & lEstranea, Assert.Single(lErrato.LOG).Testo)
+
+            Dim lSenzaTesta As String = Path.Combine(lCartella, "rh_senzatesta.txt")
+            File.WriteAllText(lSenzaTesta, String.Join(vbCrLf, {lMov1, lId1, lCoda}) & vbCrLf)
+            Dim lSenza As New CFlussoTelematicoRendicontazioneRH
+            Assert.False(lSenza.ImportaFlusso(lSenzaTesta, False, False))
+            Assert.Equal("Attesa una riga di testa (RH) e trovata la riga: " & lMov1, Assert.Single(lSenza.LOG).Testo)
+            Assert.Empty(lRisposte.Viste)
+        End Using
+    End Sub
+
+    ''' <summary>A rule of the year for the flow code, all on one expense item of a chapter of its own.</summary>
+    Friend Shared Function NuovaRegola(pEsercizio As CEsercizio, pNome As String, pCodiceFlusso As String) As CRegolaDiRipartizione
+        Dim lCapitolo As New CCapitolo
+        lCapitolo.GestoreDb = MainDB
+        lCapitolo.LinkEsercizio = pEsercizio
+        lCapitolo.Nome = pNome
+        lCapitolo.Codice = Txt_Tronca(pNome, 3)
+        lCapitolo.UsaDateEsercizio = True
+        Dim lTabella As CTabellaMillesimale = AnagraficaTests.NuovaTabella(pEsercizio)
+        lTabella.IgnoraCalcoloTotali = True
+        Assert.Equal(SqlRisultato.srOk, lTabella.Persisti(True, True))
+        lCapitolo.LinkTabellaMillesimale = lTabella
+        Assert.Equal(SqlRisultato.srOk, lCapitolo.Persisti(True, False))
+        Dim lSottocapitolo As New CSottocapitolo
+        lSottocapitolo.GestoreDb = MainDB
+        lSottocapitolo.LinkCapitolo = lCapitolo
+        lSottocapitolo.LinkEsercizio = pEsercizio
+        lSottocapitolo.Descrizione = pNome
+        lSottocapitolo.Codice = "1"
+        Assert.Equal(SqlRisultato.srOk, lSottocapitolo.Persisti(True, False))
+        Dim lRegola As New CRegolaDiRipartizione
+        lRegola.GestoreDb = MainDB
+        lRegola.Nome = pNome
+        lRegola.CodiceFlusso = pCodiceFlusso
+        lRegola.LinkEsercizio = pEsercizio
+        Dim lDettaglio As CRegolaDiRipartizione_Dettaglio = lRegola.Dettagli.AggiungiNuovo()
+        lDettaglio.LinkSottocapitolo = lSottocapitolo
+        lDettaglio.Quota = 1
+        lDettaglio.Descrizione = pNome
+        Assert.Equal(SqlRisultato.srOk, lRegola.Persisti(True, True))
+        pEsercizio.RegoleDiRipartizione.Ricarica(Nothing, True)
+        Return lRegola
+    End Function
+
+    Private Shared Function TestoLog(pLog As List(Of CMessaggio)) As String
+        Return String.Join(" | ", pLog.Select(Function(m) m.Testo))
+    End Function
+
+    ''' <summary>
+    ''' J22: two FatturaPA invoices chosen by hand (frmMain's manual import through IAF_FatturaElettronica_ImportaFiles),
+    ''' one of them signed as P7M, are read, matched to the supplier of the archive by VAT number and posted as expenses
+    ''' of the condominium's year. The import starts after its licence check (Inizializza), as the program runs in demo.
+    ''' </summary>
+    <Fact>
+    Public Sub DueFattureElettronicheUnaFirmataSiLegganoSiAbbinanoAlFornitoreESiRegistrano()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCartella As String = CartellaProva()
+        Dim lFornitore As CAnagrafica = NuovoFornitore("Ascensori Rapidi Srl", "01234567897")
+        Dim lEsercizio As CEsercizio = NuovoCondominio("EF1", "90012345675", 2045)
+        NuovaRegola(lEsercizio, "Ascensore", "*ASCENSORE*")
+        Dim lXml1 As String = Path.Combine(lCartella, "IT01234567897_00001.xml")
+        File.WriteAllText(lXml1, XMLFatturaPA("01234567897", "Ascensori Rapidi Srl", "90012345675", "A/17", New Date(2045, 3, 10), 100D, "Manutenzione ascensore marzo"))
+        Dim lXml2 As String = Path.Combine(lCartella, "IT01234567897_00002.xml")
+        File.WriteAllText(lXml2, XMLFatturaPA("01234567897", "Ascensori Rapidi Srl", "90012345675", "A/18", New Date(2045, 4, 10), 250D, "Riparazione porta ascensore"))
+        Dim lP7M As String = FirmaP7M(lXml2, lCartella)
+        File.Delete(lXml2)
+
+        Using lMain As New frmMain()
+            Dim lGestori As CPerCollection = lMain.IAF_FatturaElettronica_ImportaFiles({lXml1, lP7M})
+            Dim lGestore As CFattureTelematiche_FatturazioneElettronica = lGestori.Item(0)
+            ' The payments the invoices call for are not posted as made (the studio's option "do not create payments").
+            lGestore.LinkImpostazioniGlobali.NonCrearePagamenti = True
+            ' ScaricaDatiDisponibili after Inizializza (the licence check).
+            Assert.True(lGestore.PulisciCartellaLavoro())
+            Assert.True(lGestore.ScaricaFornitoriDisponibili(Nothing, Nothing, "Verifica fornitori"), TestoLog(lGestore.LOG))
+            Assert.True(lGestore.FornitoriDisponibili.Count = 1, TestoLog(lGestore.LOG))
+            Dim lDisponibile As CFattureTelematiche_Fornitore = lGestore.FornitoriDisponibili.Item(0)
+            Assert.True(lDisponibile.VerificaFornitoreGeCo(""), TestoLog(lGestore.LOG))
+            Assert.Equal(lFornitore.Id, lDisponibile.LinkAnagrafica.Id)
+            Assert.True(lGestore.ScaricaFattureDisponibili(lDisponibile, 1, ""), TestoLog(lGestore.LOG))
+            Assert.True(lGestore.FattureDisponibili.Count = 2, TestoLog(lGestore.LOG))
+
+            Dim lFatture = lGestore.FattureDisponibili.Cast(Of CFattureTelematiche_Fattura).OrderBy(Function(f) f.NumeroDocumento).ToList()
+            Assert.Equal({"A/17", "A/18"}, lFatture.Select(Function(f) f.NumeroDocumento).ToArray())
+            Assert.Equal({122D, 305D}, lFatture.Select(Function(f) CDec(f.ImportoTotale)).ToArray())
+            ' The condominium by its fiscal code, the rule by the line description (flow code DESC).
+            Assert.All(lFatture, Sub(f) Assert.Equal(eFattureTelematiche_Stato.NessunErrore, f.Stato))
+            Assert.All(lFatture, Sub(f) Assert.Equal(lEsercizio.LinkCondominio.Id, f.LinkCondominio.Id))
+
+            ' The selection list (ApriSelezioneFattureDaElaborare) with every document chosen, then posting.
+            Dim lElaborate As New List(Of CFattureTelematiche_Fattura)
+            For Each lFattura As CFattureTelematiche_Fattura In lFatture
+                Assert.True(lFattura.DatoElaborabile)
+                lGestore.CreaImpostazioneDaFattura(lFattura)
+                lFattura.CreaRipartizioneDaDettagli(lFattura.LinkDistribuzioneSpesa_Condominiale, True)
+                lGestore.FattureDaElaborare.AggiungiNuovo(lFattura)
+            Next
+            Assert.True(lGestore.ElaboraDatiSelezionati(lElaborate), TestoLog(lGestore.LOG))
+            Dim lImporti = MainDB.LeggiDaSqlConParametri("SELECT string_agg(importo::text, ';' ORDER BY importo) FROM registrazionicontabili WHERE id_esercizio = @p0", lEsercizio.Id)
+            Assert.Equal("122.00;305.00", CStr(lImporti))
+        End Using
+    End Sub
+
+End Class
