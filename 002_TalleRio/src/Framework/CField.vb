@@ -349,11 +349,15 @@ Public Class CField
 
     ''' <summary>Il valore del controllo dell'editor, o il valore del campo se non c'è un controllo.</summary>
     Public Function GetControlValue(Optional vConvalida As Boolean = False) As Object
+        ' Il valore di un collegamento è l'elemento scelto nell'editor (frmSceltaAnagrafica legge così il condominio).
+        If Linker Then Return GetControlValueValido()
         If Editor Is Nothing Then Return FieldValue
         Dim v As Object
         If TypeOf Editor Is CheckBox Then
             v = CType(Editor, CheckBox).Checked
         ElseIf TypeOf Editor Is DateTimePicker Then
+            ' Una data con la casella non spuntata non è data (come la riporta l'editor nel campo).
+            If CType(Editor, DateTimePicker).ShowCheckBox AndAlso Not CType(Editor, DateTimePicker).Checked Then Return Nothing
             v = CType(Editor, DateTimePicker).Value
         ElseIf TypeOf Editor Is NumericUpDown Then
             v = CType(Editor, NumericUpDown).Value

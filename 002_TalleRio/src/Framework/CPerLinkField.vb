@@ -72,6 +72,16 @@ Public Class CPerLinkField
         Return vEl.Id = AsInteger
     End Function
 
+    ''' <summary>
+    ''' True se la colonna vale ancora l'Id 0 che l'elemento collegato aveva prima di essere salvato
+    ''' (ScriviRiga la riallinea): il collegamento in memoria resta quello.
+    ''' </summary>
+    Private Function ValoreDiNonSalvato(vEl As CPerElement) As Boolean
+        If IsLinkerTestuale Then Return AsString = "0-" & vEl.GetType.Name
+        If IsStringField Then Return AsString = "0" OrElse AsString = ""
+        Return AsInteger = 0
+    End Function
+
     Private Shared Function TestoCollegamento(vEl As CPerElement) As String
         Return vEl.Id & "-" & vEl.GetType.Name
     End Function
@@ -80,7 +90,7 @@ Public Class CPerLinkField
     Public Overrides Property LinkedElement As Object
         Get
             If fLinkedElement IsNot Nothing Then
-                If fLinkedElement.Id = 0 OrElse CorrispondeAlValore(fLinkedElement) Then Return fLinkedElement
+                If fLinkedElement.Id = 0 OrElse CorrispondeAlValore(fLinkedElement) OrElse ValoreDiNonSalvato(fLinkedElement) Then Return fLinkedElement
                 fLinkedElement = Nothing
             End If
             fLinkedElement = CaricaElementoCollegato()

@@ -30,8 +30,10 @@ Public Class CDelegheAssemblea_UI
 
     Friend Overrides Function CheckDati(vFermaSuErrore As Boolean, vSender As Object) As Boolean
         CollegaAlPadre(vSender)
+        ' After the base check, which writes the editor's values into the fields.
+        If Not MyBase.CheckDati(vFermaSuErrore, vSender) Then Return False
         If Me.Millesimi = 0 Then Me.Millesimi = GetMillesimiDaTabella()
-        Return MyBase.CheckDati(vFermaSuErrore, vSender)
+        Return True
     End Function
 
     ''' <summary>I millesimi dell'unità nella tabella millesimale del verbale (0 se non si trovano).</summary>

@@ -31,8 +31,10 @@ Public Class CDettaglioVotazioneVerbale
 
     Friend Overrides Function CheckDati(vFermaSuErrore As Boolean, vSender As Object) As Boolean
         CollegaAlPadre(vSender)
+        ' After the base check, which writes the editor's values into the fields.
+        If Not MyBase.CheckDati(vFermaSuErrore, vSender) Then Return False
         If Me.Millesimi = 0 AndAlso AssignedAndSet(Me.LinkPresenza) Then Me.Millesimi = Me.LinkPresenza.GetMillesimiRappresentati()
-        Return MyBase.CheckDati(vFermaSuErrore, vSender)
+        Return True
     End Function
 
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String

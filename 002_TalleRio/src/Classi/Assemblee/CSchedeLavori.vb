@@ -74,7 +74,7 @@ Public Class CSchedeLavori
             lSql &= " LEFT JOIN Catalogo ON Catalogo.Id = SchedeLavori.Id_Tipo"
             lSql &= " WHERE SchedeLavori.Archiviato = " & Parametro(lValori, "N")
             If Me.DataInizio <> Date.MinValue Then lSql &= " AND SchedeLavori.Data >= " & Parametro(lValori, Me.DataInizio.Date)
-            If Me.SoloAperte Then lSql &= " AND SchedeLavori.Id_Esito IS NULL"
+            If Me.SoloAperte Then lSql &= " AND COALESCE(SchedeLavori.Id_Esito, 0) = 0"
             If Me.Condomini.Count > 0 Then
                 Dim lIds As New List(Of String)
                 For Each lCond As CPerElement In Me.Condomini

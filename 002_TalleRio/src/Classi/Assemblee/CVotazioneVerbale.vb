@@ -51,8 +51,17 @@ Public Class CVotazioneVerbale
         DirectCast(Me.getCampo("Id_Discussione"), CPerLinkField).LinkedElement = vDettagli.ParentElement
     End Sub
 
+    Public Const MESSAGGIO_SENZA_PRESENTI As String = "Non è possibile registrare una votazione in un'assemblea senza presenti."
+
+    ''' <summary>Rifiuta la votazione se il verbale non ha presenti (con vFermaSuErrore lo dice all'utente).</summary>
     Friend Overrides Function CheckDati(vFermaSuErrore As Boolean, vSender As Object) As Boolean
         CollegaAlPadre(vSender)
+        Dim vVerbale As CVerbale = Me.GetVerbale()
+        If Assigned(vVerbale) AndAlso vVerbale.PresenzeAssemblea.Validi(True).Count = 0 Then
+            GestoreDb.UltimoMessaggioErrore = MESSAGGIO_SENZA_PRESENTI
+            If vFermaSuErrore Then MSMsgBox(MESSAGGIO_SENZA_PRESENTI, Nothing, vbExclamation)
+            Return False
+        End If
         Return MyBase.CheckDati(vFermaSuErrore, vSender)
     End Function
 
