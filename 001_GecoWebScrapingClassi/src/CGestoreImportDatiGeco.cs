@@ -25,12 +25,12 @@ namespace GecoWebScraping.Classi
         private CGestoreCassettoFiscale gestoreCassettoFiscale { get; set; }
         private CGestoreDatiCatastali gestoreDatiCatastali { get; set; }
 
-        private readonly string _nomeFileCondomini = "condomini.csv";
-        private readonly string _nomeFileUnitaImmobiliari = "ui.csv";
-        private readonly string _nomeFileNominativi = "nominativi.csv";
-        private readonly string _nomeFileMillesimi = "tabelle_millesimali.csv";
-        private readonly string _nomeFileEsercizi = "esercizi.csv";
-        private readonly string _nomeFilePianoDeiConti = "piano_dei_conti.csv";
+        private readonly string _nomeFileCondomini = "Condomini.csv";
+        private readonly string _nomeFileUnitaImmobiliari = "Ui.csv";
+        private readonly string _nomeFileNominativi = "Nominativi.csv";
+        private readonly string _nomeFileMillesimi = "Tabelle_millesimali.csv";
+        private readonly string _nomeFileEsercizi = "Esercizi.csv";
+        private readonly string _nomeFilePianoDeiConti = "Piano_dei_conti.csv";
         private readonly string _nomeFileJsonVerificaCatasto = "verifica_catasto_result.json";
 
         private int _annoRif = 0;

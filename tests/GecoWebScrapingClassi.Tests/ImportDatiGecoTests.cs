@@ -87,17 +87,17 @@ namespace GecoWebScrapingClassi.Tests
                 Assert.True(esito.IsOk, esito.ToString());
                 Assert.True(File.Exists(esito.fileProdotto));
                 using (ZipArchive zip = ZipFile.OpenRead(esito.fileProdotto))
-                    Assert.Equal(new[] { "condomini.csv", "esercizi.csv", "nominativi.csv", "piano_dei_conti.csv", "tabelle_millesimali.csv", "ui.csv" },
+                    Assert.Equal(new[] { "Condomini.csv", "Esercizi.csv", "Nominativi.csv", "Piano_dei_conti.csv", "Tabelle_millesimali.csv", "Ui.csv" },
                         zip.Entries.Select(e => e.Name).OrderBy(n => n).ToArray());
 
                 string cartella = (string)esito.datoAggiuntivo;
-                var ui = LeggiCsv(Path.Combine(cartella, "ui.csv"));
+                var ui = LeggiCsv(Path.Combine(cartella, "Ui.csv"));
                 Assert.Equal(6, ui.Count);
                 Assert.Equal(new[] { "PR", "PR", "IN", "PR", "PR", "PR" }, ui.Select(u => u["ruolo"]).ToArray());
                 Assert.Equal(new[] { "1", "1", "1", "2", "2", "2" }, ui.Select(u => u["interno"]).ToArray());
                 Assert.All(ui, u => Assert.Equal("12", u["foglio"]));
-                Assert.Equal(6, LeggiCsv(Path.Combine(cartella, "nominativi.csv")).Count);
-                var esercizio = Assert.Single(LeggiCsv(Path.Combine(cartella, "esercizi.csv")));
+                Assert.Equal(6, LeggiCsv(Path.Combine(cartella, "Nominativi.csv")).Count);
+                var esercizio = Assert.Single(LeggiCsv(Path.Combine(cartella, "Esercizi.csv")));
                 Assert.Equal("01/01/2024", esercizio["DataInizio"]);
                 Assert.Equal("C80012345676", esercizio["id_condominio"]);
                 Assert.Contains(esito.listaEsitiSoggetti, s => s.esito == EsitoOperazioneEnum.avviso && s.identificativoSoggetto == "Riga:8");
@@ -110,7 +110,7 @@ namespace GecoWebScrapingClassi.Tests
             var (esito, ambiente) = await Importa();
             using (ambiente)
             {
-                var ui = LeggiCsv(Path.Combine((string)esito.datoAggiuntivo, "ui.csv"));
+                var ui = LeggiCsv(Path.Combine((string)esito.datoAggiuntivo, "Ui.csv"));
                 decimal Quota(Dictionary<string, string> u) => decimal.Parse(u["percent_reg"], new System.Globalization.CultureInfo("it-IT"));
                 Assert.Equal(new[] { 75m, 25m }, ui.Take(2).Select(Quota).ToArray());
                 Assert.Equal(100m, Quota(ui[2]));
@@ -141,10 +141,10 @@ namespace GecoWebScrapingClassi.Tests
                 Assert.True(esito.IsOk, esito.ToString());
                 string cartella = (string)esito.datoAggiuntivo;
                 Assert.True(File.Exists(Path.Combine(cartella, "verifica_catasto_result.json")));
-                var nominativo = Assert.Single(LeggiCsv(Path.Combine(cartella, "nominativi.csv")));
+                var nominativo = Assert.Single(LeggiCsv(Path.Combine(cartella, "Nominativi.csv")));
                 Assert.Equal("BIANCHI LUIGI", nominativo["RagioneSociale"]);
                 Assert.Equal("1 - Piano: 2", nominativo["NumeroCivico"]);
-                Assert.Equal("100,00", Assert.Single(LeggiCsv(Path.Combine(cartella, "ui.csv")))["percent_reg"]);
+                Assert.Equal("100,00", Assert.Single(LeggiCsv(Path.Combine(cartella, "Ui.csv")))["percent_reg"]);
             }
         }
     }

@@ -638,7 +638,10 @@ Public Class CGestoreDB
                 Dim vLista As New List(Of CPerElement)
                 For Each vTipo As Type In TipiElemento()
                     Try
-                        vLista.Add(CreaIstanza(vTipo))
+                        ' A class with no table of its own (a set of parameters, an import, a view...) is no persistent
+                        ' class: the callers run SQL on the NomeTabella of every prototype (ImportaOggetti).
+                        Dim vIstanza As CPerElement = CreaIstanza(vTipo)
+                        If vIstanza.NomeTabella <> "" AndAlso Not vIstanza.VirtualDB Then vLista.Add(vIstanza)
                     Catch ex As Exception
                         UltimoMessaggioErrore = vTipo.Name & ": " & ex.Message
                     End Try

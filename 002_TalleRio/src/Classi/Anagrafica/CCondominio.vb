@@ -30,7 +30,7 @@ Public Class CCondominio
         ElencoCampi.CreaEAggiungiCampo("Attivo", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Ceduto", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Online", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
-        ElencoCampi.CreaEAggiungiCampoLinker("Id_Anagrafica_Studio", PerFieldType.ftInteger, GetType(CAnagraficaStudio), "Studio", 0, True, False, 0, "", "")
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Anagrafica_Licenza", PerFieldType.ftInteger, GetType(CAnagraficaStudio), "Studio", 0, True, False, 0, "", "")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Esercizio_Previsto", PerFieldType.ftInteger, GetType(CEsercizio), "Esercizio previsto", 0, True, False, 0, "", "")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Rappresentante_Fiscale", PerFieldType.ftInteger, GetType(CAmministratore), "Rappresentante fiscale", 0, True, False, 0, "", "")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Rappresentante_Fiscale_770", PerFieldType.ftInteger, GetType(CAmministratore), "Rappresentante fiscale 770", 0, True, False, 0, "", "")
@@ -255,10 +255,10 @@ Public Class CCondominio
 
     Public Property LinkAnagraficaStudio As CAnagraficaStudio
         Get
-            Return DirectCast(getCampo("Id_Anagrafica_Studio"), CPerLinkField).LinkedElement
+            Return DirectCast(getCampo("Id_Anagrafica_Licenza"), CPerLinkField).LinkedElement
         End Get
         Set(value As CAnagraficaStudio)
-            DirectCast(getCampo("Id_Anagrafica_Studio"), CPerLinkField).LinkedElement = value
+            DirectCast(getCampo("Id_Anagrafica_Licenza"), CPerLinkField).LinkedElement = value
         End Set
     End Property
 

@@ -22,7 +22,7 @@ Public Class CGestoreBackup
         eTFB_Testo = 1
     End Enum
 
-    ''' <summary>Set when the user asked for the backup (no check of the interval).</summary>
+    ''' <summary>Set while the manager runs a backup (the user's, or the automatic one at close), not a restore.</summary>
     Public Property OperazioneBackUp As Boolean
     ''' <summary>Messages of the backup are shown to the user.</summary>
     Public Property ParametroBackup_Verboso As Boolean
@@ -119,9 +119,9 @@ Public Class CGestoreBackup
         Return lData
     End Function
 
-    ''' <summary>The principal service of the online backup (Nothing when the catalogue lacks it).</summary>
+    ''' <summary>The principal service of the online backup (made from the catalogue when the licence lacks it).</summary>
     Public Function GetServizio() As CGestoreServizi_Principale
-        Return MainGestoreServizi.GetServizioPrincipale(CODICE_SERVIZIO_BACKUP, False, False)
+        Return MainGestoreServizi.GetServizioPrincipale(CODICE_SERVIZIO_BACKUP, True, False)
     End Function
 
 #End Region
@@ -129,14 +129,12 @@ Public Class CGestoreBackup
 #Region "Backup"
 
     ''' <summary>
-    ''' Local: always when the user asked for it (OperazioneBackUp), else when the automatic backup is on and
-    ''' the days of the interval have passed since the last one. Online: when the service may be used on this
+    ''' Local: when the automatic backup is on and the days of the interval have passed since the last one. Online: when the service may be used on this
     ''' workstation and the days of the local parameter Backup/GiorniOnline have passed; with
     ''' pChiediConferma the user confirms.
     ''' </summary>
     Public Function IsBackUpDaEseguire(pTipo As eTipoBackup, Optional pMostraAvviso As Boolean = False, Optional pChiediConferma As Boolean = True) As Boolean
         If pTipo = eTipoBackup.eTB_Locale Then
-            If OperazioneBackUp Then Return True
             If Not BackupAutomatico Then Return False
             Dim lUltimo As Date = DataUltimoBackupLocale
             If lUltimo.Year < 1900 Then Return True
@@ -148,7 +146,7 @@ Public Class CGestoreBackup
         If Not MainGestoreServizi.PuòUsareServizioSuQuestaPostazione(False, CODICE_SERVIZIO_BACKUP, pMostraAvviso, False, Nothing, False, "BACKUP REMOTO") Then Return False
         Dim lGiorni As Integer = CInt(MainInstaller.GetParametroLocale("Backup", "GiorniOnline").ValoreNumerico)
         Dim lUltimoOnline As Date = GetDataUltimoBackupOnlineGlobale()
-        If lUltimoOnline <> Date.MinValue AndAlso Not OperazioneBackUp AndAlso DateDiff(DateInterval.Day, lUltimoOnline.Date, Today) < Math.Max(lGiorni, 1) Then Return False
+        If lUltimoOnline <> Date.MinValue AndAlso DateDiff(DateInterval.Day, lUltimoOnline.Date, Today) < Math.Max(lGiorni, 1) Then Return False
         If pChiediConferma Then
             Return MSMsgBox("Eseguire ora il backup remoto dell'archivio?", Nothing, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Nothing) = MsgBoxResult.Yes
         End If

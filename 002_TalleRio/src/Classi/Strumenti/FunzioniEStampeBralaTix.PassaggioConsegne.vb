@@ -158,7 +158,7 @@ Partial Public Module FunzioniEStampeBralaTix
                     End If
                 End If
             ElseIf String.Equals(lNome, "master_guid", StringComparison.OrdinalIgnoreCase) AndAlso Not IsDBNull(lValore) Then
-                lValore = pPrefissoGuid & "_" & CStr(lValore)
+                lValore = pPrefissoGuid & CStr(lValore)
             End If
             lColonne.Add(lNome)
             lValori.Add(PassaggioConsegne_Letterale(lValore))
