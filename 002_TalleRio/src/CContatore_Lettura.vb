@@ -607,6 +607,7 @@ Public Class CContatore_Lettura
 
   Public Overloads Overrides Function salva(vControlloChiamante As Object, vCaller As Object, vMascheraInChiusura As System.Windows.Forms.Form, vParent As Object, vFormChiamante As System.Windows.Forms.Form, e As System.Windows.Forms.FormClosingEventArgs) As Boolean
     If MyBase.salva(vControlloChiamante, vCaller, vMascheraInChiusura, vParent, vFormChiamante, e) Then
+      salva = True
       ' The prompt to open the table is shown only after the base save succeeded.
       If MSMsgBox("Si desidera visualizzare la tabella appena modificata?", , vbYesNo Or MsgBoxStyle.Question) = MsgBoxResult.Yes Then
         LinkTabellaMillesimale.RichiamaModifica()

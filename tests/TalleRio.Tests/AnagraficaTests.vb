@@ -156,7 +156,8 @@ Public Class AnagraficaTests
             Assert.Equal(SqlRisultato.srOk, lEsercizi(0).Persisti(True, False))
             lMain.txtCodiceCondominio.Text = ""
             Assert.Null(gCondominioDefault)
-            Assert.Null(gEsercizioDefault)
+            ' No default condominium: only years of no condominium are offered (other tests leave some), none of VR1.
+            Assert.DoesNotContain(gEsercizioDefault?.Id, lEsercizi.Select(Function(e) CType(e.Id, Integer?)))
             lMain.txtCodiceCondominio.Text = "VR1"
             Assert.Equal(2, lMain.cmbEsercizi.Items.Count)
             Assert.Null(gEsercizioDefault)

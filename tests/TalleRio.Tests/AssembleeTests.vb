@@ -447,8 +447,11 @@ Public Class AssembleeTests
         Assert.Equal(lAvviso.Id, lAvvisi.Single().Id)
         Assert.Equal(lTesto.Descrizione, lAvvisi.Single().Testo)
         Assert.Equal("Affiggere in bacheca", lAvvisi.Single().Attività.Cast(Of CModelloAvviso_Attività).Single().Descrizione)
-        lElenco.LinkTipo = MainDB.TrovaCollezioneGlobale(CModelloAvviso.NOME_CATALOGO_TIPI).Cast(Of CCatalogo).FirstOrDefault(Function(c) c.Id <> lTipo.Id)
-        If lElenco.LinkTipo IsNot Nothing Then Assert.Equal(0, lElenco.GetDettagli(True).Count)
+        Dim lAltroTipo As CCatalogo = MainDB.TrovaCollezioneGlobale(CModelloAvviso.NOME_CATALOGO_TIPI).Cast(Of CCatalogo).FirstOrDefault(Function(c) c.Id <> lTipo.Id)
+        If lAltroTipo IsNot Nothing Then
+            lElenco.LinkTipo = lAltroTipo
+            Assert.Equal(0, lElenco.GetDettagli(True).Count)
+        End If
     End Sub
 
     <Fact>

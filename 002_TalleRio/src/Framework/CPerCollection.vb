@@ -123,10 +123,24 @@ Public Class CPerCollection
 
 #Region "Elenco"
 
-    ''' <summary>Carica la collezione se era stata preparata per il caricamento al primo accesso.</summary>
+    ''' <summary>
+    ''' Carica la collezione se era stata preparata per il caricamento al primo accesso. Non quella che un elemento
+    ''' prepara per sé (Caller l'elemento) senza filtri né ordinamenti: è un elenco di lavoro che riempie a mano
+    ''' (AggiungiNuovo), e si carica solo con Carica o quando una maschera la mostra (CaricaSePreparata).
+    ''' </summary>
     Protected Sub AssicuraCaricamento()
         If fCaricamentoInCorso Then Return
+        If fDaCaricare AndAlso TypeOf Caller Is CPerElement AndAlso Not TypeOf Me Is CPerDetails AndAlso
+           ListaCondizioni.Count = 0 AndAlso ListaOrdinamenti.Count = 0 Then Return
         If fDaCaricare OrElse DeveAutoCaricarsi() Then
+            fDaCaricare = False
+            Carica(True, fAncheFigli)
+        End If
+    End Sub
+
+    ''' <summary>Carica la collezione preparata e non ancora caricata (una maschera sta per mostrarla).</summary>
+    Friend Sub CaricaSePreparata()
+        If fDaCaricare AndAlso Not fCaricamentoInCorso Then
             fDaCaricare = False
             Carica(True, fAncheFigli)
         End If

@@ -854,9 +854,19 @@ Public Class CPerElement
         Return Nothing
     End Function
 
-    ''' <summary>Apre l'editor dell'elemento, senza bloccare.</summary>
+    Private fApriModale As Boolean
+    Private fConfermatoModale As Boolean
+
+    ''' <summary>Apre l'editor dell'elemento, senza bloccare (in modo modale se chiesto da RichiamaModificaModale).</summary>
     Public Overloads Overridable Sub RichiamaModifica(vSender As Object, vCallerObject As Object)
-        FunzioniEStampeBralaTix.MainController.CreaForm(Me, vSender, Nothing, FunzioniEStampeBralaTix.MainController.MainForm, Nothing, Nothing, vCallerObject, False, False)
+        Dim vController = FunzioniEStampeBralaTix.MainController
+        If fApriModale Then
+            fApriModale = False
+            vController.CreaForm(Me, vSender, Nothing, Nothing, Nothing, TryCast(vCallerObject, Form), vCallerObject, False, True)
+            fConfermatoModale = (vController.LastModalResult = DialogResult.OK)
+            Exit Sub
+        End If
+        vController.CreaForm(Me, vSender, Nothing, vController.MainForm, Nothing, Nothing, vCallerObject, False, False)
     End Sub
 
     ''' <summary>RichiamaModifica per chiamate che omettono uno o entrambi gli argomenti.</summary>
@@ -864,11 +874,20 @@ Public Class CPerElement
         RichiamaModifica(vSender, CObj(vCallerObject))
     End Sub
 
-    ''' <summary>Apre l'editor in modo modale; True se l'utente ha confermato.</summary>
+    ''' <summary>
+    ''' Apre l'editor in modo modale; True se l'utente ha confermato. Passa da RichiamaModifica, così una classe che
+    ''' vi prepara l'editor (CContatore_Lettura chiede l'esercizio, CRegolaDiRipartizione_Dettaglio i campi) lo prepara
+    ''' anche qui; se RichiamaModifica non apre l'editor il risultato è False.
+    ''' </summary>
     Public Overloads Overridable Function RichiamaModificaModale(vSender As Object, vCallerObject As Object) As Boolean
-        Dim vController = FunzioniEStampeBralaTix.MainController
-        vController.CreaForm(Me, vSender, Nothing, Nothing, Nothing, TryCast(vCallerObject, Form), vCallerObject, False, True)
-        Return vController.LastModalResult = DialogResult.OK
+        fApriModale = True
+        fConfermatoModale = False
+        Try
+            RichiamaModifica(vSender, vCallerObject)
+        Finally
+            fApriModale = False
+        End Try
+        Return fConfermatoModale
     End Function
 
     Public Overloads Function RichiamaModificaModale(Optional vSender As Object = Nothing, Optional vCallerObject As Control = Nothing) As Boolean

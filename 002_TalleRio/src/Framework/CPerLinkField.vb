@@ -86,7 +86,17 @@ Public Class CPerLinkField
         Return vEl.Id & "-" & vEl.GetType.Name
     End Function
 
-    ''' <summary>L'elemento collegato, caricato dall'Id alla prima lettura; Nothing se non c'è.</summary>
+    ''' <summary>True se il collegamento è vuoto: nessun elemento collegato in memoria e nessun Id nella colonna.</summary>
+    Public ReadOnly Property Vuoto As Boolean
+        Get
+            Return fLinkedElement Is Nothing AndAlso Not IsLinkerTestuale AndAlso AsInteger = 0
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' L'elemento collegato, caricato dall'Id alla prima lettura. Un collegamento vuoto dà un elemento nuovo e vuoto
+    ''' (Id 0) della sua classe, non tenuto dal campo: i chiamanti ne leggono l'Id (AssignedAndSet, "Link.Id &lt;&gt; 0").
+    ''' </summary>
     Public Overrides Property LinkedElement As Object
         Get
             If fLinkedElement IsNot Nothing Then
@@ -100,6 +110,10 @@ Public Class CPerLinkField
             If fLinkedElement Is Nothing AndAlso Not IsLinkerTestuale AndAlso AsInteger = 0 AndAlso fClasseElemento IsNot Nothing AndAlso
                (GetType(CSetDiParametri).IsAssignableFrom(fClasseElemento) OrElse GetType(CVirtualElement).IsAssignableFrom(fClasseElemento)) Then
                 fLinkedElement = CGestoreDB.CreaIstanza(fClasseElemento)
+            End If
+            If fLinkedElement Is Nothing AndAlso Not IsLinkerTestuale AndAlso AsInteger = 0 AndAlso fClasseElemento IsNot Nothing AndAlso
+               GetType(CPerElement).IsAssignableFrom(fClasseElemento) AndAlso Not fClasseElemento.IsAbstract Then
+                Return CGestoreDB.CreaIstanza(fClasseElemento)
             End If
             Return fLinkedElement
         End Get

@@ -54,9 +54,9 @@ Public Class CPerProcedura
         End Set
     End Property
 
-    ''' <summary>Esegue l'azione della procedura.</summary>
-    Public Sub Esegui()
-        If fEventManager.OnEvent IsNot Nothing Then fEventManager.OnEvent.Invoke(Me)
+    ''' <summary>Esegue l'azione della procedura; riceve il controllo che l'ha chiesta (il pulsante), o la procedura se non c'è.</summary>
+    Public Sub Esegui(Optional vSender As Object = Nothing)
+        If fEventManager.OnEvent IsNot Nothing Then fEventManager.OnEvent.Invoke(If(vSender, Me))
     End Sub
 
 End Class

@@ -1,4 +1,4 @@
-''' <summary>
+﻿''' <summary>
 ''' The base catalogue entries that the installation itself reads before the patches that add to them: the types whose
 ''' Valore is an enum of the program (addresses "TipiIndirizzi" = eTipoIndirizzo, read by Descrizione "Residenza" when
 ''' the studio and its administrator are created; millesimal tables "TipiTabelleMillesimale" = eTipoTabellaMillesimale;
@@ -71,6 +71,12 @@ Partial Public Module mMSPatch
         If CatalogoGlobale_Crea("TipiRegistrazione", "MOV", "Movimento", True, Nothing, True, False, "MOV", "", 0, True) Is Nothing Then lOk = False
         If Not CreaDominioCatalogo("TipiCapitoli") Then lOk = False
         If CatalogoGlobale_Crea("TipiCapitoli", "Gen.", "Generale", True, Nothing, True, False, "GEN", "", 0, True) Is Nothing Then lOk = False
+        ' The roles of a person in a unit, read by Valore: owner, bare owner, usufructuary, tenant (in this order).
+        If Not CreaDominioCatalogo("TipiRuoli") Then lOk = False
+        If CatalogoGlobale_Crea("TipiRuoli", "Propr.", "Proprietario", True, Nothing, True, False, "PR", "Proprietari", 1, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipiRuoli", "Nudo pr.", "Nudo proprietario", True, Nothing, True, False, "NP", "Nudi proprietari", 2, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipiRuoli", "Usufr.", "Usufruttuario", True, Nothing, True, False, "USU", "Usufruttuari", 3, True) Is Nothing Then lOk = False
+        If CatalogoGlobale_Crea("TipiRuoli", "Inquil.", "Inquilino", True, Nothing, True, False, "IN", "Inquilini", 4, True) Is Nothing Then lOk = False
         Return lOk
     End Function
 

@@ -143,7 +143,9 @@ Public Class MSDateTimePicker
             Return ""
         End Get
         Set(ByVal value As Object)
-            If value Is Nothing OrElse IsDBNull(value) OrElse (TypeOf value Is String AndAlso CStr(value).Trim() = "") Then
+            ' Date.MinValue is the program's empty date (a field with no date reads as it).
+            If value Is Nothing OrElse IsDBNull(value) OrElse (TypeOf value Is String AndAlso CStr(value).Trim() = "") OrElse
+               (TypeOf value Is Date AndAlso CDate(value) = Date.MinValue) Then
                 mTesto.Text = ""
             Else
                 mTesto.Text = CDate(value).ToString(mFormato, mTesto.Culture)

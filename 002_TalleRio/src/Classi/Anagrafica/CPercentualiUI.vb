@@ -10,7 +10,8 @@ Public Class CPercentualiUI
     Public Enum eTipoPercentuale
         enuMillesimi = 1
         enuConsumo = 2
-        enuMillesimiScala = 3
+        ''' <summary>The tables a meter reading fills (CContatore_Lettura): the consumption ones.</summary>
+        enuMillesimiScala = enuConsumo
     End Enum
 
     Public Sub New(vOwnsObjects As Boolean, vCallerNuovaIstanza As Object, vGestore As CGestoreDB)

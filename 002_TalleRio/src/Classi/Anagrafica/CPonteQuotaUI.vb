@@ -138,6 +138,30 @@ Public Class CPonteQuotaUI
         Return vColl
     End Function
 
+    ''' <summary>
+    ''' Un legame nuovo senza ruolo fa scegliere prima il ruolo (frmPonteQuotaUI lo mostra, non lo sceglie); se non
+    ''' se ne sceglie nessuno la maschera non si apre.
+    ''' </summary>
+    Public Overloads Overrides Sub RichiamaModifica(vSender As Object, vCallerObject As Object)
+        If ScegliRuoloSeMancante(vSender) Then MyBase.RichiamaModifica(vSender, vCallerObject)
+    End Sub
+
+    Public Overloads Overrides Function RichiamaModificaModale(vSender As Object, vCallerObject As Object) As Boolean
+        If Not ScegliRuoloSeMancante(vSender) Then Return False
+        Return MyBase.RichiamaModificaModale(vSender, vCallerObject)
+    End Function
+
+    Private Function ScegliRuoloSeMancante(vSender As Object) As Boolean
+        If Id <> 0 OrElse AssignedAndSet(LinkTipoRuolo) Then Return True
+        Dim vRuoli As New CPerCollection(GetType(CCatalogo))
+        vRuoli.AggiungiSottoCollezione(MainDB.TrovaCollezioneGlobale("TipiRuoli"))
+        Dim vForm As Form = If(TypeOf vSender Is Control, CType(vSender, Control).FindForm, Nothing)
+        Dim vRuolo As CCatalogo = TryCast(vRuoli.SceglineUno(Me, vSender, Nothing, Nothing, vForm, Me), CCatalogo)
+        If Not AssignedAndSet(vRuolo) Then Return False
+        LinkTipoRuolo = vRuolo
+        Return True
+    End Function
+
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         Dim vRet As String = ""
         If AssignedAndSet(LinkAnagrafica) Then vRet = LinkAnagrafica.CreaDescrizioneBreve

@@ -49,7 +49,7 @@ Public Class CUnitàImmobiliari_Dettaglio
     End Sub
 
     ''' <summary>
-    ''' Il valore del campo nell'unità; per Tipo_UI la descrizione del tipo.
+    ''' Il valore del campo nell'unità; per Tipo_UI la descrizione del tipo, per Calc_EsistonoAllegati se ha allegati.
     ''' </summary>
     Private Function ValoreDaUI(ByVal pNomeCampo As String) As Object
         Dim vUI As CUnitàImmobiliare = LinkUI
@@ -58,6 +58,8 @@ Public Class CUnitàImmobiliari_Dettaglio
             If AssignedAndSet(vUI.LinkTipoUI) Then Return vUI.LinkTipoUI.Descrizione
             Return ""
         End If
+        ' The unit has no field for its attachments: the column tells whether it has any.
+        If pNomeCampo = "Calc_EsistonoAllegati" Then Return vUI.GetAllegati().Count > 0
         Return vUI.getCampo(pNomeCampo).FieldValue
     End Function
 

@@ -410,6 +410,7 @@ Public Class CBaseController
         If TypeOf vOggetto Is Form Then
             vForm = CType(vOggetto, Form)
         ElseIf vColl IsNot Nothing Then
+            vColl.CaricaSePreparata()
             vPicker = vScelta OrElse vColl.StatoDiRicerca OrElse vColl.MultiSelezione
             vForm = IstanziaFormDellaClasse(vColl.ClasseElementi, "frmScelta")
             If vForm Is Nothing Then vForm = New frmElencoGenerico
@@ -713,6 +714,7 @@ Public Class CBaseController
     ''' the elements themselves (TrovaCaller(cmb.SelectedItem) gives them back too).
     ''' </summary>
     Public Sub CaricaComboConColl(pCombo As ComboBox, pColl As CPerCollection, Optional pPulisci As Boolean = True, Optional pSelezionaSeUnico As Boolean = False)
+        If pColl IsNot Nothing Then pColl.CaricaSePreparata()
         If pCombo Is Nothing Then Exit Sub
         Dim vMappa As CInterfaceMap = MappaDi(pCombo)
         If vMappa Is Nothing Then
@@ -822,6 +824,7 @@ Public Class CBaseController
     End Sub
 
     Private Sub RiempiLista(pLista As ListView, pColl As CPerCollection)
+        If pColl IsNot Nothing Then pColl.CaricaSePreparata()
         pLista.BeginUpdate()
         Try
             pLista.Items.Clear()
@@ -1026,6 +1029,7 @@ Public Class CBaseController
             If vNome Is Nothing Then vNome = ""
             If TypeOf vControllo Is MSControls.MSListView AndAlso vNome = "" Then vNome = If(CType(vControllo, MSControls.MSListView).NomeDettagliDaMostrare, "")
             vNome = vNome.Trim
+            If TypeOf vControllo Is MSControls.MSLinkLabel Then MostraCollegatoInEtichetta(CType(vControllo, MSControls.MSLinkLabel), pOggetto)
             If vNome <> "" Then
                 If TypeOf vControllo Is ListView OrElse TypeOf vControllo Is ComboBox Then
                     Dim vColl As CPerCollection = CollezioneDaNome(pOggetto, vNome)
@@ -1049,6 +1053,27 @@ Public Class CBaseController
                 End If
             End If
             If vControllo.HasChildren Then CollegaControlli(vControllo, pOggetto, pForm)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' An MSLinkLabel whose NomeCampo is a link field of the element shows the linked element: its description, or
+    ''' DefaultTestoAttivo while there is none.
+    ''' </summary>
+    Private Shared Sub MostraCollegatoInEtichetta(pEtichetta As MSControls.MSLinkLabel, pOggetto As Object)
+        If String.IsNullOrEmpty(pEtichetta.NomeCampo) Then Exit Sub
+        Dim vLink As CPerLinkField = TryCast(CampoDaNome(pOggetto, pEtichetta.NomeCampo), CPerLinkField)
+        If vLink Is Nothing Then Exit Sub
+        Dim vCollegato As CPerElement = TryCast(vLink.LinkedElement, CPerElement)
+        If vCollegato IsNot Nothing AndAlso vCollegato.Id = 0 Then vCollegato = Nothing
+        pEtichetta.OggettoCollegato = vCollegato
+        If pEtichetta.DescrizioneAttiva Then pEtichetta.Text = If(vCollegato IsNot Nothing, vCollegato.CreaDescrizioneBreve, If(pEtichetta.DefaultTestoAttivo, ""))
+    End Sub
+
+    Private Shared Sub AggiornaEtichetteCollegate(pContenitore As Control, pOggetto As Object)
+        For Each vControllo As Control In pContenitore.Controls
+            If TypeOf vControllo Is MSControls.MSLinkLabel Then MostraCollegatoInEtichetta(CType(vControllo, MSControls.MSLinkLabel), pOggetto)
+            If vControllo.HasChildren Then AggiornaEtichetteCollegate(vControllo, pOggetto)
         Next
     End Sub
 
@@ -1112,12 +1137,12 @@ Public Class CBaseController
     End Function
 
     ''' <summary>The fields edited in a form take the values of their controls; False if one is not valid.</summary>
-    Private Function ScriviCampiDellaMaschera(pForm As Form) As Boolean
+    Private Function ScriviCampiDellaMaschera(pForm As Form, Optional pMostraErrore As Boolean = True) As Boolean
         For Each vMappa As CInterfaceMap In fMappe.ToList()
             If vMappa.Maschera IsNot pForm OrElse Not TypeOf vMappa.Oggetto Is CField Then Continue For
             Dim vCampo As CField = CType(vMappa.Oggetto, CField)
             If vCampo.Editor IsNot vMappa.ControlloGestito OrElse SoloLettura(vMappa.ControlloGestito) Then Continue For
-            If Not vCampo.CheckDato(True, True) Then Return False
+            If Not vCampo.CheckDato(True, pMostraErrore) AndAlso pMostraErrore Then Return False
         Next
         Return True
     End Function
@@ -1175,12 +1200,15 @@ Public Class CBaseController
         vScelte.StatoDiRicerca = True
         Dim vScelto As CPerElement = TryCast(CreaForm(vScelte, vEl, sender, Nothing, Nothing, vForm, vEl, True), CPerElement)
         If vScelto Is Nothing Then Exit Sub
+        ' What the form shows but has not written yet (values its own code put in the controls) is kept by the refresh below.
+        If vForm IsNot Nothing Then ScriviCampiDellaMaschera(vForm, False)
         vLink.LinkedElement = vScelto
         If vLink.EventManager.OnControlChange IsNot Nothing Then
             Dim vSender As Object = vLink
             vLink.EventManager.OnControlChange.Invoke(vSender)
         End If
         RefreshControls(vEl, sender)
+        If vForm IsNot Nothing Then AggiornaEtichetteCollegate(vForm, vEl)
     End Sub
 
     ''' <summary>A control of a program's form becomes the editor of a field: it shows its value and writes back its changes.</summary>
@@ -1333,7 +1361,7 @@ Public Class CBaseController
             Try
                 Dim vValore As String
                 If vCampo.Linker Then
-                    vCollegato = TryCast(vCampo.LinkedElement, CPerElement)
+                    vCollegato = frmEditorGenerico.CollegatoMostrato(vCampo)
                     vValore = If(vCollegato Is Nothing, "", frmEditorGenerico.DescrizioneElemento(vCollegato))
                 Else
                     vValore = vCampo.AsString

@@ -266,6 +266,13 @@ Public Class frmEditorGenerico
         If TypeOf e.ListItem Is CPerElement Then e.Value = DescrizioneElemento(CType(e.ListItem, CPerElement))
     End Sub
 
+    ''' <summary>The element a link field shows: Nothing for an empty link (not the empty element it gives).</summary>
+    Friend Shared Function CollegatoMostrato(pCampo As CField) As CPerElement
+        Dim vLink As CPerLinkField = TryCast(pCampo, CPerLinkField)
+        If vLink IsNot Nothing AndAlso vLink.Vuoto Then Return Nothing
+        Return TryCast(pCampo.LinkedElement, CPerElement)
+    End Function
+
     Friend Shared Function DescrizioneElemento(pEl As CPerElement) As String
         If pEl Is Nothing Then Return ""
         Dim vDescr As String = pEl.CreaDescrizioneBreve(False)
@@ -408,7 +415,7 @@ Public Class frmEditorGenerico
         Try
             If TypeOf vControllo Is Panel Then
                 Dim vTesto As TextBox = vControllo.Controls.OfType(Of TextBox).FirstOrDefault()
-                If vTesto IsNot Nothing Then vTesto.Text = DescrizioneElemento(TryCast(pCampo.LinkedElement, CPerElement))
+                If vTesto IsNot Nothing Then vTesto.Text = DescrizioneElemento(CollegatoMostrato(pCampo))
             ElseIf TypeOf vControllo Is ComboBox Then
                 Dim vCmb As ComboBox = CType(vControllo, ComboBox)
                 If vCmb.Items.Count = 0 Then
@@ -527,7 +534,7 @@ Public Class frmEditorGenerico
                 ElseIf vEl.ElencoCampi.Contiene(vColonna.Name) Then
                     Dim vCampo As CField = vEl.getCampo(vColonna.Name)
                     If vCampo.Linker Then
-                        vValori.Add(DescrizioneElemento(TryCast(vCampo.LinkedElement, CPerElement)))
+                        vValori.Add(DescrizioneElemento(CollegatoMostrato(vCampo)))
                     ElseIf vCampo.FieldType = PerFieldType.ftStrBool OrElse vCampo.FieldType = PerFieldType.ftBoolean Then
                         vValori.Add(If(vCampo.AsBoolean, "Sì", "No"))
                     ElseIf vCampo.IsDateField AndAlso vCampo.AsDateTime = Date.MinValue Then
@@ -569,7 +576,10 @@ Public Class frmEditorGenerico
         vDettagli.AggiungiCalcolato(sender)
         If vDettagli.Count > vPrima Then
             Dim vNuovo As CPerElement = vDettagli.Item(vDettagli.Count - 1)
-            If vNuovo IsNot Nothing AndAlso vNuovo.Id = 0 Then vNuovo.RichiamaModificaModale(sender, vDettagli)
+            ' A new row whose editor is not confirmed (nor saved) is not kept.
+            If vNuovo IsNot Nothing AndAlso vNuovo.Id = 0 Then
+                If Not vNuovo.RichiamaModificaModale(sender, vDettagli) AndAlso vNuovo.Id = 0 Then vDettagli.Remove(vNuovo)
+            End If
         End If
         fElemento.SetState(PerState.psDettagliModificati)
         AggiornaControlli()
@@ -618,7 +628,7 @@ Public Class frmEditorGenerico
         If Not vProc.Enabled Then Exit Sub
         Cursor = Cursors.WaitCursor
         Try
-            vProc.Esegui()
+            vProc.Esegui(sender)
         Finally
             Cursor = Cursors.Default
         End Try
