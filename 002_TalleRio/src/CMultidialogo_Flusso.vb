@@ -1851,7 +1851,8 @@ Public Class CMultidialogo_Flusso
                     MSMsgBox("Il file con nome """ & vDocumento.GetSoloNomeFile & """ risulta presente più volte all'interno del flusso, impossibile procedre con la spedizione", , MsgBoxStyle.Exclamation)
                     Return False
                 End If
-                My.Computer.FileSystem.CopyFile(vDocumento.Percorso, vDocumento.GetPercorsoDaSpedire, FileIO.UIOption.AllDialogs)
+                ' My.Computer.FileSystem.CopyFile with a UIOption copies a directory under Mono's VB runtime: the module's own CopyFile.
+                FileIO.FileSystem.CopyFile(vDocumento.Percorso, vDocumento.GetPercorsoDaSpedire, FileIO.UIOption.AllDialogs)
             Next
 
             Return True

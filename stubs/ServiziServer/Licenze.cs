@@ -1,4 +1,4 @@
-// Stand-in for the licence side of TalleRio's services server: every licence, workstation, support-fee and DURC
+// Stand-in for the licence side of TalleRio's services server: every licence, workstation and support-fee
 // request is refused. No licence, key or date passes here.
 using System.Text;
 
@@ -15,9 +15,5 @@ namespace ServiziServer
                 return Risposta.Testo(Servizi.Righe("00|Postazione non abilitata. " + MOTIVO), false);
             return Risposta.Testo(Servizi.Righe(Servizi.Intestazione(Servizi.SERVIZIO_NON_ATTIVO, MOTIVO)), servizio == "invia_condomini.php");
         }
-
-        /// <summary>The DURC service answers 400 with the reason, as it does for a refused request.</summary>
-        public static Risposta Durc(Richiesta r) =>
-            new Risposta { Stato = 400, Corpo = Encoding.UTF8.GetBytes(MOTIVO), Descrizione = "DURC rifiutato" };
     }
 }

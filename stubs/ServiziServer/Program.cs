@@ -1,9 +1,13 @@
 // Stand-in for the services / licence server of TalleRio (the real one can't be had). It answers on 127.0.0.1 what
 // the program sends to URL_Servizi, URL_IAF, URL_Aggiornamenti and URL_Durc:
-//  - licence, workstation, fee and DURC requests are ALWAYS refused (no licence is ever granted);
+//  - licence, workstation and fee requests are ALWAYS refused (no licence is ever granted);
+//  - DURC requests (Durc.cs, also over https with --porta-tls N) are answered per fiscal code;
 //  - the data services (fiscal uploads and previous-sending state, wrong fiscal codes, privacy upload, e-invoice
 //    lists/downloads/search, update version files, web notices) do their work on what was posted or placed under
-//    --dati.
+//    --dati;
+//  - the condominium website (/sito/..., Sito.cs) keeps what is published and the owners' changes;
+//  - the postal dispatch REST API (/md/..., Multidialogo.cs) accepts dispatches and reports their state;
+//  - with --portale-ade N, the tax agency's portal stand-in (stubs/PortaleAdE) on 127.0.0.1:N.
 // Replies use the services' text format: header "00|code|text" (code 0 = OK), then rows "01|", "02|", "03|".
 using System;
 using System.Collections.Generic;
@@ -21,11 +25,13 @@ namespace ServiziServer
 
         public static int Main(string[] args)
         {
-            int porta = 18080;
+            int porta = 18080, portaTls = 0, portaAdE = 0;
             for (int i = 0; i < args.Length; i++)
             {
                 if (args[i] == "--dati" && i + 1 < args.Length) CartellaDati = args[++i];
                 else if (args[i] == "--porta" && i + 1 < args.Length) porta = int.Parse(args[++i]);
+                else if (args[i] == "--porta-tls" && i + 1 < args.Length) portaTls = int.Parse(args[++i]);
+                else if (args[i] == "--portale-ade" && i + 1 < args.Length) portaAdE = int.Parse(args[++i]);
                 else if (int.TryParse(args[i], out int p)) porta = p;
             }
             CartellaDati = Path.GetFullPath(CartellaDati);
@@ -34,6 +40,11 @@ namespace ServiziServer
             var listener = new HttpListener();
             listener.Prefixes.Add($"http://127.0.0.1:{porta}/");
             listener.Start();
+            if (portaTls > 0) Durc.AvviaTls(portaTls);
+            // The tax agency's portal stand-in (stubs/PortaleAdE, its shipped data set) beside the services, for the
+            // program's parameter URL_Portale_AdE (set "GeCoWebScraping").
+            var portale = portaAdE > 0 ? new PortaleAdE.CPortale(PortaleAdE.CDatiPortale.Predefiniti(), portaAdE) : null;
+            if (portale != null) Console.WriteLine("Portale AdE sostitutivo su " + portale.Indirizzo);
             Console.WriteLine($"ServiziServer in ascolto su http://127.0.0.1:{porta}/ (dati in {CartellaDati})");
             Console.Out.Flush();
             while (listener.IsListening)
@@ -75,7 +86,9 @@ namespace ServiziServer
             string nome = percorso.Substring(percorso.LastIndexOf('/') + 1);
 
             if (percorso.Contains("/versioni/") || percorso.EndsWith("/versioni")) return Aggiornamenti.Gestisci(r);
-            if (percorso.Contains("durc")) return Licenze.Durc(r);
+            if (percorso.StartsWith("/sito/")) return Sito.Gestisci(r, nome);
+            if (percorso.StartsWith("/md/")) return Multidialogo.Gestisci(r, r.Percorso);
+            if (percorso.Contains("durc")) return Durc.Gestisci(r);
 
             switch (nome)
             {
@@ -108,6 +121,7 @@ namespace ServiziServer
         public byte[] Corpo = new byte[0];
         public string TipoContenuto = "";
         public byte[] File;
+        public Dictionary<string, string> Intestazioni = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
 
         public Richiesta() { }
 
@@ -117,6 +131,7 @@ namespace ServiziServer
             Percorso = req.Url.AbsolutePath;
             LeggiQuery(req.Url.Query);
             TipoContenuto = req.ContentType ?? "";
+            foreach (string k in req.Headers.AllKeys) Intestazioni[k] = req.Headers[k];
             if (req.HasEntityBody)
             {
                 using (var ms = new MemoryStream()) { req.InputStream.CopyTo(ms); Corpo = ms.ToArray(); }
@@ -137,6 +152,7 @@ namespace ServiziServer
             }
         }
 
+        public string Intestazione(string nome) => Intestazioni.TryGetValue(nome, out var v) ? v : "";
         public string P(string nome) => Parametri.TryGetValue(nome, out var v) ? v : "";
         public string CodiceCliente => P("cod_cliente").Trim();
     }

@@ -54,7 +54,8 @@ Public Class CMultidialogo_Oggetto
     ''' <summary>Dove il file viene copiato per la spedizione: la cartella del flusso nell'archivio.</summary>
     Public ReadOnly Property GetPercorsoDaSpedire As String
         Get
-            Return LinkOggettiDestinatari.LinkFlusso.GetCartellaFilePerInvio & "\" & GetSoloNomeFile
+            ' The flow's folder is written with "\": the separators are made this system's ones.
+            Return (LinkOggettiDestinatari.LinkFlusso.GetCartellaFilePerInvio & "\" & GetSoloNomeFile).Replace("\"c, IO.Path.DirectorySeparatorChar)
         End Get
     End Property
 

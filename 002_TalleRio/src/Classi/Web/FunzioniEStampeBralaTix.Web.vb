@@ -108,7 +108,7 @@ Partial Public Module FunzioniEStampeBralaTix
     ''' </summary>
     Public Function DURC_GetFornitori(pCF As String) As CPerCollection
         Dim vColl As CPerCollection = Nothing
-        For Each sCampo As String In New String() {"Upper(Codice_Fiscale)", "Upper(Partita_Iva)"}
+        For Each sCampo As String In New String() {"Upper(CF)", "Upper(PIva)"}
             vColl = New CPerCollection(GetType(CAnagrafica), Nothing, Nothing)
             vColl.ListaCondizioni.AggiungiFiltro("", sCampo, " = ", MainDB.SqlString(pCF.Trim.ToUpper), "", True, " AND ", "", "", Nothing, Nothing)
             vColl.ListaCondizioni.AggiungiFiltro("", "Fornitore", " = ", MainDB.SqlString("S"), "", True, " AND ", "", "", Nothing, Nothing)

@@ -1,0 +1,547 @@
+Imports System.IO
+Imports System.Net
+Imports Newtonsoft.Json.Linq
+Imports System.Windows.Forms
+
+''' <summary>
+''' The web services the program talks to (condominium website, postal dispatch, DURC) against their stand-ins on
+''' 127.0.0.1, each from behind its per-service licence check (the program runs in demo): a condominium with owners is
+''' created here for each test.
+''' </summary>
+<Collection("Archivio")>
+Public Class ServiziWebTests
+    Implements IDisposable
+
+    Private ReadOnly fArchivio As ArchivioDiProva
+    Private ReadOnly mServer As StandIn
+    Private ReadOnly mIndirizzo As String
+    Private ReadOnly mPortaTls As Integer
+    Private ReadOnly mCertificatoAggiunto As String
+    Private ReadOnly mConfigurazionePrecedente As CConfigurazioneVersione
+    Private ReadOnly mStudioPrecedente As CAnagraficaStudio
+    Private ReadOnly mCodiceCliente As String = "W" & Guid.NewGuid.ToString("N").Substring(0, 6)
+
+    Public Sub New(pArchivio As ArchivioDiProva)
+        fArchivio = pArchivio
+        mConfigurazionePrecedente = gConfigurazioneVersione
+        mStudioPrecedente = MainInstaller.AnagraficaStudio
+        gConfigurazioneVersione = New CConfigurazioneVersione
+        mServer = AvviaServerConHttps(mIndirizzo, mPortaTls)
+        gConfigurazioneVersione.File.URL_Servizi = mIndirizzo
+        gConfigurazioneVersione.File.URL_Durc = "localhost:" & mPortaTls & "/durc"
+        ' The DURC service is reached over https (the program's HttpClient): the stand-in's self-signed certificate
+        ' (CN localhost/127.0.0.1) is trusted for the test as `cert-sync --user durc.crt` would, in Mono's user store,
+        ' under its subject hash; it is taken away again unless it was there before.
+        Dim sTrust As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".config", ".mono", "new-certs", "Trust")
+        mCertificatoAggiunto = Path.Combine(sTrust, "88d0bdcb.0")
+        If File.Exists(mCertificatoAggiunto) Then
+            mCertificatoAggiunto = Nothing
+        Else
+            Directory.CreateDirectory(sTrust)
+            File.Copy(Path.Combine(StandIn.CartellaRadice(), "stubs", "ServiziServer", "durc.crt"), mCertificatoAggiunto)
+        End If
+        gConfigurazioneVersione.File.URL_SitoOnlineCondominio = mIndirizzo & "/sito"
+        Dim vStudio As New CAnagraficaStudio
+        vStudio.CodiceCliente = mCodiceCliente
+        vStudio.CodiceControlloOnline = "prova"
+        MainInstaller.AnagraficaStudio = vStudio
+        MainGecoonline.ResettaInviaRicevi()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If mCertificatoAggiunto IsNot Nothing Then File.Delete(mCertificatoAggiunto)
+        gConfigurazioneVersione = mConfigurazionePrecedente
+        MainInstaller.AnagraficaStudio = mStudioPrecedente
+        MainGecoonline.ResettaInviaRicevi()
+        mServer.Dispose()
+    End Sub
+
+    Private Shared Function PortaLibera() As Integer
+        Dim vAscolto As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        vAscolto.Start()
+        Dim iPorta As Integer = CType(vAscolto.LocalEndpoint, IPEndPoint).Port
+        vAscolto.Stop()
+        Return iPorta
+    End Function
+
+    ''' <summary>The services stand-in with its https side (--porta-tls), ready to answer.</summary>
+    Private Shared Function AvviaServerConHttps(ByRef pIndirizzo As String, ByRef pPortaTls As Integer) As StandIn
+        Dim iPorta As Integer = PortaLibera()
+        pPortaTls = PortaLibera()
+        pIndirizzo = "http://127.0.0.1:" & iPorta
+        Dim vServer As New StandIn("ServiziServer", iPorta & " --porta-tls " & pPortaTls)
+        Dim vLimite As Date = Now.AddSeconds(20)
+        Do
+            Try
+                Using vClient As New WebClient
+                    If vClient.DownloadString(pIndirizzo & "/servizi/ping.php").StartsWith("00|") Then Return vServer
+                End Using
+            Catch ex As WebException
+                If vServer.Processo.HasExited OrElse Now > vLimite Then
+                    vServer.Dispose()
+                    Throw New TimeoutException("Il server dei servizi sostitutivo non risponde su " & pIndirizzo, ex)
+                End If
+                Threading.Thread.Sleep(200)
+            End Try
+        Loop
+    End Function
+
+    ''' <summary>
+    ''' Closes every modal window the job opens (its summary, questions) and keeps their titles and messages, as a
+    ''' user reading and closing them would.
+    ''' </summary>
+    Private Class ChiudiFinestre
+        Implements IDisposable
+        Private ReadOnly mTimer As Threading.Timer
+        Public ReadOnly Viste As New List(Of String)
+
+        Public Sub New()
+            mTimer = New Threading.Timer(AddressOf Controlla, Nothing, 200, 200)
+        End Sub
+
+        Private Sub Controlla(pStato As Object)
+            Dim vAperte As Form()
+            Try
+                vAperte = Application.OpenForms.Cast(Of Form).ToArray()
+            Catch ex As InvalidOperationException
+                Exit Sub
+            End Try
+            For Each vForm As Form In vAperte
+                If Not vForm.IsHandleCreated OrElse Not vForm.Visible OrElse Not vForm.Modal Then Continue For
+                vForm.BeginInvoke(New MethodInvoker(Sub()
+                                                        If vForm.IsDisposed OrElse Not vForm.Visible Then Exit Sub
+                                                        Dim sTesto As String = vForm.Text
+                                                        If TypeOf vForm Is frmMessaggio Then sTesto &= ": " & String.Join(" | ", TestiListe(vForm))
+                                                        ' Mono's message box keeps its text in a field of its own.
+                                                        Dim vCampo = vForm.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                                        If vCampo IsNot Nothing Then sTesto &= ": " & CStr(vCampo.GetValue(vForm))
+                                                        SyncLock Viste
+                                                            Viste.Add(sTesto)
+                                                        End SyncLock
+                                                        vForm.Close()
+                                                    End Sub))
+            Next
+        End Sub
+
+        Private Shared Function TestiListe(pControllo As Control) As IEnumerable(Of String)
+            Dim vTesti As New List(Of String)
+            For Each vFiglio As Control In pControllo.Controls
+                Dim vLista As ListView = TryCast(vFiglio, ListView)
+                If vLista IsNot Nothing Then vTesti.AddRange(vLista.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                vTesti.AddRange(TestiListe(vFiglio))
+            Next
+            Return vTesti
+        End Function
+
+        Public ReadOnly Property Elenco As String()
+            Get
+                SyncLock Viste
+                    Return Viste.ToArray
+                End SyncLock
+            End Get
+        End Property
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            mTimer.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function Testi(pLog As List(Of CMessaggio)) As String
+        Return String.Join(vbLf, pLog.Where(Function(m) m IsNot Nothing).Select(Function(m) m.Testo))
+    End Function
+
+    ''' <summary>A condominium with a year (published on the site or not) and an owner per name, each with his quota.</summary>
+    Private Function NuovoCondominio(pPubblicato As Boolean, ParamArray pProprietari() As String) As (Condominio As CCondominio, Esercizio As CEsercizio, Proprietari As List(Of CAnagrafica))
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim sSuffisso As String = Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim vCondominio As New CCondominio
+        vCondominio.GestoreDb = MainDB
+        vCondominio.Nome = "Condominio Web " & sSuffisso
+        vCondominio.Codice = "W" & sSuffisso.Substring(0, 4)
+        Assert.Equal(SqlRisultato.srOk, vCondominio.Persisti(True, False))
+        Dim vEsercizio As CEsercizio = AnagraficaTests.EsercizioInMemoria(2041)
+        vEsercizio.LinkCondominio = vCondominio
+        vEsercizio.SitoGeCoOnline = pPubblicato
+        Assert.Equal(SqlRisultato.srOk, vEsercizio.Persisti(True, False))
+        Dim vProprietari As New List(Of CAnagrafica)
+        Dim vRuolo As CCatalogo = AnagraficaTests.Ruolo("PR", "Proprietario")
+        For Each sNome As String In pProprietari
+            Dim vPersona As New CAnagrafica
+            vPersona.GestoreDb = MainDB
+            vPersona.RagioneSociale = sNome & " " & sSuffisso
+            vPersona.UtenteOnline = sNome.ToLower & sSuffisso
+            vPersona.PasswordOnline = "pw" & sSuffisso
+            Assert.Equal(SqlRisultato.srOk, vPersona.Persisti(True, False))
+            ' The unit is only referred to by its id here (the site gets owners, not units).
+            Dim vUI As CUnitàImmobiliare = AnagraficaTests.NuovaUI(900000 + vPersona.Id, "Int. " & sNome)
+            Dim vQuota As New CQuotaPersona
+            vQuota.GestoreDb = MainDB
+            vQuota.LinkEsercizio = vEsercizio
+            vQuota.LinkUI = vUI
+            vQuota.LinkAnagrafica = vPersona
+            vQuota.LinkTipoRuolo = vRuolo
+            vQuota.Percentuale = 100
+            Assert.Equal(SqlRisultato.srOk, vQuota.Persisti(True, False))
+            vProprietari.Add(vPersona)
+        Next
+        Return (vCondominio, vEsercizio, vProprietari)
+    End Function
+
+    Private Shared Function Solo(pCondominio As CCondominio) As CPerCollection
+        Dim vColl As New CPerCollection(GetType(CCondominio))
+        vColl.AggiungiNuovo(pCondominio)
+        Return vColl
+    End Function
+
+    ''' <summary>What an owner does on the site: logs in and sends a change of his data to the administrator.</summary>
+    Private Sub ModificaDalSito(pProprietario As CAnagrafica, pCampi As String)
+        Using vClient As New WebClient
+            Dim sPagina As String = vClient.DownloadString(mIndirizzo & "/sito/index.php?cod=" & mCodiceCliente & "&username=" & pProprietario.UtenteOnline & "&password=" & pProprietario.PasswordOnline)
+            Assert.Contains(pProprietario.RagioneSociale, sPagina)
+            vClient.Headers(HttpRequestHeader.ContentType) = "application/x-www-form-urlencoded"
+            vClient.UploadString(mIndirizzo & "/sito/modifica.php?cod_cliente=" & mCodiceCliente & "&username=" & pProprietario.UtenteOnline & "&password=" & pProprietario.PasswordOnline, pCampi)
+        End Using
+    End Sub
+
+#Region "Sito condominiale (J26)"
+
+    <Fact>
+    Public Sub IlCondominioVaSulSitoELaModificaDelCondominoTornaDaApprovareEApprovataSiApplica()
+        Dim vDati = NuovoCondominio(True, "Rossi", "Bianchi")
+        ' The licence check (ONL) refuses in demo: the job is tried from behind it.
+        Assert.False(MainGecoonline.VerificaServizio(Nothing, False))
+
+        Assert.True(MainGecoonline.InviaRicevi.Sincronizza_InviaDati(Solo(vDati.Condominio)), Testi(MainGecoonline.LOG))
+        ModificaDalSito(vDati.Proprietari(1), "Note=Nuovo+telefono+333&Indirizzo_Postale=Via+Po+2")
+
+        Assert.True(MainGecoonline.InviaRicevi.Sincronizza_ScaricaDatiModificati(True, False), Testi(MainGecoonline.LOG))
+        Dim vRicevuti As CGecoonline_DatiRicevuti = MainGecoonline.InviaRicevi.DatiRicevuti
+        Assert.Equal(1, vRicevuti.DaApprovare.Count)
+        Dim vDato As CGecoonline_DatoRicevuto = vRicevuti.DaApprovare(0)
+        Assert.Equal(vDati.Proprietari(1).Id, vDato.IdOggetto)
+        Assert.Equal(eGecoonline_DatiRicevuti_Operazione.Modifica, vDato.TipoOperazione)
+
+        Assert.Equal(1, vRicevuti.ApprovaDatiRicevuti(vRicevuti.DaApprovare, True).Count)
+        Dim vLetto As CAnagrafica = MainDB.CaricaOggettoDaCampoNumerico(GetType(CAnagrafica), "Id", vDati.Proprietari(1).Id, True)
+        Assert.Equal("Nuovo telefono 333", vLetto.getCampo("Note").AsString)
+        Assert.Equal("Via Po 2", vLetto.getCampo("Indirizzo_Postale").AsString)
+
+        ' The site now lists it among the approved ones and no longer among those to approve.
+        Assert.True(MainGecoonline.InviaRicevi.Sincronizza_ScaricaDatiModificati(True, True))
+        Assert.Equal(0, vRicevuti.DaApprovare.Count)
+        Assert.Equal(1, vRicevuti.GiàApprovati.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AlSitoVannoSoloGliEserciziPubblicatiEOgniCondominoUnaVoltaConIlSuoUtente()
+        Dim vPubblicato = NuovoCondominio(True, "Verdi", "Neri")
+        Dim vNonPubblicato = NuovoCondominio(False, "Gialli")
+        Dim vCondomini As CPerCollection = Solo(vPubblicato.Condominio)
+        vCondomini.AggiungiNuovo(vNonPubblicato.Condominio)
+
+        Dim vInviati As JArray = CType(MainGecoonline.InviaRicevi.CreaDatiDaInviare(vCondomini)("condomini"), JArray)
+        Assert.Equal(1, vInviati.Count)
+        Assert.Equal(vPubblicato.Condominio.Id, CInt(vInviati(0)("id")))
+        Dim vAnagrafiche As JArray = CType(vInviati(0)("anagrafiche"), JArray)
+        Assert.Equal(vPubblicato.Proprietari.Select(Function(p) p.Id).OrderBy(Function(i) i), vAnagrafiche.Select(Function(a) CInt(a("id"))).OrderBy(Function(i) i))
+        Dim vVerdi As JToken = vAnagrafiche.Where(Function(a) CInt(a("id")) = vPubblicato.Proprietari(0).Id).Single()
+        Assert.Equal(vPubblicato.Proprietari(0).UtenteOnline, CStr(vVerdi("utente_online")))
+        Assert.Equal(vPubblicato.Esercizio.Id, CInt(vVerdi("id_esercizio")))
+    End Sub
+
+    <Fact>
+    Public Sub UnDatoRicevutoSiLeggeDalSuoJSONConTipoOperazioneEAllegato()
+        Dim vJ As JObject = JObject.Parse("{""id"":""7"",""tipo"":""Download_Allegato_Generico"",""operazione"":""Inserimento"",""id_oggetto"":0," &
+                                          """tipo_padre"":""Unità Immobiliare"",""id_padre"":12,""descrizione"":""Foto guasto"",""data"":""2041-03-05T10:20:00""," &
+                                          """nome_file"":""guasto.jpg"",""id_allegato"":""a-99"",""dati"":{""Note"":""x""}}")
+        Dim vDato As CGecoonline_DatoRicevuto = CGecoonline_InviaRicevi.CreaDatoRicevuto(vJ, False)
+        Dim vAllegato = Assert.IsType(Of CGecoonline_DatoRicevuto_AllegatoGenerico)(vDato)
+        Assert.Equal("a-99", vAllegato.IdAllegatoWeb)
+        Assert.Equal("guasto.jpg", vAllegato.NomeFile)
+        Assert.Equal(eGecoonline_DatiRicevuti_Operazione.Inserimento, vDato.TipoOperazione)
+        Assert.Equal(eGecoonline_TipoDatoParser.Unità_Immobiliare, vDato.TipoPadre)
+        Assert.Equal(12, vDato.IdPadre)
+        Assert.Equal(New Date(2041, 3, 5, 10, 20, 0), vDato.Data)
+        Assert.Equal("{""Note"":""x""}", vDato.Dati)
+        Assert.False(vDato.Approvato)
+
+        ' Unknown names fall back to "not defined".
+        Dim vIgnoto As CGecoonline_DatoRicevuto = CGecoonline_InviaRicevi.CreaDatoRicevuto(JObject.Parse("{""id"":""8"",""tipo"":""Boh"",""operazione"":""Rifai""}"), True)
+        Assert.Equal(eGecoonline_DatiRicevuti_Operazione.NonDefinita, vIgnoto.TipoOperazione)
+        Assert.True(vIgnoto.Approvato)
+    End Sub
+
+    <Fact>
+    Public Sub IlSitoIrraggiungibileORifiutanteÈRiportatoNelLogEFermaLInvio()
+        Dim vDati = NuovoCondominio(True, "Blu")
+        Dim sPortaChiusa As String
+        Dim vAscolto As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        vAscolto.Start()
+        sPortaChiusa = CType(vAscolto.LocalEndpoint, IPEndPoint).Port.ToString
+        vAscolto.Stop()
+        gConfigurazioneVersione.File.URL_SitoOnlineCondominio = "127.0.0.1:" & sPortaChiusa & "/sito"
+        Assert.False(MainGecoonline.InviaRicevi.Sincronizza_InviaDati(Solo(vDati.Condominio)))
+        Assert.Contains("Impossibile collegarsi al sito http://127.0.0.1:" & sPortaChiusa & "/sito", Testi(MainGecoonline.LOG))
+
+        ' A site that answers with a refusal: its text is reported.
+        MainGecoonline.LOG.Clear()
+        MainInstaller.AnagraficaStudio.CodiceCliente = ""
+        gConfigurazioneVersione.File.URL_SitoOnlineCondominio = mIndirizzo & "/sito"
+        Assert.False(MainGecoonline.InviaRicevi.Sincronizza_ScaricaDatiModificati(True, False))
+        Assert.Contains("Il sito ha risposto: Codice cliente mancante", Testi(MainGecoonline.LOG))
+    End Sub
+
+#End Region
+
+#Region "Postalizzazione (J25)"
+
+    ''' <summary>
+    ''' A letter flow of the condominium: one document for its owners, each at his postal address, on a postal licence
+    ''' whose REST server is the stand-in.
+    ''' </summary>
+    Private Shared Function NuovoIndirizzo(pIndirizzi As CPerCollection, pCivico As String) As CIndirizzo
+        Dim vIndirizzo As CIndirizzo = pIndirizzi.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+        vIndirizzo.Indirizzo = "Via Roma"
+        vIndirizzo.NumeroCivico = pCivico
+        vIndirizzo.CAP = "20100"
+        vIndirizzo.Comune = "Milano"
+        vIndirizzo.Provincia = "MI"
+        Return vIndirizzo
+    End Function
+
+    Private Function NuovoFlussoLettera(pDati As (Condominio As CCondominio, Esercizio As CEsercizio, Proprietari As List(Of CAnagrafica)), pFile As String) As CMultidialogo_Flusso
+        ' The kinds of flow, as the program's patches create them at installation.
+        CatalogoGlobale_Crea("MD_Tipo_Flusso", "POSTA", "Posta tradizionale", True, Nothing, True, False, "sendposta", "", 0, False)
+        CatalogoGlobale_Crea("MD_Tipo_Flusso", "EMAIL", "Email semplice", True, Nothing, True, False, "sendemail", "", 0, False)
+        CatalogoGlobale_Crea("MD_Tipo_Flusso", "SMS", "SMS", True, Nothing, True, False, "sendsms", "", 0, False)
+        Dim vLicenza As New CMultidialogo_Licenza
+        vLicenza.GestoreDb = MainDB
+        vLicenza.LinkFornitoreServizio = MainPostalizzazione.GetCatalogoFornitoreServizioMD
+        vLicenza.Utente = "studio" & mCodiceCliente
+        vLicenza.Password = "segreta"
+        vLicenza.HostAPI = mIndirizzo & "/md"
+        vLicenza.CartellaArchivio = Path.Combine(mServer.CartellaDati, "archivio")
+        NuovoIndirizzo(pDati.Condominio.Indirizzi, "100")
+        Assert.Equal(SqlRisultato.srOk, pDati.Condominio.Persisti(True, True))
+        Dim vFlusso As New CMultidialogo_Flusso
+        vFlusso.GestoreDb = MainDB
+        vFlusso.SetId(Math.Abs(Guid.NewGuid.GetHashCode) Mod 1000000 + 1)
+        vFlusso.LinkLicenza = vLicenza
+        vFlusso.LinkEsercizio = pDati.Esercizio
+        vFlusso.LinkTipoSpecifico = MainPostalizzazione.GetCatalogoTipoInvio(eMD_TipoInvio.Posta)
+        vFlusso.DataCreazione = Today
+        Dim vGruppo As CMultidialogo_OggettiDestinatari = vFlusso.OggettiDestinatari.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+        vGruppo.TipoOggetti = eMD_TipoOggetti.Allegati
+        Dim vDocumento As CMultidialogo_Oggetto = vGruppo.Oggetti.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+        vDocumento.Percorso = pFile
+        Dim iCivico As Integer = 1
+        For Each vProprietario As CAnagrafica In pDati.Proprietari
+            Dim vIndirizzo As CIndirizzo = NuovoIndirizzo(vProprietario.Indirizzi, CStr(iCivico))
+            Assert.Equal(SqlRisultato.srOk, vProprietario.Persisti(True, True))
+            iCivico += 1
+            Dim vDestinatario As CMultidialogo_Destinatario = vGruppo.Destinatari.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+            vDestinatario.LinkAnagrafica = vProprietario
+            vDestinatario.LinkTipoInvio = MainPostalizzazione.GetCatalogoTipoInvio(eMD_TipoInvio.Posta)
+            vDestinatario.LinkIndirizzo = vIndirizzo
+        Next
+        Return vFlusso
+    End Function
+
+    Private Shared Function Attendi(Of T)(pCompito As Task(Of T)) As T
+        Dim vLimite As Date = Now.AddSeconds(60)
+        Do Until pCompito.IsCompleted OrElse Now > vLimite
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Assert.True(pCompito.IsCompleted, "Operazione non terminata")
+        Return pCompito.Result
+    End Function
+
+    <Fact>
+    Public Sub LaLetteraADueCondominiÈSpeditaConIndirizzoEDocumentoPerCiascuno()
+        Dim vDati = NuovoCondominio(True, "Gallo", "Conti")
+        Dim sFile As String = Path.Combine(mServer.CartellaDati, "Convocazione assemblea.pdf")
+        File.WriteAllText(sFile, "%PDF-1.4 convocazione")
+        Dim vFlusso As CMultidialogo_Flusso = NuovoFlussoLettera(vDati, sFile)
+        Dim vInvio As New CMD_Invio
+        vInvio.Inizializza(vFlusso)
+
+        ' What is sent: the document once, and for each owner his name, address and the document he gets.
+        Dim vCoda As RestMultidialogoClient.MD_Dto.MD_PostQueueDto = vInvio.CreaCoda(eMD_TipoInvio.Posta, vFlusso.GetDestinatari(Nothing, eMD_TipoInvio.Posta, eMD_TipoOggetti.NonDefinito, ""))
+        Assert.Equal("letter", vCoda.data.attributes.channel)
+        Assert.Equal({"Convocazione assemblea.pdf"}, vCoda.data.attributes.documents.Select(Function(d) d.fileName).ToArray)
+        Assert.Equal(vDati.Proprietari.Select(Function(p) p.RagioneSociale).ToArray, vCoda.data.attributes.recipients.Select(Function(r) r.label).ToArray)
+        Assert.Equal({"Via Roma 1", "Via Roma 2"}, vCoda.data.attributes.recipients.Select(Function(r) r.address).ToArray)
+        Assert.All(vCoda.data.attributes.recipients, Sub(r)
+                                                         Assert.Equal({"Convocazione assemblea.pdf"}, r.documents.ToArray)
+                                                         Assert.Equal("20100", r.zip)
+                                                         Assert.Equal("IT", r.country)
+                                                     End Sub)
+
+        ' Without the credit confirmed nothing leaves; with it the letter is accepted and its code kept in the flow.
+        Assert.False(Attendi(vInvio.InviaFlusso()))
+        vInvio.CreditoAutorizzato = True
+        Using vChiudi As New ChiudiFinestre
+            Assert.True(Attendi(vInvio.InviaFlusso()), String.Join(" / ", vChiudi.Elenco) & vInvio.UltimaRispostaAPI)
+        End Using
+        Assert.NotEqual("", vFlusso.SendCodePosta)
+        Assert.Equal(vFlusso.SendCodePosta, vFlusso.SendCode)
+        Assert.True(File.Exists(Path.Combine(mServer.CartellaDati, "md", vFlusso.LinkLicenza.Utente, vFlusso.SendCodePosta & ".json")))
+    End Sub
+
+    <Fact>
+    Public Sub UnDestinatarioSenzaIndirizzoFermaLaCodaEIlServizioIrraggiungibileÈNelLog()
+        Dim vDati = NuovoCondominio(True, "Riva")
+        Dim sFile As String = Path.Combine(mServer.CartellaDati, "Avviso.pdf")
+        File.WriteAllText(sFile, "%PDF-1.4 avviso")
+        Dim vFlusso As CMultidialogo_Flusso = NuovoFlussoLettera(vDati, sFile)
+        Dim vInvio As New CMD_Invio
+        vInvio.Inizializza(vFlusso)
+        vInvio.CreditoAutorizzato = True
+
+        vFlusso.LinkLicenza.HostAPI = "http://127.0.0.1:" & PortaLibera() & "/md"
+        Using vChiudi As New ChiudiFinestre
+            Assert.False(Attendi(vInvio.InviaFlusso()))
+            ' The sending window then closes the sending, showing its log.
+            vInvio.TerminaInviaFlusso(False)
+            Threading.Thread.Sleep(600)
+            Assert.Contains(vChiudi.Elenco, Function(t) t.StartsWith("INVIO FLUSSO") AndAlso t.Contains("Impossibile collegarsi a " & vFlusso.LinkLicenza.HostAPI))
+        End Using
+        Assert.Equal("", vFlusso.SendCodePosta)
+
+        CType(CType(vFlusso.OggettiDestinatari(0), CMultidialogo_OggettiDestinatari).Destinatari(0), CMultidialogo_Destinatario).LinkIndirizzo = Nothing
+        Assert.Null(vInvio.CreaCoda(eMD_TipoInvio.Posta, vFlusso.GetDestinatari(Nothing, eMD_TipoInvio.Posta, eMD_TipoOggetti.NonDefinito, "")))
+    End Sub
+
+#End Region
+
+#Region "DURC"
+
+    ''' <summary>A new company fiscal code (11 digits, the last the check digit).</summary>
+    Private Shared Function NuovaPartitaIva() As String
+        Dim sCifre As String = (Math.Abs(Guid.NewGuid.GetHashCode) Mod 1000000000).ToString("D9")
+        sCifre = "1" & sCifre
+        Dim iSomma As Integer = 0
+        For i As Integer = 0 To 9
+            Dim iCifra As Integer = AscW(sCifre(i)) - 48
+            If i Mod 2 = 1 Then
+                iCifra *= 2
+                If iCifra > 9 Then iCifra -= 9
+            End If
+            iSomma += iCifra
+        Next
+        Return sCifre & ((10 - iSomma Mod 10) Mod 10).ToString
+    End Function
+
+    ''' <summary>A supplier with that fiscal code.</summary>
+    Private Function NuovoFornitore(pCF As String) As CAnagrafica
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim vFornitore As New CAnagrafica
+        vFornitore.GestoreDb = MainDB
+        vFornitore.RagioneSociale = "Impresa Edile " & pCF
+        vFornitore.Fornitore = True
+        vFornitore.CodiceFiscale = pCF
+        Assert.Equal(SqlRisultato.srOk, vFornitore.Persisti(True, False))
+        Return vFornitore
+    End Function
+
+    Private Shared Function Richieste(ParamArray pFornitori() As CAnagrafica) As CPerCollection
+        Dim vRichieste As New CPerCollection(GetType(CDURC_Richiesta), Nothing, Nothing)
+        For Each vFornitore As CAnagrafica In pFornitori
+            Dim vRichiesta As CDURC_Richiesta = vRichieste.AggiungiNuovo()
+            vRichiesta.LinkFornitore = vFornitore
+            vRichiesta.CF = vFornitore.CodiceFiscale
+        Next
+        Return vRichieste
+    End Function
+
+    Private Shared Sub PreparaDURC()
+        ' What a user sets once: the request timeout (seconds) and the attachment type of the certificates.
+        Dim vTimeout As CParametroSistema = GetParametroProgramma("DURC", "Timeout")
+        vTimeout.ValoreNumerico = 30
+        vTimeout.Persisti()
+        CatalogoGlobale_Crea("TipiAllegato", "DURC", "DURC", True, Nothing, False, False, "DURC")
+        MainGestoreServizi.LOG.Clear()
+    End Sub
+
+    ''' <summary>Runs the download as the menu does, on this thread, pumping its window messages until it ends.</summary>
+    Private Shared Function Scarica(pRichieste As CPerCollection) As Boolean
+        ' Mono's forms context posts to the thread of the first control the test process made, which an earlier test
+        ' may have left: the download's continuations (after its waiting window) run on the pool instead.
+        Dim vContesto As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+        Dim vCompito As Task(Of Boolean)
+        Try
+            vCompito = DUCR_Scarica(pRichieste, New CPerCollection(GetType(CDURC_Richiesta), Nothing, Nothing))
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(vContesto)
+            WindowsFormsSynchronizationContext.AutoInstall = True
+        End Try
+        Dim vLimite As Date = Now.AddSeconds(60)
+        Do Until vCompito.IsCompleted OrElse Now > vLimite
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Assert.True(vCompito.IsCompleted, "Download DURC non terminato")
+        Return vCompito.Result
+    End Function
+
+    <Fact>
+    Public Sub IlDURCRichiestoPerUnFornitoreÈPrimaAccettatoPoiScaricatoEAllegatoConLaScadenza()
+        PreparaDURC()
+        Dim vFornitore As CAnagrafica = NuovoFornitore(NuovaPartitaIva())
+        ' The licence check (DURC) refuses in demo: the job is tried from behind it.
+        Assert.False(MainGestoreServizi.PuòUsareServizioSuQuestaPostazione(True, "DURC", False))
+
+        Using vChiudi As New ChiudiFinestre
+            Assert.True(Scarica(Richieste(vFornitore)))
+            Assert.Contains(vFornitore.CodiceFiscale & ": la richiesta è stata accetta ma non ancora elaborata", Testi(MainGestoreServizi.LOG))
+
+            MainGestoreServizi.LOG.Clear()
+            Assert.True(Scarica(Richieste(vFornitore)))
+            Assert.Contains(vFornitore.CodiceFiscale & " - " & vFornitore.RagioneSociale & ": DURC aggiornato con successo", Testi(MainGestoreServizi.LOG))
+            Threading.Thread.Sleep(600)
+            Assert.Contains(vChiudi.Elenco, Function(t) t.StartsWith("DOWNLOAD DURC") AndAlso t.Contains("Operazione completata con successo"))
+        End Using
+
+        Dim vLetto As CAnagrafica = MainDB.CaricaOggettoDaCampoNumerico(GetType(CAnagrafica), "Id", vFornitore.Id, True)
+        Assert.Equal(Today.AddDays(120), vLetto.DataScadenzaDURC)
+        Assert.Equal(eStatoDURC.Ok, DURC_GetStato(vLetto))
+        Assert.Equal("DURC valido fino al " & FormattaData(Today.AddDays(120), eTipoFormatoData.eTFD_Italiano), DURC_GetTooltip(DURC_GetStato(vLetto), vLetto.DataScadenzaDURC))
+        Dim vAllegato As CAllegato = vLetto.Allegati.Cast(Of CAllegato).Where(Function(a) a.IdEsterno.StartsWith("DURC_" & vFornitore.CodiceFiscale)).Single()
+        Assert.StartsWith("%PDF", IO.File.ReadAllText(vAllegato.Percorso))
+    End Sub
+
+    <Fact>
+    Public Sub IlDURCScadutoONonDisponibileÈSegnalatoEIlServizioIrraggiungibileÈUnErrore()
+        PreparaDURC()
+        Dim vScaduto As CAnagrafica = NuovoFornitore(NuovaPartitaIva())
+        Dim vNonDisponibile As CAnagrafica = NuovoFornitore(NuovaPartitaIva())
+        ' The DURC office's state of these two codes: one certificate already expired, one not to be had.
+        Dim sCartella As String = Path.Combine(mServer.CartellaDati, "durc")
+        Directory.CreateDirectory(sCartella)
+        File.WriteAllText(Path.Combine(sCartella, "richieste.json"), "{""" & vScaduto.CodiceFiscale & """:""2040-01-01""}")
+        File.WriteAllText(Path.Combine(sCartella, vScaduto.CodiceFiscale & ".scadenza"), Today.AddDays(-3).ToString("yyyy-MM-dd"))
+        File.WriteAllText(Path.Combine(sCartella, "non_disponibili.txt"), vNonDisponibile.CodiceFiscale)
+
+        Using vChiudi As New ChiudiFinestre
+            Assert.True(Scarica(Richieste(vScaduto, vNonDisponibile)))
+            Dim sLog As String = Testi(MainGestoreServizi.LOG)
+            Assert.Contains(" - N.B. il DURC è scaduto il " & FormattaData(Today.AddDays(-3), eTipoFormatoData.eTFD_Italiano), sLog)
+            Assert.Contains(vNonDisponibile.CodiceFiscale & ": DURC non disponibile", sLog)
+            Assert.StartsWith("Sono presenti anomalie", sLog)
+            Dim vLetto As CAnagrafica = MainDB.CaricaOggettoDaCampoNumerico(GetType(CAnagrafica), "Id", vScaduto.Id, True)
+            Assert.Equal(eStatoDURC.Scaduto, DURC_GetStato(vLetto))
+
+            ' The service down: the transport error is reported as an error of the download.
+            MainGestoreServizi.LOG.Clear()
+            gConfigurazioneVersione.File.URL_Durc = "localhost:" & PortaLibera() & "/durc"
+            Assert.True(Scarica(Richieste(vScaduto)))
+            Assert.StartsWith("Sono presenti errori nel dowload dei DURC", Testi(MainGestoreServizi.LOG))
+        End Using
+    End Sub
+
+#End Region
+
+End Class
