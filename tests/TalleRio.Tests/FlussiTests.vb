@@ -183,17 +183,34 @@ Public Class FlussiTests
         Implements IDisposable
         Private ReadOnly fTimer As New System.Windows.Forms.Timer With {.Interval = 150}
         Public ReadOnly Viste As New List(Of String)
-        Public Sub New(pRispostaDomande As System.Windows.Forms.DialogResult)
+        Private ReadOnly fPremuti As New HashSet(Of System.Windows.Forms.Form)
+        ''' <param name="pPulsante">A window with a button of this text has that button pressed instead.</param>
+        Public Sub New(pRispostaDomande As System.Windows.Forms.DialogResult, Optional pPulsante As String = Nothing)
             AddHandler fTimer.Tick, Sub()
                                         For Each lForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
                                             If Not lForm.Modal Then Continue For
                                             Viste.Add(lForm.Text & ": " & String.Join(" ", Testi(lForm.Controls)))
+                                            Dim lPulsante As System.Windows.Forms.Button = Pulsante(lForm.Controls, pPulsante)
+                                            If lPulsante IsNot Nothing Then
+                                                ' Pressed once: the job it starts may open other windows meanwhile.
+                                                If fPremuti.Add(lForm) Then lForm.BeginInvoke(New Action(AddressOf lPulsante.PerformClick))
+                                                Continue For
+                                            End If
                                             Dim lDomanda As Boolean = lForm.Controls.Cast(Of System.Windows.Forms.Control).Any(Function(c) TypeOf c Is System.Windows.Forms.Button AndAlso (c.Text.Replace("&", "") = "Sì" OrElse c.Text.Replace("&", "") = "Yes"))
                                             lForm.DialogResult = If(lDomanda, pRispostaDomande, System.Windows.Forms.DialogResult.OK)
                                         Next
                                     End Sub
             fTimer.Start()
         End Sub
+        Private Shared Function Pulsante(pControlli As System.Windows.Forms.Control.ControlCollection, pTesto As String) As System.Windows.Forms.Button
+            If pTesto Is Nothing Then Return Nothing
+            For Each c As System.Windows.Forms.Control In pControlli
+                If TypeOf c Is System.Windows.Forms.Button AndAlso c.Visible AndAlso c.Text = pTesto Then Return CType(c, System.Windows.Forms.Button)
+                Dim lDentro As System.Windows.Forms.Button = Pulsante(c.Controls, pTesto)
+                If lDentro IsNot Nothing Then Return lDentro
+            Next
+            Return Nothing
+        End Function
         ''' <summary>The texts of the controls, inner ones and list rows included.</summary>
         Private Shared Function Testi(pControlli As System.Windows.Forms.Control.ControlCollection) As IEnumerable(Of String)
             Dim lRis As New List(Of String)
@@ -508,18 +525,167 @@ Public Class FlussiTests
             Assert.All(lFatture, Sub(f) Assert.Equal(eFattureTelematiche_Stato.NessunErrore, f.Stato))
             Assert.All(lFatture, Sub(f) Assert.Equal(lEsercizio.LinkCondominio.Id, f.LinkCondominio.Id))
 
-            ' The selection list (ApriSelezioneFattureDaElaborare) with every document chosen, then posting.
-            Dim lElaborate As New List(Of CFattureTelematiche_Fattura)
-            For Each lFattura As CFattureTelematiche_Fattura In lFatture
-                Assert.True(lFattura.DatoElaborabile)
-                lGestore.CreaImpostazioneDaFattura(lFattura)
-                lFattura.CreaRipartizioneDaDettagli(lFattura.LinkDistribuzioneSpesa_Condominiale, True)
-                lGestore.FattureDaElaborare.AggiungiNuovo(lFattura)
-            Next
-            Assert.True(lGestore.ElaboraDatiSelezionati(lElaborate), TestoLog(lGestore.LOG))
+            ' As IAF_Scarica goes on: the state of the documents (accepted), then the selection list
+            ' (ApriSelezioneFattureDaElaborare) with both documents ticked, and its "Registra" posts them.
+            Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.Yes, "Registra")
+                Assert.True(lGestore.MostraStatoFattureDisponibili(""))
+                lGestore.ApriSelezioneFattureDaElaborare("", True)
+                Assert.Contains(lRisposte.Viste, Function(v) v.StartsWith("Documenti da registrare: "))
+            End Using
+            Assert.All(lFatture, Sub(f) Assert.True(f.Seleziona))
             Dim lImporti = MainDB.LeggiDaSqlConParametri("SELECT string_agg(importo::text, ';' ORDER BY importo) FROM registrazionicontabili WHERE id_esercizio = @p0", lEsercizio.Id)
             Assert.Equal("122.00;305.00", CStr(lImporti))
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' J24 bank reporting, collections of Freccia slips (Flussi telematici > Rendicontazione RH, "Incassa Freccia",
+    ''' IncassaFreccia then IncassaBollettini): a ZT movement whose payment code is the code of a saved slip for an
+    ''' owner's instalment becomes, once confirmed, the collection of that instalment; the instalment is then paid.
+    ''' </summary>
+    <Fact>
+    Public Sub LaRendicontazioneRHDiUnBollettinoFrecciaIncassaLaRataDelBollettino()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCartella As String = CartellaProva()
+        Dim lEsercizio As CEsercizio = NuovoCondominio("RF1", "90012345691", 2047)
+        Dim lCondominio As CCondominio = lEsercizio.LinkCondominio
+        ' One unit of 1000 millesimi owned by Verdi, a budget of 720.00 and two instalments of 50%.
+        Dim lTabella As CTabellaMillesimale = AnagraficaTests.NuovaTabella(lEsercizio)
+        Assert.Equal(SqlRisultato.srOk, lTabella.Persisti(True, False))
+        Dim lEdificio As New CEdificio With {.Nome = "Edificio RF1", .LinkCondominio = lCondominio}
+        lEdificio.GestoreDb = MainDB
+        Assert.Equal(SqlRisultato.srOk, lEdificio.Persisti(True, False))
+        Dim lScala As New CScala With {.Nome = "Scala RF1", .LinkEdificio = lEdificio}
+        lScala.GestoreDb = MainDB
+        Assert.Equal(SqlRisultato.srOk, lScala.Persisti(True, False))
+        Dim lVerdi As CAnagrafica = NuovoFornitore("Verdi Luigi RF1", "")
+        Dim lUI As New CUnitàImmobiliare With {.Nome = "Int. 1", .AggiornaNome = False, .LinkScala = lScala}
+        lUI.GestoreDb = MainDB
+        Dim lPonte As CPonteQuotaUI = lUI.QuotePonte.AggiungiNuovo()
+        lPonte.LinkAnagrafica = lVerdi
+        lPonte.LinkTipoRuolo = AnagraficaTests.Ruolo("PR", "Proprietario")
+        lPonte.Percentuale = 100
+        lPonte.PercentualeCatastale = 100
+        lPonte.DataInizio = New Date(2000, 1, 1)
+        Assert.Equal(SqlRisultato.srOk, lUI.Persisti(True, True))
+        AnagraficaTests.AggiungiMillesimi(lTabella, lUI, 1000.0, lEsercizio.DataInizio, lEsercizio.DataFine, "PR", 100)
+        Assert.Equal(SqlRisultato.srOk, lTabella.Persisti(True, True))
+        lEsercizio.ImportaQuotePersona(Nothing)
+        Assert.Equal(SqlRisultato.srOk, lEsercizio.Persisti(True, True))
+        Dim lQuota As CQuotaPersona = Assert.Single(lEsercizio.QuotePersona.Validi(True).Cast(Of CQuotaPersona))
+        Dim lCapitolo As CCapitolo = lTabella.CreaCapitolo()
+        lCapitolo.GestoreDb = MainDB
+        Assert.Equal(SqlRisultato.srOk, lCapitolo.Persisti(True, False))
+        Dim lSotto As CSottocapitolo = lCapitolo.Sottocapitoli.AggiungiNuovo()
+        lSotto.LinkEsercizio = lEsercizio
+        lSotto.LinkTabellaMillesimale = lTabella
+        lSotto.Codice = "A01"
+        lSotto.Descrizione = "Pulizia scale"
+        lSotto.ImportoPreventivo = 720.0
+        Assert.Equal(SqlRisultato.srOk, lCapitolo.Persisti(True, True))
+        Dim lGruppo As New CGruppoRate
+        lGruppo.GestoreDb = MainDB
+        lGruppo.LinkEsercizio = lEsercizio
+        For Each s In {(1, New Date(2047, 3, 1)), (2, New Date(2047, 9, 1))}
+            Dim lScadenza As CGruppoRate_Scadenza = lGruppo.Scadenze.AggiungiNuovo()
+            lScadenza.Tipo = eTipoScadenzaRata.eTSR_Normale
+            lScadenza.Numero = s.Item1
+            lScadenza.Data = s.Item2
+            lScadenza.Percentuale = 50
+            lScadenza.Causale = "Rata " & s.Item1
+        Next
+        lGruppo.CalcolaRate(Nothing, Nothing, eTipoSpalmaImportoSuRate.eTSISR_Equamente)
+        Assert.Equal(SqlRisultato.srOk, lGruppo.Persisti(True, True))
+        Dim lRata As CRata = lGruppo.GetRate(False).Cast(Of CRata).First(Function(r) r.Numero = 1)
+        ' The Freccia slip printed for the first instalment (360.00).
+        Dim lCodice As String = "8864" & (Now.Ticks Mod 1000000).ToString("000000")
+        Dim lBollettino As New CBarCodeRata
+        lBollettino.GestoreDb = MainDB
+        lBollettino.Inizializza(lVerdi, lCondominio, lRata.Importo, New Date(2047, 2, 20), Now, Nothing, Nothing, lCodice, lRata.Data, "Rata 1")
+        Dim lRiga As CBarCodeRata_Dettaglio = lBollettino.Dettagli.AggiungiNuovo()
+        lRiga.Inizializza(lGruppo, lQuota, lRata.Importo, lRata.Codice, lRata.Data, "Rata 1", lRata)
+        Assert.Equal(SqlRisultato.srOk, lBollettino.Persisti(True, True))
+
+        ' The condominium's account (bank 03104, branch 77001, SIA R7F1S), where the report comes from.
+        Dim lConto As CContoCorrente = NuovoConto("03104", "77001", "000000770011", "IT15Q0310477001000000770011", "Condominio RF1")
+        lConto.CodiceSIA = "R7F1S"
+        Assert.Equal(SqlRisultato.srOk, lConto.LinkFiliale.Persisti(True, False))
+        Assert.Equal(SqlRisultato.srOk, lConto.Persisti(True, False))
+        Dim lContoCondominio As New CPonteCondominioConto With {.LinkCondominio = lCondominio, .LinkConto = lConto}
+        lContoCondominio.GestoreDb = MainDB
+        Assert.Equal(SqlRisultato.srOk, lContoCondominio.Persisti(True, False))
+        ' The CBI causal of Freccia collections, as the installer's catalogue holds it (the test archive stops before it).
+        CatalogoGlobale_Crea("CausaliCBI", "ZT", "Incasso bollettino Freccia", True, Nothing, True, False, "ZT")
+        ' The bank's report: one credit of 360,00 with causal ZT, value and operation date 05/03/47, the slip's code.
+        Dim lFile As String = Path.Combine(lCartella, "rh_freccia.txt")
+        File.WriteAllText(lFile, String.Join(vbCrLf, {Record(" RH03104R7F1S050347RH0002"),
+                                                      Record(" 610000001".PadRight(51) & "Q".PadRight(6) & "77001" & "000000770011"),
+                                                      Record(" 620000001001050347050347C000000000360,00ZT"),
+                                                      Record(" 630000001001ID1" & lCodice),
+                                                      Record(" EF03104R7F1S050347RH0002")}) & vbCrLf)
+        Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.Yes)
+            Dim lFlusso As New CFlussoTelematicoRendicontazioneRH
+            Assert.True(lFlusso.ImportaFlusso(lFile, False, True), TestoLog(lFlusso.LOG))
+            Dim lMovimenti As New CPerCollection(GetType(CFlussoTelematico_Disposizione))
+            For Each lDisp As CFlussoTelematico_Disposizione In lFlusso.GetDisposizioni()
+                lMovimenti.AggiungiNuovo(lDisp, -1, Nothing, True, Nothing, True)
+            Next
+            Assert.True(lFlusso.IncassaFreccia(lMovimenti), TestoLog(lFlusso.LOG) & " / " & String.Join(" / ", lRisposte.Viste))
+        End Using
+        Assert.Equal(360D, lRata.Versato)
+    End Sub
+
+    ''' <summary>
+    ''' J24 F24 telematic file (Modelli F24 telematici, CFlussoF24): the delegation of an F24 for withholdings paid from
+    ''' the condominium's account is the CBI record 10 (taxpayer, date, balance in cents), one record 40/01 per tax line
+    ''' (code, month, year, debit and credit in cents) and the record 50/01 of the debited account, 120 characters each;
+    ''' the balance is the debits less the credits offset. For the revenue agency file the same delegation is one V
+    ''' record of 1900 characters.
+    ''' </summary>
+    <Fact>
+    Public Sub LaDelegaF24DiventaIRecordCBI1040E50ConIlSaldoInCentesimi()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCondominio As CCondominio = NuovoCondominio("F24", "90012345691", 2047).LinkCondominio
+        ' The debited account, saved as the F24 window links it.
+        Dim lConto As CContoCorrente = NuovoConto("05428", "11101", "000000123456", "IT60X0542811101000000123456", "Condominio F24")
+        Assert.Equal(SqlRisultato.srOk, lConto.LinkFiliale.Persisti(True, False))
+        Assert.Equal(SqlRisultato.srOk, lConto.Persisti(True, False))
+        Dim lPonte As New CPonteCondominioConto With {.LinkCondominio = lCondominio, .LinkConto = lConto}
+        lPonte.GestoreDb = MainDB
+        Assert.Equal(SqlRisultato.srOk, lPonte.Persisti(True, False))
+        Dim lF24 As New CF24 With {.LinkCondominio = lCondominio, .LinkPonteCC = lPonte, .DataVersamento = New Date(2047, 4, 16)}
+        Dim lTributo As CCatalogo = CatalogoGlobale_Crea("CodiciTributoF24", "1040", "Ritenute su redditi di lavoro autonomo", True, Nothing, True, False, "1040")
+        For Each r In {(200D, 0D), (0D, 50.5D)}
+            Dim lRiga As CF24_Erario_Dettaglio = lF24.Erario.AggiungiNuovo()
+            lRiga.LinkCodiceTributo = lTributo
+            lRiga.MeseRiferimento = 3
+            lRiga.AnnoRiferimento = 2047
+            lRiga.ImportoVersato = r.Item1
+            lRiga.ImportoCompensato = r.Item2
+        Next
+
+        lF24.GestoreDb = MainDB
+        Assert.Equal(SqlRisultato.srOk, lF24.Persisti(True, True))
+
+        Dim lDelega As New CDisposizione10_F24
+        lDelega.NumeroProgressivo = 1
+        Assert.True(lDelega.RecuperaDatiDaF24(lF24))
+        Assert.Equal(149.5D, lDelega.GetSaldo())
+        Dim lRighe As String() = lDelega.CreaTesto().Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal({" 10", " 40", " 40", " 50"}, lRighe.Select(Function(r) r.Substring(0, 3)).ToArray())
+        Assert.All(lRighe, Sub(r) Assert.True(r.Length = 120, r.Length & ": " & r))
+        Assert.Equal("0000001" & "90012345691".PadRight(16) & "160447" & "000000000014950", lRighe(0).Substring(3, 44))
+        Assert.Equal("0000001" & "01" & "1040" & "0003" & "2047" & "000000000020000" & "000000000000000", lRighe(1).Substring(3, 51))
+        Assert.Equal("000000000000000" & "000000000005050", lRighe(2).Substring(24, 30))
+        Assert.Contains("0542811101000000123456", lRighe(3))
+
+        Dim lErrore As String = ""
+        Dim lProgressivo As Integer = 1
+        Dim lV As String = lDelega.CreaTestoV(eTipoF24Entratel.Contribuente, lProgressivo, lErrore)
+        Assert.Equal("", lErrore)
+        Assert.Equal(1900, lV.Length)
+        Assert.Equal("V" & "90012345691".PadRight(16) & "00000001" & "16042047" & "000000000014950" & "IT60X0542811101000000123456", lV.Substring(0, 75))
+        Assert.Equal(2, lProgressivo)
     End Sub
 
 End Class

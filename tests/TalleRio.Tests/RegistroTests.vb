@@ -2,6 +2,8 @@
 ''' The registry jobs as the program joins them: the units of a condominium with their owners and tenants (the list of
 ''' frmUnitàImmobiliari, CUnitàImmobiliari), a millesimal table filled for the units of a year (CTabellaMillesimale) and the
 ''' meter readings of the units (CContatore_Lettura with its CContatore_Lettura_UI rows).
+''' Also: addresses and contacts linked to their record as "Id-ClassName" and the policies' patch that reads them, a new
+''' unit from a work order intervention's chooser, the notices' print into a PDF, a user without a person at start-up.
 ''' </summary>
 <Collection("Archivio")>
 Public Class RegistroTests
@@ -186,6 +188,152 @@ Public Class RegistroTests
         Dim lTabellaRiletta = DirectCast(MainDB.CreaECaricaElemento(GetType(CTabellaMillesimale), lTabella.Id, TipoCaricamentoFigli.Immediato), CTabellaMillesimale)
         Assert.Equal({lUI1.Id, lUI2.Id}, lTabellaRiletta.Millesimi.Validi(True).Cast(Of CMillesimiUI).Select(Function(m) m.LinkUI.Id).OrderBy(Function(i) i).ToArray())
         Assert.Equal(500.0, CDbl(MainDB.LeggiDaSqlConParametri("SELECT sum(Millesimi) FROM MillesimiUI WHERE Id_Tabella_Millesimale = @p0", lProprieta.Id)), 6)
+    End Sub
+
+    <Fact>
+    Public Sub UnaNuovaUnitaDalSelettoreDellInterventoSiApreSenzaScala()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lIntervento As New CSchedaLavoro_Intervento
+        lIntervento.GestoreDb = MainDB
+        ' The unit chooser of the intervention's editor (frmEditorGenerico.ScegliCollegato) and its "Nuovo".
+        Dim lCampo As CField = lIntervento.getCampo("Id_UI")
+        Dim lScelte As New CPerCollection(lCampo.ClasseElemento, lIntervento, MainDB)
+        lScelte.CaricaElementi(lCampo.ClasseElemento, "Unità immobiliare", False, TipoCaricamentoFigli.Delegato, MainDB)
+        lScelte.StatoDiRicerca = True
+        Dim lNuova As CPerElement = lScelte.AggiungiNuovo()
+        Using New ChiusuraFinestre()
+            lNuova.RichiamaModificaModale(Nothing, lScelte)
+        End Using
+        Assert.Equal(0, lNuova.Id)
+    End Sub
+
+    ''' <summary>A new address of the given type in a list of addresses (of a person, a condominium or a policy).</summary>
+    Private Shared Function NuovoIndirizzo(pIndirizzi As CPerDetails, pTipo As eTipoIndirizzo, pVia As String) As CIndirizzo
+        Dim lIndirizzo As CIndirizzo = CType(pIndirizzi.AggiungiNuovo(), CIndirizzo)
+        lIndirizzo.TipoIndirizzo = pTipo
+        lIndirizzo.Indirizzo = pVia
+        lIndirizzo.Comune = "Torino"
+        Return lIndirizzo
+    End Function
+
+    <Fact>
+    Public Sub GliIndirizziSiLeganoAllaSchedaComeIdClasseELaPatchDellePolizzeLiLegge()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCondominio As CCondominio = NuovaScala("9104").LinkEdificio.LinkCondominio
+        NuovoIndirizzo(lCondominio.Indirizzi, eTipoIndirizzo.eTI_Residenza, "Via del Condominio 1")
+        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, True))
+        Dim lPersona As New CAnagrafica With {.GestoreDb = MainDB, .Cognome = "Viola", .Nome = "Ada", .RagioneSociale = "Viola Ada"}
+        CType(lPersona.Indirizzi(0), CIndirizzo).Indirizzo = "Via della Persona 2"
+        Dim lRecapito As CRecapito = CType(lPersona.Recapiti.AggiungiNuovo(), CRecapito)
+        lRecapito.LinkTipoRecapito = MainDB.TrovaCollezioneGlobale("TipiRecapiti").TrovaIlPrimoDalValoreDelCampo("Valore", "email")
+        lRecapito.ValoreVoce = "ada.viola@example.org"
+        Assert.Equal(SqlRisultato.srOk, lPersona.Persisti(True, True))
+        ' A policy with one address of a wrong type, one with a postal address and another.
+        Dim lPolizze As New List(Of CPolizza)
+        For Each lTipi In {({eTipoIndirizzo.eTI_Domicilio}), ({eTipoIndirizzo.eTI_Postale, eTipoIndirizzo.eTI_Domicilio})}
+            Dim lPolizza As New CPolizza With {.GestoreDb = MainDB, .LinkCondominio = lCondominio, .Numero = "P" & lPolizze.Count}
+            For Each lTipo In lTipi
+                NuovoIndirizzo(lPolizza.Indirizzi, lTipo, "Via della Filiale " & CInt(lTipo))
+            Next
+            Assert.Equal(SqlRisultato.srOk, lPolizza.Persisti(True, True))
+            lPolizze.Add(lPolizza)
+        Next
+
+        ' Stored as the first commit's SQL reads them: "<id>-<class>".
+        Assert.Equal(lPersona.Id & "-CAnagrafica", CStr(MainDB.LeggiDaSqlConParametri("SELECT Id_Oggetto FROM Recapiti WHERE Id = @p0", lRecapito.Id)))
+        Assert.Equal(2, CInt(MainDB.LeggiDaSqlConParametri("SELECT count(*) FROM Indirizzi WHERE Id_Oggetto = @p0", lPolizze(1).Id & "-CPolizza")))
+        ' The postal type the patch keeps its addresses with is in the base catalogue.
+        Assert.NotNull(MainDB.TrovaCollezioneGlobale("TipiIndirizzi").TrovaIlPrimoDalValoreDelCampo("Valore", CInt(eTipoIndirizzo.eTI_Postale), False))
+
+        Assert.True(PatchEliminaIndirizziErratiPolizze(Nothing, Nothing))
+
+        ' Each record finds its own addresses and contacts again; of the policies' only the kept ones, as residence.
+        Dim lPersonaRiletta = DirectCast(MainDB.CreaECaricaElemento(GetType(CAnagrafica), lPersona.Id, TipoCaricamentoFigli.Immediato), CAnagrafica)
+        Assert.Contains("Via della Persona 2", lPersonaRiletta.Indirizzi.Cast(Of CIndirizzo).Select(Function(i) i.Indirizzo))
+        Assert.Equal({"ada.viola@example.org"}, lPersonaRiletta.Recapiti.Cast(Of CRecapito).Select(Function(r) r.ValoreVoce).ToArray())
+        Assert.Equal(lPersona.Id, CType(lPersonaRiletta.Recapiti(0), CRecapito).GetIdOggetto())
+        Dim lCondominioRiletto = DirectCast(MainDB.CreaECaricaElemento(GetType(CCondominio), lCondominio.Id, TipoCaricamentoFigli.Immediato), CCondominio)
+        Assert.Equal({"Via del Condominio 1"}, lCondominioRiletto.Indirizzi.Cast(Of CIndirizzo).Select(Function(i) i.Indirizzo).ToArray())
+        Assert.Equal(lCondominio.Id, CType(lCondominioRiletto.Indirizzi(0), CIndirizzo).LinkOggetto.Id)
+        For Each lAtteso In {(lPolizze(0), "Via della Filiale 2"), (lPolizze(1), "Via della Filiale 3")}
+            Dim lRiletta = DirectCast(MainDB.CreaECaricaElemento(GetType(CPolizza), lAtteso.Item1.Id, TipoCaricamentoFigli.Immediato), CPolizza)
+            Dim lIndirizzi = lRiletta.Indirizzi.Cast(Of CIndirizzo).ToList()
+            Assert.Equal({lAtteso.Item2}, lIndirizzi.Select(Function(i) i.Indirizzo).ToArray())
+            Assert.Equal(eTipoIndirizzo.eTI_Residenza, lIndirizzi(0).TipoIndirizzo)
+        Next
+    End Sub
+
+    ''' <summary>The notices' print form (Modelli avvisi > stampa fascicolo), which on showing presses Anteprima.</summary>
+    Private Class FascicoloDiProva
+        Inherits frmOS_ModelloAvviso_FascicoloDelibere
+
+        Protected Overrides Sub OnShown(e As EventArgs)
+            MyBase.OnShown(e)
+            CType(Me.AcceptButton, Windows.Forms.Button).PerformClick()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub IlFascicoloDelleDelibereFinisceNelPdfConIlTestoDellAvviso()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' A saved studio with its address, which heads the print and the condominiums created from now on.
+        Dim lStudioPrecedente As CAnagraficaStudio = MainInstaller.AnagraficaStudio
+        Dim lStudio As New CAnagraficaStudio With {.GestoreDb = MainDB, .RagioneSociale = "STUDIO DELLE DELIBERE"}
+        lStudio.CodiceCliente = lStudio.GetCodiceDEMO()
+        CType(lStudio.Indirizzi.AggiungiNuovo(), CIndirizzo).Indirizzo = "Via degli Amministratori"
+        Assert.Equal(SqlRisultato.srOk, lStudio.Persisti(True, True))
+        MainInstaller.AnagraficaStudio = lStudio
+        Dim lOpzioni As COpzioniStampa
+        Try
+            ' A condominium with its address (the print's header reads Indirizzi(0)).
+            Dim lCondominio As New CCondominio With {.GestoreDb = MainDB, .Codice = "9105", .Nome = "Condominio 9105"}
+            NuovoIndirizzo(lCondominio.Indirizzi, eTipoIndirizzo.eTI_Residenza, "Via delle Delibere 5")
+            Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, True))
+            Dim lAvviso As New CModelloAvviso With {.GestoreDb = MainDB, .LinkCondominio = lCondominio, .Data = New Date(2045, 4, 2),
+                .Titolo = "Rifacimento facciata", .Testo = "Si approva il rifacimento della facciata nord."}
+            Dim lDelibere As New CPerCollection(GetType(CModelloAvviso))
+            lDelibere.AggiungiNuovo(lAvviso)
+
+            ' As STAMPA_FascicoliDelibere does once the A4 format is chosen.
+            Dim lReport As New rptModelloAvviso_FascicoloDelibere
+            lOpzioni = Stampa_InizializzaOpzioni(lReport, MainInstaller.AnagraficaStudio.Id, Nothing, Nothing, "FASCICOLO DELIBERE",,,, False)
+            lOpzioni.SetTitoloEsportazione("FASCICOLO DELIBERE")
+            StampeTests.ChiudendoIMessaggi(Sub() Call New FascicoloDiProva().Mostra(lOpzioni, lReport, lDelibere))
+        Finally
+            MainInstaller.AnagraficaStudio = lStudioPrecedente
+        End Try
+        For Each lViewer As frmCRViewer In Windows.Forms.Application.OpenForms.OfType(Of frmCRViewer).ToList()
+            lViewer.Close()
+        Next
+
+        Dim lFile As String = IO.Path.Combine(StampeTests.NuovaCartella(), "Fascicolo.pdf")
+        Assert.True(CR_EsportaReportSuDisco(lFile, False, CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, lOpzioni))
+        Dim lTesto As String = StampeTests.TestoPdf(lFile)
+        Assert.Contains("Rifacimento facciata", lTesto)
+        Assert.Contains("Si approva il rifacimento della facciata nord.", lTesto)
+        Assert.Contains("Via delle Delibere 5", lTesto)
+    End Sub
+
+    <Fact>
+    Public Sub UnUtenteSenzaAnagraficaEntraEIlTitoloDelProgrammaLoMostra()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' A user saved from Configurazione > Utenti with no person chosen.
+        Dim lNome As String = "senza_anagrafica_" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim lUtente As New CUtente With {.GestoreDb = MainDB, .Username = lNome, .Password = "Prova.123"}
+        Assert.Equal(SqlRisultato.srOk, lUtente.Persisti(True, False))
+        Dim lPrecedente As CUtente = MainController.LinkUtenteCorrente
+        MainController.AttivaGestioneUtenti = True
+        Try
+            Assert.True(MainController.LogIn(lNome, "Prova.123"), MainController.UltimoMessaggio)
+            ' The start-up title reads the user's person: none gives an empty name, not a stop.
+            Using lMain As New frmMain()
+                lMain.AggiornaTitoloFormMain()
+                Assert.Contains("Utente connesso: " & lNome & " ()", lMain.Text)
+            End Using
+        Finally
+            MainController.AttivaGestioneUtenti = False
+            MainController.SetUtenteCorrente(lPrecedente)
+        End Try
     End Sub
 
     ''' <summary>While alive, closes the program's windows that open modally on the test's thread (as the user's OK would).</summary>

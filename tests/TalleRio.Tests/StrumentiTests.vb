@@ -5,7 +5,8 @@ Imports Pacchetto = GecoWebScraping.Classi.Dati.ImportDatiDaGC
 
 ''' <summary>
 ''' The tools of the Configurazione menu: CSV import of condominiums (CSV_ImportaCondomini) and of the CSV pack
-''' (ApriImportazioneCSVAvanzati with CImportaDati_CSV_Avanzati), users and rights, backup and restore
+''' (ApriImportazioneCSVAvanzati with CImportaDati_CSV_Avanzati), the other programs' files (PIGC, Munifex, the SQLite archive
+''' items, Gestionale Condominio and the other column layouts), CSV invoices, XML export/import, users and rights, backup and restore
 ''' (CGestoreBackup), program options (frmOpzioniProgramma), maintenance (Ctrl+M). The menu items' licence check
 ''' (PuòImportareDaAltriSoftware) refuses a demo licence: the imports are run from the code after it.
 ''' </summary>
@@ -281,6 +282,255 @@ Public Class StrumentiTests
         Assert.Equal(1, lGestore.GetIndiceColonna({"x", "Codice Fiscale"}, "c_fisc"))
         Assert.Equal(0, lGestore.GetIndiceColonna({"COD_CONDOMINIO", "interno"}, "id_condominio"))
         Assert.Equal(2, lGestore.GetIndiceColonna({"a", "b", "Mill."}, "Mill"))
+    End Sub
+
+    ''' <summary>A file in the test's own temp folder.</summary>
+    Private Shared Function FileDiProva(pNome As String, pTesto As String) As String
+        Dim lCartella As String = Path.Combine(Path.GetTempPath(), "importa_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(lCartella)
+        Dim lFile As String = Path.Combine(lCartella, pNome)
+        File.WriteAllText(lFile, pTesto)
+        Return lFile
+    End Function
+
+    ''' <summary>The import window's "Importa" (CGestoreImportaDati.ImportaDati); returns the log's texts.</summary>
+    Private Shared Function ImportaDaAltroProgramma(pGestore As CGestoreImportaDati) As String
+        Dim lPrincipale As Form = MainController.MainForm
+        Dim lFinta As New Form
+        MainController.MainForm = lFinta
+        Try
+            Dim lTesti As List(Of String) = RispondiAiDialoghi(DialogResult.OK, Sub() pGestore.ImportaDati())
+            Return String.Join(vbLf, pGestore.LOG.Cast(Of CMessaggio).Select(Function(m) m.Testo).Concat(lTesti))
+        Finally
+            MainController.MainForm = lPrincipale
+            lFinta.Dispose()
+        End Try
+    End Function
+
+    ''' <summary>A condominium as the PIGC import of condominiums leaves it: one building "_" with the staircase "?".</summary>
+    Private Shared Function CondominioConEdificio(pCodice As String) As CCondominio
+        Dim lCondominio As New CCondominio
+        lCondominio.GestoreDb = MainDB
+        lCondominio.Nome = "Condominio " & pCodice
+        lCondominio.Codice = pCodice
+        lCondominio.CodiceFiscale = CodiceFiscaleCondominio()
+        Dim lEdificio As CEdificio = lCondominio.Edifici.AggiungiNuovo
+        lEdificio.Codice = "_"
+        lEdificio.Nome = "EDIFICIO"
+        Dim lScala As CScala = lEdificio.Scale.AggiungiNuovo
+        lScala.Codice = "?"
+        lScala.Nome = "?"
+        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
+        Return lCondominio
+    End Function
+
+    <Fact>
+    Public Sub PIGC_UnitaNominativiEFornitoriArrivanoNelCondominioEInAnagrafica()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        AnagraficaTests.Ruolo("PR", "Proprietario")
+        Dim lCodice As String = Unico()
+        Dim lCondominio As CCondominio = CondominioConEdificio("PG" & lCodice)
+        Dim lGestore As New CImportaDati_PIGC
+        lGestore.LinkCondominio = lCondominio
+        lGestore.FileAnagraficheUI = FileDiProva("anagrafiche_ui.csv",
+            "Num;Scala e interno;Nominativo;Indirizzo;Recapito" & vbCrLf &
+            "1;Scala A int. 1;ROSSI " & lCodice & ";Via Roma, 1;" & vbCrLf &
+            "2;Scala A int. 2;BIANCHI " & lCodice & ";Via Roma, 1;" & vbCrLf)
+        lGestore.FileFornitoriCF = FileDiProva("fornitori.csv",
+            "Num;Fornitore;Codice fiscale;Partita IVA;Indirizzo;CAP e città" & vbCrLf &
+            "1;IDRAULICA " & lCodice & ";;01234567890;Via Po, 5;10100 / Torino (TO)" & vbCrLf)
+
+        Dim lLog As String = ImportaDaAltroProgramma(lGestore)
+
+        Assert.Contains("Importate 2 unità e 2 nominativi", lLog)
+        Assert.Contains("Importati 1 fornitori", lLog)
+        Dim lRicaricato As CCondominio = CType(MainDB.CaricaOggettoDaCampoTesto(GetType(CCondominio), "Codice", lCondominio.Codice, False), CCondominio)
+        Dim lUI = lRicaricato.Edifici.Cast(Of CEdificio).SelectMany(Function(e) e.Scale.Cast(Of CScala)).SelectMany(Function(s) s.UnitàImmobiliari.Cast(Of CUnitàImmobiliare)).ToList()
+        Assert.Equal({"1", "2"}, lUI.Select(Function(u) u.Interno).OrderBy(Function(i) i).ToArray())
+        Assert.Equal("ROSSI " & lCodice, lUI.First(Function(u) u.Interno = "1").QuotePonte.Cast(Of CPonteQuotaUI).Single().LinkAnagrafica.RagioneSociale)
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM Anagrafica WHERE PIva = @p0 AND Ragione_Sociale = @p1", "01234567890", "IDRAULICA " & lCodice))
+
+        ' The same unit again: found by its tag, the person by name; nothing doubles.
+        lGestore.FileAnagraficheUI = FileDiProva("anagrafiche_ui.csv",
+            "Num;Scala e interno;Nominativo;Indirizzo;Recapito" & vbCrLf & "1;Scala A int. 1;ROSSI " & lCodice & ";Via Roma, 1;" & vbCrLf)
+        lLog = ImportaDaAltroProgramma(lGestore)
+        Assert.Contains(" e 0 nominativi", lLog)
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM Anagrafica WHERE Ragione_Sociale = @p0", "ROSSI " & lCodice))
+        lRicaricato = CType(MainDB.CaricaOggettoDaCampoTesto(GetType(CCondominio), "Codice", lCondominio.Codice, False), CCondominio)
+        lUI = lRicaricato.Edifici.Cast(Of CEdificio).SelectMany(Function(e) e.Scale.Cast(Of CScala)).SelectMany(Function(s) s.UnitàImmobiliari.Cast(Of CUnitàImmobiliare)).ToList()
+        Assert.Equal(2, lUI.Count)
+        Assert.Single(lUI.First(Function(u) u.Interno = "1").QuotePonte.Cast(Of CPonteQuotaUI))
+    End Sub
+
+    <Fact>
+    Public Sub FattureCSV_LaFatturaDelFornitoreArrivaNelCondominioUnaVoltaSola()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCodice As String = Unico()
+        Dim lCondominio As CCondominio = CondominioConEdificio("FT" & lCodice)
+        lCondominio.LinkRappresentanteFiscale = Amministratore()
+        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
+        Dim lPIva As String = CodiceFiscaleCondominio()
+        Dim lFornitore As New CAnagrafica
+        lFornitore.GestoreDb = MainDB
+        lFornitore.RagioneSociale = "ELETTRICISTA " & lCodice
+        lFornitore.PartitaIva = lPIva
+        lFornitore.Fornitore = True
+        Assert.Equal(SqlRisultato.srOk, lFornitore.Persisti(True, False))
+        ' Fields 0-24 as CSV_ImportaFatture reads them: row, condominium tax code, supplier (name, tax code, VAT
+        ' number), invoice date and number, amounts (7-13), payments (14-17), interest, tribute code, month,
+        ' fiscal year, chapter, subchapter, account.
+        Dim lFile As String = FileDiProva("fatture.csv",
+            "riga;cf condominio;fornitore;cf;piva;data;numero;non imponibile;imponibile;cassa;iva;netto;ritenuta;totale;data pagamento;pagato;data pagamento ritenuta;ritenuta pagata;interessi;tributo;mese;esercizio;capitolo;sottocapitolo;conto" & vbCr &
+            "1;" & lCondominio.CodiceFiscale & ";ELETTRICISTA " & lCodice & ";;" & lPIva & ";10/03/2026;F" & lCodice & ";0;100;0;22;122;0;122;;;;0;0;;;;;;" & vbCr &
+            "2;00000000000;ELETTRICISTA " & lCodice & ";;" & lPIva & ";11/03/2026;G" & lCodice & ";0;100;0;22;122;0;122;;;;0;0;;;;;;" & vbCr)
+
+        Dim lTesti As String = String.Join(vbLf, RispondiAiDialoghi(DialogResult.OK, Sub() CSV_ImportaFatture(lFile, False, True)))
+
+        Assert.Contains("Importate 1 fatture su 2", lTesti)
+        Assert.Contains(" - Condominio non trovato (00000000000)", lTesti)
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM Fatture WHERE Numero_Fattura = @p0 AND Id_Anagrafica = @p1", "F" & lCodice, lFornitore.Id))
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM Esercizi WHERE Id_Condominio = @p0 AND Nome_Esteso = @p1", lCondominio.Id, "Fatture CSV"))
+
+        ' The same file again: the invoice is found (supplier, date, number), not doubled.
+        lTesti = String.Join(vbLf, RispondiAiDialoghi(DialogResult.OK, Sub() CSV_ImportaFatture(lFile, False, True)))
+        Assert.Contains("Importate 0 fatture su 2", lTesti)
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM Fatture WHERE Numero_Fattura = @p0", "F" & lCodice))
+    End Sub
+
+    <Fact>
+    Public Sub SQLite_IFileMessiNellArchivioSQLiteTornanoCSVESiImportanoComeGestionaleCondominio()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Amministratore()
+        AnagraficaTests.Ruolo("PR", "Proprietario")
+        Dim lCodice As String = Unico()
+        Dim lCF As String = CodiceFiscaleCondominio()
+        NuovoCondominio(lCF, "SQ" & lCodice)
+        Dim lCFPersona As String = CodiceFiscalePersona()
+        ' The files with the other program's column names (idcondominio, codfisc, idcondomino, nint).
+        Dim lOrigine As String = Path.GetDirectoryName(FileDiProva("condomini.csv",
+            "idcondominio;codfisc;denominazione;indirizzo;cap;comune;prov" & vbCrLf & "C" & lCodice & ";" & lCF & ";CONDOMINIO SQLITE;VIA PO;10100;TORINO;TO" & vbCrLf))
+        File.WriteAllText(Path.Combine(lOrigine, "nominativi.csv"), "idcondomino;codfisc;cognome;nome" & vbCrLf & "P" & lCodice & ";" & lCFPersona & ";NERI;ANNA " & lCodice & vbCrLf)
+        File.WriteAllText(Path.Combine(lOrigine, "unita.csv"), "idcondominio;cod_edificio;cod_scala;nint;piano;ruolo;idcondomino;percentuale" & vbCrLf & "C" & lCodice & ";A;A;7;3;PR;P" & lCodice & ";100" & vbCrLf)
+        Dim lArchivio As String = Path.Combine(lOrigine, "gestionale.db")
+        Dim lErrore As String = ""
+        Using lCrea As New frmCreaSQLLitePIGC
+            Assert.Equal(3, lCrea.CreaArchivio(lOrigine, lArchivio, ";", lErrore))
+        End Using
+
+        ' "Elabora SQL": the tables become the pack's files; "No" to importing at once, the pack is then imported as
+        ' the same answer "Yes" would (ApriImportazioneCSVAvanzati with the Gestionale Condominio import).
+        Dim lCartella As String = Path.Combine(lOrigine, "csv")
+        Dim lElabora As New CElaboraSQLLite_GC
+        Dim lTesti = RispondiAiDialoghi(DialogResult.No, Sub() Assert.True(lElabora.ElaboraFileSQLLite(lArchivio, lCartella), lElabora.UltimoErrore))
+        Assert.Contains(lTesti, Function(t) t.Contains("Sono stati creati 3 file"))
+        Assert.Equal({"Condomini.csv", "Nominativi.csv", "Ui.csv"}, Directory.GetFiles(lCartella).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+
+        Dim lGestore As New CImportaDati_GestionaleCondominio
+        ImportaPacchetto(lCartella, lGestore)
+        Dim lLog As String = String.Join(vbLf, lGestore.LOG.Select(Function(m) m.Testo))
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM Anagrafica WHERE CF = @p0", lCFPersona))
+        Dim lCondominio As CCondominio = CType(MainDB.CaricaOggettoDaCampoTesto(GetType(CCondominio), "CF", lCF, False), CCondominio)
+        Dim lUI = lCondominio.Edifici.Cast(Of CEdificio).SelectMany(Function(e) e.Scale.Cast(Of CScala)).SelectMany(Function(s) s.UnitàImmobiliari.Cast(Of CUnitàImmobiliare)).ToList()
+        Assert.True(lUI.Count = 1, lLog)
+        Assert.Equal("7", lUI(0).Interno)
+        Assert.Equal(lCFPersona, lUI(0).QuotePonte.Cast(Of CPonteQuotaUI).Single().LinkAnagrafica.CodiceFiscale)
+    End Sub
+
+    <Fact>
+    Public Sub XML_IlCondominioEsportatoEPoiCancellatoTornaConLImportazioneESoloUnaVolta()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCF As String = CodiceFiscaleCondominio()
+        Dim lTenuto As CCondominio = NuovoCondominio(CodiceFiscaleCondominio(), "XT" & Unico())
+        Dim lCondominio As CCondominio = NuovoCondominio(lCF, "XM" & Unico())
+        Dim lFile As String = FileDiProva("trasferimento.xml", "")
+        Dim lElaboratore As New CGecoElaboratoreDati
+        ' "Esporta XML" (the tables of the condominiums only, to keep the test short).
+        Assert.True(lElaboratore.CreaXML_PerTrasferimentoLogicoDati({GetType(CCondominio)}, False, lFile), lElaboratore.UltimoMessaggio)
+        Assert.Contains(lCF, File.ReadAllText(lFile))
+        MainDB.EseguiSqlConParametri("DELETE FROM Condomini WHERE Id = @p0", lCondominio.Id)
+        Assert.Equal(0, Conta("SELECT COUNT(*) FROM Condomini WHERE CF = @p0", lCF))
+
+        ' "Importa XML" (mnuDB_ImportaXML, for a system administrator): the missing row comes back with its id, the others stay.
+        Assert.True(lElaboratore.ImportaSingoloFileXml(lFile, TipoControlloCloni.GUID_E_PRIMARY, ""), lElaboratore.UltimoMessaggio)
+        Assert.Equal(1, lElaboratore.RigheImportate)
+        Assert.True(lElaboratore.RigheGiaPresenti >= 1)
+        Dim lRitrovato As CCondominio = CType(MainDB.CaricaOggettoDaCampoTesto(GetType(CCondominio), "CF", lCF, False), CCondominio)
+        Assert.Equal(lCondominio.Id, lRitrovato.Id)
+        Assert.Equal(lCondominio.Nome, lRitrovato.Nome)
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM Condomini WHERE CF = @p0", lTenuto.CodiceFiscale))
+    End Sub
+
+    <Fact>
+    Public Sub Munifex_LaFinestraImportaNominativiUnitaEserciziEMillesimiNelCondominioDelPacchetto()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Amministratore()
+        AnagraficaTests.Ruolo("PR", "Proprietario")
+        Dim lCodice As String = Unico()
+        Dim lCF As String = CodiceFiscaleCondominio()
+        Dim lCondominio As CCondominio = NuovoCondominio(lCF, "MU" & lCodice)
+        Dim lCFPersona As String = CodiceFiscalePersona()
+        Dim lFile As New Dictionary(Of String, String) From {
+            {"Nominativi", FileDiProva("Nominativi.csv", "Id;CodiceFiscale;Cognome;Nome" & vbCrLf & "N" & lCodice & ";" & lCFPersona & ";GIALLI;PIERO " & lCodice & vbCrLf)},
+            {"Unità immobiliari", FileDiProva("Ui.csv", "Id;id_condominio;cod_edificio;cod_scala;interno;piano;ruolo;id_nominativo;percentuale_proprieta" & vbCrLf &
+                                                        "U" & lCodice & ";" & lCondominio.Codice & ";A;A;4;1;PR;N" & lCodice & ";100" & vbCrLf)},
+            {"Esercizi", FileDiProva("Esercizi.csv", "id_condominio;TipoEs;NomeBreve;NomeEsteso;DataInizio;DataFine" & vbCrLf &
+                                                      lCondominio.Codice & ";ORD;2026;Ordinario 2026;01/01/2026;31/12/2026" & vbCrLf)},
+            {"Tabelle millesimali", FileDiProva("Tabelle_millesimali.csv", "id_condominio;NomeEsercizio;Cod_Tab;Nome_Tab;id_ui;interno;Mill" & vbCrLf &
+                                                                             lCondominio.Codice & ";2026;A;Proprietà;U" & lCodice & ";4;1000" & vbCrLf)}}
+        Dim lPrincipale As Form = MainController.MainForm
+        Dim lFinta As New Form
+        MainController.MainForm = lFinta
+        Dim lTesti As List(Of String)
+        Try
+            Using lForm As New frmImportaDatiMunifex
+                lForm.Show()
+                Dim lControlli As List(Of Control) = lForm.Controls.Cast(Of Control).ToList()
+                For Each lCoppia In lFile
+                    Dim lEtichetta As Integer = lControlli.FindIndex(Function(c) TypeOf c Is Label AndAlso c.Text = lCoppia.Key)
+                    CType(lControlli(lEtichetta + 1), TextBox).Text = lCoppia.Value
+                Next
+                lTesti = RispondiAiDialoghi(DialogResult.OK, Sub() lControlli.OfType(Of Button).First(Function(b) b.Text = "Importa").PerformClick())
+            End Using
+        Finally
+            MainController.MainForm = lPrincipale
+            lFinta.Dispose()
+        End Try
+
+        Dim lTutto As String = String.Join(vbLf, lTesti)
+        Assert.Contains("IMPORTAZIONE DATI Munifex", lTutto)
+        Assert.Contains("Importati 1 esercizi", lTutto)
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM Anagrafica WHERE CF = @p0", lCFPersona))
+        Dim lRicaricato As CCondominio = CType(MainDB.CaricaOggettoDaCampoTesto(GetType(CCondominio), "CF", lCF, False), CCondominio)
+        Dim lUI As CUnitàImmobiliare = lRicaricato.Edifici.Cast(Of CEdificio).SelectMany(Function(e) e.Scale.Cast(Of CScala)).SelectMany(Function(s) s.UnitàImmobiliari.Cast(Of CUnitàImmobiliare)).Single()
+        Assert.Equal("4", lUI.Interno)
+        Dim lEsercizio As CEsercizio = lRicaricato.Esercizi.Cast(Of CEsercizio).Single(Function(e) e.Nome = "2026")
+        Assert.Equal(New Date(2026, 12, 31), lEsercizio.DataFine)
+        Dim lTabella As CTabellaMillesimale = lEsercizio.TabelleMillesimali.Cast(Of CTabellaMillesimale).Single(Function(t) t.Codice = "A")
+        Dim lMillesimi As CMillesimiUI = lTabella.Millesimi.Cast(Of CMillesimiUI).Single()
+        Assert.Equal(lUI.Id, lMillesimi.LinkUI.Id)
+        Assert.Equal(1000.0, lMillesimi.Millesimi, 2)
+    End Sub
+
+    <Fact>
+    Public Sub LeColonneDiOgniProgrammaSiTrovanoConISuoiNomiENonConQuelliDegliAltri()
+        Dim lSfera As New CImportaDati_Sfera
+        Dim lSferaIntestazioni() As String = {"Cod. Condominio", "Cod. Fiscale", "Unità", "Nominativo condomino"}
+        Assert.Equal({0, 0, 1, 2, 3}, {lSfera.GetIndiceColonna(lSferaIntestazioni, "codice"), lSfera.GetIndiceColonna(lSferaIntestazioni, "id_condominio"),
+                                       lSfera.GetIndiceColonna(lSferaIntestazioni, "CodiceFiscale"), lSfera.GetIndiceColonna(lSferaIntestazioni, "interno"),
+                                       lSfera.GetIndiceColonna(lSferaIntestazioni, "RagioneSociale")})
+        Dim lCityIntestazioni() As String = {"IdCondominio", "CodFiscale", "NumeroInterno", "IdAnagrafica"}
+        For Each lCity As FunzioniEStampeBralaTix.CImportaDati_CSV_Avanzati In {New CImportaDati_CityUp, CType(New CImportaDati_CityCloud, FunzioniEStampeBralaTix.CImportaDati_CSV_Avanzati)}
+            Assert.Equal({0, 1, 2, 3}, {lCity.GetIndiceColonna(lCityIntestazioni, "id_condominio"), lCity.GetIndiceColonna(lCityIntestazioni, "c_fisc"),
+                                        lCity.GetIndiceColonna(lCityIntestazioni, "interno"), lCity.GetIndiceColonna(lCityIntestazioni, "id_nominativo")})
+        Next
+        Dim lGCIntestazioni() As String = {"IdCondominio", "CodFisc", "NInt", "IdCondomino"}
+        For Each lGC As FunzioniEStampeBralaTix.CImportaDati_CSV_Avanzati In {New CImportaDati_GestionaleCondominio, CType(New CImportaDati_GestionaleCondominio_Cloud, FunzioniEStampeBralaTix.CImportaDati_CSV_Avanzati)}
+            Assert.Equal({0, 1, 2, 3}, {lGC.GetIndiceColonna(lGCIntestazioni, "codice"), lGC.GetIndiceColonna(lGCIntestazioni, "CodiceFiscale"),
+                                        lGC.GetIndiceColonna(lGCIntestazioni, "interno"), lGC.GetIndiceColonna(lGCIntestazioni, "Id")})
+        Next
+        ' One program's names are not another's: the pack alone, and Sfera, know none of these.
+        Dim lPacchetto As New FunzioniEStampeBralaTix.CImportaDati_CSV_Avanzati
+        Assert.Equal({-1, -1, -1}, {lPacchetto.GetIndiceColonna(lGCIntestazioni, "interno"), lPacchetto.GetIndiceColonna(lCityIntestazioni, "c_fisc"), lSfera.GetIndiceColonna(lCityIntestazioni, "interno")})
     End Sub
 
 #End Region

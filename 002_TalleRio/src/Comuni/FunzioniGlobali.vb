@@ -139,7 +139,8 @@ Public Module FunzioniGlobali
     ''' <summary>
     ''' Joins two texts with the separator. An empty first part gives the second alone; an empty
     ''' second part is left out with its separator, unless pAncheSeVuoto (used to keep the lines
-    ''' of parallel columns aligned).
+    ''' of parallel columns aligned). A first part that already ends with a line end (a record of
+    ''' a telematic file) is not followed by the default space.
     ''' </summary>
     Public Function Txt_ConcatenaStringa(ByVal pTesto1 As String, ByVal pTesto2 As String,
                                          Optional ByVal vSeparatore As String = " ",
@@ -148,6 +149,7 @@ Public Module FunzioniGlobali
         Dim v2 As String = If(pTesto2, "")
         If v1 = "" Then Return v2
         If v2 = "" AndAlso Not pAncheSeVuoto Then Return v1
+        If vSeparatore = " " AndAlso v1.EndsWith(vbLf) Then Return v1 & v2
         Return v1 & vSeparatore & v2
     End Function
 

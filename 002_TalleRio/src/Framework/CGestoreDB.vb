@@ -435,8 +435,9 @@ Public Class CGestoreDB
         Return "abs(" & vEspressione & ")"
     End Function
 
+    ''' <summary>replace() of the expression; vDa and vA are texts (the callers pass " ", ""), quoted here.</summary>
     Public Function SqlReplace(vEspressione As String, vDa As String, vA As String) As String
-        Return "replace(" & vEspressione & ", " & vDa & ", " & vA & ")"
+        Return "replace(" & vEspressione & ", " & SqlString(vDa) & ", " & SqlString(vA) & ")"
     End Function
 
     ''' <summary>"col IN (valori)" dai valori del campo degli elementi; "" se la collezione è vuota.</summary>

@@ -51,11 +51,13 @@ Public Class CPerDetails
     Protected Overrides Function CondizioniAggiuntive(vTabella As String) As String
         If ListaJoins Is Nothing OrElse ListaJoins.Count = 0 Then Return ""
         Dim vParti As New List(Of String)
+        Dim vCampione As CPerElement = If(ClasseElementi IsNot Nothing, CGestoreDB.CreaIstanza(ClasseElementi), Nothing)
         For Each vJoin As CPerJoin In ListaJoins
             Dim vCampo As CField = vJoin.CampoPadre
-            Dim v As Object = vJoin.ValorePadre
+            Dim vCampoFiglio As CField = If(vCampione IsNot Nothing, vCampione.getCampo(vJoin.CampoFiglio), Nothing)
+            Dim v As Object = ValoreLegame(vJoin, vCampoFiglio)
             Dim vValore As String
-            If vCampo IsNot Nothing AndAlso vCampo.IsStringField Then
+            If (vCampo IsNot Nothing AndAlso vCampo.IsStringField) OrElse (TypeOf vCampoFiglio Is CPerLinkField AndAlso CType(vCampoFiglio, CPerLinkField).IsLinkerTestuale) Then
                 vValore = GestoreDb.SqlString(v)
             Else
                 vValore = CGestoreDB.NumeroSql(v)
@@ -65,12 +67,25 @@ Public Class CPerDetails
         Return String.Join(" AND ", vParti)
     End Function
 
+    ''' <summary>
+    ''' Il valore del legame per il campo del figlio: l'Id del padre, o "Id-NomeClasse" del padre se il campo del figlio
+    ''' è un collegamento testuale (gli indirizzi e i recapiti di una scheda).
+    ''' </summary>
+    Private Function ValoreLegame(vJoin As CPerJoin, vCampoFiglio As CField) As Object
+        Dim vLink As CPerLinkField = TryCast(vCampoFiglio, CPerLinkField)
+        If vLink IsNot Nothing AndAlso vLink.IsLinkerTestuale AndAlso vJoin.CampoPadre IsNot Nothing AndAlso String.Equals(vJoin.CampoPadre.FieldName, "Id", StringComparison.OrdinalIgnoreCase) Then
+            Dim vPadre As CPerElement = If(vJoin.CampoPadre.ParentElement, ParentElement)
+            If vPadre IsNot Nothing Then Return CStr(vJoin.ValorePadre) & "-" & vPadre.GetType.Name
+        End If
+        Return vJoin.ValorePadre
+    End Function
+
     Private Sub ImpostaLegami(vEl As CPerElement, vSegnaModifica As Boolean)
         If ListaJoins Is Nothing Then Return
         For Each vJoin As CPerJoin In ListaJoins
             Dim vCampo As CField = vEl.getCampo(vJoin.CampoFiglio)
             If vCampo Is Nothing Then Continue For
-            Dim v As Object = CGestoreDB.ValoreDaDb(vCampo, vJoin.ValorePadre)
+            Dim v As Object = CGestoreDB.ValoreDaDb(vCampo, ValoreLegame(vJoin, vCampo))
             If Not Object.Equals(vCampo.ValoreMemorizzato, v) Then vCampo.ImpostaValore(v, vSegnaModifica)
             ' Legato per Id: il figlio punta anche in memoria al padre (che può non essere ancora salvato).
             Dim vLink As CPerLinkField = TryCast(vCampo, CPerLinkField)
@@ -124,7 +139,7 @@ Public Class CPerDetails
         For Each vJoin As CPerJoin In ListaJoins
             If vJoin.CampoPadre Is Nothing Then Continue For
             Dim vCampo As CField = vEl.getCampo(vJoin.CampoFiglio)
-            If vCampo IsNot Nothing AndAlso Not Object.Equals(vCampo.ValoreMemorizzato, CGestoreDB.ValoreDaDb(vCampo, vJoin.ValorePadre)) Then Return True
+            If vCampo IsNot Nothing AndAlso Not Object.Equals(vCampo.ValoreMemorizzato, CGestoreDB.ValoreDaDb(vCampo, ValoreLegame(vJoin, vCampo))) Then Return True
         Next
         Return False
     End Function

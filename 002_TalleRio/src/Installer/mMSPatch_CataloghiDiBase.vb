@@ -17,6 +17,8 @@ Partial Public Module mMSPatch
         If Not CreaVociDaEnum("TipiTabelleMillesimale", GetType(eTipoTabellaMillesimale)) Then lOk = False
         If Not CreaVociDaEnum("TipiBanca", GetType(eTipoBanca)) Then lOk = False
         If Not CreaVociDaEnum("TipiRegistrazione", GetType(eTipoRegistrazioneContabile)) Then lOk = False
+        ' The general payment operation (eOperazioneRegistrazioneContabilePagamento.eORCP_Generale = 0, read by Valore by the CSV invoice import).
+        If CatalogoGlobale_Crea("TipiOperazioniPagamento", "Gen.", "Generale", True, Nothing, True, False, CStr(eOperazioneRegistrazioneContabilePagamento.eORCP_Generale), "", 0, True) Is Nothing Then lOk = False
         If Not CreaDominioCatalogo("TipiTitoliOnorifici") Then lOk = False
         If CatalogoGlobale_Crea("TipiTitoliOnorifici", "Spett.", "Spettabile", True, Nothing, False, False, "SP", "", 0, True) Is Nothing Then lOk = False
         If Not PatchCreaCatalogoAgenda(vSender, vCheckList) Then lOk = False

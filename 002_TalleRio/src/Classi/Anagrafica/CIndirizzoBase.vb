@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Un indirizzo (tabella Indirizzi) di una scheda: persona, studio o condominio. La scheda
-''' proprietaria è data da Id_Oggetto (il suo Id) e Classe_Oggetto (il nome della sua classe).
+''' proprietaria è data da Id_Oggetto, il testo "Id-NomeClasse" (es. "12-CPolizza") che le patch leggono.
 ''' </summary>
 Public Class CIndirizzoBase
     Inherits CPerElement
@@ -12,8 +12,7 @@ Public Class CIndirizzoBase
         NomeSingolo = "Indirizzo"
         NomeSequence = "Seq" & NomeTabella
 
-        ElencoCampi.CreaEAggiungiCampo("Id_Oggetto", PerFieldType.ftInteger, 0, False, True, 0, Nothing, "", Nothing, "")
-        ElencoCampi.CreaEAggiungiCampo("Classe_Oggetto", PerFieldType.ftString, 100, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Oggetto", PerFieldType.ftString, Nothing, "Elemento", 100, True, False, "", "", "")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Tipo_Indirizzo", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo indirizzo", 0, True, False, 0, "TipiIndirizzi", "")
         ElencoCampi.CreaEAggiungiCampo("Presso", PerFieldType.ftString, 250, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Indirizzo", PerFieldType.ftString, 250, False, True, "", Nothing, "", Nothing, "").CampoDescrittivo = True
@@ -117,26 +116,15 @@ Public Class CIndirizzoBase
     End Property
 
     ''' <summary>
-    ''' La scheda a cui appartiene l'indirizzo (persona, studio o condominio), letta dal suo Id e dalla
+    ''' La scheda a cui appartiene l'indirizzo (persona, studio, condominio o polizza), letta dal suo Id e dalla
     ''' sua classe.
     ''' </summary>
     Public Property LinkOggetto As CPerElement
         Get
-            Dim vTipo As Type = Nothing
-            Dim vClasse As String = getCampo("Classe_Oggetto").AsString
-            If getCampo("Id_Oggetto").AsInteger = 0 Then Return Nothing
-            If vClasse <> "" Then vTipo = GetType(CIndirizzoBase).Assembly.GetType("TalleRio." & vClasse, False, True)
-            If vTipo Is Nothing Then vTipo = GetType(CAnagrafica)
-            Return GestoreDb.CaricaOggettoDaCampoNumerico(vTipo, "Id", getCampo("Id_Oggetto").AsInteger)
+            Return DirectCast(getCampo("Id_Oggetto"), CPerLinkField).LinkedElement
         End Get
         Set(value As CPerElement)
-            If value Is Nothing Then
-                getCampo("Id_Oggetto").AsInteger = 0
-                getCampo("Classe_Oggetto").AsString = ""
-            Else
-                getCampo("Id_Oggetto").AsInteger = value.Id
-                getCampo("Classe_Oggetto").AsString = value.GetType.Name
-            End If
+            DirectCast(getCampo("Id_Oggetto"), CPerLinkField).LinkedElement = value
         End Set
     End Property
 

@@ -12,7 +12,8 @@ Public Class CRecapito
         NomeSingolo = "Recapito"
         NomeSequence = "Seq" & NomeTabella
 
-        ElencoCampi.CreaEAggiungiCampo("Id_Oggetto", PerFieldType.ftInteger, 0, False, True, 0, Nothing, "", Nothing, "")
+        ' La scheda del recapito: "Id-NomeClasse" (es. "12-CAnagrafica"), come lo leggono i filtri PEC.
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Oggetto", PerFieldType.ftString, Nothing, "Elemento", 100, True, False, "", "", "")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Tipo_Recapito", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo recapito", 0, True, False, 0, "TipiRecapiti", "")
         ElencoCampi.CreaEAggiungiCampo("Valore", PerFieldType.ftString, 250, False, True, "", Nothing, "", Nothing, "").CampoDescrittivo = True
         ElencoCampi.CreaEAggiungiCampo("Contatto", PerFieldType.ftString, 250, False, True, "", Nothing, "", Nothing, "")

@@ -58,6 +58,32 @@ Public Class CGruppiRate
         fGruppiRate.Carica()
     End Sub
 
+    ''' <summary>The window's list: the groups the filter selects, filled by Cerca.</summary>
+    Public Overrides Sub DoLoadDetails(ByVal vSender As Object)
+        MyBase.DoLoadDetails(vSender)
+        CType(vSender, CPerCollDetails).AggiungiDettagli(0, 0, GetType(CGruppoRate), Nothing, "Gruppi di rate", False).AutoCaricamento = False
+    End Sub
+
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lProcedure As CPerProcedureList = Sender
+        If Not Assigned(lProcedure) Then Exit Sub
+        Dim lProcedura As New CPerProcedura(Me)
+        lProcedura.Nome = "Cerca"
+        lProcedura.EventManager.OnEvent = AddressOf Cerca
+        lProcedure.Add(lProcedura)
+    End Sub
+
+    ''' <summary>Reads again the groups of the condominium's years into the window's list.</summary>
+    Public Sub Cerca(ByVal vSender As Object)
+        Ricarica()
+        Dim lElenco As CPerDetails = ElencoDettagli.TrovaDalNome("Gruppi di rate")
+        lElenco.Clear()
+        For Each lGruppo As CGruppoRate In fGruppiRate
+            lElenco.AggiungiNuovo(lGruppo, -1, Nothing, True, Nothing, True)
+        Next
+    End Sub
+
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         Return Me.NomeSingolo
     End Function

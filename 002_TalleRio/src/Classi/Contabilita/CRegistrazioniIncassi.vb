@@ -132,6 +132,43 @@ Public Class CRegistrazioniIncassi
         fEsercizi.Clear()
     End Sub
 
+    ''' <summary>The window's commands: Cerca lists the collections the filter selects, Stampa ricevuta prints their receipts.</summary>
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lProcedure As CPerProcedureList = Sender
+        If Not Assigned(lProcedure) Then Exit Sub
+        Dim lProcedura As New CPerProcedura(Me)
+        lProcedura.Nome = "Cerca"
+        lProcedura.EventManager.OnEvent = AddressOf Cerca
+        lProcedure.Add(lProcedura)
+        lProcedura = New CPerProcedura(Me)
+        lProcedura.Nome = "Stampa ricevuta"
+        lProcedura.EventManager.OnEvent = AddressOf StampaRicevuta
+        lProcedure.Add(lProcedura)
+    End Sub
+
+    ''' <summary>Reads again the collections the filter selects into Dettagli (the window's list).</summary>
+    Public Sub Cerca(ByVal vSender As Object)
+        fRegistrazioni = Nothing
+        Dettagli.Clear()
+        CaricaDettagli()
+    End Sub
+
+    ''' <summary>The receipts (frmOS_RicevutaVersamento) of the payments of the collections the filter selects.</summary>
+    Public Sub StampaRicevuta(ByVal vSender As Object)
+        fRegistrazioni = Nothing
+        Dim lPagamenti As New CPerCollection(GetType(CRegistrazioneContabile_Pagamento))
+        For Each lReg As CRegistrazioneContabile In Me.Registrazioni
+            For Each lPag As CRegistrazioneContabile_Pagamento In lReg.Pagamenti.Validi(True)
+                lPagamenti.AggiungiNuovo(lPag, -1, Nothing, True, Nothing, True)
+            Next
+        Next
+        Dim lCondominio As CCondominio = Nothing
+        If lPagamenti.Count > 0 Then lCondominio = CType(lPagamenti(0), CRegistrazioneContabile_Pagamento).LinkRegistrazioneContabile.LinkEsercizio.LinkCondominio
+        Dim lOpzioni As COpzioniStampa = Stampa_InizializzaOpzioni(New rptRicevutaVersamento, MainInstaller.AnagraficaStudio.Id, lCondominio, Nothing, "RICEVUTA DI VERSAMENTO")
+        Call New frmOS_RicevutaVersamento().Mostra("RICEVUTA DI VERSAMENTO", lOpzioni, lPagamenti, False)
+    End Sub
+
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         Return "Incassi"
     End Function

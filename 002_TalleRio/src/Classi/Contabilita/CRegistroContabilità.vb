@@ -144,6 +144,32 @@ Public Class CRegistroContabilità
         fMovimenti = Nothing
     End Sub
 
+    ''' <summary>The window's list: the movements the filter selects, filled by Cerca.</summary>
+    Public Overrides Sub DoLoadDetails(ByVal vSender As Object)
+        MyBase.DoLoadDetails(vSender)
+        CType(vSender, CPerCollDetails).AggiungiDettagli(0, 0, GetType(CRegistrazioneContabile_Pagamento), Nothing, "Movimenti", False).AutoCaricamento = False
+    End Sub
+
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lProcedure As CPerProcedureList = Sender
+        If Not Assigned(lProcedure) Then Exit Sub
+        Dim lProcedura As New CPerProcedura(Me)
+        lProcedura.Nome = "Cerca"
+        lProcedura.EventManager.OnEvent = AddressOf Cerca
+        lProcedure.Add(lProcedura)
+    End Sub
+
+    ''' <summary>Reads again the movements between the dates into the window's list.</summary>
+    Public Sub Cerca(ByVal vSender As Object)
+        Ricalcola()
+        Dim lElenco As CPerDetails = ElencoDettagli.TrovaDalNome("Movimenti")
+        lElenco.Clear()
+        For Each lPagamento As CRegistrazioneContabile_Pagamento In Movimenti
+            lElenco.AggiungiNuovo(lPagamento, -1, Nothing, True, Nothing, True)
+        Next
+    End Sub
+
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         Return "Registro di contabilità dal " & FormattaData(Me.DataInizio, eTipoFormatoData.eTFD_Italiano) & " al " & FormattaData(Me.DataFine, eTipoFormatoData.eTFD_Italiano)
     End Function

@@ -76,6 +76,45 @@ Public Class CRendiconto
         Return lTotale
     End Function
 
+    ''' <summary>The window's list: the expense entries of the condominiums and period, filled by Cerca.</summary>
+    Public Overrides Sub DoLoadDetails(ByVal vSender As Object)
+        MyBase.DoLoadDetails(vSender)
+        CType(vSender, CPerCollDetails).AggiungiDettagli(0, 0, GetType(CRegistrazioneContabile), Nothing, "Registrazioni", False).AutoCaricamento = False
+    End Sub
+
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lProcedure As CPerProcedureList = Sender
+        If Not Assigned(lProcedure) Then Exit Sub
+        Dim lProcedura As New CPerProcedura(Me)
+        lProcedura.Nome = "Cerca"
+        lProcedura.EventManager.OnEvent = AddressOf Cerca
+        lProcedure.Add(lProcedura)
+    End Sub
+
+    ''' <summary>Reads into the window's list the expense entries of the chosen condominiums (all when none) dated within the period.</summary>
+    Public Sub Cerca(ByVal vSender As Object)
+        Dim lColl As New CPerCollection(True, Me, MainDB)
+        lColl.CaricaElementi(GetType(CRegistrazioneContabile))
+        lColl.ListaOrdinamenti.Clear()
+        lColl.ListaCondizioni.AggiungiFiltro("catalogo", "id", " = ", "registrazionicontabili.id_tipo")
+        lColl.ListaCondizioni.AggiungiFiltro("catalogo", "valore", " = ", MainDB.SqlString(CStr(CInt(eTipoRegistrazioneContabile.eTRC_Consuntivo))))
+        Dim lIdCondomini As String = String.Join(", ", fCondomini.Cast(Of CPerElement).Where(Function(c) AssignedAndSet(c)).Select(Function(c) CStr(CInt(c.Id))))
+        If lIdCondomini <> "" Then
+            lColl.ListaCondizioni.AggiungiFiltro("esercizi", "id", " = ", "registrazionicontabili.id_esercizio")
+            lColl.ListaCondizioni.AggiungiFiltro("esercizi", "id_condominio", " In ", "(" & lIdCondomini & ")")
+        End If
+        If Me.DataInizio <> Date.MinValue Then lColl.ListaCondizioni.AggiungiFiltro("", "Data", " >= ", MainDB.SqlDate(Me.DataInizio))
+        If Me.DataFine <> Date.MinValue Then lColl.ListaCondizioni.AggiungiFiltro("", "Data", " <= ", MainDB.SqlDate(Me.DataFine))
+        lColl.ListaOrdinamenti.Add("Data")
+        lColl.Carica()
+        Dim lElenco As CPerDetails = ElencoDettagli.TrovaDalNome("Registrazioni")
+        lElenco.Clear()
+        For Each lReg As CRegistrazioneContabile In lColl
+            lElenco.AggiungiNuovo(lReg, -1, Nothing, True, Nothing, True)
+        Next
+    End Sub
+
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         Return "Rendiconto dal " & FormattaData(Me.DataInizio, eTipoFormatoData.eTFD_Italiano) & " al " & FormattaData(Me.DataFine, eTipoFormatoData.eTFD_Italiano)
     End Function

@@ -224,6 +224,73 @@ Public Class CSituazionePersonale
         Return lColl
     End Function
 
+    ''' <summary>The statement's prints, offered by its window: the personal statement of each year and the summary.</summary>
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lProcedure As CPerProcedureList = Sender
+        If Not Assigned(lProcedure) Then Exit Sub
+        Dim lProcedura As New CPerProcedura(Me)
+        lProcedura.Nome = "Stampa scheda personale"
+        lProcedura.EventManager.OnEvent = AddressOf StampaSchedaPersonale
+        lProcedure.Add(lProcedura)
+        lProcedura = New CPerProcedura(Me)
+        lProcedura.Nome = "Stampa riepilogo"
+        lProcedura.EventManager.OnEvent = AddressOf StampaRiepilogo
+        lProcedure.Add(lProcedura)
+    End Sub
+
+    ''' <summary>The person of the statement, alone in a list, as the print forms take it.</summary>
+    Private Function CollAnagrafica() As CPerCollection
+        Dim lColl As New CPerCollection(GetType(CAnagrafica))
+        lColl.AggiungiNuovo(Me.LinkAnagrafica, -1, Nothing, True, Nothing, True)
+        Return lColl
+    End Function
+
+    ''' <summary>Before a print from the window: forgets what was computed, and the quotas when the person was changed since.</summary>
+    Private Sub PreparaPerStampa()
+        Svuota()
+        If fQuotePersona.Cast(Of CQuotaPersona).Any(Function(q) Not AssignedAndSet(Me.LinkAnagrafica) OrElse q.LinkAnagrafica.Id <> Me.LinkAnagrafica.Id) Then fQuotePersona.Clear()
+    End Sub
+
+    ''' <summary>The personal statement (frmOS_SchedaPersonaleRendiconto) of each year of the quotas, for their quotas.</summary>
+    Public Sub StampaSchedaPersonale(ByVal vSender As Object)
+        PreparaPerStampa()
+        If Not AssignedAndSet(Me.LinkAnagrafica) OrElse Me.QuotePersona.Count = 0 Then
+            MSMsgBox("Scegliere un nominativo con quote negli esercizi", Nothing, MsgBoxStyle.Exclamation, Nothing)
+            Exit Sub
+        End If
+        For Each lGruppo In Me.QuotePersona.Cast(Of CQuotaPersona).GroupBy(Function(q) CInt(q.LinkEsercizio.Id))
+            Dim lEsercizio As CEsercizio = lGruppo.First.LinkEsercizio
+            Dim lQuote As New CPerCollection(GetType(CQuotaPersona))
+            For Each lQP As CQuotaPersona In lGruppo
+                lQuote.AggiungiNuovo(lQP, -1, Nothing, True, Nothing, True)
+            Next
+            Dim lReport As New rptSchedaPersonaleRendiconto
+            Dim lOpzioni As COpzioniStampa = Stampa_InizializzaOpzioni(lReport, MainInstaller.AnagraficaStudio.Id, lEsercizio.LinkCondominio, lEsercizio, "SCHEDA PERSONALE")
+            Call New frmOS_SchedaPersonaleRendiconto().Mostra(lOpzioni, lReport, lEsercizio, CollAnagrafica(), lQuote)
+        Next
+    End Sub
+
+    ''' <summary>The summary of the person's instalments and payments (frmOS_RiepilogoSituazionePersonale) over the groups of its instalments.</summary>
+    Public Sub StampaRiepilogo(ByVal vSender As Object)
+        PreparaPerStampa()
+        Dim lGruppiRate As New CPerCollection(GetType(CGruppoRate))
+        If AssignedAndSet(Me.LinkAnagrafica) Then
+            For Each lRata As CRata In GetRate()
+                Dim lGruppo As CGruppoRate = lRata.LinkGruppoRate_QuotaPersona.LinkGruppoRate_Anagrafica.LinkGruppoRate
+                If lGruppiRate.Cast(Of CGruppoRate).All(Function(g) g.Id <> lGruppo.Id) Then lGruppiRate.AggiungiNuovo(lGruppo, -1, Nothing, True, Nothing, True)
+            Next
+        End If
+        If lGruppiRate.Count = 0 Then
+            MSMsgBox("Scegliere un nominativo con rate negli esercizi", Nothing, MsgBoxStyle.Exclamation, Nothing)
+            Exit Sub
+        End If
+        Dim lEsercizio As CEsercizio = CType(lGruppiRate(0), CGruppoRate).LinkEsercizio
+        Dim lReport As New rptRiepilogoSituazionePersonale
+        Dim lOpzioni As COpzioniStampa = Stampa_InizializzaOpzioni(lReport, MainInstaller.AnagraficaStudio.Id, lEsercizio.LinkCondominio, Nothing, "RIEPILOGO SITUAZIONE PERSONALE")
+        Call New frmOS_RiepilogoSituazionePersonale().Mostra(lOpzioni, lReport, lGruppiRate, CollAnagrafica(), Me.QuotePersona, lEsercizio.GetContiCorrenti_BancaPosta(False, True))
+    End Sub
+
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         Dim lTesto As String = "Situazione personale"
         If AssignedAndSet(Me.LinkAnagrafica) Then lTesto &= " - " & Me.LinkAnagrafica.RagioneSociale

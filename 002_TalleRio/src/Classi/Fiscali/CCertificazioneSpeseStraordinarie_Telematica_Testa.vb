@@ -317,7 +317,7 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Testa
     Public Function VerificaInvioTelematico(ByRef pRisultatoVerifica As List(Of Object), ByVal pIncludiVerificaFigli As Boolean, ByVal pGruppoLog As String,
                                             ByVal pSegnalaCFPersonaliErrati As Boolean, ByVal pVerificaModelloCIR As Boolean) As Boolean
         Dim lErrori As New List(Of Object)
-        If Not ValidazioneCodiceFiscale(Condominio_CodiceFiscale) Then
+        If Not ValidazioneCodiceFiscale(Condominio_CodiceFiscale, True) Then
             lErrori.Add(New CLPC_VerificaCampoDaInviare With {.Nome = "C.F. condominio", .ValoreAttuale = Condominio_CodiceFiscale, .Icona = My.Resources.Lvw_Errore16,
                                                                .MessaggioErrore = "Codice fiscale del condominio errato: " & Condominio_CodiceFiscale})
         End If

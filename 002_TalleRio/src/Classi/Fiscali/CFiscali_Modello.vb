@@ -124,7 +124,7 @@ Public Class CFiscali_Modello
         End If
 
         If pValidaCondominio Then
-            If Not ValidazioneCodiceFiscale(LinkCondominio.CodiceFiscale) Then
+            If Not ValidazioneCodiceFiscale(LinkCondominio.CodiceFiscale, True) Then
                 lMsg = New CMessaggio(My.Resources.Lvw_Errore16, "Codice fiscale del condominio errato: " & LinkCondominio.CodiceFiscale, lGruppoLog)
                 lMsg.Oggetto = LinkCondominio
                 LOG_AggiungiMessaggio(Log, lMsg)

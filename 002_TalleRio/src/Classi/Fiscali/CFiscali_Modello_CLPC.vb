@@ -86,7 +86,7 @@ Public Class CFiscali_Modello_CLPC
         Dim lTesta As CCertificazioneSpeseStraordinarie_Telematica_Testa = GetTesta()
         If lTesta Is Nothing Then Return ""
         Dim lCF As String = lTesta.Condominio_CodiceFiscale.ToUpper.Trim
-        If Not ValidazioneCodiceFiscale(lCF) Then
+        If Not ValidazioneCodiceFiscale(lCF, True) Then
             LOG_AggiungiMessaggio(Log, New CMessaggio(My.Resources.Lvw_Errore16, "Codice fiscale del condominio errato (" & lCF & ")", pGruppoLog))
             FISCALI_AggiornaRisultatoVerificaDati(RisultatoVerificaDati, eFiscali_RisultatoVerificaDati.Errore)
             Return ""

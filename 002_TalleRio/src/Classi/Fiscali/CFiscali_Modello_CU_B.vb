@@ -73,7 +73,7 @@ Public Class CFiscali_Modello_CU_B
         Dim lCF As String = GetCFSostituto()
         Dim lModello As CFiscali_Modello = LinkModello
 
-        If lCF = "" OrElse Not ValidazioneCodiceFiscale(lCF) Then
+        If lCF = "" OrElse Not ValidazioneCodiceFiscale(lCF, True) Then
             LOG_AggiungiMessaggio(lModello.Log, New CMessaggio(My.Resources.Lvw_Errore16, "Record B: codice fiscale del condominio errato (" & lCF & ")", pGruppoLog))
             FISCALI_AggiornaRisultatoVerificaDati(lModello.RisultatoVerificaDati, eFiscali_RisultatoVerificaDati.Errore)
             Return ""

@@ -24,6 +24,7 @@ Public Class frmFlussoTelematico
     Friend WithEvents cmdSpese As Button
     Friend WithEvents cmdOrdiniPagamento As Button
     Friend WithEvents cmdPagoPA As Button
+    Friend WithEvents cmdFreccia As Button
     Friend WithEvents cmdChiudi As Button
 
     Public Sub New()
@@ -63,9 +64,10 @@ Public Class frmFlussoTelematico
         cmdSpese = New Button With {.Text = "Crea spese", .Width = 110, .Left = 140, .Top = 6}
         cmdOrdiniPagamento = New Button With {.Text = "Conferma ordini di pagamento", .Width = 200, .Left = 256, .Top = 6}
         cmdPagoPA = New Button With {.Text = "Incassa PagoPA", .Width = 120, .Left = 462, .Top = 6}
+        cmdFreccia = New Button With {.Text = "Incassa Freccia", .Width = 120, .Left = 588, .Top = 6}
         cmdChiudi = New Button With {.Text = "Chiudi", .Width = 90, .Top = 6, .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         cmdChiudi.Left = pnlElabora.Width - cmdChiudi.Width - 6
-        pnlElabora.Controls.AddRange(New Control() {cmdIncassi, cmdSpese, cmdOrdiniPagamento, cmdPagoPA, cmdChiudi})
+        pnlElabora.Controls.AddRange(New Control() {cmdIncassi, cmdSpese, cmdOrdiniPagamento, cmdPagoPA, cmdFreccia, cmdChiudi})
 
         Me.Controls.Add(splFlussi)
         Me.Controls.Add(pnlElabora)
@@ -145,6 +147,7 @@ Public Class frmFlussoTelematico
         cmdSpese.Enabled = vRendicontazione
         cmdOrdiniPagamento.Enabled = vRendicontazione
         cmdPagoPA.Enabled = vRendicontazione
+        cmdFreccia.Enabled = vRendicontazione
         cmdElimina.Enabled = vFlusso IsNot Nothing AndAlso mElenco IsNot Nothing
     End Sub
 
@@ -242,6 +245,10 @@ Public Class frmFlussoTelematico
 
     Private Sub cmdPagoPA_Click(sender As Object, e As EventArgs) Handles cmdPagoPA.Click
         Elabora(Function(f, d) f.IncassaBollettiniPagoPA(d))
+    End Sub
+
+    Private Sub cmdFreccia_Click(sender As Object, e As EventArgs) Handles cmdFreccia.Click
+        Elabora(Function(f, d) f.IncassaFreccia(d))
     End Sub
 
     Private Sub cmdChiudi_Click(sender As Object, e As EventArgs) Handles cmdChiudi.Click

@@ -517,7 +517,13 @@ Partial Public Module FunzioniEStampeBralaTix
                 End If
                 Dim lEsercizio As CEsercizio = CreaEsercizioFittizio(lCondominio, lTag, lNome, If(Valore(lRiga, lIndici, "NomeEsteso") <> "", Valore(lRiga, lIndici, "NomeEsteso"), lNome),
                                                                      lInizio, lFine, lTitolo)
-                If AssignedAndSet(lEsercizio) Then lNuovi += 1 Else lOk = False
+                If AssignedAndSet(lEsercizio) Then
+                    lNuovi += 1
+                    ' The condominium's list, loaded by the search above, gets the new year (the thousandths look it up there).
+                    lCondominio.Esercizi.Ricarica()
+                Else
+                    lOk = False
+                End If
             Next
             LOG.Add(New CMessaggio(My.Resources.Lvw_Info16, "Importati " & lNuovi & " esercizi", lTitolo))
             Return lOk

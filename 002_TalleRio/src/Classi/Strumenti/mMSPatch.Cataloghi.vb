@@ -185,7 +185,18 @@ Partial Public Module mMSPatch
         Return Catalogo_AggiungiVoci("CausaliCBI", New String(,) {
             {"48000", "Bonifico", "48000"},
             {"27000", "Giroconto", "27000"},
-            {"79000", "Pagamento utenze", "79000"}})
+            {"79000", "Pagamento utenze", "79000"},
+            {"16", "Commissioni e spese", "16"},
+            {"18", "Interessi e competenze", "18"},
+            {"26", "Disposizione di pagamento", "26"},
+            {"48", "Bonifico a favore", "48"},
+            {"66", "Spese", "66"},
+            {"78", "Movimento generico", "78"},
+            {"05", "Movimento generico", "05"},
+            {"34", "Movimento generico", "34"},
+            {"Z2", "Movimento generico", "Z2"},
+            {"ZI", "Incasso", "ZI"},
+            {"ZT", "Incasso bollettino Freccia", "ZT"}})
     End Function
 
     Public Function PatchCreaCatalogoFatturazioneElettronica(ByRef vSender As Object, ByVal vCheckList As CheckedListBox) As Boolean
