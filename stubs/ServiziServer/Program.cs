@@ -88,6 +88,7 @@ namespace ServiziServer
             if (percorso.Contains("/versioni/") || percorso.EndsWith("/versioni")) return Aggiornamenti.Gestisci(r);
             if (percorso.StartsWith("/sito/")) return Sito.Gestisci(r, nome);
             if (percorso.StartsWith("/md/")) return Multidialogo.Gestisci(r, r.Percorso);
+            if (percorso.Contains("/misterdoc/")) return MisterDoc.Gestisci(r, nome);
             if (percorso.Contains("durc")) return Durc.Gestisci(r);
 
             switch (nome)

@@ -4,7 +4,7 @@ Imports Newtonsoft.Json.Linq
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The web services the program talks to (condominium website, postal dispatch, DURC) against their stand-ins on
+''' The web services the program talks to (condominium website, postal dispatch, DURC, tax agency portal) against their stand-ins on
 ''' 127.0.0.1, each from behind its per-service licence check (the program runs in demo): a condominium with owners is
 ''' created here for each test.
 ''' </summary>
@@ -541,6 +541,89 @@ Public Class ServiziWebTests
             Assert.StartsWith("Sono presenti errori nel dowload dei DURC", Testi(MainGestoreServizi.LOG))
         End Using
     End Sub
+
+#End Region
+
+#Region "Servizi AdE (J21)"
+
+    ''' <summary>A condominium, in memory, with its tax code (the portal stand-in's shipped data know it).</summary>
+    Private Shared Function CondominioAdE(pCF As String) As CCondominio
+        Dim vCondominio As New CCondominio
+        vCondominio.GestoreDb = MainDB
+        vCondominio.Nome = "Condominio " & pCF
+        vCondominio.CodiceFiscale = pCF
+        Return vCondominio
+    End Function
+
+    ''' <summary>
+    ''' The SDI address check and set as CVerificaIndirizzoTelematico and CImpostaIndirizzoTelematico run them after the
+    ''' per-service check: the session from the administrator's card with the portal of the program's parameter, the
+    ''' portal's answer through the class's own GestisciEsitoWebScaping. Missing and foreign codes are queued for the
+    ''' update; once set to the program's code a new check queues nothing.
+    ''' </summary>
+    <Fact>
+    Public Async Function LIndirizzoTelematicoMancanteOAltruiÈDaAggiornareEImpostatoNonLoÈPiù() As Task
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Using vPortale As New PortaleAdE.CPortale(PortaleAdE.CDatiPortale.Predefiniti())
+            ' The portal's address as the user keeps it: the parameter "GeCoWebScraping"/URL_Portale_AdE.
+            Dim vImpostazioni As CGestoreGeCoWebScaping_Impostazioni = MainGestoreGeCoWebScaping.Impostazioni
+            Dim sPrecedente As String = vImpostazioni.URL_PortaleAdE
+            vImpostazioni.URL_PortaleAdE = vPortale.Indirizzo
+            Assert.Equal(SqlRisultato.srOk, vImpostazioni.Persisti(True, False))
+            Try
+                Dim vAmm As New CAmministratore
+                vAmm.MasterGuid = Guid.NewGuid.ToString
+                vAmm.SetId(900002)
+                vAmm.SetADE_Utente("AMMINISTRATORE1")
+                vAmm.SetADE_Password("Password.2025")
+                vAmm.SetADE_PIN("1234567890")
+                ' No service: the licence check of ADEFT (refused in demo) is the one the test starts after.
+                Dim vLogin As CGestoreGeCoWebScaping_Login = MainGestoreGeCoWebScaping.InizializzaLogin(vAmm, Nothing)
+                Dim vLog As New List(Of CMessaggio)
+                Assert.True(MainGestoreGeCoWebScaping.IsLoginValida(vLogin, vLog, "Verifica servizio"), Testi(vLog))
+                Dim vSessione As CGestoreGeCoWebScaping_Sessione = MainGestoreGeCoWebScaping.GetSessione(vLogin)
+                Dim vSenzaCodice As CCondominio = CondominioAdE("80012345676")
+                Dim vAltroCodice As CCondominio = CondominioAdE("91234567898")
+
+                Dim Verifica = Async Function() As Task(Of CVerificaIndirizzoTelematico)
+                                   Dim vVerifica As New CVerificaIndirizzoTelematico
+                                   Dim vSoggetti As New List(Of GecoWebScraping.Classi.CSoggettoFiscale)
+                                   For Each vCondominio As CCondominio In {vSenzaCodice, vAltroCodice}
+                                       vSoggetti.Add(New GecoWebScraping.Classi.CSoggettoFiscale With {.cf_piva = vCondominio.CodiceFiscale})
+                                       vVerifica.CondominiInElaborazione.AggiungiNuovo(vCondominio)
+                                   Next
+                                   Dim vEsito = Await vSessione.Form.OttieniStatoAssociazioneSDIAsync(vLogin.Utente, vLogin.Password, vLogin.PIN, vSoggetti, New Threading.CancellationTokenSource,,,, vLogin.ModalitàAccesso, vLogin.SuggerisciMostraBrowser, False, New Progress(Of GecoWebScraping.Classi.CProgressoElaborazione))
+                                   vLog.Clear()
+                                   MainGestoreGeCoWebScaping.AggiornaLogConEsito_Old(vEsito, vLog, "VERIFICA INDIRIZZO TELEMATICO", , 100, AddressOf vVerifica.GestisciEsitoWebScaping)
+                                   Return vVerifica
+                               End Function
+
+                Dim vPrima As CVerificaIndirizzoTelematico = Await Verifica()
+                Assert.True(vPrima.CondominiACuiAggiornareSDI.Count = 2, Testi(vLog))
+                Assert.Contains(vLog, Function(m) m.Gruppo = vAltroCodice.Nome AndAlso m.Testo.Contains("Codice SDI attualmente associato: ABC1234"))
+
+                ' The set, for the queued condominiums, with the program's own code.
+                Dim vImposta As New CImpostaIndirizzoTelematico
+                Dim vDaAggiornare As New List(Of GecoWebScraping.Classi.CSoggettoFiscale)
+                For Each vCondominio As CCondominio In vPrima.CondominiACuiAggiornareSDI
+                    vDaAggiornare.Add(New GecoWebScraping.Classi.CSoggettoFiscale With {.cf_piva = vCondominio.CodiceFiscale})
+                    vImposta.CondominiInElaborazione.AggiungiNuovo(vCondominio)
+                Next
+                Dim vEsitoImposta = Await vSessione.Form.SettaAssociazioneSDIAsync(vLogin.Utente, vLogin.Password, vLogin.PIN, vDaAggiornare, GetSDI(), New Threading.CancellationTokenSource,,,, vLogin.ModalitàAccesso, vLogin.SuggerisciMostraBrowser, False, New Progress(Of GecoWebScraping.Classi.CProgressoElaborazione))
+                vLog.Clear()
+                MainGestoreGeCoWebScaping.AggiornaLogConEsito_Old(vEsitoImposta, vLog, "AGGIORNAMENTO INDIRIZZO TELEMATICO", , 100, AddressOf vImposta.GestisciEsitoWebScaping)
+                Assert.True(vEsitoImposta.IsOk, Testi(vLog))
+                Assert.Equal(GetSDI(), vPortale.Dati.IndirizziTelematici("91234567898"))
+
+                Dim vDopo As CVerificaIndirizzoTelematico = Await Verifica()
+                Assert.Equal(0, vDopo.CondominiACuiAggiornareSDI.Count)
+                Assert.Equal(2, vLog.Where(Function(m) m.Testo.Contains("già associato correttamente")).Count)
+            Finally
+                vImpostazioni.URL_PortaleAdE = sPrecedente
+                vImpostazioni.Persisti(True, False)
+            End Try
+        End Using
+    End Function
 
 #End Region
 

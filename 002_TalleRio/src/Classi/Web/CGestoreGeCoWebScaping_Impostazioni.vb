@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Gli indirizzi dei portali usati dalla libreria di automazione (vuoti = portali reali), un set
-''' di parametri del programma.
+''' di parametri del programma. Una nuova installazione usa il portale AdE sostitutivo locale
+''' (ServiziServer --portale-ade 18444, come in avvia.sh); il parametro salvato lo sostituisce.
 ''' </summary>
 Public Class CGestoreGeCoWebScaping_Impostazioni
     Inherits CSetDiParametri
@@ -8,7 +9,7 @@ Public Class CGestoreGeCoWebScaping_Impostazioni
     Public Sub New()
         MyBase.New()
         NomeSingolo = "Indirizzi dei portali"
-        ElencoCampi.CreaEAggiungiCampo("URL_Portale_AdE", PerFieldType.ftString, 255, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("URL_Portale_AdE", PerFieldType.ftString, 255, False, True, "http://127.0.0.1:18444", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("URL_Portale_BancoPosta", PerFieldType.ftString, 255, False, True, "", Nothing, "", Nothing, "")
     End Sub
 
