@@ -174,4 +174,79 @@ Public Class StampeContabiliTests
         Next
     End Sub
 
+    ''' <summary>Saves pElemento closing any message its saving shows; the save must succeed.</summary>
+    Private Shared Sub Salva(pElemento As CPerElement)
+        pElemento.GestoreDb = MainDB
+        Dim lEsito As SqlRisultato
+        Dim lMessaggi As List(Of String) = StampeTests.ChiudendoIMessaggi(Sub() lEsito = pElemento.Persisti(True, False))
+        Assert.True(lEsito = SqlRisultato.srOk, pElemento.GetType.Name & ": " & String.Join("; ", lMessaggi) & " " & MainDB.UltimoMessaggioErrore)
+    End Sub
+
+    <Fact>
+    Public Sub IlRiepilogoDellaSituazionePersonaleRiportaLeRateDelNominativo()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCondominio As CCondominio = StampeTests.CondominioConProprietari("RPS" & Guid.NewGuid.ToString("N").Substring(0, 6), "Indaco Pia", "Senape Ivo")
+        Dim lScala As CScala = CType(CType(lCondominio.Edifici(0), CEdificio).Scale(0), CScala)
+        Dim lIndaco As CAnagrafica = lCondominio.GetAnagraficheFiltrate(False, Nothing).Cast(Of CAnagrafica).Single(Function(p) p.RagioneSociale = "Indaco Pia")
+        ' An open year whose budget of 1000.00 is split by a table of 600/400 millesimi; its quotas imported from the units.
+        Dim lEsercizio As CEsercizio = AnagraficaTests.EsercizioInMemoria(2036)
+        lEsercizio.LinkCondominio = lCondominio
+        lEsercizio.LinkTipo = MainDB.TrovaCollezioneGlobale("TipiEsercizi").TrovaIlPrimoDalValoreDelCampo("Valore", "ORD")
+        lEsercizio.Attivo = True
+        Salva(lEsercizio)
+        Dim lTabella As CTabellaMillesimale = AnagraficaTests.NuovaTabella(lEsercizio)
+        lTabella.getCampo("Codice").AsString = "A"
+        Salva(lTabella)
+        For i As Integer = 0 To 1
+            AnagraficaTests.AggiungiMillesimi(lTabella, CType(lScala.UnitàImmobiliari(i), CUnitàImmobiliare), {600.0, 400.0}(i), lEsercizio.DataInizio, lEsercizio.DataFine, "PR", 100)
+        Next
+        Salva(lTabella)
+        lEsercizio.ImportaQuotePersona(Nothing)
+        Salva(lEsercizio)
+        Dim lCapitolo As CCapitolo = lTabella.CreaCapitolo()
+        Salva(lCapitolo)
+        Dim lSottocapitolo As CSottocapitolo = lCapitolo.Sottocapitoli.AggiungiNuovo()
+        lSottocapitolo.LinkEsercizio = lEsercizio
+        lSottocapitolo.LinkTabellaMillesimale = lTabella
+        lSottocapitolo.Codice = "A01"
+        lSottocapitolo.Descrizione = "Pulizia scale"
+        lSottocapitolo.ImportoPreventivo = 1000
+        Salva(lCapitolo)
+        ' Contabilità > Rate: two instalments of 50% (Indaco: 300.00 each).
+        Dim lGruppo As New CGruppoRate With {.LinkEsercizio = lEsercizio}
+        For Each r In {(1, New Date(2036, 3, 1)), (2, New Date(2036, 9, 1))}
+            Dim lScadenza As CGruppoRate_Scadenza = lGruppo.Scadenze.AggiungiNuovo()
+            lScadenza.Tipo = eTipoScadenzaRata.eTSR_Normale
+            lScadenza.Numero = r.Item1
+            lScadenza.Data = r.Item2
+            lScadenza.Percentuale = 50
+            lScadenza.Causale = "Rata " & r.Item1
+        Next
+        lGruppo.CalcolaRate(Nothing, Nothing, eTipoSpalmaImportoSuRate.eTSISR_Equamente)
+        Salva(lGruppo)
+
+        ' Indaco pays the first instalment (Incassi, on the group's instalment 1).
+        Dim lQuota As CQuotaPersona = lEsercizio.QuotePersona.Validi(True).Cast(Of CQuotaPersona).Single(Function(q) q.LinkAnagrafica.Id = lIndaco.Id)
+        Dim lIncasso As New CRegistrazioneContabile With {.LinkEsercizio = lEsercizio, .Data = New Date(2036, 3, 4), .Descrizione = "Versamento Indaco", .Importo = 300D,
+            .LinkTipo = MainDB.TrovaCollezioneGlobale("TipiRegistrazione").TrovaIlPrimoDalValoreDelCampo("Valore", CStr(CInt(eTipoRegistrazioneContabile.eTRC_Incasso)))}
+        Dim lRiga As CRegistrazioneContabile_Dettaglio = lIncasso.Dettagli.AggiungiNuovo()
+        lRiga.LinkQuota = lQuota
+        lRiga.LinkGruppoRate = lGruppo
+        lRiga.NumeroRata = 1
+        lRiga.Importo = 300D
+        Salva(lIncasso)
+
+        ' Contabilità > Situazione personale with the owner chosen, then its "Stampa riepilogo": her instalments, their
+        ' total and what is left to pay; not the other owner's.
+        Dim lSituazione As New CSituazionePersonale With {.RaggruppaVersamenti = True, .DataFine = New Date(2036, 12, 31), .LinkAnagrafica = lIndaco}
+        Dim lTesto As String = StampaDalComando(lSituazione, "Stampa riepilogo")
+        Assert.DoesNotContain("Senape Ivo", lTesto)
+        ' The rows of her column, by their description.
+        Dim lRighe As String() = lTesto.Replace(vbLf, "").Split({"TipoColonna:"}, StringSplitOptions.None).Where(Function(r) r.Contains("IdColonna: Indaco Pia")).ToArray()
+        For Each lAtteso In {("01/03/2036 / Rata 1", "300,00"), ("01/09/2036 / Rata 2", "300,00"), ("TOTALE / RATE", "600,00"), ("VERSAMENTI / EFFETTUATI", "300,00"), ("TOTALE / DA VERSARE", "300,00")}
+            Dim lRigaStampa As String = Assert.Single(lRighe.Where(Function(r) r.Contains("DescrizioneRiga: " & lAtteso.Item1 & " ")))
+            Assert.Contains("| Importo: " & lAtteso.Item2 & " |", lRigaStampa)
+        Next
+    End Sub
+
 End Class

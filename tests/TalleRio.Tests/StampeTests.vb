@@ -326,6 +326,109 @@ Public Class StampeTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' The export form as the viewer opens it, which on showing presses Ctrl+M (the Outlook button appears), then the
+    ''' button, answering the subject and text it asks and closing its report of messages; then closes.
+    ''' </summary>
+    Private Class EsportaConOutlookDiProva
+        Inherits frmCRPrint_Esporta
+
+        Public Oggetto As String
+        Public Testo As String
+        Public PulsanteVisibile As New List(Of Boolean)
+        Public Finestre As New List(Of String)
+
+        Protected Overrides Sub OnShown(e As EventArgs)
+            MyBase.OnShown(e)
+            Me.BeginInvoke(New Action(AddressOf Invia))
+        End Sub
+
+        Private Sub Invia()
+            Dim lPulsante As Button = CType(Me.Controls.Find("cmdOutlook", True)(0), Button)
+            PulsanteVisibile.Add(lPulsante.Visible)
+            Me.OnKeyUp(New KeyEventArgs(Keys.Control Or Keys.M))
+            PulsanteVisibile.Add(lPulsante.Visible)
+            Dim lGiàAperti = Application.OpenForms.Cast(Of Form).ToList()
+            Using lTimer As New Timer With {.Interval = 200}
+                AddHandler lTimer.Tick, Sub()
+                                            For Each lForm As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) Not lGiàAperti.Contains(f) AndAlso f.Visible AndAlso f.Tag Is Nothing).ToList()
+                                                lForm.Tag = "visto"
+                                                Finestre.Add(lForm.GetType.Name & ": " & lForm.Text)
+                                                If TypeOf lForm Is frmChiediTesto Then
+                                                    Dim lTesto As TextBox = Discendenti(lForm).OfType(Of TextBox).First()
+                                                    lTesto.Text = If(lTesto.Multiline, Testo, Oggetto)
+                                                    Dim lOK As Button = CType(lForm.AcceptButton, Button)
+                                                    lForm.BeginInvoke(New Action(Sub() lOK.PerformClick()))
+                                                Else
+                                                    lForm.Close()
+                                                End If
+                                            Next
+                                        End Sub
+                lTimer.Start()
+                lPulsante.PerformClick()
+            End Using
+            Me.Close()
+        End Sub
+
+        Private Shared Function Discendenti(pControllo As Control) As IEnumerable(Of Control)
+            Return pControllo.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Discendenti(c)))
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub LaCircolareInviataConOutlookDaUnMessaggioPerCondominoColSuoPdf()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCodice As String = "OUT" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim lCondominio As CCondominio = CondominioConProprietari(lCodice, "Rosa Elena " & lCodice, "Marrone Ugo " & lCodice)
+        ' Each owner with an e-mail address (Archivi > Anagrafiche, Recapiti).
+        Dim lIndirizzi As New Dictionary(Of String, String)
+        For Each lPersona As CAnagrafica In lCondominio.GetAnagraficheFiltrate(False, Nothing)
+            Dim lRecapito As CRecapito = CType(lPersona.Recapiti.AggiungiNuovo(), CRecapito)
+            lRecapito.LinkTipoRecapito = MainDB.TrovaCollezioneGlobale("TipiRecapiti").TrovaIlPrimoDalValoreDelCampo("Valore", "email")
+            lRecapito.ValoreVoce = lPersona.RagioneSociale.Split(" "c)(0).ToLower & "." & lCodice.ToLower & "@example.org"
+            Assert.Equal(SqlRisultato.srOk, lPersona.Persisti(True, True))
+            lIndirizzi.Add(lPersona.RagioneSociale, lRecapito.ValoreVoce)
+        Next
+        Dim lForm As New CircolareDiProva With {.Oggetto = "Assemblea ordinaria", .Testo = "L'assemblea si terrà il 20 marzo."}
+        ChiudendoIMessaggi(Sub() lForm.Mostra(lCondominio, Nothing, lCondominio.GetAnagraficheFiltrate(False, Nothing)))
+        For Each lViewer As frmCRViewer In Application.OpenForms.OfType(Of frmCRViewer).ToList()
+            lViewer.Close()
+        Next
+
+        ' The viewer's export form, its Outlook send (the stand-in writes each mail as an .eml file).
+        Dim lCartella As String = NuovaCartella()
+        Dim lPrima As String = Environment.GetEnvironmentVariable("TALLERIO_OUTLOOK_DIR")
+        Environment.SetEnvironmentVariable("TALLERIO_OUTLOOK_DIR", lCartella)
+        Dim lEsporta As New EsportaConOutlookDiProva With {.Oggetto = "Convocazione " & lCodice, .Testo = "In allegato la circolare."}
+        Try
+            Dim lOpzioni As New CPerCollection(GetType(COpzioniStampa))
+            lOpzioni.Add(lForm.Opzioni)
+            lEsporta.Mostra("CIRCOLARE", lOpzioni)
+        Finally
+            Environment.SetEnvironmentVariable("TALLERIO_OUTLOOK_DIR", lPrima)
+        End Try
+
+        Assert.Equal({False, True}, lEsporta.PulsanteVisibile.ToArray())
+        Dim lMessaggi As String() = Directory.GetFiles(lCartella, "*.eml")
+        Assert.True(lMessaggi.Length = 2, String.Join("; ", lEsporta.Finestre))
+        For Each lCoppia In lIndirizzi
+            Dim lMessaggio As String = Assert.Single(lMessaggi.Select(Function(f) File.ReadAllText(f)).Where(Function(t) t.Contains("To: " & lCoppia.Value & vbCrLf)))
+            Assert.Contains("Subject: =?utf-8?B?" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("Convocazione " & lCodice)) & "?=", lMessaggio)
+            ' One attachment: the owner's own letter.
+            Dim lParti As String() = lMessaggio.Split({"Content-Disposition: attachment; filename="}, StringSplitOptions.None)
+            Assert.Equal(2, lParti.Length)
+            Assert.Contains(lCoppia.Key, lParti(1).Substring(0, lParti(1).IndexOf(vbCrLf)))
+            Dim lBase64 As String = lParti(1).Substring(lParti(1).IndexOf(vbCrLf & vbCrLf) + 4)
+            lBase64 = lBase64.Substring(0, lBase64.IndexOf("--"))
+            Dim lPdf As String = Path.Combine(lCartella, lCoppia.Key & ".pdf")
+            File.WriteAllBytes(lPdf, Convert.FromBase64String(lBase64))
+            Dim lTesto As String = TestoPdf(lPdf)
+            Assert.Contains(lCoppia.Key, lTesto)
+            Assert.Contains("L'assemblea si terrà il 20 marzo.", lTesto)
+            Assert.DoesNotContain(lIndirizzi.Keys.Single(Function(k) k <> lCoppia.Key), lTesto)
+        Next
+    End Sub
+
     <Fact>
     Public Sub UnEsportazioneInUnaCartellaNonScrivibileERiferitaENonRegistraFile()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
