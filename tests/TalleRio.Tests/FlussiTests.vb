@@ -539,27 +539,23 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
-    ''' J24 bank reporting, collections of Freccia slips (Flussi telematici > Rendicontazione RH, "Incassa Freccia",
-    ''' IncassaFreccia then IncassaBollettini): a ZT movement whose payment code is the code of a saved slip for an
-    ''' owner's instalment becomes, once confirmed, the collection of that instalment; the instalment is then paid.
+    ''' A condominium of year 2047 with one unit (interno 1) of 1000 millesimi owned by pProprietario, a budget of 720.00
+    ''' and two instalments of 50% (1 March, 1 September); the first instalment is given back.
     ''' </summary>
-    <Fact>
-    Public Sub LaRendicontazioneRHDiUnBollettinoFrecciaIncassaLaRataDelBollettino()
-        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
-        Dim lCartella As String = CartellaProva()
-        Dim lEsercizio As CEsercizio = NuovoCondominio("RF1", "90012345691", 2047)
+    Friend Shared Function CondominoConDueRate(pCodice As String, pCF As String, pProprietario As String) As (Esercizio As CEsercizio, Anagrafica As CAnagrafica, Quota As CQuotaPersona, Gruppo As CGruppoRate, Rata As CRata)
+        Dim lEsercizio As CEsercizio = NuovoCondominio(pCodice, pCF, 2047)
         Dim lCondominio As CCondominio = lEsercizio.LinkCondominio
-        ' One unit of 1000 millesimi owned by Verdi, a budget of 720.00 and two instalments of 50%.
+        ' One unit of 1000 millesimi owned by the given owner, a budget of 720.00 and two instalments of 50%.
         Dim lTabella As CTabellaMillesimale = AnagraficaTests.NuovaTabella(lEsercizio)
         Assert.Equal(SqlRisultato.srOk, lTabella.Persisti(True, False))
-        Dim lEdificio As New CEdificio With {.Nome = "Edificio RF1", .LinkCondominio = lCondominio}
+        Dim lEdificio As New CEdificio With {.Nome = "Edificio " & pCodice, .LinkCondominio = lCondominio}
         lEdificio.GestoreDb = MainDB
         Assert.Equal(SqlRisultato.srOk, lEdificio.Persisti(True, False))
-        Dim lScala As New CScala With {.Nome = "Scala RF1", .LinkEdificio = lEdificio}
+        Dim lScala As New CScala With {.Nome = "Scala " & pCodice, .LinkEdificio = lEdificio}
         lScala.GestoreDb = MainDB
         Assert.Equal(SqlRisultato.srOk, lScala.Persisti(True, False))
-        Dim lVerdi As CAnagrafica = NuovoFornitore("Verdi Luigi RF1", "")
-        Dim lUI As New CUnitàImmobiliare With {.Nome = "Int. 1", .AggiornaNome = False, .LinkScala = lScala}
+        Dim lVerdi As CAnagrafica = NuovoFornitore(pProprietario, "")
+        Dim lUI As New CUnitàImmobiliare With {.Nome = "Int. 1", .Interno = "1", .AggiornaNome = False, .LinkScala = lScala}
         lUI.GestoreDb = MainDB
         Dim lPonte As CPonteQuotaUI = lUI.QuotePonte.AggiungiNuovo()
         lPonte.LinkAnagrafica = lVerdi
@@ -597,6 +593,24 @@ Public Class FlussiTests
         lGruppo.CalcolaRate(Nothing, Nothing, eTipoSpalmaImportoSuRate.eTSISR_Equamente)
         Assert.Equal(SqlRisultato.srOk, lGruppo.Persisti(True, True))
         Dim lRata As CRata = lGruppo.GetRate(False).Cast(Of CRata).First(Function(r) r.Numero = 1)
+        Return (lEsercizio, lVerdi, lQuota, lGruppo, lRata)
+    End Function
+
+    ''' <summary>
+    ''' J24 bank reporting, collections of Freccia slips (Flussi telematici > Rendicontazione RH, "Incassa Freccia",
+    ''' IncassaFreccia then IncassaBollettini): a ZT movement whose payment code is the code of a saved slip for an
+    ''' owner's instalment becomes, once confirmed, the collection of that instalment; the instalment is then paid.
+    ''' </summary>
+    <Fact>
+    Public Sub LaRendicontazioneRHDiUnBollettinoFrecciaIncassaLaRataDelBollettino()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCartella As String = CartellaProva()
+        Dim lRate = CondominoConDueRate("RF1", "90012345691", "Verdi Luigi RF1")
+        Dim lCondominio As CCondominio = lRate.Esercizio.LinkCondominio
+        Dim lVerdi As CAnagrafica = lRate.Anagrafica
+        Dim lQuota As CQuotaPersona = lRate.Quota
+        Dim lGruppo As CGruppoRate = lRate.Gruppo
+        Dim lRata As CRata = lRate.Rata
         ' The Freccia slip printed for the first instalment (360.00).
         Dim lCodice As String = "8864" & (Now.Ticks Mod 1000000).ToString("000000")
         Dim lBollettino As New CBarCodeRata
@@ -686,6 +700,148 @@ Public Class FlussiTests
         Assert.Equal(1900, lV.Length)
         Assert.Equal("V" & "90012345691".PadRight(16) & "00000001" & "16042047" & "000000000014950" & "IT60X0542811101000000123456", lV.Substring(0, 75))
         Assert.Equal(2, lProgressivo)
+    End Sub
+
+    ''' <summary>
+    ''' J09/J24 MAV (Contabilità > MAV, mnuMAV: frmMAV_Teste, "Importa flusso" through CMAV_Flusso.ImportaFile): a bank's MAV
+    ''' return file is read into one flow (record IM) with its MAVs (record 14: due date, causal, amount in cents) and
+    ''' their creditor (20), debtor (30) and slip code (51), saved, read back and listed in the MAV window as the menu
+    ''' opens it. A record 20 before any record 14 refuses the file at its line.
+    ''' </summary>
+    <Fact>
+    Public Sub IlFlussoMAVDiRitornoSiLeggeSiSalvaESiElencaNellaFinestraMAV()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCartella As String = CartellaProva()
+        Dim lNome As String = "mav_" & Guid.NewGuid.ToString("N").Substring(0, 8) & ".txt"
+        Dim lFile As String = Path.Combine(lCartella, lNome)
+        File.WriteAllText(lFile, String.Join(vbCrLf, {Record(" IMA1B2C03069150647MAV001"),
+                                                      Record(" 140000001" & Space(12) & "010347" & "07000" & "0000000012345" & "+"),
+                                                      Record(" 200000001" & "CONDOMINIO MAV1".PadRight(24) & "VIA ROMA 1".PadRight(24)),
+                                                      Record(" 300000001" & "ROSSI".PadRight(30) & "MARIO".PadRight(30) & "RSSMRA70A01H501U"),
+                                                      Record(" 510000001" & "4712340001"),
+                                                      Record(" 140000002" & Space(12) & "010947" & "07000" & "0000000067890" & "-"),
+                                                      Record(" 510000002" & "4712340002"),
+                                                      Record(" EFA1B2C03069150647MAV001")}) & vbCrLf)
+        ' The return type of the MAV flows, as the installer's catalogue holds it (the test archive stops before it).
+        CatalogoGlobale_Crea("TipiFlussiMAV", "RIT", "Ritorno", True, Nothing, True, False, "RIT")
+        Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.OK)
+            Dim lFlusso As New CMAV_Flusso
+            Assert.True(lFlusso.ImportaFile(Nothing, lFile), TestoLog(lFlusso.LOG))
+
+            Dim lTesta As CMAV_Testa = CType(MainDB.CaricaOggettoDaCampoTesto(GetType(CMAV_Testa), "Nome_File", lNome, False, True, False), CMAV_Testa)
+            Assert.NotNull(lTesta)
+            Assert.Equal("RIT", lTesta.LinkTipo.Valore)
+            Dim lMAV As CMAV_Record14() = lTesta.R14.Cast(Of CMAV_Record14).OrderBy(Function(r) r.Progressivo).ToArray()
+            Assert.Equal({123.45D, -678.9D}, lMAV.Select(Function(r) r.Importo).ToArray())
+            Assert.Equal(New Date(2047, 3, 1), lMAV(0).DataScadenza)
+            Assert.Equal("07000", lMAV(0).Causale)
+            Assert.Equal("CONDOMINIO MAV1", CType(lMAV(0).R20(0), CMAV_Record20).Creditore1)
+            Assert.Equal("ROSSI MARIO", CType(lMAV(0).R30(0), CMAV_Record30).Debitore)
+            Assert.Equal({"4712340001", "4712340002"}, lMAV.Select(Function(r) CType(r.R51(0), CMAV_Record51).NumeroDisposizione).ToArray())
+
+            ' The window as mnuMAV opens it lists the flow.
+            Using lPrincipale As New System.Windows.Forms.Form
+                lPrincipale.IsMdiContainer = True
+                lPrincipale.Show()
+                Dim lRiferimento As New CPerCollection(True, Nothing, MainDB)
+                lRiferimento.CaricaElementi(GetType(CMAV_Testa))
+                Dim lFinestra As frmMAV_Teste = Assert.IsType(Of frmMAV_Teste)(MainController.CreaForm(lRiferimento, Nothing, Nothing, lPrincipale))
+                Try
+                    Assert.Contains(lRiferimento.Cast(Of CMAV_Testa), Function(t) t.Id = lTesta.Id)
+                    Dim lElenco As System.Windows.Forms.ListView = CType(lFinestra.Controls.Find("lvwElenco", True).Single(), System.Windows.Forms.ListView)
+                    Assert.Contains(lElenco.Items.Cast(Of System.Windows.Forms.ListViewItem), Function(i) i.SubItems.Cast(Of System.Windows.Forms.ListViewItem.ListViewSubItem).Any(Function(si) si.Text = lTesta.SysDescrizioneBreve))
+                Finally
+                    lFinestra.Close()
+                End Try
+            End Using
+
+            Dim lErrato As String = Path.Combine(lCartella, "mav_errato.txt")
+            File.WriteAllText(lErrato, String.Join(vbCrLf, {Record(" IMA1B2C03069150647MAV002"), Record(" 200000001CONDOMINIO"), Record(" EFA1B2C03069150647MAV002")}) & vbCrLf)
+            Dim lRifiutato As New CMAV_Flusso
+            Assert.False(lRifiutato.ImportaFile(Nothing, lErrato))
+            Assert.Equal("Riga 2: record 20 prima di un record 14", Assert.Single(lRifiutato.LOG).Testo)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' J24 collections from a CSV list (Flussi telematici, origin "Incassi CSV": CFlussoTelematicoIncassiCSV.ImportaFlusso):
+    ''' each row after the header finds its condominium by tax code (column 0), the year by name (2), the owner by name
+    ''' (1) and the unit by its number (10); with the owner's share in that unit it is ready to be collected (amount in
+    ''' column 4, decimal comma) and the user is asked to create the collections; rows whose condominium, owner or unit
+    ''' are not found are discarded. Declining the question ends the import without collections.
+    ''' </summary>
+    <Fact>
+    Public Sub IlFlussoCSVDegliIncassiSiRileggeESiChiedeDiIncassareLeRigheDeiCondomini()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lRate = CondominoConDueRate("CS1", "80012345668", "Bianchi Anna CS1")
+        Dim lNomeEsercizio As String = lRate.Esercizio.NomeEsteso
+        Dim lFile As String = Path.Combine(CartellaProva(), "incassi.csv")
+        File.WriteAllText(lFile, String.Join(vbCrLf, {
+            "CF condominio;Nominativo;Esercizio;Data;Importo;Rif. spesa;Descrizione;Banca/cassa;Rif. pagamento;;Unità",
+            "80012345668;Bianchi Anna CS1;" & lNomeEsercizio & ";05/03/2047;360,00;;Rata 1;;P1;;1",
+            "99999999999;Bianchi Anna CS1;" & lNomeEsercizio & ";05/03/2047;10,00;;Rata 1;;P2;;1",
+            "80012345668;Nessuno CS1;" & lNomeEsercizio & ";05/03/2047;10,00;;Rata 1;;P3;;1",
+            "80012345668;Bianchi Anna CS1;" & lNomeEsercizio & ";05/03/2047;10,00;;Rata 1;;P4;;9"}) & vbCrLf)
+        Dim lOrigine As CCatalogo = CatalogoGlobale_Crea("OrigineBarcode", "CSV", "Incassi CSV", True, Nothing, True, False, "CSV")
+        CatalogoGlobale_Crea("TipiFlussiMAV", "RIT", "Ritorno", True, Nothing, True, False, "RIT")
+        Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.No)
+            ' As the flows window imports a file of its origin (frmFlussoTelematico.cmdImporta_Click).
+            Dim lFlusso As CFlussoTelematico = CType(Activator.CreateInstance(CFlussiTelematici.GetClasseFlusso(lOrigine)), CFlussoTelematico)
+            Assert.IsType(Of CFlussoTelematicoIncassiCSV)(lFlusso)
+            lFlusso.LinkOrigine = lOrigine
+            lFlusso.LinkTipo = MainGestoreFlussiTelematici.GetCatalogoTipo(eTipoBollettinoTelematico.Ritorno)
+            Assert.False(lFlusso.ImportaFlusso(lFile, False, True))
+            Dim lRighe = lFlusso.Gruppi.Cast(Of CFlussoTelematico_Gruppo).SelectMany(Function(g) g.Disposizioni.Cast(Of CFlussoTelematicoIncassoCSV_Disposizione)).ToArray()
+            Assert.Equal({eFlussoTelematicoStatoDisposizione.Elaborabile, eFlussoTelematicoStatoDisposizione.Scartata,
+                          eFlussoTelematicoStatoDisposizione.Scartata, eFlussoTelematicoStatoDisposizione.Scartata}, lRighe.Select(Function(d) d.Stato).ToArray())
+            Assert.Equal(360D, lRighe(0).GetImporto())
+            Assert.Equal(lRate.Anagrafica.Id, lRighe(0).LinkAnagrafica.Id)
+            ' The one question asked: whether to create the collection (declined).
+            Assert.Single(lRisposte.Viste)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' J23 ENEL flow (mnuImportaENEL, CFlussoFatture with the ENEL layout): each row after the header is an invoice by
+    ''' its columns (0 number, 2 date, 3 due date, 4 period, 6 supply code, 10 condominium tax code, 22 total, 31 taxable,
+    ''' 32 VAT, 35 out of VAT scope); the supply code finds the rule of its meter, and the invoice is posted for its total.
+    ''' </summary>
+    <Fact>
+    Public Sub UnFlussoENELSiLeggeDalleSueColonneESiContabilizza()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lEsercizio As CEsercizio = NuovoCondominio("EN1", "80076543216", 2047)
+        Dim lFornitore As CAnagrafica = NuovoFornitore("Enel Energia EN1", "06655971007")
+        ' The supply's meter, linked to the rule: utility flows find the rule through it.
+        Dim lContatore As New CContatore With {.Nome = "Luce scale EN1", .NumeroUtenza = "IT001E5678", .LinkCondominio = lEsercizio.LinkCondominio}
+        lContatore.GestoreDb = MainDB
+        Assert.Equal(SqlRisultato.srOk, lContatore.Persisti(True, False))
+        Dim lRegola As CRegolaDiRipartizione = NuovaRegola(lEsercizio, "Luce scale EN1", "")
+        lRegola.LinkContatore = lContatore
+        Assert.Equal(SqlRisultato.srOk, lRegola.Persisti(True, True))
+        Dim lCampi(39) As String
+        For i As Integer = 0 To 39
+            lCampi(i) = ""
+        Next
+        lCampi(0) = "E-201" : lCampi(2) = "15/02/2047" : lCampi(3) = "15/03/2047" : lCampi(4) = "gennaio 2047"
+        lCampi(6) = "IT001E5678" : lCampi(8) = "Condominio EN1" : lCampi(10) = "80076543216" : lCampi(19) = "RID_BANCA"
+        lCampi(22) = "122,00" : lCampi(31) = "100,00" : lCampi(32) = "22,00" : lCampi(35) = "0,00"
+        Dim lFile As String = Path.Combine(CartellaProva(), "enel.csv")
+        File.WriteAllText(lFile, String.Join(";", Enumerable.Range(0, 40).Select(Function(i) "C" & i)) & vbCr & String.Join(";", lCampi) & vbCr)
+
+        Dim lFlusso As New CFlussoFatture
+        lFlusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.ENEL
+        lFlusso.LinkFornitore = lFornitore
+        Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.Yes)
+            Assert.True(lFlusso.ImportaFile(Nothing, lFile), String.Join(" | ", lFlusso.Log.Select(Function(m) m.Gruppo & ": " & m.Testo)))
+            Dim lFattura As CFlussoFatture_Dettaglio = Assert.Single(lFlusso.Dettagli.Cast(Of CFlussoFatture_Dettaglio))
+            Assert.Equal("E-201", lFattura.NumeroDocumento)
+            Assert.Equal(New Date(2047, 3, 15), lFattura.DataScadenza)
+            Assert.Equal(22D, CDec(lFattura.ImportoIva))
+            Assert.True(lFattura.AbilitaPagamento)
+            Assert.True(lFlusso.Contabilizza(), String.Join(" | ", lFlusso.Log.Select(Function(m) m.Testo)) & " / " & String.Join(" | ", lRisposte.Viste))
+        End Using
+        Dim lImporti = MainDB.LeggiDaSqlConParametri("SELECT string_agg(importo::text, ';' ORDER BY importo) FROM registrazionicontabili WHERE id_esercizio = @p0", lEsercizio.Id)
+        Assert.Equal("122.00", CStr(lImporti))
     End Sub
 
 End Class

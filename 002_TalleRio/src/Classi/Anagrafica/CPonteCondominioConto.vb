@@ -1,5 +1,5 @@
 ''' <summary>
-''' Legame fra un condominio e un suo conto corrente (tabella PontiCondominiConti). Ogni esercizio usa
+''' Legame fra un condominio e un suo conto corrente (tabella ContiCondominio, come la nomina l'SQL dei flussi). Ogni esercizio usa
 ''' i conti del condominio attraverso un CPonteEsercizioConto.
 ''' </summary>
 Public Class CPonteCondominioConto
@@ -7,7 +7,7 @@ Public Class CPonteCondominioConto
 
     Public Sub New()
         MyBase.New()
-        NomeTabella = "PontiCondominiConti"
+        NomeTabella = "ContiCondominio"
         DescrizioneTabella = "Conti correnti dei condomini"
         NomeSingolo = "Conto corrente del condominio"
         NomeSequence = "Seq" & NomeTabella

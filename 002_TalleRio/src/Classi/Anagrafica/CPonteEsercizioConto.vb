@@ -1,5 +1,5 @@
 ''' <summary>
-''' Un conto del condominio usato in un esercizio (tabella PontiEserciziConti): attivo o no, il
+''' Un conto del condominio usato in un esercizio (tabella ContiEsercizi): attivo o no, il
 ''' predefinito dell'esercizio e il predefinito per gli F24.
 ''' </summary>
 Public Class CPonteEsercizioConto
@@ -7,7 +7,7 @@ Public Class CPonteEsercizioConto
 
     Public Sub New()
         MyBase.New()
-        NomeTabella = "PontiEserciziConti"
+        NomeTabella = "ContiEsercizi"
         DescrizioneTabella = "Conti correnti degli esercizi"
         NomeSingolo = "Conto corrente dell'esercizio"
         NomeSequence = "Seq" & NomeTabella

@@ -85,9 +85,9 @@ Public Class CEstrattoContoCassaBanca
         lSql = "Select pc.id_condominio, pc.id_conto, c.nome as nome_condominio, cc.descrizione as descrizione_conto,"
         lSql &= " coalesce((Select Sum(p.importo * (Case When tr.valore = " & MainDB.SqlString(CStr(CInt(eTipoRegistrazioneContabile.eTRC_Incasso))) & " Then 1 Else -1 End) * coalesce(p.moltiplicatore_contabile, 1))"
         lSql &= "   From registrazionicontabilipagamenti p Inner Join registrazionicontabili r On r.id = p.id_registrazione_contabile Inner Join catalogo tr On tr.id = r.id_tipo"
-        lSql &= "   Inner Join pontieserciziconti pe On pe.id = p.id_conto_esercizio Inner Join ponticondominiconti pc2 On pc2.id = pe.id_conto_condominio"
+        lSql &= "   Inner Join contiesercizi pe On pe.id = p.id_conto_esercizio Inner Join conticondominio pc2 On pc2.id = pe.id_conto_condominio"
         lSql &= "   Where pc2.id_conto = pc.id_conto And p.data <= " & MainDB.SqlDate(pAllaData) & "), 0) as saldo"
-        lSql &= " From ponticondominiconti pc Inner Join condomini c On c.id = pc.id_condominio Inner Join conticorrenti cc On cc.id = pc.id_conto"
+        lSql &= " From conticondominio pc Inner Join condomini c On c.id = pc.id_condominio Inner Join conticorrenti cc On cc.id = pc.id_conto"
         lSql &= " Where c.attivo = 'S'"
         If AssignedAndSet(pCondominio) Then lSql &= " And c.id = " & CInt(pCondominio.Id)
         lSql &= " Order By c.nome, cc.descrizione"

@@ -138,8 +138,8 @@ Public Class CPatrimoniale_Dettaglio_BancaCassa
         lSql &= " From registrazionicontabilipagamenti p"
         lSql &= " Inner Join registrazionicontabili r On r.id = p.id_registrazione_contabile"
         lSql &= " Inner Join catalogo tr On tr.id = r.id_tipo"
-        lSql &= " Inner Join pontieserciziconti pe On pe.id = p.id_conto_esercizio"
-        lSql &= " Inner Join ponticondominiconti pc On pc.id = pe.id_conto_condominio"
+        lSql &= " Inner Join contiesercizi pe On pe.id = p.id_conto_esercizio"
+        lSql &= " Inner Join conticondominio pc On pc.id = pe.id_conto_condominio"
         lSql &= " Where pc.id_conto = @p0 And p.data <= @p4"
         Dim lRighe As DataTable = MainDB.CaricaTabella(lSql, lConto.Id, pDataInizio, pEsercizio.Id, pDataFineParziale, pDataFine)
         Dim lRiga As DataRow = lRighe.Rows(0)

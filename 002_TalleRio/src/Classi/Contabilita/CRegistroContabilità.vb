@@ -91,8 +91,8 @@ Public Class CRegistroContabilità
         lSql &= " Inner Join registrazionicontabili r On r.id = p.id_registrazione_contabile"
         lSql &= " Inner Join catalogo tr On tr.id = r.id_tipo"
         lSql &= " Inner Join esercizi On esercizi.id = r.id_esercizio"
-        lSql &= " Inner Join pontieserciziconti pe On pe.id = p.id_conto_esercizio"
-        lSql &= " Inner Join ponticondominiconti pc On pc.id = pe.id_conto_condominio"
+        lSql &= " Inner Join contiesercizi pe On pe.id = p.id_conto_esercizio"
+        lSql &= " Inner Join conticondominio pc On pc.id = pe.id_conto_condominio"
         lSql &= " Where (1 = 1)"
         If fCondomini.Count > 0 Then lSql = Txt_ConcatenaStringa(lSql, MainDB.SqlIN("esercizi.id_condominio", fCondomini, "id",,, False), " And ")
         If fContiCorrenti.Count > 0 Then lSql = Txt_ConcatenaStringa(lSql, MainDB.SqlIN("pc.id_conto", fContiCorrenti, "id",,, False), " And ")

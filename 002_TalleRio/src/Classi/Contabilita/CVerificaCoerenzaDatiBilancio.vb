@@ -36,7 +36,7 @@ Public Class CVerificaCoerenzaDatiBilancio
         lOk = Conta("Select Count(*) From registrazionicontabilidettagli d, registrazionicontabili r, quotepersona q" &
                     " Where d.id_registrazione_contabile = r.id And d.id_quota_persona = q.id And q.id_esercizio <> r.id_esercizio" & FiltroEsercizio("r.id_esercizio"),
                     pLog, "dettagli di registrazione su quote persona di un altro esercizio") And lOk
-        lOk = Conta("Select Count(*) From registrazionicontabilipagamenti p, pontieserciziconti pe" &
+        lOk = Conta("Select Count(*) From registrazionicontabilipagamenti p, contiesercizi pe" &
                     " Where p.id_conto_esercizio = pe.id And pe.id_esercizio <> p.id_esercizio" & FiltroEsercizio("p.id_esercizio"),
                     pLog, "pagamenti su conti di un altro esercizio") And lOk
         If Me.Filtro_UI_Tabelle Then

@@ -17,7 +17,7 @@ Public Class CAssociaContoAEsercizioxF24
 
         ' The accounts offered are those of the current year of the row.
         Dim lFiltro As New CPerCollection(True, Me, MainDB)
-        lFiltro.ListaCondizioni.AggiungiFiltro("PontiEserciziConti", "Id_Esercizio", "=", , , True, " AND ", , , lCampoEsercizio)
+        lFiltro.ListaCondizioni.AggiungiFiltro("ContiEsercizi", "Id_Esercizio", "=", , , True, " AND ", , , lCampoEsercizio)
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Conto_da_Usare", PerFieldType.ftInteger, GetType(CPonteEsercizioConto), "Conto corrente", 0, False, False, 0, "", lFiltro.ListaCondizioni)
     End Sub
 

@@ -44,6 +44,7 @@ Public Class CMAV_Flusso
                     vTesta.LinkTipo = vTipoRitorno
                     vTesta.Data = Today
                     vTesta.NomeFile = IO.Path.GetFileName(pPercorso)
+                    vTesta.Descrizione = "Ritorno " & vTesta.NomeFile
                     vTeste.Add(vTesta)
                     vR14 = Nothing
                 ElseIf vTesta Is Nothing Then

@@ -229,7 +229,10 @@ Partial Public Module mMSPatch
     Public Function PatchCreafileMAV(ByRef vSender As Object, ByVal vCheckList As CheckedListBox) As Boolean
         Return Catalogo_AggiungiVoci("TipiFlussiMAV", New String(,) {
             {"CBI", "Codifica CBI", "CBI"},
-            {"CBIXML", "Codifica CBI XML", "CBIXML"}})
+            {"CBIXML", "Codifica CBI XML", "CBIXML"},
+            {"IN", "Invio", "IN"},
+            {"CANC", "Cancellazione", "CANC"},
+            {"RIT", "Ritorno", "RIT"}})
     End Function
 
     Public Function PatchRicreaUMAlertAgenda(ByRef vSender As Object, ByVal vCheckList As CheckedListBox) As Boolean

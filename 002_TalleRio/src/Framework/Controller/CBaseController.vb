@@ -1091,6 +1091,8 @@ Public Class CBaseController
     ''' </summary>
     Public Function CollezioneDaNome(pOggetto As Object, pNome As String) As CPerCollection
         If pOggetto Is Nothing OrElse pNome = "" Then Return Nothing
+        ' A list tagged "Main" in the form of a collection shows the collection itself (frmMAV_Teste).
+        If TypeOf pOggetto Is CPerCollection AndAlso String.Equals(pNome, "Main", StringComparison.OrdinalIgnoreCase) Then Return CType(pOggetto, CPerCollection)
         Dim vEl As CPerElement = TryCast(pOggetto, CPerElement)
         If vEl IsNot Nothing Then
             Dim vDett As CPerDetails = vEl.ElencoDettagli.TrovaDalNome(pNome)
