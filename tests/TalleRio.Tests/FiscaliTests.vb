@@ -315,4 +315,149 @@ Public Class FiscaliTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Answers the modal windows a job opens, as the user would: a question with Yes, any other window with its accept
+    ''' button when it has one, else OK. pCompila runs once on each new window before it is answered (to fill it in).
+    ''' The titles seen are kept in Viste.
+    ''' </summary>
+    Private NotInheritable Class RispostaFinestre
+        Implements IDisposable
+        Private ReadOnly fTimer As New System.Windows.Forms.Timer With {.Interval = 200}
+        Public ReadOnly Viste As New List(Of String)
+        Private ReadOnly fViste As New HashSet(Of System.Windows.Forms.Form)
+        Public Sub New(pCompila As Action(Of System.Windows.Forms.Form))
+            AddHandler fTimer.Tick, Sub()
+                                        For Each lForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                            If Not lForm.Modal OrElse Not fViste.Add(lForm) Then Continue For
+                                            Viste.Add(lForm.Text)
+                                            If pCompila IsNot Nothing Then pCompila(lForm)
+                                            Dim lDomanda As Boolean = Pulsanti(lForm.Controls).Any(Function(b) b.Text.Replace("&", "") = "Sì" OrElse b.Text.Replace("&", "") = "Yes")
+                                            Dim lConferma As System.Windows.Forms.Button = TryCast(lForm.AcceptButton, System.Windows.Forms.Button)
+                                            If lConferma Is Nothing Then lConferma = Pulsanti(lForm.Controls).FirstOrDefault(Function(b) b.Text = "Salva")
+                                            Dim lModulo As System.Windows.Forms.Form = lForm
+                                            ' Answered after this tick: the answer may open other windows.
+                                            If Not lDomanda AndAlso lConferma IsNot Nothing Then
+                                                lForm.BeginInvoke(New Action(AddressOf lConferma.PerformClick))
+                                            Else
+                                                lForm.BeginInvoke(New Action(Sub() lModulo.DialogResult = If(lDomanda, System.Windows.Forms.DialogResult.Yes, System.Windows.Forms.DialogResult.OK)))
+                                            End If
+                                        Next
+                                    End Sub
+            fTimer.Start()
+        End Sub
+        Friend Shared Function Pulsanti(pControlli As System.Windows.Forms.Control.ControlCollection) As IEnumerable(Of System.Windows.Forms.Button)
+            Dim lRis As New List(Of System.Windows.Forms.Button)
+            For Each c As System.Windows.Forms.Control In pControlli
+                If TypeOf c Is System.Windows.Forms.Button Then lRis.Add(CType(c, System.Windows.Forms.Button))
+                lRis.AddRange(Pulsanti(c.Controls))
+            Next
+            Return lRis
+        End Function
+        Public Sub Dispose() Implements IDisposable.Dispose
+            fTimer.Stop()
+            fTimer.Dispose()
+        End Sub
+    End Class
+
+    ''' <summary>The condominium's bank account (bank type 1) used for the year and flagged for F24, saved.</summary>
+    Private Shared Function NuovoContoF24(pEsercizio As CEsercizio, pABI As String, pIBAN As String) As CPonteEsercizioConto
+        Dim lBanca As New CBanca With {.GestoreDb = MainDB, .Nome = "Banca " & pABI, .ABI = pABI}
+        lBanca.LinkTipo = MainDB.TrovaCollezioneGlobale("TipiBanca").TrovaIlPrimoDalValoreDelCampo("Valore", "1")
+        Assert.Equal(SqlRisultato.srOk, lBanca.Persisti(True, False))
+        Dim lFiliale As New CFiliale With {.GestoreDb = MainDB, .Nome = "Filiale " & pABI, .CAB = "01600", .LinkBanca = lBanca}
+        Assert.Equal(SqlRisultato.srOk, lFiliale.Persisti(True, False))
+        Dim lConto As New CContoCorrente With {.GestoreDb = MainDB, .Numero = pIBAN.Substring(15), .IBAN = pIBAN, .IntestatoA = pEsercizio.LinkCondominio.Nome, .LinkFiliale = lFiliale}
+        Assert.Equal(SqlRisultato.srOk, lConto.Persisti(True, False))
+        Dim lPonteCondominio As New CPonteCondominioConto With {.GestoreDb = MainDB, .LinkCondominio = pEsercizio.LinkCondominio, .LinkConto = lConto}
+        Assert.Equal(SqlRisultato.srOk, lPonteCondominio.Persisti(True, False))
+        Dim lPonte As New CPonteEsercizioConto With {.GestoreDb = MainDB, .LinkEsercizio = pEsercizio, .LinkContoCondominio = lPonteCondominio, .PredefinitoF24 = True}
+        Assert.Equal(SqlRisultato.srOk, lPonte.Persisti(True, False))
+        Return lPonte
+    End Function
+
+    <Fact>
+    Public Sub LaRitenutaSiVersaConUnF24CreatoDalleRitenuteDaVersareEIlSuoFileTelematico()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' The F24 lists (grouping of the forms and of the Erario lines, cumulative payment) as the program's patch makes them.
+        Assert.True(mMSPatch.PatchCreaCatalogoF24(Nothing, Nothing))
+        Dim lEsercizio As CEsercizio = NuovoEsercizioCondominio("Condominio F24 telematico", "80000080004", 2035)
+        Dim lConto As CPonteEsercizioConto = NuovoContoF24(lEsercizio, "03069", "IT13X0306901600000012345678")
+        Dim lIndirizzo As CIndirizzo = CType(lEsercizio.LinkCondominio.Indirizzi.AggiungiNuovo(), CIndirizzo)
+        lIndirizzo.Indirizzo = "Via Roma"
+        lIndirizzo.NumeroCivico = "3"
+        lIndirizzo.Comune = "Torino"
+        lIndirizzo.Provincia = "TO"
+        lIndirizzo.CAP = "10121"
+        Assert.Equal(SqlRisultato.srOk, lEsercizio.LinkCondominio.Persisti(True, False))
+        ' The condominium's registry card (same fiscal code): the taxpayer of the telematic file.
+        NuovoFornitore("Condominio F24 telematico", "80000080004", "1040")
+        Dim lAmministratore As New CAmministratore With {.GestoreDb = MainDB, .LinkAnagrafica = NuovoFornitore("Studio Amministrazioni srl", "01234567897", "1040")}
+        Assert.Equal(SqlRisultato.srOk, lAmministratore.Persisti(True, False))
+        lEsercizio.LinkCondominio.LinkRappresentanteFiscale = lAmministratore
+        Assert.Equal(SqlRisultato.srOk, lEsercizio.LinkCondominio.Persisti(True, False))
+        Dim lFornitore As CAnagrafica = NuovoFornitore("Serramenti Gialli srl", "01234567897", "1040")
+        Dim lFattura As CFattura = NuovaFatturaConRitenuta(lEsercizio, lFornitore, "V1", New Date(2035, 4, 3), 1000D, 1020D, New Date(2035, 4, 20))
+        Assert.True(RitenutaDaContabilizzare(lFattura).Contabilizza())
+
+        ' Fiscali > Ritenute da versare: the user ticks the withholding and presses "Crea F24"; the account grid comes
+        ' with the year's F24 account, then the creation form, where the payment date is entered.
+        Dim lForm As New frmRitenuteDaVersare
+        Using lRisposte As New RispostaFinestre(Sub(f)
+                                                    Dim lCrea As CCreaF24 = TryCast(MainController.TrovaCaller(f), CCreaF24)
+                                                    If lCrea IsNot Nothing Then
+                                                        ' The payment date entered and "use offsets" unticked (no 770 year given).
+                                                        lCrea.DataVersamento = New Date(2035, 5, 16)
+                                                        lCrea.UsaCompensazioni = False
+                                                        lCrea.RefreshControls(f)
+                                                    End If
+                                                End Sub)
+            ' The program makes the F24 creation's options once frmMain has started.
+            gProgrammaInizializzato = True
+            lForm.Show()
+            Dim lGriglia As System.Windows.Forms.DataGridView = lForm.Controls.OfType(Of System.Windows.Forms.DataGridView).Single()
+            Dim lRiga As System.Windows.Forms.DataGridViewRow = lGriglia.Rows.Cast(Of System.Windows.Forms.DataGridViewRow).Single(Function(r) CType(r.Tag, CRitenutaDaVersare).LinkFattura.Id = lFattura.Id)
+            lRiga.Cells("colScelta").Value = True
+            RispostaFinestre.Pulsanti(lForm.Controls).Single(Function(b) b.Text = "Crea F24").PerformClick()
+            gProgrammaInizializzato = False
+            Assert.True(lRisposte.Viste.Count >= 2, String.Join(" | ", lRisposte.Viste))
+        End Using
+        lForm.Close()
+
+        Dim lModelli As New CPerCollection(True, Nothing, MainDB)
+        lModelli.ListaCondizioni.AggiungiFiltro("", "Id_Condominio", "=", CStr(lEsercizio.LinkCondominio.Id))
+        lModelli.CaricaElementi(GetType(CF24), "", False, TipoCaricamentoFigli.Delegato)
+        Dim lF24 As CF24 = lModelli.Cast(Of CF24).Single()
+        Dim lErario As CF24_Erario_Dettaglio = lF24.Erario.Cast(Of CF24_Erario_Dettaglio).Single()
+        Assert.Equal({"1040", "200", "4", "2035"}, {lErario.LinkCodiceTributo.Valore, CStr(CDec(lErario.ImportoVersato)), CStr(lErario.MeseRiferimento), CStr(lErario.AnnoRiferimento)})
+        Assert.Equal(lConto.LinkContoCondominio.Id, lF24.LinkPonteCC.Id)
+
+        ' The F24 goes into the bank flow of payment orders, which writes the telematic file for the taxpayer.
+        Dim lFlusso As New CFlussoF24 With {.GestoreDb = MainDB}
+        lFlusso.LinkTipo = New CCatalogo With {.Valore = "IN"}
+        lFlusso.F24Scelti = lModelli
+        Dim lFiles As List(Of CFileF24Entratel)
+        Using lRisposte As New RispostaFinestre(Nothing)
+            lFiles = lFlusso.CreaTestoEntratel(eTipoF24Entratel.Contribuente, Nothing)
+        End Using
+        Assert.True(lFlusso.LOG.Count = 0, String.Join(" | ", lFlusso.LOG.Select(Function(m) m.Gruppo & ": " & m.Testo)))
+        Dim lFile As CFileF24Entratel = Assert.Single(lFiles)
+        Dim lRecord As String() = lFile.Testo.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal({"A", "M", "V", "Z"}, lRecord.Select(Function(r) r.Substring(0, 1)).ToArray())
+        Assert.All(lRecord, Sub(r) Assert.Equal(1898, r.Length))
+        Assert.StartsWith("M80000080004     00000001", lRecord(1))
+        ' V: the taxpayer, the payment date, the total in cents, the IBAN debited, then the Erario line: tax code 1040,
+        ' month 0004 of 2035, 200.00 owed.
+        Assert.StartsWith("V80000080004     00000001" & "16052035" & "000000000020000" & "IT13X0306901600000012345678" & "1040" & "00042035" & "000000000020000", lRecord(2))
+        Assert.StartsWith("Z" & Space(14) & "000000001" & "000000001", lRecord(3))
+    End Sub
+
+    <Fact>
+    Public Sub UnArchivioNuovoHaICodiciTributoDelleRitenuteCheIlProgrammaCercaPerValore()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' The installation's base catalogue (the supplier's withholding code, the CU and 770 checks); no test creates these.
+        For Each lCodice As String In {"1038", "1019", "1020"}
+            Assert.NotNull(MainDB.TrovaCollezioneGlobale("CodiciTributoF24").TrovaIlPrimoDalValoreDelCampo("Valore", lCodice))
+        Next
+    End Sub
+
 End Class

@@ -79,6 +79,11 @@ Partial Public Module mMSPatch
         If CatalogoGlobale_Crea("TipiRuoli", "Nudo pr.", "Nudo proprietario", True, Nothing, True, False, "NP", "Nudi proprietari", 2, True) Is Nothing Then lOk = False
         If CatalogoGlobale_Crea("TipiRuoli", "Usufr.", "Usufruttuario", True, Nothing, True, False, "USU", "Usufruttuari", 3, True) Is Nothing Then lOk = False
         If CatalogoGlobale_Crea("TipiRuoli", "Inquil.", "Inquilino", True, Nothing, True, False, "IN", "Inquilini", 4, True) Is Nothing Then lOk = False
+        ' The withholding tax codes the fiscal jobs read by Valore (suppliers' withholding, F24, CU, 770); the patches add
+        ' only 1628, 6782 and the late-payment codes.
+        For Each lCodice As String In {"1040", "1038", "1019", "1020"}
+            If CatalogoGlobale_Crea("CodiciTributoF24", lCodice, lCodice, True, Nothing, True, False, lCodice, "", 0, True) Is Nothing Then lOk = False
+        Next
         Return lOk
     End Function
 
