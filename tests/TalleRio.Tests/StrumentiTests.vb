@@ -360,6 +360,26 @@ Public Class StrumentiTests
         lUI = lRicaricato.Edifici.Cast(Of CEdificio).SelectMany(Function(e) e.Scale.Cast(Of CScala)).SelectMany(Function(s) s.UnitàImmobiliari.Cast(Of CUnitàImmobiliare)).ToList()
         Assert.Equal(2, lUI.Count)
         Assert.Single(lUI.First(Function(u) u.Interno = "1").QuotePonte.Cast(Of CPonteQuotaUI))
+
+        ' The millesimi of the same units (found by "Num"), into a new fiscal year: each new row goes 100% to the owners.
+        lGestore.FileAnagraficheUI = ""
+        lGestore.FileFornitoriCF = ""
+        lGestore.NomeEsercizio = "P" & lCodice
+        lGestore.DataInizioEsercizio = New Date(2026, 1, 1)
+        lGestore.DataFineEsercizio = New Date(2026, 12, 31)
+        lGestore.FileMillesimi = FileDiProva("millesimi.csv",
+            "Num;Scala;Interno;Condomino;A / Generali" & vbCrLf & "1;A;1;ROSSI;600" & vbCrLf & "2;A;2;BIANCHI;400" & vbCrLf)
+        lLog = ImportaDaAltroProgramma(lGestore)
+        Assert.Contains("Importate 1 tabelle", lLog)
+        Assert.Contains("Esercizio P" & lCodice & " creato", lLog)
+        Dim lTabella As CTabellaMillesimale = CType(MainDB.CaricaOggettoDaCampoTesto(GetType(CCondominio), "Codice", lCondominio.Codice, False), CCondominio).
+            Esercizi.Cast(Of CEsercizio).Single().TabelleMillesimali.Cast(Of CTabellaMillesimale).Single()
+        Assert.Equal("A", lTabella.Codice)
+        Dim lMillesimi As CMillesimiUI = lTabella.Millesimi.Cast(Of CMillesimiUI).Single(Function(m) m.LinkUI.Interno = "1")
+        Assert.Equal(600.0, lMillesimi.Millesimi, 2)
+        Assert.Equal(MainDB.TrovaCollezioneGlobale("TipiRuoli").Count, lMillesimi.Percentuali.Count)
+        Assert.Equal(100.0, lMillesimi.Percentuali.Cast(Of CPercentualeRuoli).Single(Function(p) p.LinkTipoRuolo.Valore = "PR").Percentuale, 2)
+        Assert.Equal(1000.0, lTabella.Millesimi.Cast(Of CMillesimiUI).Sum(Function(m) m.Millesimi), 2)
     End Sub
 
     <Fact>

@@ -106,6 +106,12 @@ Public Class CMillesimiUI
     Public ReadOnly Property Percentuali As CPercentualiUI
         Get
             ElencoDettagli.Carica(fCollPercentuali, GetType(CPercentualeRuoli))
+            ' A new row comes with one percentage (0) for each role of the TipiRuoli catalogue.
+            If Id = 0 AndAlso fCollPercentuali.Count = 0 Then
+                For Each vRuolo As CCatalogo In MainDB.TrovaCollezioneGlobale("TipiRuoli")
+                    CType(fCollPercentuali.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True), CPercentualeRuoli).LinkTipoRuolo = vRuolo
+                Next
+            End If
             Return fCollPercentuali
         End Get
     End Property
