@@ -175,6 +175,25 @@ Public Class EsercizioTests
     End Sub
 
     <Fact>
+    Public Sub UnSottocapitoloSiAggiungeAUnCapitoloNonAncoraSalvatoEPrendeLaSuaTabella()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As Condominio = NuovoCondominio("S66", 2026, 100)
+        ' Piano dei conti: a new chapter with its sub-account written before the chapter is saved.
+        Dim lCapitolo As New CCapitolo With {.LinkEsercizio = c.Esercizio, .LinkTabellaMillesimale = c.Tabella, .Codice = "B", .Nome = "Ascensore"}
+        lCapitolo.GestoreDb = MainDB
+        lCapitolo.LinkTipo = MainDB.TrovaCollezioneGlobale("TipiCapitoli").TrovaIlPrimoDalValoreDelCampo("Valore", "GEN")
+        Dim lSotto As CSottocapitolo = lCapitolo.Sottocapitoli.AggiungiNuovo()
+        lSotto.Codice = "B01"
+        lSotto.Descrizione = "Ascensore"
+        Dim lValido As Boolean
+        Assert.Empty(ChiudendoIMessaggi(Sub() lValido = lSotto.VerificaElemento(Nothing)))
+        Assert.True(lValido)
+        Salva(lCapitolo)
+        Assert.NotEqual(0, lSotto.Id)
+        Assert.Equal(c.Tabella.Id, lSotto.LinkTabellaMillesimale.Id)
+    End Sub
+
+    <Fact>
     Public Sub LeRateDelPreventivoSiGeneranoSiIncassanoEChiNonHaPagatoRestaTraIMorosi()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim c As Condominio = NuovoCondominio("R58", 2026, 1200)
@@ -411,6 +430,53 @@ Public Class EsercizioTests
         Dim lMessaggi As List(Of String) = ChiudendoIMessaggi(Sub() lRegistrazioni = lDiNuovo.CreaIncassi(Nothing, Nothing, pData:=New Date(2026, 4, 4)))
         Assert.Equal(0, lRegistrazioni.Count)
         Assert.Contains(lMessaggi, Function(m) m.Contains("Non ci sono importi da incassare"))
+    End Sub
+
+    <Fact>
+    Public Sub UnIncassoMaggioreDelDovutoChiedeConfermaERifiutatoNonRegistraNulla()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As Condominio = NuovoCondominio("B65", 2026, 1200)
+        Dim lGruppo As CGruppoRate = NuovoGruppoRate(c, New Date(2026, 4, 1), New Date(2026, 10, 1))
+        Dim lRata As CRata = lGruppo.GetRate(False).Cast(Of CRata).First(Function(r) r.LinkGruppoRate_QuotaPersona.LinkQuotaPersona.Id = c.Rossi.Id AndAlso r.Numero = 1)
+        Dim lBollettino As New CBarCodeRata
+        lBollettino.GestoreDb = MainDB
+        lBollettino.Inizializza(c.Rossi.LinkAnagrafica, c.Esercizio.LinkCondominio, lRata.Importo, New Date(2026, 3, 20), Now, Nothing, Nothing, "8865000001", lRata.Data, "Rata 1")
+        CType(lBollettino.Dettagli.AggiungiNuovo(), CBarCodeRata_Dettaglio).Inizializza(lGruppo, c.Rossi, lRata.Importo, lRata.Codice, lRata.Data, "Rata 1", lRata)
+        Salva(lBollettino)
+
+        ' Incasso rate con codice a barre asking the amount: 400.00 typed in frmChiediImporto against 360.00 due gives
+        ' the warning; answered No nothing is booked, answered Yes the 400.00 are booked.
+        For Each lRisposta In {System.Windows.Forms.DialogResult.No, System.Windows.Forms.DialogResult.Yes}
+            Dim lIncasso As New CIncassoRateBarcode With {.BarCode = "8865000001"}
+            lIncasso.GetDettagli(True)
+            Dim lRegistrazioni As CPerCollection = Nothing
+            Dim lAvvisi As New List(Of String)
+            Dim lGiàAperti = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+            Using lTimer As New System.Windows.Forms.Timer With {.Interval = 200}
+                AddHandler lTimer.Tick, Sub()
+                                            For Each lForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                                If lGiàAperti.Contains(lForm) OrElse Not lForm.Visible OrElse Not lForm.Modal Then Continue For
+                                                If TypeOf lForm Is frmChiediImporto Then
+                                                    Dim lCampi = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                                                    CType(GetType(frmChiediImporto).GetField("txtImporto", lCampi).GetValue(lForm), System.Windows.Forms.TextBox).Text = (400D).ToString("0.00")
+                                                    CType(GetType(frmChiediBase).GetField("cmdOK", lCampi).GetValue(lForm), System.Windows.Forms.Button).PerformClick()
+                                                Else
+                                                    lAvvisi.Add(CStr(lForm.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(lForm)))
+                                                    lForm.DialogResult = lRisposta
+                                                End If
+                                            Next
+                                        End Sub
+                lTimer.Start()
+                lRegistrazioni = lIncasso.CreaIncassi(Nothing, Nothing, pData:=New Date(2026, 4, 3), pChiediImporto:=True)
+            End Using
+            Assert.Contains(lAvvisi, Function(m) m IsNot Nothing AndAlso m.Contains("supera il dovuto"))
+            If lRisposta = System.Windows.Forms.DialogResult.No Then
+                Assert.Equal(0, lRegistrazioni.Count)
+            Else
+                Dim lReg As CRegistrazioneContabile = Assert.Single(lRegistrazioni.Cast(Of CRegistrazioneContabile))
+                Assert.Equal(400D, lReg.Pagamenti.Validi(True).Cast(Of CRegistrazioneContabile_Pagamento).Single().Importo)
+            End If
+        Next
     End Sub
 
     <Fact>

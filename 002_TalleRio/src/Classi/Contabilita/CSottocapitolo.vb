@@ -280,7 +280,7 @@ Public Class CSottocapitolo
             MSMsgBox("Indicare la descrizione del sottocapitolo", Me, MsgBoxStyle.Exclamation)
             Return False
         End If
-        If Not AssignedAndSet(Me.LinkCapitolo) Then
+        If Not Assigned(Me.LinkCapitolo) Then
             MSMsgBox("Indicare il capitolo del sottocapitolo", Me, MsgBoxStyle.Exclamation)
             Return False
         End If
@@ -289,7 +289,7 @@ Public Class CSottocapitolo
 
     ''' <summary>Takes the chapter's table and dates when so set, then checks.</summary>
     Friend Overrides Function CheckDati(ByVal vFermaSuErrore As Boolean, ByVal vSender As Object) As Boolean
-        If AssignedAndSet(Me.LinkCapitolo) Then
+        If Assigned(Me.LinkCapitolo) Then
             If Not AssignedAndSet(Me.LinkEsercizio) Then Me.LinkEsercizio = Me.LinkCapitolo.LinkEsercizio
             If Me.UsaTabellaCapitolo Then Me.LinkTabellaMillesimale = Me.LinkCapitolo.LinkTabellaMillesimale
             If Me.UsaDateCapitolo Then

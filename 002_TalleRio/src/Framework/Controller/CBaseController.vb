@@ -1029,7 +1029,11 @@ Public Class CBaseController
             If vNome Is Nothing Then vNome = ""
             If TypeOf vControllo Is MSControls.MSListView AndAlso vNome = "" Then vNome = If(CType(vControllo, MSControls.MSListView).NomeDettagliDaMostrare, "")
             vNome = vNome.Trim
-            If TypeOf vControllo Is MSControls.MSLinkLabel Then MostraCollegatoInEtichetta(CType(vControllo, MSControls.MSLinkLabel), pOggetto)
+            If TypeOf vControllo Is MSControls.MSLinkLabel Then
+                MostraCollegatoInEtichetta(CType(vControllo, MSControls.MSLinkLabel), pOggetto)
+                If Not fOggettiDelleEtichette.ContainsKey(vControllo) Then AddHandler CType(vControllo, MSControls.MSLinkLabel).LinkClicked, AddressOf EtichettaCliccata
+                fOggettiDelleEtichette(vControllo) = pOggetto
+            End If
             If vNome <> "" Then
                 If TypeOf vControllo Is ListView OrElse TypeOf vControllo Is ComboBox Then
                     Dim vColl As CPerCollection = CollezioneDaNome(pOggetto, vNome)
@@ -1068,6 +1072,32 @@ Public Class CBaseController
         If vCollegato IsNot Nothing AndAlso vCollegato.Id = 0 Then vCollegato = Nothing
         pEtichetta.OggettoCollegato = vCollegato
         If pEtichetta.DescrizioneAttiva Then pEtichetta.Text = If(vCollegato IsNot Nothing, vCollegato.CreaDescrizioneBreve, If(pEtichetta.DefaultTestoAttivo, ""))
+    End Sub
+
+    Private ReadOnly fOggettiDelleEtichette As New Dictionary(Of Control, Object)
+
+    ''' <summary>
+    ''' A click on an MSLinkLabel bound to a link field opens the linked element in its editor; with none linked yet,
+    ''' a new element of the link's class, which, once saved, becomes the linked one.
+    ''' </summary>
+    Private Sub EtichettaCliccata(sender As Object, e As LinkLabelLinkClickedEventArgs)
+        Dim vEtichetta As MSControls.MSLinkLabel = CType(sender, MSControls.MSLinkLabel)
+        Dim vOggetto As Object = Nothing
+        If Not fOggettiDelleEtichette.TryGetValue(vEtichetta, vOggetto) OrElse String.IsNullOrEmpty(vEtichetta.NomeCampo) Then Exit Sub
+        Dim vLink As CPerLinkField = TryCast(CampoDaNome(vOggetto, vEtichetta.NomeCampo), CPerLinkField)
+        If vLink Is Nothing OrElse vLink.ClasseElemento Is Nothing Then Exit Sub
+        Dim vCollegato As CPerElement = TryCast(vLink.LinkedElement, CPerElement)
+        Dim vForm As Form = vEtichetta.FindForm()
+        If vCollegato Is Nothing OrElse vCollegato.Id = 0 Then
+            vCollegato = CType(Activator.CreateInstance(vLink.ClasseElemento), CPerElement)
+            vCollegato.GestoreDb = CType(vOggetto, CPerElement).GestoreDb
+            CreaForm(vCollegato, vOggetto, vEtichetta, Nothing, Nothing, vForm, vOggetto, False, True)
+            If vCollegato.Id = 0 Then Exit Sub
+            vLink.LinkedElement = vCollegato
+        Else
+            CreaForm(vCollegato, vOggetto, vEtichetta, Nothing, Nothing, vForm, vOggetto, False, True)
+        End If
+        MostraCollegatoInEtichetta(vEtichetta, vOggetto)
     End Sub
 
     Private Shared Sub AggiornaEtichetteCollegate(pContenitore As Control, pOggetto As Object)
