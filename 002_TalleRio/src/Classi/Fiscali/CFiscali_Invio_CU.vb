@@ -2,11 +2,11 @@
 ''' A submission of CU models (one per condominium) as one telematic file, sent through the services.
 ''' </summary>
 Public Class CFiscali_Invio_CU
-    Inherits CFiscali_Invio
+    Inherits CFiscali_Invio_Modelli
 
-    Public Overrides Function GetServizio() As CGestoreServizi_Fiscale
-        Return CType(MainGestoreServizi.GetServizioPrincipale_Condominiale("CU"), CGestoreServizi_Fiscale)
-    End Function
+    Protected Overrides ReadOnly Property CodiceServizio As String = "CU"
+    Protected Overrides ReadOnly Property CartellaServizi As String = "fiscali_cu"
+    Protected Overrides ReadOnly Property CodiceFornitura As String = "CUR"
 
     Public Overrides Function GetNomeModello() As String
         Return "Certificazione Unica"
@@ -14,55 +14,5 @@ Public Class CFiscali_Invio_CU
 
     Public Overrides Function GetEstensioneFile() As String
         Return "cur"
-    End Function
-
-    Public Overrides Function GetURL_Upload() As String
-        Return MainGestoreServizi.GetURLBase(True) & "/servizi/fiscali_cu"
-    End Function
-
-    Public Overrides Function GetURL_DatiInviiPrecedenti() As String
-        Return MainGestoreServizi.GetURLBase(True) & "/servizi/fiscali_cu/script"
-    End Function
-
-    ''' <summary>
-    ''' Record A: supply code, supplier type (10 intermediary) and the intermediary's fiscal code.
-    ''' </summary>
-    Public Overrides Function CreaTesta(pGruppoLog As String) As String
-        Return FISCALI_CreaRecordTesta(Me, "CUR", pGruppoLog)
-    End Function
-
-    ''' <summary>
-    ''' Record Z: the number of records of each type written.
-    ''' </summary>
-    Public Overrides Function CreaCoda(pGruppoLog As String) As String
-        Return FISCALI_CreaRecordCoda(Me)
-    End Function
-
-    Public Overrides Function ChiediTipologiaInvio(ByRef pTipologieInvii As CPerCollection, pPuòModificareTipo As Boolean) As Boolean
-        Return FISCALI_ChiediTipologieInvio(Me, pTipologieInvii, pPuòModificareTipo)
-    End Function
-
-    Public Overrides Sub AggiornaTipologieInvioConDatiInvioPrecedente(ByRef pTipologieDaAggiornare As CPerCollection, ByRef pDatiInviiPrecedenti As List(Of String), ByRef pSuggerisciTipologiaInvio As Boolean)
-        FISCALI_AggiornaTipologieDaInviiPrecedenti(Me, pTipologieDaAggiornare, pDatiInviiPrecedenti, pSuggerisciTipologiaInvio)
-    End Sub
-
-    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
-        MyBase.DoLoadProcedure(Sender)
-        FISCALI_AggiungiProcedureInvio(Me, TryCast(Sender, CPerProcedureList))
-    End Sub
-
-    Public Overloads Overrides Sub ElaboraDati(pMostraLog As Boolean, pDisabilitaCorrezioneErrori As Boolean)
-        FISCALI_CollegaModelliAInvio(Me)
-        MyBase.ElaboraDati(pMostraLog, pDisabilitaCorrezioneErrori)
-    End Sub
-
-    Public Overrides Function CreaFile(pPercorso As String, Optional pCreaFileLog As Boolean = True) As Boolean
-        FISCALI_CollegaModelliAInvio(Me)
-        Return MyBase.CreaFile(pPercorso, pCreaFileLog)
-    End Function
-
-    Public Overloads Overrides Function VerificaAbilitazioneFiscale(ByRef pLog As List(Of CMessaggio), pGruppoLog As String, pVerificaInvio As Boolean, pVerificaContratto As Boolean, pVerificaAcconto As Boolean, pVerificaSaldo As Boolean) As eFiscali_RisultatoVerificaDati
-        FISCALI_CollegaModelliAInvio(Me)
-        Return MyBase.VerificaAbilitazioneFiscale(pLog, pGruppoLog, pVerificaInvio, pVerificaContratto, pVerificaAcconto, pVerificaSaldo)
     End Function
 End Class
