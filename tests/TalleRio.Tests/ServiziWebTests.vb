@@ -88,14 +88,16 @@ Public Class ServiziWebTests
 
     ''' <summary>
     ''' Closes every modal window the job opens (its summary, questions) and keeps their titles and messages, as a
-    ''' user reading and closing them would.
+    ''' user reading and closing them would; questions get pRisposta (by default they are closed unanswered).
     ''' </summary>
     Private Class ChiudiFinestre
         Implements IDisposable
         Private ReadOnly mTimer As Threading.Timer
+        Private ReadOnly mRisposta As DialogResult
         Public ReadOnly Viste As New List(Of String)
 
-        Public Sub New()
+        Public Sub New(Optional pRisposta As DialogResult = DialogResult.None)
+            mRisposta = pRisposta
             mTimer = New Threading.Timer(AddressOf Controlla, Nothing, 200, 200)
         End Sub
 
@@ -115,10 +117,16 @@ Public Class ServiziWebTests
                                                         ' Mono's message box keeps its text in a field of its own.
                                                         Dim vCampo = vForm.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                                         If vCampo IsNot Nothing Then sTesto &= ": " & CStr(vCampo.GetValue(vForm))
+                                                        ' A notice of the program's own (the licence's) has its text in labels.
+                                                        If vCampo Is Nothing AndAlso TypeOf vForm IsNot frmMessaggio Then sTesto &= ": " & String.Join(" | ", TestiEtichette(vForm))
                                                         SyncLock Viste
                                                             Viste.Add(sTesto)
                                                         End SyncLock
-                                                        vForm.Close()
+                                                        If vCampo IsNot Nothing AndAlso mRisposta <> DialogResult.None Then
+                                                            vForm.DialogResult = mRisposta
+                                                        Else
+                                                            vForm.Close()
+                                                        End If
                                                     End Sub))
             Next
         End Sub
@@ -129,6 +137,15 @@ Public Class ServiziWebTests
                 Dim vLista As ListView = TryCast(vFiglio, ListView)
                 If vLista IsNot Nothing Then vTesti.AddRange(vLista.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
                 vTesti.AddRange(TestiListe(vFiglio))
+            Next
+            Return vTesti
+        End Function
+
+        Private Shared Function TestiEtichette(pControllo As Control) As IEnumerable(Of String)
+            Dim vTesti As New List(Of String)
+            For Each vFiglio As Control In pControllo.Controls
+                If TypeOf vFiglio Is Label AndAlso vFiglio.Visible AndAlso vFiglio.Text <> "" Then vTesti.Add(vFiglio.Text)
+                vTesti.AddRange(TestiEtichette(vFiglio))
             Next
             Return vTesti
         End Function
@@ -289,6 +306,68 @@ Public Class ServiziWebTests
         gConfigurazioneVersione.File.URL_SitoOnlineCondominio = mIndirizzo & "/sito"
         Assert.False(MainGecoonline.InviaRicevi.Sincronizza_ScaricaDatiModificati(True, False))
         Assert.Contains("Il sito ha risposto: Codice cliente mancante", Testi(MainGecoonline.LOG))
+    End Sub
+
+    ''' <summary>Pumps the window messages until the condition holds (or 20 seconds pass).</summary>
+    Private Shared Function AttendiCheSia(pCondizione As Func(Of Boolean)) As Boolean
+        Dim vLimite As Date = Now.AddSeconds(20)
+        Do Until pCondizione() OrElse Now > vLimite
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return pCondizione()
+    End Function
+
+    ''' <summary>
+    ''' frmGecoonline_DatiRicevuti as SincronizzaGecoonline opens it (behind its ONL check): two owners' changes listed; one
+    ''' ticked and approved (answered Yes) is applied and leaves the list, the other ignored without a reason (confirmed)
+    ''' leaves it unapplied.
+    ''' </summary>
+    <Fact>
+    Public Sub IDatiRicevutiSiVedonoNellaLoroMascheraEUnoApprovatoEUnoIgnoratoLascianoLaLista()
+        Dim vDati = NuovoCondominio(True, "Sala", "Neri")
+        Assert.True(MainGecoonline.InviaRicevi.Sincronizza_InviaDati(Solo(vDati.Condominio)), Testi(MainGecoonline.LOG))
+        ModificaDalSito(vDati.Proprietari(0), "Note=Citofono+guasto")
+        ModificaDalSito(vDati.Proprietari(1), "Note=Cambio+telefono")
+        Assert.True(MainGecoonline.InviaRicevi.Sincronizza_ScaricaDatiModificati(True, False), Testi(MainGecoonline.LOG))
+
+        Dim vGiàAperte As List(Of frmGecoonline_DatiRicevuti) = Application.OpenForms.OfType(Of frmGecoonline_DatiRicevuti).ToList
+        MainGecoonline.InviaRicevi.DatiRicevuti.RichiamaModifica()
+        Dim vForm As frmGecoonline_DatiRicevuti = Application.OpenForms.OfType(Of frmGecoonline_DatiRicevuti).Except(vGiàAperte).Single
+        Try
+            Assert.True(AttendiCheSia(Function() vForm.lvwDatiDaApprovare.Items.Count = 2))
+            Dim Riga = Function(pPersona As CAnagrafica) vForm.lvwDatiDaApprovare.Items.Cast(Of ListViewItem).SingleOrDefault(Function(r) r.SubItems.Cast(Of ListViewItem.ListViewSubItem).Any(Function(c) c.Text.Contains(pPersona.RagioneSociale)))
+            Assert.Equal("DA APPROVARE (2)", vForm.cmdDaApprovare.Text)
+            Assert.False(vForm.cmdApprovaDatoRicevuto.Enabled)
+
+            ' The first owner's row ticked, then "Approva" answered Yes.
+            Riga(vDati.Proprietari(0)).Checked = True
+            Assert.True(vForm.cmdApprovaDatoRicevuto.Enabled)
+            Using vChiudi As New ChiudiFinestre(DialogResult.Yes)
+                vForm.cmdApprovaDatoRicevuto.PerformClick()
+                Assert.True(AttendiCheSia(Function() vChiudi.Elenco.Any(Function(t) t.StartsWith("RIEPILOGO DATI APPROVATI"))), String.Join(" / ", vChiudi.Elenco))
+            End Using
+            Assert.Null(Riga(vDati.Proprietari(0)))
+            Assert.NotNull(Riga(vDati.Proprietari(1)))
+            Assert.Equal("DA APPROVARE (1)", vForm.cmdDaApprovare.Text)
+
+            ' "Tutti", then "Ignora": no reason given, and confirmed.
+            vForm.cmdTuttiDatiRicevutiDaApprovare.PerformClick()
+            Using vChiudi As New ChiudiFinestre(DialogResult.Yes)
+                vForm.cmdIgnoraDatoRicevuto.PerformClick()
+                Assert.Contains(vChiudi.Elenco, Function(t) t.Contains("senza indicare una motivazione?"))
+            End Using
+            Assert.Equal(0, vForm.lvwDatiDaApprovare.Items.Count)
+        Finally
+            vForm.Close()
+        End Try
+        Dim Note = Function(pPersona As CAnagrafica) CType(MainDB.CaricaOggettoDaCampoNumerico(GetType(CAnagrafica), "Id", pPersona.Id, True), CAnagrafica).getCampo("Note").AsString
+        Assert.Equal("Citofono guasto", Note(vDati.Proprietari(0)))
+        Assert.NotEqual("Cambio telefono", Note(vDati.Proprietari(1)))
+        ' The site keeps the approved one only.
+        Assert.True(MainGecoonline.InviaRicevi.Sincronizza_ScaricaDatiModificati(True, True))
+        Assert.Equal(0, MainGecoonline.InviaRicevi.DatiRicevuti.DaApprovare.Count)
+        Assert.Equal(1, MainGecoonline.InviaRicevi.DatiRicevuti.GiàApprovati.Count)
     End Sub
 
 #End Region
@@ -544,7 +623,100 @@ Public Class ServiziWebTests
 
 #End Region
 
+#Region "MisterDoc"
+
+    Private Shared Function Pulsanti(pControllo As Control) As IEnumerable(Of Button)
+        Dim vPulsanti As New List(Of Button)
+        For Each vFiglio As Control In pControllo.Controls
+            If TypeOf vFiglio Is Button Then vPulsanti.Add(CType(vFiglio, Button))
+            vPulsanti.AddRange(Pulsanti(vFiglio))
+        Next
+        Return vPulsanti
+    End Function
+
+    ''' <summary>
+    ''' Contabilità > Allegati > MisterDoc: the requests' window shows all its commands inside it; "Aggiorna dal sito" stops at
+    ''' the MRDOC licence check (refused in demo) and lists nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub LaFinestraMisterDocMostraTuttiISuoiComandiEAggiornaSiFermaAllaLicenza()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim vViste As String()
+        Using vMain As New frmMain(), vChiudi As New ChiudiFinestre
+            vMain.mnuMisterDoc.PerformClick()
+            Dim vForm As frmMisterDoc = vMain.MdiChildren.OfType(Of frmMisterDoc).Single
+            Application.DoEvents()
+            Dim vComandi As List(Of Button) = Pulsanti(vForm).ToList
+            Assert.Equal({"Aggiorna dal sito", "Scarica documenti nuovi", "Nuova richiesta..."}, vComandi.Select(Function(b) b.Text).ToArray)
+            Assert.All(vComandi, Sub(b) Assert.True(b.Bottom <= b.Parent.ClientSize.Height AndAlso b.Right <= b.Parent.ClientSize.Width, b.Text & " fuori dalla finestra"))
+
+            ' What "Aggiorna dal sito" runs.
+            vForm.Aggiorna()
+            Assert.True(AttendiCheSia(Function() vChiudi.Elenco.Length > 0))
+            Assert.Equal(0, vForm.Controls.OfType(Of ListView).Single.Items.Count)
+            vViste = vChiudi.Elenco
+            vForm.Close()
+        End Using
+        Assert.Contains(vViste, Function(t) t.Contains("Per l'utilizzo di questa funzione è necessario possedere una versione attiva del programma"))
+    End Sub
+
+    ''' <summary>
+    ''' "Nuova richiesta...": the people ticked in the people's chooser, opened from the window, are listed in it (the chooser
+    ''' is set up from its calling window); "Invia richieste" stops at the MRDOC licence check.
+    ''' </summary>
+    <Fact>
+    Public Sub LaNuovaRichiestaMisterDocElencaINominativiSceltiEInviaSiFermaAllaLicenza()
+        Dim vPersona As CAnagrafica = NuovoFornitore(NuovaPartitaIva())
+        Using vFrm As New frmMisterDoc_InviaRichieste, vScelta As New System.Windows.Forms.Timer With {.Interval = 200}
+            AddHandler vScelta.Tick, Sub()
+                                         For Each vScegli As frmSceltaAnagrafica In Application.OpenForms.OfType(Of frmSceltaAnagrafica).Where(Function(f) f.Visible).ToList
+                                             vScelta.Stop()
+                                             vScegli.cmdMostraTutti.PerformClick()
+                                             vScegli.cmdTutti.PerformClick()
+                                             vScegli.cmdOK.PerformClick()
+                                         Next
+                                     End Sub
+            vFrm.Show()
+            vScelta.Start()
+            Pulsanti(vFrm).Single(Function(b) b.Text = "Scegli nominativi...").PerformClick()
+            Dim vElenco As ListView = vFrm.Controls.OfType(Of ListView).Single
+            Assert.Contains(vElenco.Items.Cast(Of ListViewItem), Function(i) i.Text = vPersona.RagioneSociale AndAlso i.SubItems(1).Text = vPersona.CodiceFiscale)
+
+            Using vChiudi As New ChiudiFinestre
+                Pulsanti(vFrm).Single(Function(b) b.Text = "Invia richieste").PerformClick()
+                Assert.True(AttendiCheSia(Function() vChiudi.Elenco.Length > 0))
+                Assert.Contains("Per l'utilizzo di questa funzione è necessario possedere una versione attiva del programma", vChiudi.Elenco(0))
+            End Using
+            Assert.NotEqual(DialogResult.OK, vFrm.DialogResult)
+        End Using
+    End Sub
+
+#End Region
+
 #Region "Servizi AdE (J21)"
+
+    ''' <summary>
+    ''' Strumenti professionali > Verifica dati catastali > Esegui, and the portal checks of the condominiums (e-invoicing
+    ''' state, delegations), stop at their licence checks (VDC; the program's licence for 2022) with the notice of each.
+    ''' </summary>
+    <Fact>
+    Public Sub LaVerificaCatastaleEIControlliDeiCondominiSulPortaleSiFermanoAllaLoroLicenza()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim vViste As String()
+        Using vMain As New frmMain(), vChiudi As New ChiudiFinestre
+            vMain.mnuVerificaDatiCatastali_Esegui.PerformClick()
+            vMain.mnuADE_EFATT_VerificaStatoCondomini.PerformClick()
+            vMain.mnuADE_Incarichi_Verifica.PerformClick()
+            Threading.Thread.Sleep(400)
+            vViste = vChiudi.Elenco
+        End Using
+        Assert.True(vViste.Length = 3, String.Join(" / ", vViste))
+        ' The service's title (its kind's name, as the services' list describes it).
+        Assert.Contains(": SERVIZIO ", vViste(0))
+        Assert.Contains("Verifica stato condominio (fatturazione elettronica su sito A.d.E.", vViste(1))
+        Assert.Contains("Verifica associazione condominio/amministratore su sito A.d.E.", vViste(2))
+        Assert.All(vViste, Sub(t) Assert.Contains("necessario possedere una versione attiva del programma", t))
+    End Sub
 
     ''' <summary>A condominium, in memory, with its tax code (the portal stand-in's shipped data know it).</summary>
     Private Shared Function CondominioAdE(pCF As String) As CCondominio
@@ -624,6 +796,64 @@ Public Class ServiziWebTests
             End Try
         End Using
     End Function
+
+    ''' <summary>A condominium, saved, with its tax code (possibly none) and its fiscal representative (possibly none).</summary>
+    Private Function CondominioAA5(pCF As String, pRappresentante As CAmministratore) As CCondominio
+        Dim vCondominio As New CCondominio
+        vCondominio.GestoreDb = MainDB
+        vCondominio.Nome = "Condominio AA5 " & Guid.NewGuid.ToString("N").Substring(0, 6)
+        vCondominio.Codice = "A" & Guid.NewGuid.ToString("N").Substring(0, 4)
+        vCondominio.CodiceFiscale = pCF
+        If pRappresentante IsNot Nothing Then vCondominio.LinkRappresentanteFiscale = pRappresentante
+        Assert.Equal(SqlRisultato.srOk, vCondominio.Persisti(True, False))
+        Return vCondominio
+    End Function
+
+    ''' <summary>
+    ''' Fiscali > Variazione dati condomini > Stampa modello, "Attribuzione C.F." (frmMain.ChiamaVariazioneDatiCondominiali): a
+    ''' condominium that already has a valid code and one without a natural person as fiscal representative are reported
+    ''' and left out; asked whether to go on, Yes prints the forms of the one left.
+    ''' </summary>
+    <Fact>
+    Public Sub IlModelloAA5DiAttribuzioneSiStampaSoloPerChiNonHaCodiceEHaUnRappresentantePersonaFisica()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim vPersona As New CAnagrafica
+        vPersona.GestoreDb = MainDB
+        vPersona.Cognome = "ROSSI"
+        vPersona.Nome = "MARIO"
+        vPersona.RagioneSociale = "ROSSI MARIO"
+        vPersona.CodiceFiscale = "RSSMRA80A01H501U"
+        vPersona.DataNascita = New Date(1980, 1, 1)
+        vPersona.LuogoNascita = "ROMA"
+        vPersona.ProvinciaNascita = "RM"
+        vPersona.LinkSesso = CatalogoGlobale_Crea("Sesso", "M", "Maschio", True, Nothing, False, False, "1")
+        Assert.Equal(SqlRisultato.srOk, vPersona.Persisti(True, False))
+        Dim vRappresentante As New CAmministratore
+        vRappresentante.GestoreDb = MainDB
+        vRappresentante.LinkAnagrafica = vPersona
+        Assert.Equal(SqlRisultato.srOk, vRappresentante.Persisti(True, False))
+        Dim vDaStampare As CCondominio = CondominioAA5("", vRappresentante)
+        Dim vConCodice As CCondominio = CondominioAA5(NuovaPartitaIva(), vRappresentante)
+        Dim vSenzaRappresentante As CCondominio = CondominioAA5("", Nothing)
+        Dim vCondomini As New CPerCollection(GetType(CCondominio))
+        For Each vCondominio As CCondominio In {vDaStampare, vConCodice, vSenzaRappresentante}
+            vCondomini.AggiungiNuovo(vCondominio)
+        Next
+
+        Dim vViste As String()
+        Using vMain As New frmMain(), vChiudi As New ChiudiFinestre(DialogResult.Yes)
+            vMain.ChiamaVariazioneDatiCondominiali(vCondomini, True)
+            Threading.Thread.Sleep(400)
+            vViste = vChiudi.Elenco
+        End Using
+        Assert.Equal({vDaStampare.Id}, vCondomini.Cast(Of CCondominio).Select(Function(c) c.Id).ToArray)
+        Dim sRiepilogo As String = vViste.Where(Function(t) t.StartsWith("RIEPILOGO")).Single
+        Assert.Contains(vConCodice.SysDescrizioneBreve & ": C.F. " & vConCodice.CodiceFiscale, sRiepilogo)
+        Assert.Contains(vSenzaRappresentante.Nome.ToUpper & ": è necessario indicare una persona fisica", sRiepilogo)
+        Assert.DoesNotContain(vDaStampare.Nome.ToUpper, sRiepilogo)
+        Assert.Contains(vViste, Function(t) t.Contains("si desidera proseguire ugualmente con la stampa dei modelli?"))
+        Assert.Contains(vViste, Function(t) t.ToUpper.StartsWith("ATTRIBUZIONE C.F. / VARIAZIONE DATI"))
+    End Sub
 
 #End Region
 

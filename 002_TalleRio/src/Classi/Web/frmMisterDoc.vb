@@ -34,7 +34,7 @@ Public Class frmMisterDoc
         cmdScaricaDocumenti.Text = "Scarica documenti nuovi"
         cmdScaricaDocumenti.AutoSize = True
         pnlFiltri.Dock = DockStyle.Top
-        pnlFiltri.Height = 34
+        pnlFiltri.AutoSize = True
         pnlFiltri.Controls.AddRange(New Control() {New Label With {.Text = "Dal", .AutoSize = True}, dtpDal, New Label With {.Text = "al", .AutoSize = True}, dtpAl, chkEscludiTerminate, cmdAggiorna, cmdScaricaDocumenti, cmdNuovaRichiesta})
 
         lvwRichieste.View = View.Details

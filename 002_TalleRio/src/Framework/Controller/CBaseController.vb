@@ -633,6 +633,8 @@ Public Class CBaseController
         Dim vMappa As CInterfaceMap = MappaDi(pForm)
         If vMappa Is Nothing Then Return Nothing
         If vMappa.Chiamante IsNot Nothing AndAlso Not TypeOf vMappa.Chiamante Is Form Then Return vMappa.Chiamante
+        ' A calling form is no parent object (TrovaFormChiamante gives it).
+        If TypeOf vMappa.OggettoChiamante Is Form Then Return Nothing
         Return vMappa.OggettoChiamante
     End Function
 
