@@ -1,12 +1,12 @@
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents mnuFiscali As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFiscali As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents lblAvvisi As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents tmrAvvisi As System.Windows.Forms.Timer
     Friend WithEvents mnuAnticipiCausali As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents lblPromemoriaAgenda As System.Windows.Forms.ToolStripStatusLabel
-    Friend WithEvents mnuFiscali_Opzioni As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFiscali_Opzioni As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents txtCodiceCondominio As System.Windows.Forms.ToolStripTextBox
     Friend WithEvents cmbEsercizi As System.Windows.Forms.ToolStripComboBox
 

@@ -55,10 +55,10 @@ namespace PortaleAdE
             dati.Catasto.Add(new CIntestatarioCatasto { CodiceCatastaleComune = "H501", Foglio = "12", Particella = "345", Sub = "2", CodiceFiscale = "VRDGPP60M10L219B", Cognome = "VERDI", Nome = "GIUSEPPE" });
             dati.IndirizziTelematici["91234567898"] = "ABC1234";
 
-            dati.Versamenti.Add(new CVersamentoF24 { CodiceFiscale = "80012345676", Data = new DateTime(2025, 2, 17), CodiceTributo = "1040", AnnoRiferimento = "2025", ImportoDebito = 200m });
-            dati.Versamenti.Add(new CVersamentoF24 { CodiceFiscale = "80012345676", Data = new DateTime(2025, 3, 17), CodiceTributo = "1040", AnnoRiferimento = "2025", ImportoDebito = 120.50m });
+            dati.Versamenti.Add(new CVersamentoF24 { CodiceFiscale = "80012345676", Data = new DateTime(2025, 2, 17), CodiceTributo = "1040", AnnoRiferimento = "2025", MeseRiferimento = "0001", ImportoDebito = 200m });
+            dati.Versamenti.Add(new CVersamentoF24 { CodiceFiscale = "80012345676", Data = new DateTime(2025, 3, 17), CodiceTributo = "1040", AnnoRiferimento = "2025", MeseRiferimento = "0002", ImportoDebito = 120.50m });
             dati.Versamenti.Add(new CVersamentoF24 { CodiceFiscale = "80012345676", Data = new DateTime(2025, 3, 17), CodiceTributo = "6099", AnnoRiferimento = "2024", ImportoCredito = 80m });
-            dati.Versamenti.Add(new CVersamentoF24 { CodiceFiscale = "80012345676", Data = new DateTime(2024, 12, 16), CodiceTributo = "1040", AnnoRiferimento = "2024", ImportoDebito = 99m });
+            dati.Versamenti.Add(new CVersamentoF24 { CodiceFiscale = "80012345676", Data = new DateTime(2024, 12, 16), CodiceTributo = "1040", AnnoRiferimento = "2024", MeseRiferimento = "0011", ImportoDebito = 99m });
             return dati;
         }
     }

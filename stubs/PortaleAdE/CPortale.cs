@@ -518,9 +518,9 @@ window.addEventListener('hashchange', vista); vista();";
                 {
                     var it = new CultureInfo("it-IT");
                     var righe = Dati.Versamenti.Where(v => v.CodiceFiscale == cf && v.Data >= da && v.Data <= a).OrderBy(v => v.Data).ToList();
-                    sb.Append("<table id=\"versamenti\"><tr><th>Data versamento</th><th>Codice tributo</th><th>Anno di riferimento</th><th>Importo a debito</th><th>Importo a credito</th></tr>");
+                    sb.Append("<table id=\"versamenti\"><tr><th>Data versamento</th><th>Codice tributo</th><th>Anno di riferimento</th><th>Importo a debito</th><th>Importo a credito</th><th>Rateazione/Mese rif.</th></tr>");
                     foreach (var v in righe)
-                        sb.Append("<tr><td>" + v.Data.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + "</td><td>" + H(v.CodiceTributo) + "</td><td>" + H(v.AnnoRiferimento) + "</td><td>" + v.ImportoDebito.ToString("N2", it) + "</td><td>" + v.ImportoCredito.ToString("N2", it) + "</td></tr>");
+                        sb.Append("<tr><td>" + v.Data.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + "</td><td>" + H(v.CodiceTributo) + "</td><td>" + H(v.AnnoRiferimento) + "</td><td>" + v.ImportoDebito.ToString("N2", it) + "</td><td>" + v.ImportoCredito.ToString("N2", it) + "</td><td>" + H(v.MeseRiferimento) + "</td></tr>");
                     sb.Append("</table>");
                     if (r.Campo("conSaldi") == "1")
                     {

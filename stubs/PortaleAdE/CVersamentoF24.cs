@@ -9,6 +9,8 @@ namespace PortaleAdE
         public DateTime Data { get; set; }
         public string CodiceTributo { get; set; } = "";
         public string AnnoRiferimento { get; set; } = "";
+        /// <summary>"Rateazione / mese di riferimento" of the line, e.g. "0001" for January's withholding.</summary>
+        public string MeseRiferimento { get; set; } = "";
         public decimal ImportoDebito { get; set; }
         public decimal ImportoCredito { get; set; }
     }

@@ -58,8 +58,9 @@ namespace ServiziServer
 
         /// <summary>
         /// Reads the posted request ("01|service" then one row a subject, whose 2nd field is the code looked for) and
-        /// answers, for each row, "02|row fields|date sent|file" when a file already sent holds that code, or
-        /// "03|row fields" when none does.
+        /// answers, for each row, "02|row fields|protocol|outcome|type" when a file already sent holds that code (the
+        /// protocol is the name the latest one is kept under, the outcome 1 = accepted, the type 0 = first sending or
+        /// 1 = a sending that replaced an earlier one), or "03|row fields" when none does.
         /// </summary>
         public static Risposta StatoInviiPrecedenti(Richiesta r)
         {
@@ -77,8 +78,8 @@ namespace ServiziServer
                 var campi = riga.Split('|');
                 string chiave = campi.Length > 1 ? campi[1].Trim().ToUpperInvariant() : "";
                 string resto = string.Join("|", campi.Skip(1));
-                var trovato = chiave == "" ? null : invii.LastOrDefault(i => i.Contenuto.Contains(chiave));
-                righe.Add(trovato != null ? "02|" + resto + "|" + trovato.Data + "|" + trovato.Nome : "03|" + resto);
+                var trovati = chiave == "" ? new List<Invio>() : invii.Where(i => i.Contenuto.Contains(chiave)).ToList();
+                righe.Add(trovati.Count > 0 ? "02|" + resto + "|" + Path.GetFileNameWithoutExtension(trovati.Last().Nome) + "|1|" + (trovati.Count > 1 ? "1" : "0") : "03|" + resto);
             }
             return Risposta.Testo(Servizi.Righe(righe.ToArray()), true);
         }

@@ -451,6 +451,357 @@ Public Class FiscaliTests
         Assert.StartsWith("Z" & Space(14) & "000000001" & "000000001", lRecord(3))
     End Sub
 
+    ''' <summary>
+    ''' A condominium (with its fiscal representative) whose supplier's withholding of pImponibile * 20% is booked and then
+    ''' paid with an F24 on pDataVersamento under tax code 1040 for month pMese (the F24's confirmation records the payment).
+    ''' </summary>
+    Private Shared Function NuovoCondominioConRitenutaVersata(pNome As String, pCodiceFiscale As String, pAnno As Integer, pMese As Integer,
+                                                             pImponibile As Decimal, pDataVersamento As Date) As CEsercizio
+        Dim lEsercizio As CEsercizio = NuovoEsercizioCondominio(pNome, pCodiceFiscale, pAnno)
+        Dim lAmministratore As New CAmministratore With {.GestoreDb = MainDB, .LinkAnagrafica = NuovoFornitore("Rossi Mario " & pNome, "RSSMRA80A01H501U", "1040")}
+        Assert.Equal(SqlRisultato.srOk, lAmministratore.Persisti(True, False))
+        lEsercizio.LinkCondominio.LinkRappresentanteFiscale = lAmministratore
+        lEsercizio.LinkCondominio.LinkRappresentanteFiscale770 = lAmministratore
+        Assert.Equal(SqlRisultato.srOk, lEsercizio.LinkCondominio.Persisti(True, False))
+        Dim lFornitore As CAnagrafica = NuovoFornitore("Fornitore " & pNome, "01234567897", "1040")
+        Dim lFattura As CFattura = NuovaFatturaConRitenuta(lEsercizio, lFornitore, "R" & pMese, New Date(pAnno, pMese, 2), pImponibile, pImponibile * 1.02D, New Date(pAnno, pMese, 10))
+        Assert.True(RitenutaDaContabilizzare(lFattura).Contabilizza())
+        Dim lDaVersare As New CRitenuteDaVersare
+        lDaVersare.LinkCondominio = lEsercizio.LinkCondominio
+        Dim lReg As CRegistrazioneContabile = lDaVersare.Ritenute.Cast(Of CRitenutaDaVersare).Single().LinkRegistrazioneRA
+        ' The F24 paid on pDataVersamento with its Erario line for the withholding; confirming it records the payment.
+        Dim lF24 As New CF24 With {.GestoreDb = MainDB, .LinkCondominio = lEsercizio.LinkCondominio, .DataVersamento = pDataVersamento, .Confermato = True}
+        Dim lErario As CF24_Erario_Dettaglio = CType(lF24.Erario.AggiungiNuovo(), CF24_Erario_Dettaglio)
+        lErario.LinkCodiceTributo = Tributo("1040")
+        lErario.LinkRegistrazioneContabile = lReg
+        lErario.AnnoRiferimento = pAnno
+        lErario.MeseRiferimento = pMese
+        lErario.ImportoVersato = pImponibile * 0.2D
+        Assert.Equal(SqlRisultato.srOk, lF24.Persisti(True, False))
+        Dim lLog As New List(Of CMessaggio)
+        Assert.True(lErario.AggiornaCollegamentoInPagamento(True, lLog, False), String.Join(" | ", lLog.Select(Function(m) m.Testo)))
+        Return lEsercizio
+    End Function
+
+    <Fact>
+    Public Sub Il770DelleRitenuteVersateSiVerificaSegnalaIlCodiceFiscaleErratoSiScriveESiInvia()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        mMSPatch.Patch_FiscaliTipologiaInvio(Nothing, Nothing)
+        Dim lBuono As CCondominio = NuovoCondominioConRitenutaVersata("Condominio 770 uno", "80000090003", 2036, 4, 1000D, New Date(2036, 5, 16)).LinkCondominio
+        Dim lEsercizioErrato As CEsercizio = NuovoCondominioConRitenutaVersata("Condominio 770 due", "80000100000", 2036, 6, 500D, New Date(2036, 7, 16))
+        Dim lErrato As CCondominio = lEsercizioErrato.LinkCondominio
+        ' Its November withholding is booked but not paid yet.
+        Dim lNonVersata As CFattura = NuovaFatturaConRitenuta(lEsercizioErrato, NuovoFornitore("Fornitore novembre", "01234567897", "1040"), "N11", New Date(2036, 11, 2), 300D, 306D, New Date(2036, 11, 10))
+        Assert.True(RitenutaDaContabilizzare(lNonVersata).Contabilizza())
+        ' The second condominium's code came in wrong (its check digit is off).
+        MainDB.EseguiSqlConParametri("UPDATE condomini SET cf = @p0 WHERE id = @p1", "80000100001", lErrato.Id)
+
+        ' Fiscali > Modello 770 telematico > Verifica CU/770 telematico, "Modello 770", year 2036, both condominiums
+        ' chosen: the paid withholding of the year, one model per condominium, checked.
+        Dim lCondomini As New CPerCollection(GetType(CCondominio))
+        lCondomini.AggiungiNuovo(MainDB.CaricaOggettoDaCampoNumerico(GetType(CCondominio), "id", lBuono.Id, True))
+        lCondomini.AggiungiNuovo(MainDB.CaricaOggettoDaCampoNumerico(GetType(CCondominio), "id", lErrato.Id, True))
+        Dim lInvio As New CFiscali_Invio_770 With {.AnnoFiscale = 2036}
+        Dim lPagate As CRitenutePagate = MainGestoreFiscali.GetRitenutePagate(lInvio.AnnoFiscale, lCondomini)
+        lInvio.Modelli.AggiungiSottoCollezione(lPagate.InizializzaModelli(lPagate.GetDettagli(False, eTipoOrdinamento.eTO_Data)))
+        Assert.Equal(2, lInvio.Modelli.Count)
+        Dim lPrincipale As Object = MainController.MainForm
+        Using lMain As New frmMain()
+            MainController.MainForm = lMain
+            Try
+                lInvio.ElaboraDati(False, False)
+            Finally
+                MainController.MainForm = lPrincipale
+            End Try
+        End Using
+        Dim lTesti As List(Of String) = lInvio.Log.Select(Function(m) m.Gruppo & ": " & m.Testo).ToList()
+        Assert.Contains(lTesti, Function(t) t.Contains("Codice fiscale del condominio errato: 80000100001"))
+        ' The withholding still to pay goes into the ST frame, and the user is told where to see it.
+        Assert.Contains(lTesti, Function(t) t.Contains("Presenza di ritenute operate ma non ancora versate (60,00"))
+        Assert.Contains(lTesti, Function(t) t.Contains("menu &Fiscali - F24 - Ritenute da versare"))
+        Assert.DoesNotContain(lTesti, Function(t) t.Contains("errato: 80000090003"))
+        Assert.Equal(eFiscali_RisultatoVerificaDati.Errore, lInvio.RisultatoVerificaDati)
+
+        ' The good condominium's model written as the telematic file: head A (supply 77S of the next year), record B,
+        ' record D with the ST line (month 04/2036, 200.00 withheld and paid under 1040 on 16/05/2036), tail Z.
+        Dim lModello As CFiscali_Modello_770 = lInvio.Modelli.Cast(Of CFiscali_Modello_770).Single(Function(m) m.LinkCondominio.Id = lBuono.Id)
+        Dim lInvioBuono As New CFiscali_Invio_770 With {.AnnoFiscale = 2036}
+        lInvioBuono.DatiPresentazione = New CFiscali_DatiPresentazione With {.Intermediario_CF = "RSSMRA80A01H501U"}
+        lInvioBuono.Modelli.AggiungiNuovo(lModello)
+        Dim lFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "m770_" & Guid.NewGuid.ToString("N") & ".770")
+        ' (A log of the creation is shown in a window, which the user closes.)
+        Using lRisposte As New RispostaFinestre(Nothing)
+            Assert.True(lInvioBuono.CreaFile(lFile), String.Join(" | ", lInvioBuono.Log.Select(Function(m) m.Testo)))
+        End Using
+        Dim lRighe As String() = IO.File.ReadAllLines(lFile)
+        Assert.Equal({"A", "B", "D", "Z"}, lRighe.Select(Function(r) r.Substring(0, 1)).ToArray())
+        Assert.All(lRighe, Sub(r) Assert.Equal(1898, r.Length))
+        Assert.StartsWith("A" & Space(14) & "77S37" & "10" & "RSSMRA80A01H501U", lRighe(0))
+        Assert.StartsWith("B80000090003     00000001", lRighe(1))
+        Assert.StartsWith("D80000090003     00000001", lRighe(2))
+        Assert.Equal("ST001001" & "042036".PadRight(16) & "ST001002" & "200,00".PadLeft(16) & "ST001009" & "1040".PadRight(16) &
+                     "ST001010" & "200,00".PadLeft(16) & "ST001012" & "16052036".PadRight(16), lRighe(2).Substring(89, 5 * 24))
+        Assert.StartsWith("Z" & Space(14) & "000000001" & "000000000" & "000000001", lRighe(3))
+
+        ' Sent to the services stand-in, which records it.
+        Dim lConfigurazione As CConfigurazioneVersione = gConfigurazioneVersione
+        Dim lStudio As CAnagraficaStudio = MainInstaller.AnagraficaStudio
+        Dim lIndirizzo As String = ""
+        gConfigurazioneVersione = New CConfigurazioneVersione
+        MainGestoreServizi.ServerTest = False
+        MainGestoreServizi.ResetServizi()
+        Dim lServer As StandIn = StandIn.AvviaServiziServer(lIndirizzo)
+        Try
+            gConfigurazioneVersione.File.URL_Servizi = lIndirizzo
+            MainInstaller.AnagraficaStudio = New CAnagraficaStudio With {.CodiceCliente = "004713", .CodiceControlloOnline = "prova"}
+            Dim lServizi As New CPerCollection(GetType(CCatalogo))
+            lServizi.AggiungiNuovo(New CCatalogo With {.Valore = "770", .Descrizione = "Modello 770", .DescrizioneBreve = "770"})
+            MainDB.CollezioniGlobali("ServiziGeCo") = lServizi
+            Dim lLog As New List(Of CMessaggio)
+            lInvioBuono.UploadFile(lLog, lFile, False)
+            Assert.Contains(lLog, Function(m) m.Testo.Contains("file ricevuto correttamente dal server ""Modello 770"""))
+            Dim lRegistrati As String() = IO.Directory.GetFiles(lServer.CartellaDati, "*.txt", IO.SearchOption.AllDirectories).Where(Function(f) Not f.EndsWith("invii.txt")).ToArray()
+            Assert.Equal(IO.File.ReadAllText(lFile), IO.File.ReadAllText(Assert.Single(lRegistrati)))
+        Finally
+            MainDB.CollezioniGlobali.Remove("ServiziGeCo")
+            gConfigurazioneVersione = lConfigurazione
+            MainInstaller.AnagraficaStudio = lStudio
+            MainGestoreServizi.ResetServizi()
+            lServer.Dispose()
+            IO.File.Delete(lFile)
+            IO.File.Delete(lInvioBuono.GetPercorsoFileLog(lFile))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub IlCassettoFiscaleScaricatoDalPortaleDiventaIlFile770DelCondominio()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        mMSPatch.Patch_FiscaliTipologiaInvio(Nothing, Nothing)
+        ' The drawer import works on the year before the current one.
+        Dim lAnno As Integer = Today.Year - 1
+        Dim lEsercizio As CEsercizio = NuovoEsercizioCondominio("Condominio cassetto", "80000110009", lAnno)
+        Dim lCondominio As CCondominio = lEsercizio.LinkCondominio
+        Dim lAmministratore As New CAmministratore With {.GestoreDb = MainDB, .LinkAnagrafica = NuovoFornitore("Rossi Mario cassetto", "RSSMRA80A01H501U", "1040")}
+        Assert.Equal(SqlRisultato.srOk, lAmministratore.Persisti(True, False))
+        ' The portal credentials on the administrator's card (kept encrypted with the saved card's key).
+        lAmministratore.SetADE_Utente("AMMINISTRATORE1")
+        lAmministratore.SetADE_Password("Password.2025")
+        lAmministratore.SetADE_PIN("1234567890")
+        Assert.Equal(SqlRisultato.srOk, lAmministratore.Persisti(True, False))
+        lCondominio.LinkRappresentanteFiscale = lAmministratore
+        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
+
+        Dim lCartella As String = IO.Path.Combine(IO.Path.GetTempPath(), "cassetto_" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(lCartella)
+        Using lPortale As New PortaleAdE.CPortale(PortaleAdE.CDatiPortale.Predefiniti())
+            ' The condominium has delegated its drawer to the administrator: two withholding payments of the year, one of
+            ' the year before and a payment of another tax.
+            lPortale.Dati.Deleghe.Add(New PortaleAdE.CDelegaPortale With {.CodiceFiscaleCondominio = "80000110009", .Intermediario = "RSSMRA80A01H501U"})
+            lPortale.Dati.Versamenti.Add(New PortaleAdE.CVersamentoF24 With {.CodiceFiscale = "80000110009", .Data = New Date(lAnno, 4, 16), .CodiceTributo = "1040", .AnnoRiferimento = CStr(lAnno), .MeseRiferimento = "0003", .ImportoDebito = 1200.5D})
+            lPortale.Dati.Versamenti.Add(New PortaleAdE.CVersamentoF24 With {.CodiceFiscale = "80000110009", .Data = New Date(lAnno, 6, 16), .CodiceTributo = "1040", .AnnoRiferimento = CStr(lAnno), .MeseRiferimento = "0005", .ImportoDebito = 150D})
+            lPortale.Dati.Versamenti.Add(New PortaleAdE.CVersamentoF24 With {.CodiceFiscale = "80000110009", .Data = New Date(lAnno, 1, 16), .CodiceTributo = "1040", .AnnoRiferimento = CStr(lAnno - 1), .MeseRiferimento = "0012", .ImportoDebito = 90D})
+            lPortale.Dati.Versamenti.Add(New PortaleAdE.CVersamentoF24 With {.CodiceFiscale = "80000110009", .Data = New Date(lAnno, 6, 16), .CodiceTributo = "3918", .AnnoRiferimento = CStr(lAnno), .ImportoDebito = 300D})
+            MainGestoreGeCoWebScaping.Impostazioni.URL_PortaleAdE = lPortale.Indirizzo
+            Try
+                ' The service behind the download (ADECAFI) is not active on a demo: the program refuses the login there.
+                Dim lCassetto As New CFiscali_Cassetto With {.LinkCondominio = lCondominio}
+                Dim lLogin As CGestoreGeCoWebScaping_Login = MainGestoreGeCoWebScaping.InizializzaLogin(lAmministratore, lCassetto.GetServizio())
+                Assert.False(MainGestoreGeCoWebScaping.IsLoginValida(lLogin, New List(Of CMessaggio), "Cassetto", False))
+
+                ' Behind that check, as CFiscali_Cassetto.Download goes on: the drawer's F24 file (with the credits) through
+                ' the library, its text fixed and read into the drawer's lines.
+                lLogin.Servizio = Nothing
+                Dim lSessione As CGestoreGeCoWebScaping_Sessione = MainGestoreGeCoWebScaping.GetSessione(lLogin)
+                Dim lEsito As GecoWebScraping.Classi.CEsitoOperazione = lSessione.Form.OttieniFileF24Sync(lLogin.Utente, lLogin.Password, lLogin.PIN, "80000110009", lLogin.CodiceSegretoIntermediario,
+                                                                                     New Date(lAnno, 1, 1), Today, GecoWebScraping.Classi.TipoFileF24Enum.SaldiEstrail, GecoWebScraping.Classi.FormatoFile.XLS,
+                                                                                     New Threading.CancellationTokenSource, "", "", False, lLogin.ModalitàAccesso, lLogin.SuggerisciMostraBrowser, False, 30)
+                Assert.True(lEsito.esito = GecoWebScraping.Classi.EsitoOperazioneEnum.Completata, lEsito.descrizione)
+                lCassetto.Testo = FISCALI_FixTestoCassetto(Text.Encoding.UTF8.GetString(Convert.FromBase64String(lEsito.datoAggiuntivo)))
+                lCassetto.ElaboraTesto()
+                ' (The other tax, 3918, is not among the archive's codes.)
+                Assert.Equal({"1040 12/" & (lAnno - 1) & " 90,00", "1040 03/" & lAnno & " 1200,50", " 00/" & lAnno & " 300,00", "1040 05/" & lAnno & " 150,00"},
+                             lCassetto.Dettagli.Cast(Of CFiscali_Cassetto_Dettaglio).OrderBy(Function(d) d.Data).ThenBy(Function(d) CStr(d.LinkCodiceTributo?.Valore)).
+                                 Select(Function(d) d.LinkCodiceTributo?.Valore & " " & Format(d.Mese, "00") & "/" & d.Anno & " " & FISCALI_ImportoNP(d.ImportoVersato)).ToArray())
+
+                ' frmMain's import (Importa cassetto fiscale da AdE) writes the 770 of the year into the chosen folder.
+                Using lMain As New frmMain(), lRisposte As New RispostaFinestre(Nothing)
+                    Dim lModello As CFiscali_Modello_770 = lMain.ElaboraTestoCassettoFiscale(lAnno, lCassetto, lCartella, "80000110009")
+                    Assert.Equal(2, lModello.LinkRecordB.LinkD.ST.Count)
+                End Using
+            Finally
+                MainGestoreGeCoWebScaping.Impostazioni.URL_PortaleAdE = ""
+            End Try
+        End Using
+        Try
+            Dim lRighe As String() = IO.File.ReadAllLines(IO.Path.Combine(lCartella, "80000110009.770"))
+            Assert.Equal({"A", "B", "D", "Z"}, lRighe.Select(Function(r) r.Substring(0, 1)).ToArray())
+            Assert.All(lRighe, Sub(r) Assert.Equal(1898, r.Length))
+            Assert.StartsWith("A" & Space(14) & "77S" & Format((lAnno + 1) Mod 100, "00") & "10" & CF_BAIO, lRighe(0))
+            ' The two payments of the year, by payment date, as the ST lines of the drawer's 770.
+            Assert.Equal("D80000110009     00000001", lRighe(2).Substring(0, 25))
+            Assert.Equal("ST001001" & ("03" & lAnno).PadRight(16) & "ST001002" & "1200,50".PadLeft(16) & "ST001009" & "1040".PadRight(16) &
+                         "ST001010" & "1200,50".PadLeft(16) & "ST001012" & Format(New Date(lAnno, 4, 16), "ddMMyyyy").PadRight(16) &
+                         "ST002001" & ("05" & lAnno).PadRight(16), lRighe(2).Substring(89, 6 * 24))
+        Finally
+            IO.Directory.Delete(lCartella, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub IlQuadroSTCheNonStaInUnRecordProsegueNeiRecordDelloStessoModuloEDodiciRigheFannoUnModulo()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        mMSPatch.Patch_FiscaliTipologiaInvio(Nothing, Nothing)
+        Dim lModello As New CFiscali_Modello_770 With {.AnnoFiscale = 2037, .LinkCondominio = NuovoEsercizioCondominio("Condominio ST lungo", "80000120008", 2037).LinkCondominio}
+        lModello.InizializzaRecordB()
+        lModello.InizializzaTipologieInvii(MainGestoreFiscali.Catalogo_NuovoInvio)
+        lModello.LinkRecordB.LinkD = New CFiscali_Modello_770_D With {.LinkB = lModello.LinkRecordB}
+        ' Thirteen late payments of the year (withholding, interest and "ravvedimento": seven fields a line).
+        For lMese As Integer = 1 To 13
+            Dim lST As CFiscali_Modello_770_ST = CType(lModello.LinkRecordB.LinkD.ST.AggiungiNuovo(), CFiscali_Modello_770_ST)
+            lST.LinkCodiceTributo = Tributo("1040")
+            lST.Anno = 2037
+            lST.Mese = If(lMese > 12, 12, lMese)
+            lST.Data = New Date(2038, 1, 20).AddDays(lMese)
+            lST.Ritenuta = 100D
+            lST.Interessi = 1.5D
+            lST.Ravvedimento = True
+            lST.ImportoVersato = 101.5D
+        Next
+        Dim lInvio As New CFiscali_Invio_770 With {.AnnoFiscale = 2037}
+        lInvio.DatiPresentazione = New CFiscali_DatiPresentazione With {.Intermediario_CF = "RSSMRA80A01H501U"}
+        lInvio.Modelli.AggiungiNuovo(lModello)
+        Dim lFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "m770_" & Guid.NewGuid.ToString("N") & ".770")
+        Try
+            Using lRisposte As New RispostaFinestre(Nothing)
+                Assert.True(lInvio.CreaFile(lFile), String.Join(" | ", lInvio.Log.Select(Function(m) m.Testo)))
+            End Using
+            Dim lRighe As String() = IO.File.ReadAllLines(lFile)
+            Assert.All(lRighe, Sub(r) Assert.Equal(1898, r.Length))
+            ' Module 1 holds ST lines 1-12 (12 x 168 characters) in two D records, module 2 the thirteenth, again as line 1.
+            Assert.Equal({"A", "B", "D80000120008     00000001", "D80000120008     00000001", "D80000120008     00000002", "Z"},
+                         lRighe.Select(Function(r) If(r.StartsWith("D"), r.Substring(0, 25), r.Substring(0, 1))).ToArray())
+            Assert.Equal("ST001001" & "012037".PadRight(16), lRighe(2).Substring(89, 24))
+            ' The first record is filled with whole fields (75 of them: up to column 1889), the rest go on in the next.
+            Assert.Equal("ST011009", lRighe(2).Substring(89 + 74 * 24, 8))
+            Assert.Equal("ST011010", lRighe(3).Substring(89, 8))
+            Assert.Equal("ST001001" & "122037".PadRight(16), lRighe(4).Substring(89, 24))
+            Assert.DoesNotContain("ST013", String.Join("", lRighe))
+            Assert.StartsWith("Z" & Space(14) & "000000001" & "000000000" & "000000003", lRighe(5))
+        Finally
+            IO.File.Delete(lFile)
+            IO.File.Delete(lInvio.GetPercorsoFileLog(lFile))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub IlCreditoDelQuadroSXEIlResiduoDaCompensareENegativoSeSiUsaPiuDelCredito()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        mMSPatch.Patch_FiscaliTipologiaInvio(Nothing, Nothing)
+        Dim lCondominio As CCondominio = NuovoCondominioConRitenutaVersata("Condominio 770 crediti", "80000130007", 2038, 2, 400D, New Date(2038, 3, 16)).LinkCondominio
+        Dim lCondomini As New CPerCollection(GetType(CCondominio))
+        lCondomini.AggiungiNuovo(MainDB.CaricaOggettoDaCampoNumerico(GetType(CCondominio), "id", lCondominio.Id, True))
+        Dim lInvio As New CFiscali_Invio_770 With {.AnnoFiscale = 2038}
+        Dim lPagate As CRitenutePagate = MainGestoreFiscali.GetRitenutePagate(lInvio.AnnoFiscale, lCondomini)
+        lInvio.Modelli.AggiungiSottoCollezione(lPagate.InizializzaModelli(lPagate.GetDettagli(False, eTipoOrdinamento.eTO_Data)))
+        Dim lModello As CFiscali_Modello_770 = lInvio.Modelli.Cast(Of CFiscali_Modello_770).Single()
+        ' A credit of 100.00 from last year's 770, 30.00 of it used in F24 (6782) and 80.00 asked back: 10.00 too much.
+        With lModello.GetTipologiaInvio()
+            .CreditoAnnoPrecedente = 100D
+            .CreditoUsatoInF24_6782 = 30D
+            .CreditoChiestoComeRimborso = 80D
+            Assert.Equal(-10D, .GetTotaleCreditoDaCompensare())
+        End With
+        Dim lPrincipale As System.Windows.Forms.Form = MainController.MainForm
+        MainController.MainForm = New System.Windows.Forms.Form
+        Try
+            lInvio.ElaboraDati(False, False)
+        Finally
+            MainController.MainForm.Dispose()
+            MainController.MainForm = lPrincipale
+        End Try
+        Assert.Contains(lModello.Log, Function(m) m.Testo.StartsWith("Impossibile dichiarare il credito da compensare (importo negativo"))
+        Assert.Equal(eFiscali_RisultatoVerificaDati.Errore, lModello.RisultatoVerificaDati)
+
+        ' With 20.00 asked back, 50.00 is left to offset: the SX frame of the first record D (numbers right-aligned).
+        lModello.GetTipologiaInvio().CreditoChiestoComeRimborso = 20D
+        Dim lSX As String = lModello.CreaTestoSX(1, "")
+        Assert.Equal("SX004001" & "100,00".PadLeft(16) & "SX004002" & "30,00".PadLeft(16) & "SX004004" & "70,00".PadLeft(16) &
+                     "SX004005" & "50,00".PadLeft(16) & "SX004006" & "20,00".PadLeft(16) & "SX033002" & "50,00".PadLeft(16), lSX)
+    End Sub
+
+    <Fact>
+    Public Sub LoStatoDelModelloCreatoEIlRiepilogoDegliInviiMostranoCioCheIlCentroServiziHaRicevuto()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        mMSPatch.Patch_FiscaliTipologiaInvio(Nothing, Nothing)
+        ' (The status of the models created is kept for the fiscal year 2024, as the menu's summary reads it.)
+        Dim lInviato As CCondominio = NuovoEsercizioCondominio("Condominio riepilogo uno", "80000140006", 2024).LinkCondominio
+        Dim lMaiInviato As CCondominio = NuovoEsercizioCondominio("Condominio riepilogo due", "80000150005", 2024).LinkCondominio
+        Dim lModello As New CFiscali_Modello_770 With {.AnnoFiscale = 2024, .LinkCondominio = lInviato}
+        lModello.InizializzaRecordB()
+        lModello.InizializzaTipologieInvii(MainGestoreFiscali.Catalogo_NuovoInvio)
+        lModello.LinkRecordB.LinkD = New CFiscali_Modello_770_D With {.LinkB = lModello.LinkRecordB}
+        Dim lST As CFiscali_Modello_770_ST = CType(lModello.LinkRecordB.LinkD.ST.AggiungiNuovo(), CFiscali_Modello_770_ST)
+        lST.LinkCodiceTributo = Tributo("1040")
+        lST.Anno = 2024
+        lST.Mese = 9
+        lST.Data = New Date(2024, 10, 16)
+        lST.Ritenuta = 80D
+        lST.ImportoVersato = 80D
+        Dim lInvio As New CFiscali_Invio_770 With {.AnnoFiscale = 2024}
+        lInvio.DatiPresentazione = New CFiscali_DatiPresentazione With {.Intermediario_CF = "RSSMRA80A01H501U"}
+        lInvio.Modelli.AggiungiNuovo(lModello)
+        Dim lFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "m770_" & Guid.NewGuid.ToString("N") & ".770")
+        Using lRisposte As New RispostaFinestre(Nothing)
+            Assert.True(lInvio.CreaFile(lFile), String.Join(" | ", lInvio.Log.Select(Function(m) m.Testo)))
+        End Using
+
+        ' Fiscali > Modello 770 telematico > Stato modelli fiscali creati/stampati: the file's creation is recorded for
+        ' the condominium (and for it alone).
+        For Each lCondominio In {lInviato, lMaiInviato}
+            Dim lStato As CPerCollection = MainGestoreFiscali.GetParametriStatoModelliFiscali(lCondominio, New CFiscali_Modello_770 With {.AnnoFiscale = 2024, .LinkCondominio = lCondominio}, eTipoParametroStatoModello.CreazioneFile)
+            Assert.Equal(If(lCondominio Is lInviato, 1, 0), lStato.Count)
+        Next
+
+        ' Sent twice (the second replacing the first); the summary of the sendings (Riepilogo invii) asks the services
+        ' about both condominiums.
+        Dim lConfigurazione As CConfigurazioneVersione = gConfigurazioneVersione
+        Dim lStudio As CAnagraficaStudio = MainInstaller.AnagraficaStudio
+        Dim lIndirizzo As String = ""
+        gConfigurazioneVersione = New CConfigurazioneVersione
+        MainGestoreServizi.ServerTest = False
+        MainGestoreServizi.ResetServizi()
+        Dim lServer As StandIn = StandIn.AvviaServiziServer(lIndirizzo)
+        Try
+            gConfigurazioneVersione.File.URL_Servizi = lIndirizzo
+            MainInstaller.AnagraficaStudio = New CAnagraficaStudio With {.CodiceCliente = "004714", .CodiceControlloOnline = "prova"}
+            Dim lServizi As New CPerCollection(GetType(CCatalogo))
+            lServizi.AggiungiNuovo(New CCatalogo With {.Valore = "770", .Descrizione = "Modello 770", .DescrizioneBreve = "770"})
+            MainDB.CollezioniGlobali("ServiziGeCo") = lServizi
+            For lVolta As Integer = 1 To 2
+                Dim lLog As New List(Of CMessaggio)
+                lInvio.UploadFile(lLog, lFile, False)
+                Assert.Contains(lLog, Function(m) m.Testo.Contains("file ricevuto correttamente"))
+                Threading.Thread.Sleep(20)
+            Next
+            Dim lUltimo As String = IO.Path.GetFileNameWithoutExtension(IO.Directory.GetFiles(lServer.CartellaDati, "*_fiscali_cu.txt", IO.SearchOption.AllDirectories).Max())
+            Dim lRiepilogo As List(Of CMessaggio)
+            Using lRisposte As New RispostaFinestre(Nothing)
+                lRiepilogo = FISCALI_MostraRiepilogoInvii("770", 2024, "RIEPILOGO INVII MODELLO 770", New CCondominio() {lInviato, lMaiInviato})
+            End Using
+            Assert.Equal({"Condominio riepilogo uno (C.F. 80000140006): Protocollo " & lUltimo & " - tipo 1 - accettato",
+                          "Condominio riepilogo due (C.F. 80000150005): Nessun invio per l'anno fiscale 2024"},
+                         lRiepilogo.Select(Function(m) m.Gruppo & ": " & m.Testo).ToArray())
+        Finally
+            MainDB.CollezioniGlobali.Remove("ServiziGeCo")
+            gConfigurazioneVersione = lConfigurazione
+            MainInstaller.AnagraficaStudio = lStudio
+            MainGestoreServizi.ResetServizi()
+            lServer.Dispose()
+            IO.File.Delete(lFile)
+            IO.File.Delete(lInvio.GetPercorsoFileLog(lFile))
+        End Try
+    End Sub
+
     <Fact>
     Public Sub UnArchivioNuovoHaICodiciTributoDelleRitenuteCheIlProgrammaCercaPerValore()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)

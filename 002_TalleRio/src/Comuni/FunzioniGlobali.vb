@@ -224,7 +224,7 @@ Public Module FunzioniGlobali
     ''' pTerminatore is appended at the end (the record end of fixed-width files).
     ''' </summary>
     Public Function Txt_CreaStringaSeparata(Optional ByVal pSeparatore As String = "", Optional ByVal pLista As IEnumerable = Nothing,
-                                            Optional ByVal pSostituisciSeparatore As String = " ", Optional ByVal pTerminatore As String = "",
+                                            Optional ByVal pSostituisciSeparatore As String = " ", Optional ByVal pTerminatore As String = vbCrLf,
                                             Optional ByVal pSostituisciACapo As String = " ") As String
         Dim vRisultato As New StringBuilder
         Dim vPrimo As Boolean = True

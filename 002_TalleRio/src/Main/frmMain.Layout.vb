@@ -2853,8 +2853,9 @@ Partial Class frmMain
     Friend WithEvents mnuSeparatorDopoMRDoc As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents mnuArxivar_Impostazioni As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuRitenuteDaContabilizzare As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnuF24 As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnuRitenuteDaVersare As System.Windows.Forms.ToolStripMenuItem
+    ' (mnuF24 and mnuRitenuteDaVersare are read late-bound through MainController.MainForm: public.)
+    Public WithEvents mnuF24 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuRitenuteDaVersare As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuListaF24 As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuFiscali_GestisciF24 As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuRitenuteVersate As System.Windows.Forms.ToolStripMenuItem

@@ -15,10 +15,10 @@ Public Class CGestoreServizi_Principale_Condominiale
     End Sub
 
     ''' <summary>
-    ''' The record of this service for pCondominio; with pCrea a new one (not active) is added when missing. With
-    ''' pSoloSeUsabile only a usable record is returned.
+    ''' The record of this service for pCondominio; with pCrea (the default: callers use the record at once) a new one
+    ''' (not active) is added when missing. With pSoloSeUsabile only a usable record is returned.
     ''' </summary>
-    Public Function GetServizioCondominio(pCondominio As CCondominio, Optional pCrea As Boolean = False, Optional pSoloSeUsabile As Boolean = False) As CGestoreServizi_Secondario_Condominiale
+    Public Function GetServizioCondominio(pCondominio As CCondominio, Optional pCrea As Boolean = True, Optional pSoloSeUsabile As Boolean = False) As CGestoreServizi_Secondario_Condominiale
         If Not AssignedAndSet(pCondominio) Then Return Nothing
         Dim lTrovato As CGestoreServizi_Secondario_Condominiale = Nothing
         For Each lDettaglio As CGestoreServizi_Secondario_Condominiale In Dettagli

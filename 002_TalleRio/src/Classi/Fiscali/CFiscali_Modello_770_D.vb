@@ -49,7 +49,8 @@ Public Class CFiscali_Modello_770_D
 
     ''' <summary>
     ''' Module pModulo of record D: ST lines (pModulo-1)*12+1 to pModulo*12, numbered 1 to 12, and
-    ''' in module 1 the SX frame. pNumeroRecordD gets the records written (1).
+    ''' in module 1 the SX frame. Fields that do not fit one record go on in further D records of the
+    ''' same module; pNumeroRecordD gets the records written.
     ''' </summary>
     Public Function CreaTesto(ByVal pModulo As Integer, ByRef pNumeroRecordD As Integer, ByVal pGruppoLog As String) As String
         Dim lModello As CFiscali_Modello_770 = LinkB.LinkModello
@@ -64,18 +65,21 @@ Public Class CFiscali_Modello_770_D
             End If
             lCampi.AddRange(lST.CreaCampi(lModello, lIndice - lInizio + 1))
         Next
+        If pModulo = 1 Then lCampi.Add(lModello.CreaTestoSX(1, pGruppoLog))
 
-        Dim lTesto As String = FISCALI_CreaRecord("D" & FISCALI_CampoAN(LinkB.GetCFSostituto, 16) & FISCALI_CampoNU(pModulo, 8), lCampi)
-        If lTesto Is Nothing Then Return ""
-        If pModulo = 1 Then
-            Dim lSX As String = lModello.CreaTestoSX(1, pGruppoLog)
-            If lSX.Trim <> "" Then
-                Dim lParte As String = lTesto.Substring(0, InizioCampiNonPosizionali - 1 + String.Join("", lCampi).Length)
-                lTesto = FISCALI_CreaRecord(lParte.Substring(0, InizioCampiNonPosizionali - 1), New List(Of String) From {String.Join("", lCampi), lSX.Trim})
-                If lTesto Is Nothing Then Return ""
-            End If
-        End If
-        pNumeroRecordD = 1
+        ' Whole 24-character fields, as many as a record holds.
+        Dim lTuttiCampi As String = String.Join("", lCampi)
+        Dim lPerRecord As Integer = ((FineCampiNonPosizionali - InizioCampiNonPosizionali + 1) \ 24) * 24
+        Dim lTesto As String = ""
+        pNumeroRecordD = 0
+        Do
+            Dim lParte As String = Left(lTuttiCampi, lPerRecord)
+            lTuttiCampi = Mid(lTuttiCampi, lPerRecord + 1)
+            Dim lRecord As String = FISCALI_CreaRecord("D" & FISCALI_CampoAN(LinkB.GetCFSostituto, 16) & FISCALI_CampoNU(pModulo, 8), New List(Of String) From {lParte})
+            If lRecord Is Nothing Then Return ""
+            lTesto &= lRecord
+            pNumeroRecordD += 1
+        Loop While lTuttiCampi <> ""
         Return lTesto
     End Function
 End Class

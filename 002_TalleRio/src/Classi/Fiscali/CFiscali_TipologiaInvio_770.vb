@@ -61,11 +61,9 @@ Public Class CFiscali_TipologiaInvio_770
 
     ''' <summary>
     ''' Credit left to offset: previous credit plus payments in excess, less what was used in F24
-    ''' and what is asked back; never below zero.
+    ''' and what is asked back (below zero when more was used than there was: the check reports it).
     ''' </summary>
     Public Function GetTotaleCreditoDaCompensare() As Decimal
-        Dim lRit As Decimal = CreditoAnnoPrecedente + VersamentiInEccesso - CreditoUsatoInF24_6782 - CreditoUsatoInF24_1628 - CreditoChiestoComeRimborso
-        If lRit < 0 Then lRit = 0
-        Return lRit
+        Return CreditoAnnoPrecedente + VersamentiInEccesso - CreditoUsatoInF24_6782 - CreditoUsatoInF24_1628 - CreditoChiestoComeRimborso
     End Function
 End Class

@@ -53,7 +53,10 @@ Partial Module FunzioniEStampeBralaTix
 
     ''' <summary>
     ''' The text of a tax-drawer file as the import reads it: LF line ends, no quotes, no empty
-    ''' lines, amounts without thousands separators, and a final LF.
+    ''' lines, amounts without thousands separators, and a final LF. The F24 list of the portal (a
+    ''' table headed "Data versamento;Codice tributo;...", then the table of the credit balances)
+    ''' becomes the drawer's layout: a "Selezione" heading, then per payment line its number, date,
+    ''' tax code, office, reference month, reference year, amount owed and amount offset.
     ''' </summary>
     Public Function FISCALI_FixTestoCassetto(ByVal pTesto As String) As String
         Dim lRighe As New List(Of String)
@@ -69,6 +72,24 @@ Partial Module FunzioniEStampeBralaTix
             lRighe.Add(String.Join(";", lCampi))
         Next
         If lRighe.Count = 0 Then Return ""
+        Dim lColonne As List(Of String) = lRighe(0).ToLower.Split(";"c).ToList
+        If lColonne.Contains("data versamento") AndAlso lColonne.Contains("codice tributo") Then
+            Dim lPosizioni() As Integer = {lColonne.IndexOf("data versamento"), lColonne.IndexOf("codice tributo"), -1,
+                                           lColonne.FindIndex(Function(c) c.Contains("mese")), lColonne.IndexOf("anno di riferimento"),
+                                           lColonne.IndexOf("importo a debito"), lColonne.IndexOf("importo a credito")}
+            Dim lVersamenti As New List(Of String) From {"Selezione;Data versamento;Codice tributo;Ente;Mese di riferimento;Anno di riferimento;Importo a debito;Importo a credito"}
+            For lIndice As Integer = 1 To lRighe.Count - 1
+                Dim lCampi() As String = lRighe(lIndice).Split(";"c)
+                ' The table of the credit balances (another heading) closes the list of the payments.
+                If lCampi.Length <> lColonne.Count OrElse lCampi(0).ToLower = lColonne(0) Then Exit For
+                Dim lRiga As New List(Of String) From {CStr(lIndice)}
+                For Each lPosizione As Integer In lPosizioni
+                    lRiga.Add(If(lPosizione >= 0, lCampi(lPosizione), ""))
+                Next
+                lVersamenti.Add(String.Join(";", lRiga))
+            Next
+            lRighe = lVersamenti
+        End If
         Return String.Join(vbLf, lRighe) & vbLf
     End Function
 

@@ -128,33 +128,45 @@ Public Module FunzioniFiscali
         Next
     End Sub
     ''' <summary>
-    ''' Asks the services (stato_invii_precedenti2.php, the request "01|service" then one
-    ''' "02|condominium fiscal code|" row per condominium with the service and the sending active)
-    ''' for the submissions of a fiscal year and shows them: rows "02|cf|code|protocol|outcome|type".
+    ''' Shows the submissions of a fiscal year for the condominiums with the service and the sending
+    ''' active (see the overload).
     ''' </summary>
     Public Sub FISCALI_MostraRiepilogoInvii(ByVal pServizio As CGestoreServizi_Fiscale, ByVal pAnnoFiscale As Integer, ByVal pTitolo As String)
-        Dim lLog As New List(Of CMessaggio)
-        Dim lGruppo As String = pTitolo
-        Dim lServizi As CPerCollection = pServizio.GetServiziCondominiAttiviConInvio
-        Dim lRichiesta As String = "01|" & pServizio.LinkTipo.Valore
-        Dim lCondomini As New Dictionary(Of String, CCondominio)
-        For Each lServ As CGestoreServizi_Fiscale_Condominio In lServizi
-            Dim lCF As String = lServ.LinkCondominio.CodiceFiscale.Trim.ToUpper
-            If lCF = "" OrElse lCondomini.ContainsKey(lCF) Then Continue For
-            lCondomini(lCF) = lServ.LinkCondominio
-            lRichiesta &= vbNewLine & "02|" & lCF & "|"
+        Dim lCondomini As New List(Of CCondominio)
+        For Each lServ As CGestoreServizi_Fiscale_Condominio In pServizio.GetServiziCondominiAttiviConInvio
+            lCondomini.Add(lServ.LinkCondominio)
         Next
         If lCondomini.Count = 0 Then
             MSMsgBox("Nessun condominio con il servizio di invio attivo", , MsgBoxStyle.Information)
             Exit Sub
         End If
+        FISCALI_MostraRiepilogoInvii(CStr(pServizio.LinkTipo.Valore), pAnnoFiscale, pTitolo, lCondomini)
+    End Sub
+
+    ''' <summary>
+    ''' Asks the services (stato_invii_precedenti2.php, the request "01|service" then one
+    ''' "02|condominium fiscal code|" row per condominium) for the submissions of a fiscal year and
+    ''' shows them: rows "02|cf|code|protocol|outcome|type", "03|cf|code" for none. The messages shown
+    ''' are returned.
+    ''' </summary>
+    Public Function FISCALI_MostraRiepilogoInvii(ByVal pCodiceServizio As String, ByVal pAnnoFiscale As Integer, ByVal pTitolo As String, ByVal pCondomini As IEnumerable(Of CCondominio)) As List(Of CMessaggio)
+        Dim lLog As New List(Of CMessaggio)
+        Dim lGruppo As String = pTitolo
+        Dim lRichiesta As String = "01|" & pCodiceServizio
+        Dim lCondomini As New Dictionary(Of String, CCondominio)
+        For Each lCondominio As CCondominio In pCondomini
+            Dim lCF As String = lCondominio.CodiceFiscale.Trim.ToUpper
+            If lCF = "" OrElse lCondomini.ContainsKey(lCF) Then Continue For
+            lCondomini(lCF) = lCondominio
+            lRichiesta &= vbNewLine & "02|" & lCF & "|"
+        Next
 
         Dim lFile As String = IO.Path.Combine(IO.Path.GetTempPath, "Richiesta_riepilogo_invii.txt")
         Dim lRighe As New List(Of String)
         Try
             IO.File.WriteAllText(lFile, lRichiesta)
-            Dim lURL As String = MainGestoreServizi.GetURLBase(True) & "/servizi/fiscali_" & CStr(pServizio.LinkTipo.Valore).ToLower & "/script/stato_invii_precedenti2.php?" & WEB_StringaLogin(Nothing)
-            lURL &= "&servizio=" & pServizio.LinkTipo.Valore & "&anno_fiscale=" & pAnnoFiscale
+            Dim lURL As String = MainGestoreServizi.GetURLBase(True) & "/servizi/fiscali_" & pCodiceServizio.ToLower & "/script/stato_invii_precedenti2.php?" & WEB_StringaLogin(Nothing)
+            lURL &= "&servizio=" & pCodiceServizio & "&anno_fiscale=" & pAnnoFiscale
             Dim lRisposta As String = WEBClient_UploadFile(lURL, lFile, lLog, lGruppo, 300000)
             If lRisposta <> "" Then
                 Dim lCP As New CGestoreServizi_ElaboraRisposta
@@ -187,7 +199,8 @@ Public Module FunzioniFiscali
 
         Dim lFrm As New frmMessaggio
         lFrm.Carica(eTipoFrmMessaggio.eMSGeventi, lLog, pTitolo)
-    End Sub
+        Return lLog
+    End Function
     ''' <summary>
     ''' The commands of a submission's editor: create the telematic file (in the service's folder
     ''' of the year, or where the user chooses) and send it to the services.

@@ -59,6 +59,8 @@ Public Class CGestoreGeCoWebScaping
             vErrori.Add("Amministratore non indicato")
         Else
             Dim vServizio As CGestoreServizi_Principale = TryCast(pLogin.Servizio, CGestoreServizi_Principale)
+            ' A condominium's record of the service (the tax drawer's) is checked as its service.
+            If TypeOf pLogin.Servizio Is CGestoreServizi_Secondario Then vServizio = CType(pLogin.Servizio, CGestoreServizi_Secondario).GetServizioPrincipale()
             If vServizio IsNot Nothing AndAlso Not MainGestoreServizi.PuòUsareServizioSuQuestaPostazione(False, vServizio.GetCodiceServizio(), pMostraMessaggio) Then
                 Return False
             End If
