@@ -3,7 +3,7 @@ Imports TalleRio.FunzioniEStampeBralaTix
 Partial Public Class frmCertificazioneSpeseStraordinarie
     Inherits System.Windows.Forms.Form
 
-    Private Sub cmdCondominio_Click(sender As Object, e As EventArgs)
+    Private Sub cmdCondominio_Click(sender As Object, e As EventArgs) Handles cmdCondominio.Click
         Dim Condominio As CCondominio
         Condominio = SelezionaCondominio(Me, cmdCondominio, False, Nothing, eTipoSceltaCollection.NonDefinito, True)
         ' SelezionaCondominio can return Nothing. In that case the current building code is left

@@ -260,7 +260,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		txtCodCond.Focus()
 	End Sub
 
-	Private Sub cmdImpostazioni_Click(sender As Object, e As EventArgs)
+	Private Sub cmdImpostazioni_Click(sender As Object, e As EventArgs) Handles cmdImpostazioni.Click
 		VisualizzaPannello(ePannello.ePnl_Dati)
 	End Sub
 
@@ -273,7 +273,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		mPannelloAttivo = pPannello
 	End Sub
 
-	Private Sub cmdRipartizione_Click(sender As Object, e As EventArgs)
+	Private Sub cmdRipartizione_Click(sender As Object, e As EventArgs) Handles cmdRipartizione.Click
 		VisualizzaPannello(ePannello.ePnl_Ripartizione)
 	End Sub
 
@@ -332,7 +332,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		End If
 	End Sub
 
-	Private Sub lvwSpese_DoubleClick(sender As Object, e As EventArgs)
+	Private Sub lvwSpese_DoubleClick(sender As Object, e As EventArgs) Handles lvwSpese.DoubleClick
 		VisualizzaRegistrazione()
 	End Sub
 
@@ -340,13 +340,13 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 
 	End Sub
 
-	Private Sub lvwSpese_KeyUp(sender As Object, e As KeyEventArgs)
+	Private Sub lvwSpese_KeyUp(sender As Object, e As KeyEventArgs) Handles lvwSpese.KeyUp
 		If e.KeyCode = Keys.Enter Then
 			VisualizzaRegistrazione()
 		End If
 	End Sub
 
-	Private Sub lvwSpese_SelectedIndexChanged(sender As Object, e As EventArgs)
+	Private Sub lvwSpese_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lvwSpese.SelectedIndexChanged
 		AggiornaStatoForm()
 	End Sub
 
@@ -429,7 +429,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		End If
 	End Sub
 
-	Private Sub txtCodCond_TextChanged(sender As Object, e As EventArgs)
+	Private Sub txtCodCond_TextChanged(sender As Object, e As EventArgs) Handles txtCodCond.TextChanged
 		Dim mCondominio As CCondominio
 
 		mAbilitaCaricaLvwElencoRegistrazioni = False
@@ -480,7 +480,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		AggiornaPnlRecord1()
 	End Sub
 
-	Private Sub cmdAssegnaTipoIntervento_Click(sender As Object, e As EventArgs)
+	Private Sub cmdAssegnaTipoIntervento_Click(sender As Object, e As EventArgs) Handles cmdAssegnaTipoIntervento.Click
 		Dim mSelected As CPerCollection
 		Dim mElencoScelte As New CPerCollection(GetType(CScelta))
 		Dim mScelta As CScelta
@@ -546,7 +546,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 
 	End Sub
 
-	Private Sub cmdRecord1_Click(sender As Object, e As EventArgs)
+	Private Sub cmdRecord1_Click(sender As Object, e As EventArgs) Handles cmdRecord1.Click
 		VisualizzaPannello(ePannello.ePnl_Record1)
 	End Sub
 
@@ -585,13 +585,13 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		End If
 	End Sub
 
-	Private Sub txtAnnoFiscale_TextChanged(sender As Object, e As EventArgs)
+	Private Sub txtAnnoFiscale_TextChanged(sender As Object, e As EventArgs) Handles txtAnnoFiscale.TextChanged
 		' Val returns 0 for non-numeric text, and a partial year such as "20" is below the
 		' threshold. Neither triggers a reload.
 		If CDbl(Val(Me.txtAnnoFiscale.Text)) > 1900 Then CaricaLvwRegistrazioni()
 	End Sub
 
-	Private Sub cmdStampeRecord1_Click(sender As Object, e As EventArgs)
+	Private Sub cmdStampeRecord1_Click(sender As Object, e As EventArgs) Handles cmdStampeRecord1.Click
 		ApriStampe()
 	End Sub
 
@@ -620,7 +620,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		RefreshLvwRecord1()
 	End Sub
 
-	Private Sub cmdVerifica_Click(sender As Object, e As EventArgs)
+	Private Sub cmdVerifica_Click(sender As Object, e As EventArgs) Handles cmdVerifica.Click
 		Dim mTelematica As CCertificazioneSpeseStraordinarie_Telematica = mCertificazione.CertificazioneTelematica
 		Dim mElencoOggetti As List(Of Object) = Nothing
 
@@ -633,19 +633,19 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		'***********************************************************************
 	End Sub
 
-	Private Sub mnuVersatoNulloParziale_Click(sender As Object, e As EventArgs)
+	Private Sub mnuVersatoNulloParziale_Click(sender As Object, e As EventArgs) Handles mnuVersatoNulloParziale.Click
 		Dim mDettaglio As CCertificazioneSpeseStraordinarie_Telematica_Dettaglio = GetRecord1()
 
 		ImpostaStatoVersato(mDettaglio, False)
 	End Sub
 
-	Private Sub mnuVersatoTutto_Click(sender As Object, e As EventArgs)
+	Private Sub mnuVersatoTutto_Click(sender As Object, e As EventArgs) Handles mnuVersatoTutto.Click
 		Dim mDettaglio As CCertificazioneSpeseStraordinarie_Telematica_Dettaglio = GetRecord1()
 
 		ImpostaStatoVersato(mDettaglio, True)
 	End Sub
 
-	Private Sub cmdRichiediDati_Click(sender As Object, e As EventArgs)
+	Private Sub cmdRichiediDati_Click(sender As Object, e As EventArgs) Handles cmdRichiediDati.Click
 
 		' Verification runs before the missing-data request is printed, with its fourth argument
 		' set to False.
@@ -654,7 +654,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		mCertificazione.StampaRichiestaDatiMancanti(Me, mCertificazione.CertificazioneTelematica.GetUnitàImmobiliari)
 	End Sub
 
-	Private Sub lvwRecord1_DoubleClick(sender As Object, e As EventArgs)
+	Private Sub lvwRecord1_DoubleClick(sender As Object, e As EventArgs) Handles lvwRecord1.DoubleClick
 		VisualizzaUIDaRecord1()
 	End Sub
 End Class

@@ -4,21 +4,21 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
     ''' <summary>
     ''' Enter opens the UI of the selected record.
     ''' </summary>
-    Private Sub lvwRecord1_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub lvwRecord1_KeyUp(sender As Object, e As KeyEventArgs) Handles lvwRecord1.KeyUp
         If e.KeyCode = Keys.Enter Then
             VisualizzaUIDaRecord1()
         End If
     End Sub
 
-    Private Sub lvwRecord1_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub lvwRecord1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lvwRecord1.SelectedIndexChanged
         AggiornaStatoForm()
     End Sub
 
-    Private Sub cmdStampeRiparto_Click(sender As Object, e As EventArgs)
+    Private Sub cmdStampeRiparto_Click(sender As Object, e As EventArgs) Handles cmdStampeRiparto.Click
         ApriStampe()
     End Sub
 
-    Private Sub cmdAssegnaProsecuzioneLavori_Click(sender As Object, e As EventArgs)
+    Private Sub cmdAssegnaProsecuzioneLavori_Click(sender As Object, e As EventArgs) Handles cmdAssegnaProsecuzioneLavori.Click
         Dim sc As CPerCollection
         Dim registrazione As CCertificazioneSpeseStraordinarie_Registrazione
         Dim lCol As CPerCollection
@@ -121,7 +121,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
         Me.RefreshLvwElencoRegistrazioni()
     End Sub
 
-    Private Sub optRaggruppaRipartoPerUI_Click(sender As Object, e As EventArgs)
+    Private Sub optRaggruppaRipartoPerUI_Click(sender As Object, e As EventArgs) Handles optRaggruppaRipartoPerUI.Click
 
         Me.ImpostaGruppiLvwRiparto()
     End Sub
@@ -130,7 +130,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 
     End Sub
 
-    Private Sub optRaggruppaRipartoPerNominativo_Click(sender As Object, e As EventArgs)
+    Private Sub optRaggruppaRipartoPerNominativo_Click(sender As Object, e As EventArgs) Handles optRaggruppaRipartoPerNominativo.Click
 
         Me.ImpostaGruppiLvwRiparto()
     End Sub

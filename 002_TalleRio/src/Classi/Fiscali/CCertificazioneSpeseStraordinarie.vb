@@ -79,10 +79,12 @@ Public Class CCertificazioneSpeseStraordinarie
     End Property
 
     ''' <summary>The communications of the telematic certification.</summary>
-    Public Function Record1() As CPerCollection
-        If mRecord1 Is Nothing Then mRecord1 = New CPerCollection(GetType(CCertificazioneSpeseStraordinarie_Telematica_Dettaglio), Me, MainDB)
-        Return mRecord1
-    End Function
+    Public ReadOnly Property Record1 As CPerCollection
+        Get
+            If mRecord1 Is Nothing Then mRecord1 = New CPerCollection(GetType(CCertificazioneSpeseStraordinarie_Telematica_Dettaglio), Me, MainDB)
+            Return mRecord1
+        End Get
+    End Property
 
     Public ReadOnly Property CertificazioneTelematica As CCertificazioneSpeseStraordinarie_Telematica
         Get
@@ -387,7 +389,8 @@ Public Class CCertificazioneSpeseStraordinarie
             End If
         Next
         lRipartizioni.Ripartisci(False)
-        For Each lQuota As CQuotaPersona In lRipartizioni.QuotePersona
+        ' CRipartizioni.QuotePersona only restricts an allocation: the shares are those of the year's quotas.
+        For Each lQuota As CQuotaPersona In lEsercizio.QuotePersona
             Dim lImporto As Decimal = lRipartizioni.GetImportoQuotaPersona(lQuota)
             If lImporto <> 0 Then lRit.Add(New KeyValuePair(Of CQuotaPersona, Decimal)(lQuota, lImporto))
         Next

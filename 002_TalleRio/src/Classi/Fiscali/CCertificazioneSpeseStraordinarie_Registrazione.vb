@@ -27,6 +27,8 @@ Public Class CCertificazioneSpeseStraordinarie_Registrazione
         With ElencoCampiNonPersistenti
             .CreaEAggiungiCampoNonPersistente("Calc_TipologiaSpesa").EventManager.OnCalcolaCampo = AddressOf CalcolaTipologiaSpesa
             .CreaEAggiungiCampoNonPersistente("Calc_DicituraAnnoInizio").EventManager.OnCalcolaCampo = AddressOf CalcolaDicituraAnnoInizio
+            .CreaEAggiungiCampoNonPersistente("Calc_AnnoInizio").EventManager.OnCalcolaCampo = Sub(ByRef s As Object) s = GetAnnoInizio()
+            .CreaEAggiungiCampoNonPersistente("Descrizione").EventManager.OnCalcolaCampo = Sub(ByRef s As Object) s = Descrizione
             .CreaEAggiungiCampoNonPersistente("Calc_TipoPagamento").EventManager.OnCalcolaCampo = AddressOf CalcolaTipoPagamento
             .CreaEAggiungiCampoNonPersistente("Calc_TipoBanca").EventManager.OnCalcolaCampo = AddressOf CalcolaTipoBanca
             .CreaEAggiungiCampoNonPersistente("Calc_ImportoPagato").EventManager.OnCalcolaCampo = AddressOf CalcolaImportoPagato

@@ -20,6 +20,9 @@ Public Class CCertificazioneSpeseStraordinarie_Riparto
             .CreaEAggiungiCampoNonPersistente("Calc_TipoInterventoPagamento").EventManager.OnCalcolaCampo = AddressOf CalcolaTipoIntervento
             .CreaEAggiungiCampoNonPersistente("Calc_RiferimentoUICodId").EventManager.OnCalcolaCampo = AddressOf CalcolaRiferimentoUI
             .CreaEAggiungiCampoNonPersistente("Calc_RiferimentoRiparto").EventManager.OnCalcolaCampo = AddressOf CalcolaRiferimentoRiparto
+            .CreaEAggiungiCampoNonPersistente("Calc_Spesa").EventManager.OnCalcolaCampo = Sub(ByRef s As Object) s = FormattaValuta(Spesa, True)
+            .CreaEAggiungiCampoNonPersistente("Calc_Versato").EventManager.OnCalcolaCampo = Sub(ByRef s As Object) s = FormattaValuta(Versato, True)
+            .CreaEAggiungiCampoNonPersistente("Calc_Ruolo").EventManager.OnCalcolaCampo = Sub(ByRef s As Object) s = If(AssignedAndSet(LinkQuotaPersona) AndAlso AssignedAndSet(LinkQuotaPersona.LinkTipoRuolo), LinkQuotaPersona.LinkTipoRuolo.Descrizione, "")
         End With
     End Sub
 

@@ -34,6 +34,10 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Dettaglio
             .CreaEAggiungiCampoNonPersistente("Calc_CodiceTipologiaSoggetto").EventManager.OnCalcolaCampo = AddressOf CalcolaCodiceTipologiaSoggetto
             .CreaEAggiungiCampoNonPersistente("Calc_SituazioneParticolare").EventManager.OnCalcolaCampo = AddressOf CalcolaSituazioneParticolare
             .CreaEAggiungiCampoNonPersistente("Calc_FlagCessioneSconto").EventManager.OnCalcolaCampo = AddressOf CalcolaFlagCessioneSconto
+            .CreaEAggiungiCampoNonPersistente("Calc_ImportoAssegnato").EventManager.OnCalcolaCampo = Sub(ByRef s As Object) s = FormattaValuta(ImportoAssegnato, True)
+            .CreaEAggiungiCampoNonPersistente("Calc_PagatoCompletamente").EventManager.OnCalcolaCampo = Sub(ByRef s As Object) s = IIf(PagatoCompletamente, "S", "N")
+            .CreaEAggiungiCampoNonPersistente("Calc_ImportoInDetrazione").EventManager.OnCalcolaCampo = Sub(ByRef s As Object) s = FormattaValuta(GetDetrazione(ImportoAssegnato), True)
+            .CreaEAggiungiCampoNonPersistente("Calc_CreditoCeduto").EventManager.OnCalcolaCampo = Sub(ByRef s As Object) s = FormattaValuta(GetTotaleCredito, True)
         End With
     End Sub
 
@@ -328,7 +332,8 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Dettaglio
     ''' <summary>
     ''' Works out whether the line is a particular situation and, unless the flag was set by hand
     ''' (or pDaOpzioni asks to take it from the options), the credit flag from the options:
-    ''' credit to suppliers only, to others only, to both, none, or not transferable.
+    ''' credit to suppliers only, to others only, to both; without options it stays not set (with
+    ''' pDaOpzioni: none, or not transferable).
     ''' </summary>
     Public Sub AssegnaSituazioneParticolare(Optional ByVal pDaOpzioni As Boolean = False)
         Dim lInt As CCertificazioneSpeseStraordinarie_Telematica_Intervento = GetIntervento()
@@ -351,10 +356,11 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Dettaglio
                 FlagCessioneSconto = eCLPC_FlagCessioneSconto.Sconto_O_Ceduto_A_Fornitori
             ElseIf lAltri Then
                 FlagCessioneSconto = eCLPC_FlagCessioneSconto.Ceduto_A_Diversi_Dai_Fornitori
-            ElseIf lInt IsNot Nothing AndAlso lInt.IsCessioneOppureScontoPossibile Then
-                FlagCessioneSconto = eCLPC_FlagCessioneSconto.Non_Ceduto_Non_Scontato
+            ElseIf pDaOpzioni Then
+                FlagCessioneSconto = GetFlagCessioneScontoSenzaOpzioni()
             Else
-                FlagCessioneSconto = eCLPC_FlagCessioneSconto.Non_Cedibile_O_Applicabile
+                ' Without options the flag stays not set: the intervention's check reads any other value as set by hand.
+                FlagCessioneSconto = eCLPC_FlagCessioneSconto.Non_Definito
             End If
         End If
 
@@ -363,6 +369,13 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Dettaglio
                                 FlagCessioneSconto = eCLPC_FlagCessioneSconto.Sconto_O_Ceduto_A_Fornitori OrElse
                                 FlagCessioneSconto = eCLPC_FlagCessioneSconto.Corrisposto_Sia_A_Fornitori_Che_Non_Fornitori
     End Sub
+
+    ''' <summary>The flag of a line without credit options: not transferred when the intervention allows it, else not transferable.</summary>
+    Public Function GetFlagCessioneScontoSenzaOpzioni() As eCLPC_FlagCessioneSconto
+        Dim lInt As CCertificazioneSpeseStraordinarie_Telematica_Intervento = GetIntervento()
+        If lInt IsNot Nothing AndAlso lInt.IsCessioneOppureScontoPossibile Then Return eCLPC_FlagCessioneSconto.Non_Ceduto_Non_Scontato
+        Return eCLPC_FlagCessioneSconto.Non_Cedibile_O_Applicabile
+    End Function
 
     Private Function GetRiferimentoIntervento() As String
         Dim lInt As CCertificazioneSpeseStraordinarie_Telematica_Intervento = GetIntervento()

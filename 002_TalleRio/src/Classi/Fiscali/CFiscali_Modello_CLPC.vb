@@ -145,7 +145,9 @@ Public Class CFiscali_Modello_CLPC
             lCampi.Add(CreaCampoNonPosizionale("CP004002", lD.CodiceTipologiaSoggetto, True))
             lCampi.Add(CreaCampoNonPosizionale("CP004003", FISCALI_ImportoNP(lD.ImportoAssegnato), True))
             lCampi.Add(CreaCampoNonPosizionale("CP004004", IIf(lD.PagatoCompletamente, "1", "0"), True))
-            Dim lFlag As String = MainGestoreFiscali.CLPC_GetFlagCessioneSconto_ValorePerFile(lD.FlagCessioneSconto)
+            Dim lFlagCessione As eCLPC_FlagCessioneSconto = lD.FlagCessioneSconto
+            If lFlagCessione = eCLPC_FlagCessioneSconto.Non_Definito Then lFlagCessione = lD.GetFlagCessioneScontoSenzaOpzioni
+            Dim lFlag As String = MainGestoreFiscali.CLPC_GetFlagCessioneSconto_ValorePerFile(lFlagCessione)
             If lFlag.Trim <> "" Then lCampi.Add(CreaCampoNonPosizionale("CP004005", lFlag, True))
             If lD.SituazioneParticolare Then lCampi.Add(CreaCampoNonPosizionale("CP004006", "1", True))
 
