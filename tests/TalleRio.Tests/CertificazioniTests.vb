@@ -146,7 +146,8 @@ Public Class CertificazioniTests
         lPagamento.Data = pDataPagamento
         lPagamento.Importo = pImporto
         lPagamento.Descrizione = "Bonifico"
-        lPagamento.LinkTipoPagamento = CatalogoGlobale_Crea("TipiPagamento", "BON", "Bonifico", True, Nothing, True, False, "MP05")
+        mMSPatch.PatchAggiornaTipoPagamentoPerFatturaElettronica(Nothing, Nothing)
+        lPagamento.LinkTipoPagamento = MainDB.TrovaCollezioneGlobale("TipiPagamento").TrovaIlPrimoDalValoreDelCampo("Valore", "MP05")
         Assert.Equal(SqlRisultato.srOk, lReg.Persisti(True, False))
         Return lReg
     End Function

@@ -32,4 +32,19 @@ Public Class InstallazioneTests
         Assert.Equal("localhost", MainDB.DbPath)
     End Sub
 
+    <Fact>
+    Public Sub ITipiDiPagamentoCheLePatchCreanoPerCodiceERinominanoSiTrovanoColCodiceFinale()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' In the installer's order: RID by its code, cash/cheque/transfer/MAV/slip renamed to MP codes, the credit transfer
+        ' by its code, the MP short descriptions, then the credit transfer renamed.
+        mMSPatch.PatchAggiungiDatiCatalogoPagamento_RID(Nothing, Nothing)
+        mMSPatch.PatchAggiornaTipoPagamentoPerFatturaElettronica(Nothing, Nothing)
+        mMSPatch.PatchAggiungTipoPagamento_CessioneDelCredito(Nothing, Nothing)
+        mMSPatch.PatchAggiornaTipoPagamentoPerFatturaElettronica1(Nothing, Nothing)
+        mMSPatch.PatchModificaTipoPagamentoCessioneCreditoSconto(Nothing, Nothing)
+        For Each lValore As String In {"MP01", "MP05", "MP09", "MP13", "MP19", "CES_SCO"}
+            Assert.True(MainDB.TrovaCollezioneGlobale("TipiPagamento").TrovaIlPrimoDalValoreDelCampo("Valore", lValore) IsNot Nothing, lValore)
+        Next
+        Assert.Equal("MP19", CType(MainDB.TrovaCollezioneGlobale("TipiPagamento").TrovaIlPrimoDalValoreDelCampo("Valore", "MP19"), CCatalogo).DescrizioneBreve)
+    End Sub
 End Class

@@ -19,6 +19,13 @@ Partial Public Module mMSPatch
         If Not CreaVociDaEnum("TipiRegistrazione", GetType(eTipoRegistrazioneContabile)) Then lOk = False
         ' The general payment operation (eOperazioneRegistrazioneContabilePagamento.eORCP_Generale = 0, read by Valore by the CSV invoice import).
         If CatalogoGlobale_Crea("TipiOperazioniPagamento", "Gen.", "Generale", True, Nothing, True, False, CStr(eOperazioneRegistrazioneContabilePagamento.eORCP_Generale), "", 0, True) Is Nothing Then lOk = False
+        ' The payment types of the first lists, that the e-invoice patch finds by Valore and renames to their codes: "2"
+        ' cash (MP01), "1" cheque (MP02), "3" bank transfer (MP05, read by the certifications and the transfer flows),
+        ' "5" MAV (MP13), "6" bank slip (MP07).
+        For Each lTipo As String() In {New String() {"2", "Contanti"}, New String() {"1", "Assegno"}, New String() {"3", "Bonifico"},
+                                       New String() {"5", "MAV"}, New String() {"6", "Bollettino"}}
+            If CatalogoGlobale_Crea("TipiPagamento", "", lTipo(1), True, Nothing, True, False, lTipo(0), "", 0, True) Is Nothing Then lOk = False
+        Next
         If Not CreaDominioCatalogo("TipiTitoliOnorifici") Then lOk = False
         If CatalogoGlobale_Crea("TipiTitoliOnorifici", "Spett.", "Spettabile", True, Nothing, False, False, "SP", "", 0, True) Is Nothing Then lOk = False
         If Not PatchCreaCatalogoAgenda(vSender, vCheckList) Then lOk = False

@@ -79,6 +79,15 @@ Public Class CCatalogo
         End Set
     End Property
 
+    ''' <summary>
+    ''' A new row made without a value is found by its code: the patches create entries with the short description only
+    ''' ("RID", "CESS_CRE_FORN", "MP06"...) and later read them by Valore.
+    ''' </summary>
+    Public Overrides Function Persisti(vAncheFigli As Boolean, vLog As Boolean, Optional vNoTrans As Boolean = False, Optional vSender As Object = Nothing, Optional vOptimisticLock As Boolean = False, Optional vRefreshControls As Boolean = True, Optional pCaricaCache As Boolean = True) As SqlRisultato
+        If Id = 0 AndAlso Valore = "" Then Valore = DescrizioneBreve
+        Return MyBase.Persisti(vAncheFigli, vLog, vNoTrans, vSender, vOptimisticLock, vRefreshControls, pCaricaCache)
+    End Function
+
     ''' <summary>The row's position in its list (the system column Posizione).</summary>
     Public Property Posizione As Integer
         Get
