@@ -272,12 +272,21 @@ Public Class EsercizioTests
         Assert.Equal({80D, 120D}, {c.Rossi.SaldoFinale, c.Bianchi.SaldoFinale})
         Assert.Equal(80D, CDec(MainDB.LeggiDaSqlConParametri("SELECT saldo_finale FROM quotepersona WHERE id = @p0", c.Rossi.Id)))
 
-        ' The next year, with the same owners, takes the balances as its opening ones.
+        ' The next year, with the same owners and linked to this one ("Esercizi collegati"), takes the balances as its
+        ' opening ones from its editor's "Importa i saldi dall'esercizio precedente".
         Dim lNuovo As New CEsercizio With {.LinkCondominio = c.Esercizio.LinkCondominio, .LinkTipo = c.Esercizio.LinkTipo, .Nome = "2027", .NomeEsteso = "Esercizio ordinario 2027",
                                            .DataInizio = New Date(2027, 1, 1), .DataFine = New Date(2027, 12, 31)}
         Salva(lNuovo)
         lNuovo.ImportaQuotePersona(Nothing)
-        ChiudendoIMessaggi(Sub() Assert.True(lNuovo.ImportaSaldiPersone(c.Esercizio, False)))
+        CType(lNuovo.EserciziCollegati.AggiungiNuovo(), CEsercizioCollegato).LinkEsercizio = c.Esercizio
+        Dim lForm As frmEsercizio = CType(MainController.CreaForm(lNuovo, vModale:=False), frmEsercizio)
+        Try
+            Dim lPulsante = CType(GetType(frmEsercizio).GetField("_cmdImportaSaldi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lForm), System.Windows.Forms.Button)
+            ChiudendoIMessaggi(Sub() lPulsante.PerformClick())
+        Finally
+            lForm.ChiusuraConfermata = True
+            lForm.Close()
+        End Try
         Salva(lNuovo)
         Assert.Equal({80D, 120D}, {QuotaDellUnità(lNuovo, c.Rossi.LinkUI).SaldoIniziale, QuotaDellUnità(lNuovo, c.Bianchi.LinkUI).SaldoIniziale})
         Assert.Equal(80D, CDec(MainDB.LeggiDaSqlConParametri("SELECT saldo_iniziale FROM quotepersona WHERE id = @p0", QuotaDellUnità(lNuovo, c.Rossi.LinkUI).Id)))
@@ -514,6 +523,95 @@ Public Class EsercizioTests
         Assert.Equal({100D, 50D, 0D}, CIncassoRateBarcode.RipartisciIncasso(lDovuti, 150D, eTipoRipartizioneIncassoDaDebito.eTIDR_SaldaAScalare).ToArray())
         ' More than is due: each line is paid in full and the excess goes to the last.
         Assert.Equal({100D, 200D, 43.33D}, CIncassoRateBarcode.RipartisciIncasso(lDovuti, 343.33D, eTipoRipartizioneIncassoDaDebito.eTIDR_InPercentuale).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub LEditorDelGruppoDiRateCalcolaLeRateDallePercentualiDelleScadenze()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As Condominio = NuovoCondominio("G67", 2026, 1000)
+        Dim lGruppo As New CGruppoRate
+        lGruppo.GestoreDb = MainDB
+        lGruppo.LinkEsercizio = c.Esercizio
+        lGruppo.Descrizione = "Rate G67"
+        For Each s In {(1, New Date(2026, 2, 1), 40.0), (2, New Date(2026, 7, 1), 60.0)}
+            Dim lScadenza As CGruppoRate_Scadenza = lGruppo.Scadenze.AggiungiNuovo()
+            lScadenza.Tipo = eTipoScadenzaRata.eTSR_Normale
+            lScadenza.Numero = s.Item1
+            lScadenza.Data = s.Item2
+            lScadenza.Percentuale = s.Item3
+            lScadenza.Causale = "Rata " & s.Item1
+        Next
+
+        ' Contabilità > Rate, Aggiungi: the group's editor, whose "Calcola rate" splits the budget over the due dates.
+        Dim lForm As System.Windows.Forms.Form = CType(MainController.CreaForm(lGruppo, vModale:=False), System.Windows.Forms.Form)
+        Try
+            Assert.IsType(Of frmGruppoRate)(lForm)
+            Dim lPulsante = CType(GetType(frmGruppoRate).GetField("_cmdCalcolaRate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lForm), System.Windows.Forms.Button)
+            ChiudendoIMessaggi(Sub() lPulsante.PerformClick())
+        Finally
+            CType(lForm, frmEditorGenerico).ChiusuraConfermata = True
+            lForm.Close()
+        End Try
+        Dim lRate = lGruppo.GetRate(False).Cast(Of CRata).Where(Function(r) Not r.Annullata).ToList()
+        Assert.Equal({240D, 360D}, lRate.Where(Function(r) r.LinkGruppoRate_QuotaPersona.LinkQuotaPersona.Id = c.Rossi.Id).OrderBy(Function(r) r.Numero).Select(Function(r) r.Importo).ToArray())
+        Assert.Equal({160D, 240D}, lRate.Where(Function(r) r.LinkGruppoRate_QuotaPersona.LinkQuotaPersona.Id = c.Bianchi.Id).OrderBy(Function(r) r.Numero).Select(Function(r) r.Importo).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub LEsercizioApertoDallElencoSiChiudeNelSuoEditoreConISaldiDellePersone()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As Condominio = NuovoCondominio("K68", 2026, 1000)
+        ' 300.00 of expenses (180.00 to Rossi, 120.00 to Bianchi); Rossi has paid 100.00.
+        Registra(c, eTipoRegistrazioneContabile.eTRC_Consuntivo, New Date(2026, 5, 2), 300D)
+        Registra(c, eTipoRegistrazioneContabile.eTRC_Incasso, New Date(2026, 6, 2), 100D, c.Rossi)
+        MainGarbage.Rimuovi()
+
+        ' Archivi > Esercizi: the year read from the list and opened in its editor (its "Attivo" box ticked), then
+        ' ApriChiudi answered Yes: the year is saved closed (not given back the box's old tick) with each person's
+        ' expenses less payments frozen as the final balance.
+        Dim lElenco As New CPerCollection(True)
+        lElenco.CaricaElementi(GetType(CEsercizio), "Elenco Esercizi")
+        lElenco.Carica()
+        Dim lEsercizio As CEsercizio = lElenco.TrovaConId(c.Esercizio.Id)
+        Dim lForm As System.Windows.Forms.Form = CType(MainController.CreaForm(lEsercizio, vModale:=False), System.Windows.Forms.Form)
+        Dim lMessaggi As List(Of String)
+        Try
+            lMessaggi = ChiudendoIMessaggi(Sub() lEsercizio.ApriChiudi(Nothing), System.Windows.Forms.DialogResult.Yes)
+        Finally
+            CType(lForm, frmEditorGenerico).ChiusuraConfermata = True
+            lForm.Close()
+        End Try
+        Assert.Contains(lMessaggi, Function(m) m.Contains("è stato chiuso"))
+        Assert.Equal("N", CStr(MainDB.LeggiDaSqlConParametri("SELECT attivo FROM esercizi WHERE id = @p0", c.Esercizio.Id)))
+        Assert.Equal({80D, 120D}, {c.Rossi.Id, c.Bianchi.Id}.Select(Function(id) CDec(MainDB.LeggiDaSqlConParametri("SELECT saldo_finale FROM quotepersona WHERE id = @p0", id))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub IlCodiceLettoNellaFinestraDellIncassoSiCercaAllInvio()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As Condominio = NuovoCondominio("B69", 2026, 1200)
+        Dim lGruppo As CGruppoRate = NuovoGruppoRate(c, New Date(2026, 4, 1), New Date(2026, 10, 1))
+        Dim lRata As CRata = lGruppo.GetRate(False).Cast(Of CRata).First(Function(r) r.LinkGruppoRate_QuotaPersona.LinkQuotaPersona.Id = c.Bianchi.Id AndAlso r.Numero = 1)
+        Dim lBollettino As New CBarCodeRata
+        lBollettino.GestoreDb = MainDB
+        lBollettino.Inizializza(c.Bianchi.LinkAnagrafica, c.Esercizio.LinkCondominio, lRata.Importo, New Date(2026, 3, 20), Now, Nothing, Nothing, "8869000001", lRata.Data, "Rata 1")
+        CType(lBollettino.Dettagli.AggiungiNuovo(), CBarCodeRata_Dettaglio).Inizializza(lGruppo, c.Bianchi, lRata.Importo, lRata.Codice, lRata.Data, "Rata 1", lRata)
+        Salva(lBollettino)
+
+        ' Contabilità > Incasso rate con codice a barre: the code typed (or scanned) and Enter, the focus still in the box.
+        Dim lForm As frmIncassoRateBarcode = CType(MainController.CreaForm(New CIncassoRateBarcode, vModale:=False), frmIncassoRateBarcode)
+        Try
+            System.Windows.Forms.Application.DoEvents()
+            lForm.chkCreaAutomaticamente.Checked = False
+            lForm.txtBarcode.Text = "8869000001"
+            Dim lTasto As New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Enter)
+            For Each lEvento In {"OnKeyDown", "OnKeyUp"}
+                GetType(System.Windows.Forms.Control).GetMethod(lEvento, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lForm.txtBarcode, {lTasto})
+            Next
+            Assert.StartsWith("Codice valido", lForm.lblDescrizione.Text)
+        Finally
+            lForm.Close()
+        End Try
     End Sub
 
 End Class

@@ -46,6 +46,17 @@ Public Class CPerDetails
 
     Protected Overrides Sub DopoCaricamento()
         fCaricato = True
+        ' Un figlio legato all'Id del padre trova nel collegamento il padre stesso, non una sua copia letta di nuovo
+        ' (le quote di un esercizio leggono il riparto calcolato su quell'esercizio).
+        If ParentElement Is Nothing OrElse ListaJoins Is Nothing Then Exit Sub
+        For Each vJoin As CPerJoin In ListaJoins
+            If vJoin.CampoPadre Is Nothing OrElse Not String.Equals(vJoin.CampoPadre.FieldName, "Id", StringComparison.OrdinalIgnoreCase) Then Continue For
+            Dim vPadre As CPerElement = If(vJoin.CampoPadre.ParentElement, ParentElement)
+            For Each vFiglio As CPerElement In Me
+                Dim vLink As CPerLinkField = TryCast(vFiglio.getCampo(vJoin.CampoFiglio), CPerLinkField)
+                If vLink IsNot Nothing Then vLink.ImpostaCollegatoCaricato(vPadre)
+            Next
+        Next
     End Sub
 
     Protected Overrides Function CondizioniAggiuntive(vTabella As String) As String

@@ -673,10 +673,14 @@ Public Class CPerElement
 
 #Region "Verifica"
 
-    ''' <summary>Verifica i campi (tipo e lunghezza) e poi VerificaElemento.</summary>
+    ''' <summary>
+    ''' Verifica i valori dei controlli dei campi (tipo e lunghezza) e poi VerificaElemento. I valori
+    ''' sono già nei campi (gli editor li scrivono a ogni modifica): qui non si copiano, così un valore
+    ''' dato dal codice (un numero assegnato, l'esercizio chiuso) non torna quello del controllo.
+    ''' </summary>
     Friend Overridable Function CheckDati(vFermaSuErrore As Boolean, vSender As Object) As Boolean
         For Each vCampo As CPerField In fElencoCampi
-            If vCampo.Editor IsNot Nothing AndAlso Not vCampo.CheckDato(True, vFermaSuErrore) Then Return False
+            If vCampo.Editor IsNot Nothing AndAlso Not vCampo.CheckDato(False, vFermaSuErrore) Then Return False
         Next
         Return VerificaElemento(vSender)
     End Function

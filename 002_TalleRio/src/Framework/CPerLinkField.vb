@@ -157,6 +157,13 @@ Public Class CPerLinkField
         End If
     End Sub
 
+    ''' <summary>L'elemento già in memoria che il campo collega (il padre di un figlio caricato): lo tiene senza cambiare il valore.</summary>
+    Friend Sub ImpostaCollegatoCaricato(vEl As CPerElement)
+        If vEl Is Nothing OrElse IsLinkerTestuale OrElse vEl.Id = 0 OrElse vEl.Id <> AsInteger Then Exit Sub
+        If fClasseElemento IsNot Nothing AndAlso Not fClasseElemento.IsAssignableFrom(vEl.GetType) Then Exit Sub
+        fLinkedElement = vEl
+    End Sub
+
     Private Function CaricaElementoCollegato() As CPerElement
         Dim vClasse As Type = fClasseElemento
         Dim vId As Integer

@@ -1273,6 +1273,8 @@ Public Class CBaseController
         If vMappa Is Nothing Then
             Registra(New CInterfaceMap(pControllo, pCampo, pForm))
             AddHandler pControllo.Validated, AddressOf ControlloCampoCambiato
+            ' Enter confirms a typed value too (a code read by a scanner ends with Enter, before the form's KeyUp).
+            If TypeOf pControllo Is TextBoxBase Then AddHandler pControllo.KeyDown, AddressOf InvioNelControllo
             If TypeOf pControllo Is CheckBox Then AddHandler CType(pControllo, CheckBox).CheckedChanged, AddressOf ControlloCampoCambiato
             If TypeOf pControllo Is RadioButton Then AddHandler CType(pControllo, RadioButton).CheckedChanged, AddressOf ControlloCampoCambiato
         Else
@@ -1285,6 +1287,10 @@ Public Class CBaseController
         Finally
             fAggiornamentoCampiInCorso = False
         End Try
+    End Sub
+
+    Private Sub InvioNelControllo(sender As Object, e As KeyEventArgs)
+        If e.KeyCode = Keys.Enter Then ControlloCampoCambiato(sender, e)
     End Sub
 
     ''' <summary>The value of a bound control goes into its field, then the field's OnControlChange runs.</summary>
