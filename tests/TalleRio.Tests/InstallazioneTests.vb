@@ -27,6 +27,10 @@ Public Class InstallazioneTests
         For Each lColonna As String In {"id", "id_esercizio", "nome", "codice_flusso", "id_contatore", "master_guid"}
             Assert.Contains(lColonna, lColonne.Split(","c))
         Next
+        ' The slip origins the flows and the slip print find by code.
+        For Each lOrigine As eOrigineBollettinoTelematico In {eOrigineBollettinoTelematico.MAV, eOrigineBollettinoTelematico.Freccia, eOrigineBollettinoTelematico.ProspettoRateTriplo}
+            Assert.True(MainGestoreFlussiTelematici.GetCatalogoOrigine(lOrigine) IsNot Nothing, lOrigine.ToString)
+        Next
         ' The connection the installer used is the one of the ini, and the archive was marked as just created.
         Assert.True(MainInstaller.DBAppenaCreato)
         Assert.Equal("localhost", MainDB.DbPath)

@@ -26,6 +26,11 @@ Partial Public Module mMSPatch
                                        New String() {"5", "MAV"}, New String() {"6", "Bollettino"}}
             If CatalogoGlobale_Crea("TipiPagamento", "", lTipo(1), True, Nothing, True, False, lTipo(0), "", 0, True) Is Nothing Then lOk = False
         Next
+        ' The origins of the instalment slips that the flows and the slip print find by Valore (the patches add RH, BPP, CSV).
+        If Not CreaDominioCatalogo("OrigineBarcode") Then lOk = False
+        For Each lOrigine As String() In {New String() {"MAV", "MAV"}, New String() {"FR", "Freccia"}, New String() {"BOL", "Prospetto rate"}}
+            If CatalogoGlobale_Crea("OrigineBarcode", lOrigine(0), lOrigine(1), True, Nothing, True, False, lOrigine(0), "", 0, True) Is Nothing Then lOk = False
+        Next
         If Not CreaDominioCatalogo("TipiTitoliOnorifici") Then lOk = False
         If CatalogoGlobale_Crea("TipiTitoliOnorifici", "Spett.", "Spettabile", True, Nothing, False, False, "SP", "", 0, True) Is Nothing Then lOk = False
         If Not PatchCreaCatalogoAgenda(vSender, vCheckList) Then lOk = False
