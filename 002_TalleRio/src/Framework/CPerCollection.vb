@@ -256,8 +256,11 @@ Public Class CPerCollection
         Dim vTabella As String = vElemento.NomeTabella
         For Each vFiltro As CPerFiltro In ListaCondizioni
             If vFiltro.Operatore.Trim <> "=" OrElse Not CPerFiltro.IsNomeSemplice(vFiltro.Campo) Then Continue For
-            If vFiltro.Tabella <> "" AndAlso Not String.Equals(vFiltro.Tabella, vTabella, StringComparison.OrdinalIgnoreCase) Then Continue For
-            Dim vCampo As CField = vElemento.ElencoCampi.getCampo(vFiltro.Campo)
+            Dim vCampo As CField = Nothing
+            If vFiltro.Tabella = "" OrElse String.Equals(vFiltro.Tabella, vTabella, StringComparison.OrdinalIgnoreCase) Then vCampo = vElemento.ElencoCampi.getCampo(vFiltro.Campo)
+            ' A condition on a joined table, valued from a field, fills the new element's non-persistent field of that
+            ' name (a unit's Id_Condominio, which its staircase picker reads).
+            If vCampo Is Nothing AndAlso vFiltro.CampoValore IsNot Nothing Then vCampo = vElemento.ElencoCampiNonPersistenti.getCampo(vFiltro.Campo)
             If vCampo Is Nothing OrElse String.Equals(vCampo.FieldName, "Id", StringComparison.OrdinalIgnoreCase) Then Continue For
             Dim v As Object
             If vFiltro.CampoValore IsNot Nothing Then

@@ -8,11 +8,24 @@ Public Class CSchedaLavoro_UI
         Me.DescrizioneTabella = "Unità immobiliari delle schede lavori"
         Me.NomeSingolo = "Unità immobiliare della scheda"
         Me.NomeSequence = "Seq" & Me.NomeTabella
+        ' The unit is chosen among those of the work order's condominium (a calculated field, not shown); a unit made
+        ' new from that list takes the condominium in its Id_Condominio, so that its staircase can be chosen.
+        Dim vCondominio As New CPerField("Id_Condominio", PerFieldType.ftInteger)
+        vCondominio.EventManager.OnCalcolaCampo = AddressOf CalcolaIdCondominio
+        Dim vFiltri As New CPerListaFiltriSql
+        vFiltri.Add(New CPerFiltro("Scale", "Id", " = ", "UnitaImmobiliari.Id_Scala"))
+        vFiltri.Add(New CPerFiltro("Edifici", "Id", " = ", "Scale.Id_Edificio"))
+        vFiltri.Add(New CPerFiltro("Edifici", "Id_Condominio", " = ", "", True, "", "FiltroCondominio", vCondominio))
         With Me.ElencoCampi
             .CreaEAggiungiCampoLinker("Id_Scheda_Lavoro", PerFieldType.ftInteger, GetType(CSchedaLavoro))
-            .CreaEAggiungiCampoLinker("Id_UI", PerFieldType.ftInteger, GetType(CUnitàImmobiliare), "Unità immobiliare", 0, False)
+            .CreaEAggiungiCampoLinker("Id_UI", PerFieldType.ftInteger, GetType(CUnitàImmobiliare), "Unità immobiliare", 0, False, , , , vFiltri)
             .CreaEAggiungiCampo("Note", PerFieldType.ftString, -1, False, True, "", Nothing, "Note")
         End With
+    End Sub
+
+    Private Sub CalcolaIdCondominio(ByRef Sender As Object)
+        Dim vScheda As CSchedaLavoro = Me.LinkSchedaLavoro
+        Sender = If(vScheda IsNot Nothing AndAlso vScheda.LinkCondominio IsNot Nothing, vScheda.LinkCondominio.Id, 0)
     End Sub
 
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String

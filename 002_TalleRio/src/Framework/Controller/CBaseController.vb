@@ -386,7 +386,8 @@ Public Class CBaseController
     ''' <summary>
     ''' Opens the interface of an object and records who opened it.
     ''' - A collection opens in a list. When it is a picker (vScelta, or the collection's
-    '''   StatoDiRicerca or MultiSelezione) the list is modal and the result is the chosen
+    '''   StatoDiRicerca, or its MultiSelezione asked by a calling form; a multi-selection list
+    '''   opened from a menu stays a list) the list is modal and the result is the chosen
     '''   element (Nothing when cancelled) or, with MultiSelezione, True when confirmed with the
     '''   choice left in the collection's Selezionati.
     ''' - An element opens in its editor: the form of the program named after its class
@@ -411,7 +412,7 @@ Public Class CBaseController
             vForm = CType(vOggetto, Form)
         ElseIf vColl IsNot Nothing Then
             vColl.CaricaSePreparata()
-            vPicker = vScelta OrElse vColl.StatoDiRicerca OrElse vColl.MultiSelezione
+            vPicker = vScelta OrElse vColl.StatoDiRicerca OrElse (vColl.MultiSelezione AndAlso vFormChiamante IsNot Nothing)
             vForm = IstanziaFormDellaClasse(vColl.ClasseElementi, "frmScelta")
             If vForm Is Nothing Then vForm = New frmElencoGenerico
         ElseIf TypeOf vOggetto Is CPerElement Then
