@@ -192,4 +192,116 @@ Public Class AnagraficaTests
         Assert.Equal("Cognome e nome mancanti per una persona fisica", CStr(lProblema))
     End Sub
 
+    ''' <summary>Runs pAzione closing each message box it opens; the texts of the boxes are returned.</summary>
+    Private Shared Function MessaggiDi(pAzione As Action) As List(Of String)
+        Dim lTesti As New List(Of String)
+        Dim lGiàAperti = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+        Using lTimer As New System.Windows.Forms.Timer With {.Interval = 200}
+            AddHandler lTimer.Tick, Sub()
+                                        For Each lForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                            If lGiàAperti.Contains(lForm) OrElse Not lForm.Visible Then Continue For
+                                            Dim lCampo = lForm.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                            lTesti.Add(If(lCampo IsNot Nothing, CStr(lCampo.GetValue(lForm)), lForm.Text))
+                                            If lForm.Modal Then lForm.DialogResult = System.Windows.Forms.DialogResult.OK Else lForm.Close()
+                                        Next
+                                    End Sub
+            lTimer.Start()
+            pAzione()
+        End Using
+        Return lTesti
+    End Function
+
+    ''' <summary>A person saved by code, as the imports make them: no address.</summary>
+    Private Shared Function NominativoSalvatoSenzaIndirizzi(pNome As String) As CAnagrafica
+        Dim lPersona As New CAnagrafica
+        lPersona.GestoreDb = MainDB
+        lPersona.RagioneSociale = pNome & " " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Assert.Equal(SqlRisultato.srOk, lPersona.Persisti(True, False))
+        Return lPersona
+    End Function
+
+    Private Shared Function Riletto(pPersona As CAnagrafica) As CAnagrafica
+        Return DirectCast(MainDB.CreaECaricaElemento(GetType(CAnagrafica), pPersona.Id, TipoCaricamentoFigli.Immediato), CAnagrafica)
+    End Function
+
+    <Fact>
+    Public Sub LaQuotaDiUnaPersonaSiAggiungeAllaNuovaUnitaNonAncoraSalvata()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lPersona As CAnagrafica = NominativoSalvatoSenzaIndirizzi("Proprietaria")
+        Dim lUI As New CUnitàImmobiliare
+        lUI.GestoreDb = MainDB
+        ' "Quote Persone > Aggiungi" in the new unit's editor: a new quota of the unit's details, the person chosen.
+        Dim lQuota As CQuotaPersona = lUI.ElencoDettagli.TrovaDalNome("Quote Persone").AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+        lQuota.LinkAnagrafica = lPersona
+        Dim lEsito As Boolean
+        Assert.Empty(MessaggiDi(Sub() lEsito = lQuota.VerificaElemento(Nothing)))
+        Assert.True(lEsito)
+        Assert.Same(lUI, lQuota.LinkUI)
+
+        ' A quota of no unit, or of no person, is still refused with the program's message.
+        Dim lSenzaUnità As New CQuotaPersona With {.GestoreDb = MainDB}
+        lSenzaUnità.LinkAnagrafica = lPersona
+        Dim lSenzaPersona As CQuotaPersona = lUI.ElencoDettagli.TrovaDalNome("Quote Persone").AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+        For Each lQ As CQuotaPersona In {lSenzaUnità, lSenzaPersona}
+            Assert.Equal({"Indicare il nominativo e l'unità immobiliare della quota"}, MessaggiDi(Sub() lEsito = lQ.VerificaElemento(Nothing)))
+            Assert.False(lEsito)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub AUnNominativoSenzaIndirizzoPostaleSeNeAggiungeUnoNuovoDaCompilare()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lPersona As CAnagrafica = Riletto(NominativoSalvatoSenzaIndirizzi("Senza indirizzi"))
+        Assert.Null(lPersona.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Postale))
+
+        ' What the card's postal-address link gives the person (and opens): a new postal address, filled in the editor.
+        Dim lIndirizzo As CIndirizzo = lPersona.AggiungiIndirizzo(eTipoIndirizzo.eTI_Postale)
+        Assert.Equal(eTipoIndirizzo.eTI_Postale, lIndirizzo.TipoIndirizzo)
+        lIndirizzo.Indirizzo = "Via Roma"
+        lIndirizzo.Comune = "Milano"
+        Assert.Same(lIndirizzo, lPersona.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Postale))
+        Assert.Equal(SqlRisultato.srOk, lPersona.Persisti(True, False))
+
+        Dim lRiletta As CAnagrafica = Riletto(lPersona)
+        Assert.Equal("Via Roma - Milano", lRiletta.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Postale).CreaDescrizioneBreve(False))
+        Assert.Null(lRiletta.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza))
+    End Sub
+
+    <Fact>
+    Public Sub LaResidenzaCopiataNelDomicilioENellIndirizzoPostaleDaITreIndirizzi()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' As the imports and the installer make a person: the residence filled, then cloned into the other two.
+        Dim lPersona As New CAnagrafica With {.GestoreDb = MainDB, .RagioneSociale = "Importata " & Guid.NewGuid.ToString("N").Substring(0, 8)}
+        Dim lResidenza As CIndirizzo = lPersona.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza)
+        lResidenza.Indirizzo = "Via Verdi"
+        lResidenza.Comune = "Torino"
+        lResidenza.Clona(False, lPersona.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Domicilio))
+        lResidenza.Clona(False, lPersona.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Postale))
+        Assert.Equal(SqlRisultato.srOk, lPersona.Persisti(True, False))
+
+        Dim lRiletta As CAnagrafica = Riletto(lPersona)
+        For Each lTipo As eTipoIndirizzo In {eTipoIndirizzo.eTI_Residenza, eTipoIndirizzo.eTI_Domicilio, eTipoIndirizzo.eTI_Postale}
+            Assert.Equal("Via Verdi - Torino", lRiletta.GetIndirizzoPerTipo(lTipo)?.CreaDescrizioneBreve(False))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub LImportazioneCSVDaLaResidenzaAUnNominativoGiaInArchivioCheNonLHa()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lEsistente As CAnagrafica = NominativoSalvatoSenzaIndirizzi("Da CSV")
+        Dim lPIva As String = (90000000000L + lEsistente.Id).ToString
+        lEsistente.PartitaIva = lPIva
+        Assert.Equal(SqlRisultato.srOk, lEsistente.Persisti(True, False))
+
+        Dim lColonne As New List(Of CCSV_AssociaCampo) From {New CCSV_AssociaCampo(TCSV_AssociaCampo.eTC_PiVa, 0),
+            New CCSV_AssociaCampo(TCSV_AssociaCampo.eTC_Indirizzo, 1), New CCSV_AssociaCampo(TCSV_AssociaCampo.eTC_Comune, 2)}
+        Dim lLetta As New CAnagrafica With {.GestoreDb = MainDB}
+        Dim lLog As List(Of CMessaggio) = Nothing
+        Assert.True(lLetta.CSV_Importa(Nothing, "T", lPIva & ";Via Po;Asti", lColonne, ";", lLog, False, "Prova"))
+        Assert.Equal(lEsistente.Id, lLetta.Id)
+        Assert.Equal(SqlRisultato.srOk, lLetta.Persisti(True, False))
+
+        Assert.Equal("Via Po - Asti", Riletto(lEsistente).GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza)?.CreaDescrizioneBreve(False))
+    End Sub
+
 End Class

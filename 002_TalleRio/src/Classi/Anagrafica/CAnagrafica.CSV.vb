@@ -94,7 +94,10 @@ Partial Public Class CAnagrafica
         Return True
     End Function
 
-    ''' <summary>L'indirizzo di residenza dalla riga, completato (provincia, comune) dal gestore dell'importazione.</summary>
+    ''' <summary>
+    ''' L'indirizzo di residenza dalla riga, completato (provincia, comune) dal gestore dell'importazione; un nominativo
+    ''' già in archivio che non l'ha (importato prima senza indirizzo) ne riceve uno nuovo.
+    ''' </summary>
     Private Sub CSV_ImportaIndirizzo(ByVal pGestoreImportazione As CGestoreImportaDati, ByVal pAssociazioni As List(Of CCSV_AssociaCampo), ByVal pDati() As String,
                                      ByVal pRiferimento As String, ByVal pGruppoLog As String, ByVal pRiga As String)
         Dim vVia As String = CSV_GetValoreCampo(TCSV_AssociaCampo.eTC_Indirizzo, pAssociazioni, pDati)
@@ -105,7 +108,7 @@ Partial Public Class CAnagrafica
         If vVia & vCivico & vCAP & vComune & vProvincia = "" Then Exit Sub
 
         Dim vIndirizzo As CIndirizzo = CType(GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza), CIndirizzo)
-        If vIndirizzo Is Nothing Then Exit Sub
+        If vIndirizzo Is Nothing Then vIndirizzo = AggiungiIndirizzo(eTipoIndirizzo.eTI_Residenza)
         If vVia <> "" Then vIndirizzo.Indirizzo = vVia
         If vCivico <> "" Then vIndirizzo.NumeroCivico = vCivico
         If vCAP <> "" Then vIndirizzo.CAP = vCAP

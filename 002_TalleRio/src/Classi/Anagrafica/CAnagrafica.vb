@@ -378,9 +378,19 @@ Public Class CAnagrafica
     ''' </summary>
     Private Sub CreaIndirizziNuovaAnagrafica()
         For Each vTipo As eTipoIndirizzo In New eTipoIndirizzo() {eTipoIndirizzo.eTI_Residenza, eTipoIndirizzo.eTI_Domicilio, eTipoIndirizzo.eTI_Postale}
-            DirectCast(fCollIndirizziBase.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True), CIndirizzo).TipoIndirizzo = vTipo
+            AggiungiIndirizzo(vTipo)
         Next
     End Sub
+
+    ''' <summary>
+    ''' Aggiunge alla scheda un indirizzo nuovo (vuoto) di tipo pTipo, come quelli di una scheda nuova: serve alle schede
+    ''' che non l'hanno (importate o create da codice) quando lo si vuole indicare.
+    ''' </summary>
+    Public Function AggiungiIndirizzo(ByVal pTipo As eTipoIndirizzo) As CIndirizzo
+        Dim vIndirizzo As CIndirizzo = DirectCast(Indirizzi.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True), CIndirizzo)
+        vIndirizzo.TipoIndirizzo = pTipo
+        Return vIndirizzo
+    End Function
 
     Public Overrides Sub DoLoadDetails(ByVal vSender As Object)
         Dim vColl As CPerCollDetails = DirectCast(vSender, CPerCollDetails)

@@ -185,4 +185,18 @@ Public Class CIndirizzoBase
         Return StringaIndirizzo(False, True, True)
     End Function
 
+    ''' <summary>
+    ''' Copia l'indirizzo in vClonedEl; un indirizzo che ha già un tipo lo tiene (la residenza copiata nel domicilio e
+    ''' nell'indirizzo postale di una scheda nuova, come fanno le importazioni), uno senza tipo prende questo.
+    ''' </summary>
+    Public Overloads Overrides Function Clona(vInEditor As Boolean, vClonedEl As CPerElement, Optional vJoinFieldName As String = "", Optional vAncheFigli As Boolean = True,
+                                              Optional vCheckForClone As Boolean = False, Optional vCloneMasterGuid As Boolean = False,
+                                              Optional ByRef pLog As List(Of CMessaggio) = Nothing) As Boolean
+        Dim vTipo As CPerLinkField = If(vClonedEl Is Nothing, Nothing, TryCast(vClonedEl.getCampo("Id_Tipo_Indirizzo"), CPerLinkField))
+        Dim vTipoDestinazione As Object = If(vTipo Is Nothing OrElse vTipo.Vuoto, Nothing, vTipo.ValoreMemorizzato)
+        If Not MyBase.Clona(vInEditor, vClonedEl, vJoinFieldName, vAncheFigli, vCheckForClone, vCloneMasterGuid, pLog) Then Return False
+        If vTipoDestinazione IsNot Nothing Then vTipo.ImpostaValore(vTipoDestinazione, False)
+        Return True
+    End Function
+
 End Class

@@ -53,7 +53,8 @@ Partial Public Class frmAnagrafica
 
     ''' <summary>
     ''' The three address links open the address of their type (Tag: Residenza, Domicilio, Postale);
-    ''' the link then shows it as Shown does.
+    ''' the link then shows it as Shown does. A person without that address (imported or made by code)
+    ''' is given a new one, as a new person gets its three, to fill in.
     ''' </summary>
     Private Sub lnkIndirizzo_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkIndirizzoResidenza.LinkClicked, lnkIndirizzoDomicilio.LinkClicked, lnkIndirizzoPostale.LinkClicked
         Dim vLink As LinkLabel = CType(sender, LinkLabel)
@@ -61,7 +62,7 @@ Partial Public Class frmAnagrafica
         If vLink Is lnkIndirizzoDomicilio Then vTipo = eTipoIndirizzo.eTI_Domicilio
         If vLink Is lnkIndirizzoPostale Then vTipo = eTipoIndirizzo.eTI_Postale
         Dim vIndirizzo As CIndirizzoBase = mAnagraficaCorrente.GetIndirizzoPerTipo(vTipo)
-        If vIndirizzo Is Nothing Then Exit Sub
+        If vIndirizzo Is Nothing Then vIndirizzo = mAnagraficaCorrente.AggiungiIndirizzo(vTipo)
         vIndirizzo.RichiamaModificaModale(vLink, Me)
         If vIndirizzo.Indirizzo <> "" OrElse vIndirizzo.Comune <> "" Then vLink.Text = vIndirizzo.CreaDescrizioneBreve(False)
     End Sub

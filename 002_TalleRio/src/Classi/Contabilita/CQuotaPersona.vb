@@ -283,9 +283,12 @@ Public Class CQuotaPersona
         Return Txt_ConcatenaStringa(Me.CreaDescrizioneBreve(vFromEditor), GetTestoPeriodo(False), " ")
     End Function
 
-    ''' <summary>A quota needs a person and a unit; its percentage lies between 0 and 100 and its dates are in order.</summary>
+    ''' <summary>
+    ''' A quota needs a person and a unit (a new unit not saved yet counts: its owners are added in its editor); its
+    ''' percentage lies between 0 and 100 and its dates are in order.
+    ''' </summary>
     Public Overrides Function VerificaElemento(ByVal vSender As Object) As Boolean
-        If Not AssignedAndSet(Me.LinkAnagrafica) OrElse Not AssignedAndSet(Me.LinkUI) Then
+        If Not AssignedAndSet(Me.LinkAnagrafica) OrElse DirectCast(Me.getCampo("Id_UI"), CPerLinkField).Vuoto Then
             MSMsgBox("Indicare il nominativo e l'unità immobiliare della quota", Me, MsgBoxStyle.Exclamation)
             Return False
         End If

@@ -113,9 +113,10 @@ Partial Public Class CImportaDati_PIGC
                 If lPIva <> "" Then lFornitore.PartitaIva = lPIva
                 lFornitore.Fornitore = True
                 Dim lVia As String = Colonna(pRiga, pIndici, "indirizzo")
-                ' A new supplier comes with its three empty addresses: the first one (residence) takes the street.
+                ' A new supplier comes with its three empty addresses: the first one (residence) takes the street; one
+                ' already in the archive without addresses is given a new residence.
                 If lVia <> "" AndAlso lFornitore.Indirizzi.All(Function(pInd) CType(pInd, CIndirizzo).Indirizzo = "") Then
-                    Dim lIndirizzo As CIndirizzo = If(lFornitore.Indirizzi.Count > 0, CType(lFornitore.Indirizzi(0), CIndirizzo), CType(lFornitore.Indirizzi.AggiungiNuovo, CIndirizzo))
+                    Dim lIndirizzo As CIndirizzo = If(lFornitore.Indirizzi.Count > 0, CType(lFornitore.Indirizzi(0), CIndirizzo), lFornitore.AggiungiIndirizzo(eTipoIndirizzo.eTI_Residenza))
                     lIndirizzo.Indirizzo = Txt_GetSubString(lVia, ",", True, True).Trim
                     lIndirizzo.NumeroCivico = Txt_GetSubString(lVia, ",", False, False).Trim
                     Dim lCapCitta As String = Colonna(pRiga, pIndici, "cap e città", "cap e citta")
