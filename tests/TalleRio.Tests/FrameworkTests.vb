@@ -123,4 +123,49 @@ Public Class FrameworkTests
         Assert.Equal(lEs2029.Id, lCampo.AsInteger)
     End Sub
 
+    Private Shared Iterator Function Discendenti(pControllo As System.Windows.Forms.Control) As IEnumerable(Of System.Windows.Forms.Control)
+        For Each lFiglio As System.Windows.Forms.Control In pControllo.Controls
+            Yield lFiglio
+            For Each lNipote In Discendenti(lFiglio)
+                Yield lNipote
+            Next
+        Next
+    End Function
+
+    ''' <summary>
+    ''' Opens the out-of-year payments list as frmMain's Contabilità menu does, ticks off "Esercizi attivi" when pCambia,
+    ''' closes it as the user does, and gives the texts of the windows that came up meanwhile (each answered No).
+    ''' </summary>
+    Private Shared Function DomandeAllaChiusura(pCambia As Boolean) As List(Of String)
+        Dim lPrecedenti = System.Windows.Forms.Application.OpenForms.OfType(Of frmEditorGenerico).ToList()
+        Dim lElenco As New CPagamentiFuoriEsercizio
+        lElenco.RichiamaModifica(Nothing, Nothing)
+        Dim lEditor = System.Windows.Forms.Application.OpenForms.OfType(Of frmEditorGenerico).Except(lPrecedenti).Single()
+        Assert.Equal("Pagamenti fuori esercizio (nuovo)", lEditor.Text)
+        If pCambia Then Discendenti(lEditor).OfType(Of System.Windows.Forms.CheckBox).Single().Checked = False
+        Dim lDomande As New List(Of String)
+        Using lTimer As New System.Windows.Forms.Timer With {.Interval = 100}
+            AddHandler lTimer.Tick, Sub()
+                                        For Each lForm In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                            If lForm Is lEditor OrElse Not lForm.Modal OrElse lForm.DialogResult <> System.Windows.Forms.DialogResult.None Then Continue For
+                                            ' The message box's text is a field of its own (it draws it).
+                                            lDomande.Add(String.Join(" ", lForm.GetType.GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
+                                                                     Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) CStr(f.GetValue(lForm)))))
+                                            lForm.DialogResult = System.Windows.Forms.DialogResult.No
+                                        Next
+                                    End Sub
+            lTimer.Start()
+            lEditor.Close()
+        End Using
+        Assert.True(lEditor.IsDisposed OrElse Not lEditor.Visible)
+        Return lDomande
+    End Function
+
+    <Fact>
+    Public Sub UnElencoChiusoSenzaModificheNonChiedeDiSalvarlo()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Assert.Empty(DomandeAllaChiusura(False))
+        Assert.Contains("Salvare le modifiche a Pagamenti fuori esercizio?", Assert.Single(DomandeAllaChiusura(True)))
+    End Sub
+
 End Class

@@ -60,7 +60,7 @@ Public Class CAnagrafiche_Dettaglio
     ''' solo se viene salvato); le altre aprono la scheda del loro nominativo.
     ''' </summary>
     Public Overrides Function RichiamaModificaModale(vSender As Object, vCallerObject As Object) As Boolean
-        If LinkAnagrafica IsNot Nothing Then Return LinkAnagrafica.RichiamaModificaModale(vSender, vCallerObject)
+        If AssignedAndSet(LinkAnagrafica) Then Return LinkAnagrafica.RichiamaModificaModale(vSender, vCallerObject)
         Dim vNuovo As New CAnagrafica
         vNuovo.RichiamaModificaModale(vSender, vCallerObject)
         If vNuovo.Id = 0 Then

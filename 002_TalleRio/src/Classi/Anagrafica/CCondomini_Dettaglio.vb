@@ -58,7 +58,7 @@ Public Class CCondomini_Dettaglio
     ''' solo se viene salvato); le altre aprono la scheda del loro condominio.
     ''' </summary>
     Public Overrides Function RichiamaModificaModale(vSender As Object, vCallerObject As Object) As Boolean
-        If LinkCondominio IsNot Nothing Then Return LinkCondominio.RichiamaModificaModale(vSender, vCallerObject)
+        If AssignedAndSet(LinkCondominio) Then Return LinkCondominio.RichiamaModificaModale(vSender, vCallerObject)
         Dim vNuovo As New CCondominio
         vNuovo.RichiamaModificaModale(vSender, vCallerObject)
         If vNuovo.Id = 0 Then

@@ -7,6 +7,7 @@ Public Class CEstrattoContoCassaBanca
 
     Public Sub New()
         MyBase.New()
+        DescrizioneTabella = "Riepilogo istituti e fondi"
         NomeSingolo = "Riepilogo istituti e fondi"
         With ElencoCampi
             .CreaEAggiungiCampoLinker("Id_Condominio", PerFieldType.ftInteger, GetType(CCondominio))

@@ -21,6 +21,8 @@ Public Class frmEditorGenerico
     Private ReadOnly fGriglie As New Dictionary(Of DataGridView, CPerCollection)
     Private ReadOnly fProcedure As New Dictionary(Of Button, CPerProcedura)
     Private fAggiornamentoInCorso As Boolean
+    ''' <summary>The values of the fields when the editor opened: a new element left as it was is closed without asking.</summary>
+    Private fValoriIniziali As List(Of Object)
 
     Private ReadOnly pnlCampi As New TableLayoutPanel
     Private ReadOnly tabDettagli As New TabControl
@@ -84,7 +86,8 @@ Public Class frmEditorGenerico
     Public Function Inizializza(pElemento As CPerElement) As Boolean
         fElemento = pElemento
         pElemento.AssicuraInizializzazioneCampi()
-        Me.Text = pElemento.NomeSingolo
+        fValoriIniziali = ValoriDeiCampi()
+        Me.Text = NomeElemento(pElemento)
         If pElemento.Id <> 0 Then
             Dim vDescr As String = pElemento.CreaDescrizioneBreve(True)
             If vDescr <> "" Then Me.Text &= " - " & vDescr
@@ -115,6 +118,30 @@ Public Class frmEditorGenerico
         Return True
     End Function
 
+    ''' <summary>
+    ''' The name an editor shows for its element: NomeSingolo, else DescrizioneTabella; a class that declares neither
+    ''' is named after itself (CPagamentiFuoriEsercizio: "Pagamenti fuori esercizio").
+    ''' </summary>
+    Friend Shared Function NomeElemento(pEl As CPerElement) As String
+        If pEl.NomeSingolo <> "" Then Return pEl.NomeSingolo
+        If pEl.DescrizioneTabella <> "" Then Return pEl.DescrizioneTabella
+        Dim vNome As String = pEl.GetType.Name
+        If vNome.Length > 1 AndAlso vNome(0) = "C"c AndAlso Char.IsUpper(vNome(1)) Then vNome = vNome.Substring(1)
+        Dim vRis As New Text.StringBuilder
+        For i As Integer = 0 To vNome.Length - 1
+            If vNome(i) = "_"c Then
+                vRis.Append(" "c)
+            ElseIf i > 0 AndAlso Char.IsUpper(vNome(i)) AndAlso i + 1 < vNome.Length AndAlso Char.IsLower(vNome(i + 1)) AndAlso
+                   (Char.IsLower(vNome(i - 1)) OrElse vNome(i - 1) = "_"c) Then
+                If Char.IsLower(vNome(i - 1)) Then vRis.Append(" "c)
+                vRis.Append(Char.ToLower(vNome(i)))
+            Else
+                vRis.Append(vNome(i))
+            End If
+        Next
+        Return vRis.ToString
+    End Function
+
     Private Shared Function CampiRichiesti(pElemento As CPerElement) As List(Of CField)
         Dim vRis As New List(Of CField)
         If pElemento.ElencoChiediCampi IsNot Nothing Then
@@ -129,7 +156,7 @@ Public Class frmEditorGenerico
     Friend Sub InizializzaCampiRichiesti(pElemento As CPerElement, pCampi As List(Of CField))
         fElemento = pElemento
         fSoloCampiRichiesti = True
-        Me.Text = pElemento.NomeSingolo & ": dati iniziali"
+        Me.Text = NomeElemento(pElemento) & ": dati iniziali"
         Me.Size = New Size(520, 120 + 32 * pCampi.Count)
         cmdSalva.Text = "Avanti"
         For Each vCampo As CField In pCampi
@@ -376,7 +403,7 @@ Public Class frmEditorGenerico
     End Function
 
     Private Sub ControlloCambiato(sender As Object, e As EventArgs)
-        If fAggiornamentoInCorso Then Exit Sub
+        If fAggiornamentoInCorso OrElse fChiusuraInCorso Then Exit Sub
         Dim vCampo As CField = TryCast(CType(sender, Control).Tag, CField)
         If vCampo Is Nothing Then Exit Sub
         If ScriviNelCampo(vCampo, False) Then CampoCambiato(vCampo)
@@ -699,12 +726,38 @@ Public Class frmEditorGenerico
         End If
     End Sub
 
+    ''' <summary>
+    ''' Set while the form handles its closing: Mono validates every control before FormClosing, and the redraw after one
+    ''' of them would put the fields' values back into the others (an edit not yet written would be lost). The closing
+    ''' writes the controls itself.
+    ''' </summary>
+    Private fChiusuraInCorso As Boolean
+
+    Protected Overrides Sub WndProc(ByRef m As Message)
+        Const WM_CLOSE As Integer = &H10
+        If m.Msg <> WM_CLOSE Then
+            MyBase.WndProc(m)
+            Exit Sub
+        End If
+        fChiusuraInCorso = True
+        Try
+            MyBase.WndProc(m)
+        Finally
+            fChiusuraInCorso = False
+        End Try
+    End Sub
+
+    Private Function ValoriDeiCampi() As List(Of Object)
+        Return fElemento.ElencoCampi.Cast(Of CField).Select(Function(c) c.ValoreMemorizzato).ToList()
+    End Function
+
     Private Sub frmEditorGenerico_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If fSoloCampiRichiesti OrElse fElemento Is Nothing Then Exit Sub
         If Not ChiusuraConfermata AndAlso e.CloseReason = CloseReason.UserClosing Then
             ScriviTuttiICampi(False)
-            If fElemento.State <> PerState.psNoModificato Then
-                Select Case MSMsgBox("Salvare le modifiche a " & fElemento.NomeSingolo & "?", Me, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question)
+            If fElemento.State <> PerState.psNoModificato AndAlso
+               Not (fElemento.State = PerState.psNuovo AndAlso ValoriDeiCampi().SequenceEqual(fValoriIniziali)) Then
+                Select Case MSMsgBox("Salvare le modifiche a " & NomeElemento(fElemento) & "?", Me, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question)
                     Case MsgBoxResult.Yes
                         If Not Salva(Me, e) Then
                             e.Cancel = True
