@@ -110,6 +110,7 @@ Public Class ServiziWebTests
             End Try
             For Each vForm As Form In vAperte
                 If Not vForm.IsHandleCreated OrElse Not vForm.Visible OrElse Not vForm.Modal Then Continue For
+                Try
                 vForm.BeginInvoke(New MethodInvoker(Sub()
                                                         If vForm.IsDisposed OrElse Not vForm.Visible Then Exit Sub
                                                         Dim sTesto As String = vForm.Text
@@ -128,6 +129,9 @@ Public Class ServiziWebTests
                                                             vForm.Close()
                                                         End If
                                                     End Sub))
+                Catch ex As InvalidOperationException
+                    ' The window was closed (its handle gone) between the check above and the post: nothing left to answer.
+                End Try
             Next
         End Sub
 
@@ -543,25 +547,45 @@ Public Class ServiziWebTests
         MainGestoreServizi.LOG.Clear()
     End Sub
 
+    ''' <summary>Keeps what is posted to it until the thread that waits (pumping its windows) runs it.</summary>
+    Private NotInheritable Class ContestoDiQuestoThread
+        Inherits Threading.SynchronizationContext
+        Private ReadOnly mCoda As New Collections.Concurrent.ConcurrentQueue(Of Action)
+
+        Public Overrides Sub Post(d As Threading.SendOrPostCallback, state As Object)
+            mCoda.Enqueue(Sub() d(state))
+        End Sub
+
+        Public Sub Esegui()
+            Dim vAzione As Action = Nothing
+            While mCoda.TryDequeue(vAzione)
+                vAzione()
+            End While
+        End Sub
+    End Class
+
     ''' <summary>Runs the download as the menu does, on this thread, pumping its window messages until it ends.</summary>
     Private Shared Function Scarica(pRichieste As CPerCollection) As Boolean
         ' Mono's forms context posts to the thread of the first control the test process made, which an earlier test
-        ' may have left: the download's continuations (after its waiting window) run on the pool instead.
+        ' may have left, and with no context the download's continuations (closing its waiting window, showing its
+        ' summary) ran on pool threads beside this one: they are posted back to this thread instead.
         Dim vContesto As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        Dim vQuesto As New ContestoDiQuestoThread
         WindowsFormsSynchronizationContext.AutoInstall = False
-        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+        Threading.SynchronizationContext.SetSynchronizationContext(vQuesto)
         Dim vCompito As Task(Of Boolean)
         Try
             vCompito = DUCR_Scarica(pRichieste, New CPerCollection(GetType(CDURC_Richiesta), Nothing, Nothing))
+            Dim vLimite As Date = Now.AddSeconds(60)
+            Do Until vCompito.IsCompleted OrElse Now > vLimite
+                Application.DoEvents()
+                vQuesto.Esegui()
+                Threading.Thread.Sleep(20)
+            Loop
         Finally
             Threading.SynchronizationContext.SetSynchronizationContext(vContesto)
             WindowsFormsSynchronizationContext.AutoInstall = True
         End Try
-        Dim vLimite As Date = Now.AddSeconds(60)
-        Do Until vCompito.IsCompleted OrElse Now > vLimite
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
         Assert.True(vCompito.IsCompleted, "Download DURC non terminato")
         Return vCompito.Result
     End Function
