@@ -213,31 +213,13 @@ Public Class CertificazioniTests
             Assert.StartsWith("Z", lRighe(4))
 
             ' Sent to the services stand-in, which records it among the customer's sendings.
-            Dim lConfigurazione As CConfigurazioneVersione = gConfigurazioneVersione
-            Dim lStudio As CAnagraficaStudio = MainInstaller.AnagraficaStudio
-            Dim lIndirizzo As String = ""
-            gConfigurazioneVersione = New CConfigurazioneVersione
-            MainGestoreServizi.ServerTest = False
-            MainGestoreServizi.ResetServizi()
-            Dim lServer As StandIn = StandIn.AvviaServiziServer(lIndirizzo)
-            Try
-                gConfigurazioneVersione.File.URL_Servizi = lIndirizzo
-                MainInstaller.AnagraficaStudio = New CAnagraficaStudio With {.CodiceCliente = "004712", .CodiceControlloOnline = "prova"}
-                Dim lServizi As New CPerCollection(GetType(CCatalogo))
-                lServizi.AggiungiNuovo(New CCatalogo With {.Valore = "CS", .Descrizione = "Certificazione spese straordinarie", .DescrizioneBreve = "CS"})
-                MainDB.CollezioniGlobali("ServiziGeCo") = lServizi
+            StandIn.ConCentroServizi("004712", New CCatalogo With {.Valore = "CS", .Descrizione = "Certificazione spese straordinarie", .DescrizioneBreve = "CS"}, Sub(lServer As StandIn)
                 Dim lLog As New List(Of CMessaggio)
                 lInvio.UploadFile(lLog, lFile, False)
                 Assert.Contains(lLog, Function(m) m.Testo.Contains("file ricevuto correttamente dal server ""Certificazione spese straordinarie (CLPC)"""))
                 Dim lRegistrati As String() = IO.Directory.GetFiles(lServer.CartellaDati, "*_fiscali_cs.txt", IO.SearchOption.AllDirectories)
                 Assert.Equal(IO.File.ReadAllText(lFile), IO.File.ReadAllText(Assert.Single(lRegistrati)))
-            Finally
-                MainDB.CollezioniGlobali.Remove("ServiziGeCo")
-                gConfigurazioneVersione = lConfigurazione
-                MainInstaller.AnagraficaStudio = lStudio
-                MainGestoreServizi.ResetServizi()
-                lServer.Dispose()
-            End Try
+            End Sub)
         Finally
             IO.File.Delete(lFile)
             IO.File.Delete(lInvio.GetPercorsoFileLog(lFile))

@@ -284,32 +284,17 @@ Public Class FiscaliTests
         Assert.StartsWith("Z" & Space(14) & "000000001" & "000000000" & "000000001" & "000000000" & "000000000" & "000000001", lRighe(4))
 
         ' Sent to the services stand-in, which records it among the sendings of the customer.
-        Dim lConfigurazione As CConfigurazioneVersione = gConfigurazioneVersione
-        Dim lStudio As CAnagraficaStudio = MainInstaller.AnagraficaStudio
-        Dim lIndirizzo As String = ""
-        gConfigurazioneVersione = New CConfigurazioneVersione
-        MainGestoreServizi.ServerTest = False
-        MainGestoreServizi.ResetServizi()
-        Dim lServer As StandIn = StandIn.AvviaServiziServer(lIndirizzo)
         Try
-            gConfigurazioneVersione.File.URL_Servizi = lIndirizzo
-            MainInstaller.AnagraficaStudio = New CAnagraficaStudio With {.CodiceCliente = "004712", .CodiceControlloOnline = "prova"}
-            Dim lServizi As New CPerCollection(GetType(CCatalogo))
-            lServizi.AggiungiNuovo(New CCatalogo With {.Valore = "CU", .Descrizione = "Certificazione Unica", .DescrizioneBreve = "CU"})
-            MainDB.CollezioniGlobali("ServiziGeCo") = lServizi
-            Dim lLog As New List(Of CMessaggio)
-            ' (Its return stays False here: in demo state the service has no reseller, whose contact the success
-            ' message reads.)
-            lInvio.UploadFile(lLog, lFile, False)
-            Assert.Contains(lLog, Function(m) m.Testo.Contains("file ricevuto correttamente dal server ""Certificazione Unica"""))
-            Dim lRegistrati As String() = IO.Directory.GetFiles(lServer.CartellaDati, "*_fiscali_cu.txt", IO.SearchOption.AllDirectories)
-            Assert.Equal(IO.File.ReadAllText(lFile), IO.File.ReadAllText(Assert.Single(lRegistrati)))
+            StandIn.ConCentroServizi("004712", New CCatalogo With {.Valore = "CU", .Descrizione = "Certificazione Unica", .DescrizioneBreve = "CU"}, Sub(lServer As StandIn)
+                Dim lLog As New List(Of CMessaggio)
+                ' (Its return stays False here: in demo state the service has no reseller, whose contact the success
+                ' message reads.)
+                lInvio.UploadFile(lLog, lFile, False)
+                Assert.Contains(lLog, Function(m) m.Testo.Contains("file ricevuto correttamente dal server ""Certificazione Unica"""))
+                Dim lRegistrati As String() = IO.Directory.GetFiles(lServer.CartellaDati, "*_fiscali_cu.txt", IO.SearchOption.AllDirectories)
+                Assert.Equal(IO.File.ReadAllText(lFile), IO.File.ReadAllText(Assert.Single(lRegistrati)))
+            End Sub)
         Finally
-            MainDB.CollezioniGlobali.Remove("ServiziGeCo")
-            gConfigurazioneVersione = lConfigurazione
-            MainInstaller.AnagraficaStudio = lStudio
-            MainGestoreServizi.ResetServizi()
-            lServer.Dispose()
             IO.File.Delete(lFile)
             IO.File.Delete(lInvio.GetPercorsoFileLog(lFile))
         End Try
@@ -544,30 +529,15 @@ Public Class FiscaliTests
         Assert.StartsWith("Z" & Space(14) & "000000001" & "000000000" & "000000001", lRighe(3))
 
         ' Sent to the services stand-in, which records it.
-        Dim lConfigurazione As CConfigurazioneVersione = gConfigurazioneVersione
-        Dim lStudio As CAnagraficaStudio = MainInstaller.AnagraficaStudio
-        Dim lIndirizzo As String = ""
-        gConfigurazioneVersione = New CConfigurazioneVersione
-        MainGestoreServizi.ServerTest = False
-        MainGestoreServizi.ResetServizi()
-        Dim lServer As StandIn = StandIn.AvviaServiziServer(lIndirizzo)
         Try
-            gConfigurazioneVersione.File.URL_Servizi = lIndirizzo
-            MainInstaller.AnagraficaStudio = New CAnagraficaStudio With {.CodiceCliente = "004713", .CodiceControlloOnline = "prova"}
-            Dim lServizi As New CPerCollection(GetType(CCatalogo))
-            lServizi.AggiungiNuovo(New CCatalogo With {.Valore = "770", .Descrizione = "Modello 770", .DescrizioneBreve = "770"})
-            MainDB.CollezioniGlobali("ServiziGeCo") = lServizi
-            Dim lLog As New List(Of CMessaggio)
-            lInvioBuono.UploadFile(lLog, lFile, False)
-            Assert.Contains(lLog, Function(m) m.Testo.Contains("file ricevuto correttamente dal server ""Modello 770"""))
-            Dim lRegistrati As String() = IO.Directory.GetFiles(lServer.CartellaDati, "*.txt", IO.SearchOption.AllDirectories).Where(Function(f) Not f.EndsWith("invii.txt")).ToArray()
-            Assert.Equal(IO.File.ReadAllText(lFile), IO.File.ReadAllText(Assert.Single(lRegistrati)))
+            StandIn.ConCentroServizi("004713", New CCatalogo With {.Valore = "770", .Descrizione = "Modello 770", .DescrizioneBreve = "770"}, Sub(lServer As StandIn)
+                Dim lLog As New List(Of CMessaggio)
+                lInvioBuono.UploadFile(lLog, lFile, False)
+                Assert.Contains(lLog, Function(m) m.Testo.Contains("file ricevuto correttamente dal server ""Modello 770"""))
+                Dim lRegistrati As String() = IO.Directory.GetFiles(lServer.CartellaDati, "*.txt", IO.SearchOption.AllDirectories).Where(Function(f) Not f.EndsWith("invii.txt")).ToArray()
+                Assert.Equal(IO.File.ReadAllText(lFile), IO.File.ReadAllText(Assert.Single(lRegistrati)))
+            End Sub)
         Finally
-            MainDB.CollezioniGlobali.Remove("ServiziGeCo")
-            gConfigurazioneVersione = lConfigurazione
-            MainInstaller.AnagraficaStudio = lStudio
-            MainGestoreServizi.ResetServizi()
-            lServer.Dispose()
             IO.File.Delete(lFile)
             IO.File.Delete(lInvioBuono.GetPercorsoFileLog(lFile))
         End Try
@@ -764,39 +734,24 @@ Public Class FiscaliTests
 
         ' Sent twice (the second replacing the first); the summary of the sendings (Riepilogo invii) asks the services
         ' about both condominiums.
-        Dim lConfigurazione As CConfigurazioneVersione = gConfigurazioneVersione
-        Dim lStudio As CAnagraficaStudio = MainInstaller.AnagraficaStudio
-        Dim lIndirizzo As String = ""
-        gConfigurazioneVersione = New CConfigurazioneVersione
-        MainGestoreServizi.ServerTest = False
-        MainGestoreServizi.ResetServizi()
-        Dim lServer As StandIn = StandIn.AvviaServiziServer(lIndirizzo)
         Try
-            gConfigurazioneVersione.File.URL_Servizi = lIndirizzo
-            MainInstaller.AnagraficaStudio = New CAnagraficaStudio With {.CodiceCliente = "004714", .CodiceControlloOnline = "prova"}
-            Dim lServizi As New CPerCollection(GetType(CCatalogo))
-            lServizi.AggiungiNuovo(New CCatalogo With {.Valore = "770", .Descrizione = "Modello 770", .DescrizioneBreve = "770"})
-            MainDB.CollezioniGlobali("ServiziGeCo") = lServizi
-            For lVolta As Integer = 1 To 2
-                Dim lLog As New List(Of CMessaggio)
-                lInvio.UploadFile(lLog, lFile, False)
-                Assert.Contains(lLog, Function(m) m.Testo.Contains("file ricevuto correttamente"))
-                Threading.Thread.Sleep(20)
-            Next
-            Dim lUltimo As String = IO.Path.GetFileNameWithoutExtension(IO.Directory.GetFiles(lServer.CartellaDati, "*_fiscali_cu.txt", IO.SearchOption.AllDirectories).Max())
-            Dim lRiepilogo As List(Of CMessaggio)
-            Using lRisposte As New RispostaFinestre(Nothing)
-                lRiepilogo = FISCALI_MostraRiepilogoInvii("770", 2024, "RIEPILOGO INVII MODELLO 770", New CCondominio() {lInviato, lMaiInviato})
-            End Using
-            Assert.Equal({"Condominio riepilogo uno (C.F. 80000140006): Protocollo " & lUltimo & " - tipo 1 - accettato",
-                          "Condominio riepilogo due (C.F. 80000150005): Nessun invio per l'anno fiscale 2024"},
-                         lRiepilogo.Select(Function(m) m.Gruppo & ": " & m.Testo).ToArray())
+            StandIn.ConCentroServizi("004714", New CCatalogo With {.Valore = "770", .Descrizione = "Modello 770", .DescrizioneBreve = "770"}, Sub(lServer As StandIn)
+                For lVolta As Integer = 1 To 2
+                    Dim lLog As New List(Of CMessaggio)
+                    lInvio.UploadFile(lLog, lFile, False)
+                    Assert.Contains(lLog, Function(m) m.Testo.Contains("file ricevuto correttamente"))
+                    Threading.Thread.Sleep(20)
+                Next
+                Dim lUltimo As String = IO.Path.GetFileNameWithoutExtension(IO.Directory.GetFiles(lServer.CartellaDati, "*_fiscali_cu.txt", IO.SearchOption.AllDirectories).Max())
+                Dim lRiepilogo As List(Of CMessaggio)
+                Using lRisposte As New RispostaFinestre(Nothing)
+                    lRiepilogo = FISCALI_MostraRiepilogoInvii("770", 2024, "RIEPILOGO INVII MODELLO 770", New CCondominio() {lInviato, lMaiInviato})
+                End Using
+                Assert.Equal({"Condominio riepilogo uno (C.F. 80000140006): Protocollo " & lUltimo & " - tipo 1 - accettato",
+                              "Condominio riepilogo due (C.F. 80000150005): Nessun invio per l'anno fiscale 2024"},
+                             lRiepilogo.Select(Function(m) m.Gruppo & ": " & m.Testo).ToArray())
+            End Sub)
         Finally
-            MainDB.CollezioniGlobali.Remove("ServiziGeCo")
-            gConfigurazioneVersione = lConfigurazione
-            MainInstaller.AnagraficaStudio = lStudio
-            MainGestoreServizi.ResetServizi()
-            lServer.Dispose()
             IO.File.Delete(lFile)
             IO.File.Delete(lInvio.GetPercorsoFileLog(lFile))
         End Try

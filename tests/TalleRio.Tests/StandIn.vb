@@ -69,6 +69,35 @@ Public Class StandIn
         Loop
     End Function
 
+    ''' <summary>
+    ''' Runs pCorpo with the program pointed at a services stand-in started for it, as customer pCodiceCliente whose only
+    ''' service is pServizio; then puts back the version settings, the studio and the services catalogue, and stops the
+    ''' stand-in. pCorpo gets the stand-in (its CartellaDati holds what it recorded).
+    ''' </summary>
+    Public Shared Sub ConCentroServizi(pCodiceCliente As String, pServizio As CCatalogo, pCorpo As Action(Of StandIn))
+        Dim vConfigurazione As CConfigurazioneVersione = gConfigurazioneVersione
+        Dim vStudio As CAnagraficaStudio = MainInstaller.AnagraficaStudio
+        Dim vIndirizzo As String = ""
+        gConfigurazioneVersione = New CConfigurazioneVersione
+        MainGestoreServizi.ServerTest = False
+        MainGestoreServizi.ResetServizi()
+        Dim vServer As StandIn = AvviaServiziServer(vIndirizzo)
+        Try
+            gConfigurazioneVersione.File.URL_Servizi = vIndirizzo
+            MainInstaller.AnagraficaStudio = New CAnagraficaStudio With {.CodiceCliente = pCodiceCliente, .CodiceControlloOnline = "prova"}
+            Dim vServizi As New CPerCollection(GetType(CCatalogo))
+            vServizi.AggiungiNuovo(pServizio)
+            MainDB.CollezioniGlobali("ServiziGeCo") = vServizi
+            pCorpo(vServer)
+        Finally
+            MainDB.CollezioniGlobali.Remove("ServiziGeCo")
+            gConfigurazioneVersione = vConfigurazione
+            MainInstaller.AnagraficaStudio = vStudio
+            MainGestoreServizi.ResetServizi()
+            vServer.Dispose()
+        End Try
+    End Sub
+
     Friend Shared Function CartellaRadice() As String
         Dim vCartella As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do While vCartella IsNot Nothing AndAlso Not File.Exists(Path.Combine(vCartella.FullName, "TalleRio.sln"))
