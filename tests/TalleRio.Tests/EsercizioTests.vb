@@ -229,6 +229,16 @@ Public Class EsercizioTests
     End Sub
 
     ''' <summary>A saved ordinary group of instalments of the year: two of 50%, split from the budget.</summary>
+    ''' <summary>The slip printed for pRata of pQuota in pGruppo, with the code pCodice, saved.</summary>
+    Private Shared Function NuovoBollettino(c As Condominio, pGruppo As CGruppoRate, pQuota As CQuotaPersona, pRata As CRata, pCodice As String) As CBarCodeRata
+        Dim lBollettino As New CBarCodeRata
+        lBollettino.GestoreDb = MainDB
+        lBollettino.Inizializza(pQuota.LinkAnagrafica, c.Esercizio.LinkCondominio, pRata.Importo, New Date(2026, 3, 20), Now, Nothing, Nothing, pCodice, pRata.Data, "Rata 1")
+        CType(lBollettino.Dettagli.AggiungiNuovo(), CBarCodeRata_Dettaglio).Inizializza(pGruppo, pQuota, pRata.Importo, pRata.Codice, pRata.Data, "Rata 1", pRata)
+        Salva(lBollettino)
+        Return lBollettino
+    End Function
+
     Private Shared Function NuovoGruppoRate(c As Condominio, pPrima As Date, pSeconda As Date) As CGruppoRate
         Dim lGruppo As New CGruppoRate
         lGruppo.GestoreDb = MainDB
@@ -412,12 +422,7 @@ Public Class EsercizioTests
         Dim lGruppo As CGruppoRate = NuovoGruppoRate(c, New Date(2026, 4, 1), New Date(2026, 10, 1))
         Dim lRata As CRata = lGruppo.GetRate(False).Cast(Of CRata).First(Function(r) r.LinkGruppoRate_QuotaPersona.LinkQuotaPersona.Id = c.Rossi.Id AndAlso r.Numero = 1)
         ' The slip printed for Rossi's first instalment (360.00), with its code.
-        Dim lBollettino As New CBarCodeRata
-        lBollettino.GestoreDb = MainDB
-        lBollettino.Inizializza(c.Rossi.LinkAnagrafica, c.Esercizio.LinkCondominio, lRata.Importo, New Date(2026, 3, 20), Now, Nothing, Nothing, "8863000001", lRata.Data, "Rata 1")
-        Dim lRiga As CBarCodeRata_Dettaglio = lBollettino.Dettagli.AggiungiNuovo()
-        lRiga.Inizializza(lGruppo, c.Rossi, lRata.Importo, lRata.Codice, lRata.Data, "Rata 1", lRata)
-        Salva(lBollettino)
+        Dim lBollettino As CBarCodeRata = NuovoBollettino(c, lGruppo, c.Rossi, lRata, "8863000001")
 
         ' Contabilità > Incasso rate da codice a barre: the code read finds the slip; the collection books what is due.
         Dim lIncasso As New CIncassoRateBarcode With {.BarCode = "8863000001"}
@@ -447,11 +452,7 @@ Public Class EsercizioTests
         Dim c As Condominio = NuovoCondominio("B65", 2026, 1200)
         Dim lGruppo As CGruppoRate = NuovoGruppoRate(c, New Date(2026, 4, 1), New Date(2026, 10, 1))
         Dim lRata As CRata = lGruppo.GetRate(False).Cast(Of CRata).First(Function(r) r.LinkGruppoRate_QuotaPersona.LinkQuotaPersona.Id = c.Rossi.Id AndAlso r.Numero = 1)
-        Dim lBollettino As New CBarCodeRata
-        lBollettino.GestoreDb = MainDB
-        lBollettino.Inizializza(c.Rossi.LinkAnagrafica, c.Esercizio.LinkCondominio, lRata.Importo, New Date(2026, 3, 20), Now, Nothing, Nothing, "8865000001", lRata.Data, "Rata 1")
-        CType(lBollettino.Dettagli.AggiungiNuovo(), CBarCodeRata_Dettaglio).Inizializza(lGruppo, c.Rossi, lRata.Importo, lRata.Codice, lRata.Data, "Rata 1", lRata)
-        Salva(lBollettino)
+        NuovoBollettino(c, lGruppo, c.Rossi, lRata, "8865000001")
 
         ' Incasso rate con codice a barre asking the amount: 400.00 typed in frmChiediImporto against 360.00 due gives
         ' the warning; answered No nothing is booked, answered Yes the 400.00 are booked.
@@ -592,11 +593,7 @@ Public Class EsercizioTests
         Dim c As Condominio = NuovoCondominio("B69", 2026, 1200)
         Dim lGruppo As CGruppoRate = NuovoGruppoRate(c, New Date(2026, 4, 1), New Date(2026, 10, 1))
         Dim lRata As CRata = lGruppo.GetRate(False).Cast(Of CRata).First(Function(r) r.LinkGruppoRate_QuotaPersona.LinkQuotaPersona.Id = c.Bianchi.Id AndAlso r.Numero = 1)
-        Dim lBollettino As New CBarCodeRata
-        lBollettino.GestoreDb = MainDB
-        lBollettino.Inizializza(c.Bianchi.LinkAnagrafica, c.Esercizio.LinkCondominio, lRata.Importo, New Date(2026, 3, 20), Now, Nothing, Nothing, "8869000001", lRata.Data, "Rata 1")
-        CType(lBollettino.Dettagli.AggiungiNuovo(), CBarCodeRata_Dettaglio).Inizializza(lGruppo, c.Bianchi, lRata.Importo, lRata.Codice, lRata.Data, "Rata 1", lRata)
-        Salva(lBollettino)
+        NuovoBollettino(c, lGruppo, c.Bianchi, lRata, "8869000001")
 
         ' Contabilità > Incasso rate con codice a barre: the code typed (or scanned) and Enter, the focus still in the box.
         Dim lForm As frmIncassoRateBarcode = CType(MainController.CreaForm(New CIncassoRateBarcode, vModale:=False), frmIncassoRateBarcode)
