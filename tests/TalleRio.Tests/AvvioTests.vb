@@ -4,7 +4,10 @@ Imports System.IO
 ''' The program as a user starts it: TalleRio.exe (My.Application opening frmMain) run with mono from a copy of its
 ''' build folder, on the test display, against the services stand-in; frmMain's title tells what the start-up chain
 ''' reached (archive, licence state, logged-in user). Started by the launcher's stand-in, its call-in message opens the
-''' person's form.
+''' person's form. Each copy runs with a home of its own (an empty Mono registry: a machine where the program never
+''' ran), so its first start goes as frmMain.3.vb has it: the server's postgres password is changed, written into the
+''' copy's ini and a restart asked for; the test answers, starts the program again, and at the end gives the server the
+''' tests' password back.
 ''' </summary>
 <Collection("Archivio")>
 Public Class AvvioTests
@@ -43,15 +46,64 @@ Public Class AvvioTests
         Loop
     End Function
 
-    ''' <summary>Ends every program started from the copy, and removes it.</summary>
+    ''' <summary>Starts the copy's program with mono, with the copy's folder casa as its home (its Mono registry).</summary>
+    Private Shared Function AvviaProgramma(pCopia As String) As Process
+        Dim lAvvio As New ProcessStartInfo("mono", """" & Path.Combine(pCopia, "TalleRio.exe") & """")
+        lAvvio.UseShellExecute = False
+        lAvvio.WorkingDirectory = pCopia
+        lAvvio.EnvironmentVariables("MONO_IOMAP") = "all"
+        lAvvio.EnvironmentVariables("HOME") = Directory.CreateDirectory(Path.Combine(pCopia, "casa")).FullName
+        Return Process.Start(lAvvio)
+    End Function
+
+    ''' <summary>
+    ''' The first start on a new archive as a user goes through it: the program writes a new postgres password into the
+    ''' copy's ini and asks for a restart; its OK is clicked and the program ends.
+    ''' </summary>
+    Private Shared Sub PrimoAvvio(pCopia As String)
+        Using lProgramma As Process = AvviaProgramma(pCopia)
+            Assert.True(AttendiFinestre("^OK$", 180).Count = 1, "Riavvio non chiesto: " & String.Join(" | ", AttendiFinestre(".", 0)))
+            Using lClic As Process = Process.Start("xdotool", "search --name ""^OK$"" mousemove --window %1 5 5 click 1")
+                lClic.WaitForExit()
+            End Using
+            Assert.True(lProgramma.WaitForExit(60000), "Il programma non si chiude dopo il messaggio")
+        End Using
+        Assert.DoesNotContain("DB_Password=""postgres""", File.ReadAllText(Path.Combine(pCopia, "MSInfoXMLIni.xml")))
+    End Sub
+
+    ''' <summary>
+    ''' Ends every program started from the copy; gives the server's postgres user the tests' password back, connecting
+    ''' with the one the program wrote into the copy's ini (when it changed it); and removes the copy.
+    ''' </summary>
     Private Shared Sub ChiudiProgramma(pCopia As String)
         Using lKill As Process = Process.Start("pkill", "-f """ & pCopia & """")
             lKill.WaitForExit()
         End Using
         Threading.Thread.Sleep(500)
         Try
-            Directory.Delete(pCopia, True)
-        Catch ex As IOException
+            Dim lIni As New Xml.XmlDocument
+            lIni.Load(Path.Combine(pCopia, "MSInfoXMLIni.xml"))
+            Dim lPassword As String = lIni.DocumentElement.GetAttribute("DB_Password")
+            If lPassword <> ArchivioDiProva.PasswordPostgres Then
+                Dim lServer As New CGestoreDB
+                lServer.DbPath = lIni.DocumentElement.GetAttribute("DB_Server")
+                lServer.DBPort = lIni.DocumentElement.GetAttribute("DB_Porta")
+                lServer.DBName = "postgres"
+                lServer.DBNomeUtenteDB = "postgres"
+                lServer.DBPasswordUtente = lPassword
+                Try
+                    lServer.EseguiNonQuery(lServer.LeggiDaSqlConParametri("SELECT format('ALTER USER postgres PASSWORD %L', @p0)", ArchivioDiProva.PasswordPostgres))
+                Catch ex As Npgsql.PostgresException When ex.SqlState = "28P01"
+                    ' The server no longer has the program's password (set back meanwhile): nothing to give back.
+                Finally
+                    lServer.Close()
+                End Try
+            End If
+        Finally
+            Try
+                Directory.Delete(pCopia, True)
+            Catch ex As IOException
+            End Try
         End Try
     End Sub
 
@@ -62,11 +114,8 @@ Public Class AvvioTests
         Using lServizi As StandIn = StandIn.AvviaServiziServer(lIndirizzo)
             Dim lCopia As String = CopiaProgramma(lArchivio, lIndirizzo)
             Try
-                Dim lAvvio As New ProcessStartInfo("mono", """" & Path.Combine(lCopia, "TalleRio.exe") & """")
-                lAvvio.UseShellExecute = False
-                lAvvio.WorkingDirectory = lCopia
-                lAvvio.EnvironmentVariables("MONO_IOMAP") = "all"
-                Process.Start(lAvvio).Dispose()
+                PrimoAvvio(lCopia)
+                AvviaProgramma(lCopia).Dispose()
 
                 Dim lTitoli = AttendiFinestre("Licenza DEMO", 180)
                 Assert.True(lTitoli.Count = 1, "frmMain non raggiunta: " & String.Join(" | ", AttendiFinestre(".", 0)))
@@ -87,7 +136,8 @@ Public Class AvvioTests
         Using lServizi As StandIn = StandIn.AvviaServiziServer(lIndirizzo)
             Dim lCopia As String = CopiaProgramma(lArchivio, lIndirizzo)
             Try
-                Using lLauncher As New StandIn("Launcher", "--avvia """ & Path.Combine(lCopia, "TalleRio.exe") & """ --apri 1 --dopo 20")
+                PrimoAvvio(lCopia)
+                Using lLauncher As New StandIn("Launcher", "--avvia """ & Path.Combine(lCopia, "TalleRio.exe") & """ --apri 1 --dopo 20", Path.Combine(lCopia, "casa"))
                     Assert.Single(AttendiFinestre("Licenza DEMO", 180))
                     Dim lSchede = AttendiFinestre("SCHEDA STUDIO DEMO", 60)
                     Assert.True(lSchede.Count > 0, "Scheda non aperta; launcher: " & lLauncher.Uscita)

@@ -12,7 +12,8 @@ Public Class StandIn
     Public ReadOnly Processo As Process
     Public ReadOnly CartellaDati As String
 
-    Public Sub New(pNomeStub As String, pArgomenti As String)
+    ''' <summary>Starts stubs/pNomeStub with mono; with pCasa as the home of it and of what it starts, when given.</summary>
+    Public Sub New(pNomeStub As String, pArgomenti As String, Optional pCasa As String = Nothing)
         Dim vEseguibile As String = Path.Combine(CartellaRadice(), "stubs", pNomeStub, "bin", "Debug", "net48", pNomeStub & ".exe")
         If Not File.Exists(vEseguibile) Then Throw New FileNotFoundException("Stand-in non compilato (dotnet build TalleRio.sln)", vEseguibile)
         CartellaDati = Path.Combine(Path.GetTempPath(), "tallerio-test-" & Guid.NewGuid.ToString("N"))
@@ -22,6 +23,7 @@ Public Class StandIn
         vInfo.RedirectStandardInput = True
         vInfo.RedirectStandardOutput = True
         vInfo.WorkingDirectory = CartellaDati
+        If pCasa IsNot Nothing Then vInfo.EnvironmentVariables("HOME") = pCasa
         Processo = Process.Start(vInfo)
         AddHandler Processo.OutputDataReceived, AddressOf RigaRicevuta
         Processo.BeginOutputReadLine()
