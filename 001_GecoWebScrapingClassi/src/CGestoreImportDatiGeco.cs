@@ -700,6 +700,7 @@ namespace GecoWebScraping.Classi
                 if (!esitoOperazione.IsOk)
                     return esitoOperazione;
                 string testoFileCLPC = esitoLetturaFile.datoAggiuntivo;
+                _listaCondomini = new List<CCondominio>();
 
                 // Splitting only on Environment.NewLine means a file with bare LF endings is read
                 // as a single line.
@@ -1077,15 +1078,14 @@ namespace GecoWebScraping.Classi
                         .Where(x => x.sezione.Equals(item.sezione) && x.foglio.Equals(item.foglio) && x.particella.Equals(item.particella) && x.est_particella.Equals(item.est_particella) && x.sub.Equals(item.sub) && x.ruolo.Equals(item.ruolo))
                         .ToList();
 
-                    // Share of the whole condominium's expense held by this cadastral unit and
-                    // role, in thousandths: e.g. 250 out of a total of 1000 gives 250 millesimi.
+                    // Share of the whole condominium's expense held by this cadastral unit (all
+                    // its roles), in thousandths: e.g. 250 out of a total of 1000 gives 250 millesimi.
                     // totImportoSpese is above zero here, since this group's total is positive and
                     // every amount parsed through TryParse is added in.
-                    decimal millesimiDellaMaggioreProprietà = item.totale_spesa_ui / totImportoSpese * 1000;
+                    decimal millesimiDellaMaggioreProprietà = totaliPerUI.Where(x => x.sezione == item.sezione && x.foglio == item.foglio && x.particella == item.particella && x.est_particella == item.est_particella && x.sub == item.sub).Sum(x => x.totale_spesa_ui) / totImportoSpese * 1000;
 
-                    // Only the first unit matching the coordinates receives mill_pr. The role is
-                    // not part of this match, so when one cadastral unit has both PR and IN
-                    // groups, the value written last wins.
+                    // Only the first unit matching the coordinates receives mill_pr: the unit's
+                    // share over all its roles (PR and IN groups write the same value).
                     MettiMillesimiProprietaInListesAMillesimi(item.sezione, item.foglio, item.particella, item.est_particella, item.sub, millesimiDellaMaggioreProprietà);
 
                     decimal totalePerCheck = 0;
@@ -1151,12 +1151,8 @@ namespace GecoWebScraping.Classi
             {
                 decimal differenzaDaDistibuire = pValoreTotale - differenzaTotale;
 
-                for (int i = 0; i < listaCorretti.Count; i++)
-                {
-                    // Aggiustiamo in proporzione
-                    listaCorretti[i] += differenzaDaDistibuire * (listaCorretti[i] / differenzaTotale);
-                    listaCorretti[i] = decimal.Round(listaCorretti[i], 2); // Arrotondiamo nuovamente
-                }
+                // La differenza (pochi centesimi) va tutta al valore maggiore
+                listaCorretti[listaCorretti.IndexOf(listaCorretti.Max())] += differenzaDaDistibuire;
             }
             return listaCorretti;
         }
