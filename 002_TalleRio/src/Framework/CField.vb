@@ -361,6 +361,9 @@ Public Class CField
             v = CType(Editor, DateTimePicker).Value
         ElseIf TypeOf Editor Is NumericUpDown Then
             v = CType(Editor, NumericUpDown).Value
+        ElseIf TypeOf Editor Is MSDateTimePicker Then
+            ' Its Text is always empty: the date is its Value ("" when none is written).
+            v = CType(Editor, MSDateTimePicker).Value
         ElseIf TypeOf Editor Is ComboBox AndAlso CType(Editor, ComboBox).SelectedItem IsNot Nothing AndAlso TypeOf CType(Editor, ComboBox).SelectedItem Is CPerElement Then
             v = CType(CType(Editor, ComboBox).SelectedItem, CPerElement).Id
         ElseIf TypeOf Editor Is Control Then
@@ -419,6 +422,8 @@ Public Class CField
                 If AsDateTime <> Date.MinValue Then CType(Editor, DateTimePicker).Value = AsDateTime
             ElseIf TypeOf Editor Is NumericUpDown Then
                 CType(Editor, NumericUpDown).Value = AsCurrency
+            ElseIf TypeOf Editor Is MSDateTimePicker Then
+                CType(Editor, MSDateTimePicker).Value = AsDateTime
             ElseIf TypeOf Editor Is ComboBox AndAlso Linker Then
                 ' A link chosen in a combo of elements: the element with the Id is selected.
                 FunzioniEStampeBralaTix.MainController.SelezionaIdInCombo(AsInteger, CType(Editor, ComboBox))
