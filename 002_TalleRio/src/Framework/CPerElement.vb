@@ -487,7 +487,7 @@ Public Class CPerElement
                                      State = PerState.psModifica OrElse State = PerState.psInserimento OrElse State = PerState.psEditing
         Dim vFigliDaScrivere As Boolean = vAncheFigli AndAlso fElencoDettagli IsNot Nothing AndAlso fElencoDettagli.CiSonoModifiche()
         If Not vDaScrivere AndAlso Not vFigliDaScrivere Then Return SqlRisultato.srOk
-        If vDaScrivere AndAlso Not CheckDati(False, vSender) Then Return SqlRisultato.srValidazioneFallita
+        If vDaScrivere AndAlso Not fDatiVerificati AndAlso Not CheckDati(False, vSender) Then Return SqlRisultato.srValidazioneFallita
 
         Dim vTrans As Integer = 0
         Dim vNuovo As Boolean = False
@@ -676,12 +676,18 @@ Public Class CPerElement
     ''' <summary>
     ''' Verifica i valori dei controlli dei campi (tipo e lunghezza) e poi VerificaElemento. I valori
     ''' sono già nei campi (gli editor li scrivono a ogni modifica): qui non si copiano, così un valore
-    ''' dato dal codice (un numero assegnato, l'esercizio chiuso) non torna quello del controllo.
+    ''' dato dal codice (un numero assegnato, l'esercizio chiuso) non torna quello del controllo. Solo
+    ''' un campo di testo vuoto prende il testo che il codice ha messo nel suo controllo durante la
+    ''' verifica (CAnagraficaBase: la ragione sociale "Cognome Nome"). Una classe che scrive il proprio
+    ''' CheckDati vi chiama VerificaElemento da sé, come fanno tutte quelle del programma: qui no, così
+    ''' le sue domande si fanno una volta sola.
     ''' </summary>
     Friend Overridable Function CheckDati(vFermaSuErrore As Boolean, vSender As Object) As Boolean
         For Each vCampo As CPerField In fElencoCampi
-            If vCampo.Editor IsNot Nothing AndAlso Not vCampo.CheckDato(False, vFermaSuErrore) Then Return False
+            If vCampo.Editor IsNot Nothing AndAlso Not vCampo.CheckDato(vCampo.IsStringField AndAlso Not vCampo.Linker AndAlso vCampo.AsString = "", vFermaSuErrore) Then Return False
         Next
+        If Me.GetType.GetMethod("CheckDati", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing,
+                                {GetType(Boolean), GetType(Object)}, Nothing).DeclaringType IsNot GetType(CPerElement) Then Return True
         Return VerificaElemento(vSender)
     End Function
 
@@ -898,11 +904,20 @@ Public Class CPerElement
         Return RichiamaModificaModale(vSender, CObj(vCallerObject))
     End Function
 
-    ''' <summary>Il salvataggio dall'editor: verifica e salva; True se riuscito.</summary>
+    ''' <summary>True mentre salva scrive l'elemento appena verificato: Persisti non lo verifica di nuovo.</summary>
+    Private fDatiVerificati As Boolean
+
+    ''' <summary>Il salvataggio dall'editor: verifica l'elemento (una volta, con sé stesso come mittente) e salva; True se riuscito.</summary>
     Public Overridable Function salva(vControlloChiamante As Object, vCaller As Object, vMascheraInChiusura As Form, vParent As Object, vFormChiamante As Form,
                                       e As FormClosingEventArgs) As Boolean
-        If Not CheckDati(True, vCaller) Then Return False
-        Dim vRis As SqlRisultato = Persisti(True, True, False, vCaller)
+        If Not CheckDati(True, Me) Then Return False
+        Dim vRis As SqlRisultato
+        fDatiVerificati = True
+        Try
+            vRis = Persisti(True, True, False, vCaller)
+        Finally
+            fDatiVerificati = False
+        End Try
         If vRis <> SqlRisultato.srOk Then
             If vRis = SqlRisultato.srErroreGenerico Then
                 MessageBox.Show("Salvataggio non riuscito: " & GestoreDb.UltimoMessaggioErrore, If(NomeSingolo, ""), MessageBoxButtons.OK, MessageBoxIcon.Error)
