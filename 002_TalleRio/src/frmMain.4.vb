@@ -22,7 +22,7 @@ Partial Public Class frmMain
 	Private Sub MostraContatori()
         Dim lRiferimento As New CPerCollection(True, Nothing, MainDB)
         lRiferimento.CaricaElementi(GetType(CContatore_Lettura), "Elenco contatori", False, TipoCaricamentoFigli.Delegato)
-        ' The condition id = 0 limits the first load of the meter list to records with id 0.
+        ' "FiltroInutile" (id = 0) is a placeholder: it does not enter the query, so the list shows every reading.
         lRiferimento.ListaCondizioni.AggiungiFiltro("", "id", " = ", "0", "", True, , , "FiltroInutile")
         Dim lForm As Form = MainController.CreaForm(lRiferimento, Nothing, Me, Application.OpenForms.Item(0))
 	End Sub

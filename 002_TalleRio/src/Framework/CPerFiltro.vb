@@ -41,6 +41,16 @@ Public Class CPerFiltro
         CampoValore = vCampoValore
     End Sub
 
+    ''' <summary>
+    ''' True per il segnaposto "FiltroInutile" che il programma mette in un elenco finché una ricerca non lo sostituisce
+    ''' (frmSceltaAnagrafica lo toglie per nome): resta nell'elenco, dove lo si trova per nome, ma non entra nella query.
+    ''' </summary>
+    Public ReadOnly Property Segnaposto As Boolean
+        Get
+            Return String.Equals(Nome, "FiltroInutile", StringComparison.OrdinalIgnoreCase)
+        End Get
+    End Property
+
     ''' <summary>Il valore come testo SQL.</summary>
     Public Function ValoreSql() As String
         If CampoValore IsNot Nothing Then

@@ -58,6 +58,7 @@ Public Class CPerListaFiltriSql
     Public Function TabelleAggiuntive(vTabellaPrincipale As String) As List(Of String)
         Dim vLista As New List(Of String)
         For Each vFiltro As CPerFiltro In fFiltri
+            If vFiltro.Segnaposto Then Continue For
             If vFiltro.Tabella <> "" AndAlso Not String.Equals(vFiltro.Tabella, vTabellaPrincipale, StringComparison.OrdinalIgnoreCase) AndAlso
                Not vLista.Exists(Function(x) String.Equals(x, vFiltro.Tabella, StringComparison.OrdinalIgnoreCase)) Then
                 vLista.Add(vFiltro.Tabella)
@@ -66,10 +67,11 @@ Public Class CPerListaFiltriSql
         Return vLista
     End Function
 
-    ''' <summary>Le condizioni unite dai loro connettori, senza "WHERE"; "" se non ce ne sono.</summary>
+    ''' <summary>Le condizioni (non i segnaposto) unite dai loro connettori, senza "WHERE"; "" se non ce ne sono.</summary>
     Public Function ToSql(vTabellaPrincipale As String) As String
         Dim vSb As New System.Text.StringBuilder
         For Each vFiltro As CPerFiltro In fFiltri
+            If vFiltro.Segnaposto Then Continue For
             If vSb.Length > 0 Then vSb.Append(" " & vFiltro.Connettore.Trim & " ")
             vSb.Append(vFiltro.ToSql(vTabellaPrincipale))
         Next
