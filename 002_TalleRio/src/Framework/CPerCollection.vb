@@ -20,6 +20,9 @@ Public Class CPerCollection
     Private fAncheFigli As TipoCaricamentoFigli = TipoCaricamentoFigli.Delegato
     Private fCaricamentoInCorso As Boolean
     Private fListaProcedure As CPerProcedureList
+    ''' <summary>Le condizioni che la collezione aveva quando una maschera l'ha mostrata, e quelle della sua ultima lettura.</summary>
+    Private fCondizioniDellaMaschera As List(Of CPerFiltro)
+    Private fCondizioniLette As List(Of CPerFiltro)
 
     Public Property ClasseElementi As Type
     Public Property NomeDescrittivo As String = ""
@@ -140,6 +143,7 @@ Public Class CPerCollection
 
     ''' <summary>Carica la collezione preparata e non ancora caricata (una maschera sta per mostrarla).</summary>
     Friend Sub CaricaSePreparata()
+        If fCondizioniDellaMaschera Is Nothing Then fCondizioniDellaMaschera = ListaCondizioni.ToList()
         If fDaCaricare AndAlso Not fCaricamentoInCorso Then
             fDaCaricare = False
             Carica(True, fAncheFigli)
@@ -402,10 +406,21 @@ Public Class CPerCollection
         Return vSql
     End Function
 
-    ''' <summary>Carica gli elementi dal database con i filtri e gli ordinamenti correnti. srOk (0) se riuscito.</summary>
-    Public Function Carica(Optional p1 As Boolean = True, Optional vAncheFigli As TipoCaricamentoFigli = TipoCaricamentoFigli.Delegato,
+    ''' <summary>
+    ''' Carica gli elementi dal database con i filtri e gli ordinamenti correnti. srOk (0) se riuscito. Con vDaCapo una
+    ''' collezione che una maschera mostra si rilegge da capo: le condizioni aggiunte per la lettura precedente (una ricerca
+    ''' precedente della maschera, come in frmSceltaAnagrafica) si tolgono; restano quelle che aveva quando la maschera l'ha
+    ''' mostrata e quelle aggiunte per questa lettura.
+    ''' </summary>
+    Public Function Carica(Optional vDaCapo As Boolean = True, Optional vAncheFigli As TipoCaricamentoFigli = TipoCaricamentoFigli.Delegato,
                            Optional vGestoreDb As CGestoreDB = Nothing, Optional vGrant As UserGrant = UserGrant.UNKNOWN, Optional p5 As Boolean = False,
                            Optional p6 As Boolean = True) As SqlRisultato
+        If vDaCapo AndAlso fCondizioniDellaMaschera IsNot Nothing AndAlso fCondizioniLette IsNot Nothing Then
+            For Each vFiltro As CPerFiltro In fCondizioniLette.Except(fCondizioniDellaMaschera)
+                ListaCondizioni.Remove(vFiltro)
+            Next
+        End If
+        If fCondizioniDellaMaschera IsNot Nothing Then fCondizioniLette = ListaCondizioni.ToList()
         If vGestoreDb IsNot Nothing Then fGestoreDb = vGestoreDb
         fDaCaricare = False
         If ClasseElementi Is Nothing Then Return SqlRisultato.srNonEseguito
@@ -463,12 +478,12 @@ Public Class CPerCollection
         Return CaricaDaSql(vSql, ClasseElementi, TipoCaricamentoFigli.Delegato)
     End Function
 
-    ''' <summary>Ricarica con l'ultima query.</summary>
+    ''' <summary>Ricarica con l'ultima query (le stesse condizioni, non da capo).</summary>
     Public Overridable Sub Ricarica(Optional vSender As Object = Nothing, Optional p2 As Boolean = False)
         If fUltimoSql IsNot Nothing Then
             CaricaDaSql(fUltimoSql, ClasseElementi, TipoCaricamentoFigli.Delegato)
         Else
-            Carica(True, fAncheFigli)
+            Carica(False, fAncheFigli)
         End If
     End Sub
 
