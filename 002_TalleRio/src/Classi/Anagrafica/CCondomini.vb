@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Modello (senza tabella) della ricerca dei condomini: i criteri (solo attivi, rappresentante fiscale
-''' attuale o dell'anno fiscale, testo contenuto in SysUtils) e le righe trovate (Dettagli, una
+''' attuale o dell'anno fiscale, testo contenuto nel codice, nel nome o in SysUtils) e le righe trovate (Dettagli, una
 ''' CCondomini_Dettaglio per condominio).
 ''' </summary>
 Public Class CCondomini
@@ -58,7 +58,7 @@ Public Class CCondomini
     End Property
 
     ''' <summary>
-    ''' Testo che SysUtils del condominio deve contenere ("" = nessun filtro).
+    ''' Testo che il codice, il nome o SysUtils del condominio deve contenere ("" = nessun filtro).
     ''' </summary>
     Public Property LikeSysutils As String
         Get
@@ -95,7 +95,10 @@ Public Class CCondomini
             End If
         End If
         If LikeSysutils <> "" Then
-            vColl.ListaCondizioni.AggiungiFiltro("", MainDB.SqlLower() & "(SysUtils)", " like ", MainDB.SqlString("%" & LikeSysutils.ToLower & "%"))
+            ' The text is looked for in what the list shows (code and name) as well as in SysUtils.
+            Dim vTesto As String = MainDB.SqlString("%" & LikeSysutils.ToLower & "%")
+            vColl.ListaCondizioni.AggiungiFiltro("", "(" & MainDB.SqlLower() & "(SysUtils) like " & vTesto & " Or " & MainDB.SqlLower() & "(Codice) like " & vTesto &
+                                                 " Or " & MainDB.SqlLower() & "(Nome)", " like ", vTesto & ")")
         End If
         Select Case pTipoOrdinamento
             Case eTipoOrdinamento.eTO_Nome

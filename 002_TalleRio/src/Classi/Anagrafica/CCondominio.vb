@@ -23,7 +23,7 @@ Public Class CCondominio
 
         ElencoCampi.CreaEAggiungiCampo("Codice", PerFieldType.ftString, 20, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Nome", PerFieldType.ftString, 250, False, False, "", Nothing, "", Nothing, "").CampoDescrittivo = True
-        ElencoCampi.CreaEAggiungiCampoLinker("Id_Tipo", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo", 0, True, False, 0, "TipiCondominio", "")
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Tipo", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo", 0, True, False, 0, "TipiDicitura", "")
         ElencoCampi.CreaEAggiungiCampo("CF", PerFieldType.ftString, 40, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("PIva", PerFieldType.ftString, 100, False, True, "", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Data_Costituzione", PerFieldType.ftDateTime, 0, False, True, Nothing, Nothing, "", Nothing, "")

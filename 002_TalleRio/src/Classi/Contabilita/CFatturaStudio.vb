@@ -22,7 +22,7 @@ Public Class CFatturaStudio
             .CreaEAggiungiCampoLinker("Id_Tipo_Fattura", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo documento", 0, True, False, 0, "TipiFattura", Nothing)
             .CreaEAggiungiCampoLinker("Id_Tipo_Pagamento", PerFieldType.ftInteger, GetType(CCatalogo), "Modalità di pagamento", 0, True, False, 0, "TipiPagamento", Nothing)
             .CreaEAggiungiCampoLinker("Id_Conto_Amministratore", PerFieldType.ftInteger, GetType(CPonteAnagraficaConto), "Conto di accredito", 0, True, False, 0, "", Nothing)
-            .CreaEAggiungiCampoLinker("Id_Stato_SDI", PerFieldType.ftInteger, GetType(CCatalogo), "Stato SDI", 0, True, False, 0, "", Nothing)
+            .CreaEAggiungiCampoLinker("Id_Stato_SDI", PerFieldType.ftInteger, GetType(CCatalogo), "Stato SDI", 0, True, False, 0, "SDI_StatoXML", Nothing)
             .CreaEAggiungiCampo("Numero", PerFieldType.ftInteger, 0, False, True, 0, Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Sigla", PerFieldType.ftString, 20, False, True, "", Nothing, "", Nothing, "")
             .CreaEAggiungiCampo("Data", PerFieldType.ftDateTime, 0, False, False, Today.Date, Nothing, "", Nothing, "")
