@@ -16,7 +16,7 @@ Public Class EsercizioTests
 
     ''' <summary>A saved condominium with a year, two units of 600 and 400 millesimi, one owner each, and the chapter of
     ''' the table with one sub-account whose budget is pPreventivo.</summary>
-    Private Class Condominio
+    Friend Class Condominio
         Public Esercizio As CEsercizio
         Public Tabella As CTabellaMillesimale
         Public Capitolo As CCapitolo
@@ -35,7 +35,7 @@ Public Class EsercizioTests
         Return pElemento
     End Function
 
-    Private Shared Function NuovoCondominio(pCodice As String, pAnno As Integer, pPreventivo As Double) As Condominio
+    Friend Shared Function NuovoCondominio(pCodice As String, pAnno As Integer, pPreventivo As Double) As Condominio
         Dim c As New Condominio
         Dim lCondominio As New CCondominio With {.Codice = pCodice, .Nome = "Condominio " & pCodice}
         Salva(lCondominio)
@@ -107,7 +107,7 @@ Public Class EsercizioTests
 
     ''' <summary>Runs pAzione answering pRisposta to each message box or dialog it opens (closing the other windows); the
     ''' texts of the boxes (titles of the windows) are returned.</summary>
-    Private Shared Function ChiudendoIMessaggi(pAzione As Action, Optional pRisposta As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.Cancel) As List(Of String)
+    Friend Shared Function ChiudendoIMessaggi(pAzione As Action, Optional pRisposta As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.Cancel) As List(Of String)
         Dim lTesti As New List(Of String)
         Dim lGiàAperti = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
         Using lTimer As New System.Windows.Forms.Timer With {.Interval = 200}

@@ -188,6 +188,18 @@ Public Class RegistroTests
         Dim lTabellaRiletta = DirectCast(MainDB.CreaECaricaElemento(GetType(CTabellaMillesimale), lTabella.Id, TipoCaricamentoFigli.Immediato), CTabellaMillesimale)
         Assert.Equal({lUI1.Id, lUI2.Id}, lTabellaRiletta.Millesimi.Validi(True).Cast(Of CMillesimiUI).Select(Function(m) m.LinkUI.Id).OrderBy(Function(i) i).ToArray())
         Assert.Equal(500.0, CDbl(MainDB.LeggiDaSqlConParametri("SELECT sum(Millesimi) FROM MillesimiUI WHERE Id_Tabella_Millesimale = @p0", lProprieta.Id)), 6)
+
+        ' Lettura contatori (frmMain): the list of the readings shows it.
+        Using lMain As New frmMain(), lAperta As New System.Windows.Forms.Form With {.ShowInTaskbar = False}
+            lAperta.Show()
+            lMain.LetturaContatoriToolStripMenuItem.PerformClick()
+            Dim lElenco = System.Windows.Forms.Application.OpenForms.OfType(Of frmElencoGenerico).Single(Function(f) f.Text = "Elenco contatori")
+            Try
+                Assert.Contains(lLettura.Id, lElenco.Collezione.Cast(Of CPerElement).Select(Function(l) l.Id))
+            Finally
+                lElenco.Close()
+            End Try
+        End Using
     End Sub
 
     <Fact>
