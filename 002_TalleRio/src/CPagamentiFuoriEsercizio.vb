@@ -153,5 +153,14 @@ Public Class CPagamentiFuoriEsercizio
     lDettagliParent.AggiungiDettagli(0, 0, GetType(CPagamentoFuoriEsercizio), lPerJoins, "Pagamenti", False).AutoCaricamento = False
   End Sub
 
+  ' The window's Cerca runs the query again with the filters written.
+  Friend Overrides Sub DoLoadProcedure(Sender As Object)
+    MyBase.DoLoadProcedure(Sender)
+    Dim lCerca As New CPerProcedura(Me)
+    lCerca.Nome = "Cerca"
+    lCerca.EventManager.OnEvent = Sub(vSender As Object) GetPagamenti(True)
+    CType(Sender, CPerProcedureList).Add(lCerca)
+  End Sub
+
 
 End Class

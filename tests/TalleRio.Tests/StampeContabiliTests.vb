@@ -77,6 +77,11 @@ Public Class StampeContabiliTests
     ''' </summary>
     Private Shared Function StampaDalComando(pElemento As CPerElement, pNome As String) As String
         Dim lProcedura As CPerProcedura = pElemento.ElencoOperazioni.Cast(Of CPerProcedura).Single(Function(p) p.Nome = pNome)
+        Return StampaDa(Sub() lProcedura.Esegui(), pNome)
+    End Function
+
+    ''' <summary>As StampaDalComando, for the print options dialog that pAzione opens (a menu's handler).</summary>
+    Friend Shared Function StampaDa(pAzione As Action, pNome As String) As String
         Dim lGiàAperti = Application.OpenForms.Cast(Of Form).ToList()
         Dim lChiusi As New List(Of String)
         Using lTimer As New Timer With {.Interval = 200}
@@ -88,7 +93,9 @@ Public Class StampeContabiliTests
                                         For Each lForm As Form In If(lMessaggi.Count > 0, lMessaggi, lNuovi)
                                             If lForm.GetType.Name.StartsWith("frmOS_") AndAlso lForm.Tag Is Nothing Then
                                                 lForm.Tag = "OK"
-                                                Dim lOK As Button = CType(lForm.Controls.Find("cmdOK", True)(0), Button)
+                                                ' Its OK button, or the one Enter presses (frmOS_Base's Anteprima).
+                                                Dim lTrovati As Control() = lForm.Controls.Find("cmdOK", True)
+                                                Dim lOK As IButtonControl = If(lTrovati.Length > 0, CType(lTrovati(0), Button), lForm.AcceptButton)
                                                 lForm.BeginInvoke(New Action(Sub()
                                                                                  Try
                                                                                      lOK.PerformClick()
@@ -104,7 +111,7 @@ Public Class StampeContabiliTests
                                         Next
                                     End Sub
             lTimer.Start()
-            lProcedura.Esegui()
+            pAzione()
         End Using
         Dim lViewer As frmCRViewer = Application.OpenForms.OfType(Of frmCRViewer).SingleOrDefault(Function(f) Not lGiàAperti.Contains(f))
         Assert.True(lViewer IsNot Nothing, "Nessuna anteprima: " & String.Join("; ", lChiusi))

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Riepilogo dei dati condominiali: per ogni condominio (solo gli attivi, se scelto) i suoi
-''' esercizi con il periodo.
+''' esercizi con il periodo, il preventivo (Importo1) e il rendiconto (Importo2).
 ''' </summary>
 Public Class frmOS_CI_RiepilogoCondomini
     Inherits frmOS_Base
@@ -32,6 +32,9 @@ Public Class frmOS_CI_RiepilogoCondomini
                 lRiga.Testo3 = lEs.Nome
                 lRiga.Testo4 = FormattaData(lEs.DataInizio, eTipoFormatoData.eTFD_Italiano) & " - " & FormattaData(lEs.DataFine, eTipoFormatoData.eTFD_Italiano)
                 lRiga.Data1 = lEs.DataInizio
+                Dim lPiano As New CPianoDeiConti With {.LinkEsercizio = lEs}
+                lRiga.Importo1 = lPiano.TotalePreventivo()
+                lRiga.Importo2 = lPiano.TotaleConsuntivo()
                 lRiga.PosizioneC1 = lCond.Codice & "_" & FormattaData(lEs.DataInizio, eTipoFormatoData.eTFD_AnnoMeseGiornoNoSimboli)
                 lRighe.Add(lRiga)
             Next

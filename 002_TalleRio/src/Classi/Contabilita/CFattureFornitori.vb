@@ -20,6 +20,7 @@ Public Class CFattureFornitori
             .CreaEAggiungiCampo("Data_Fine", PerFieldType.ftDateTime, 0, False, True, "null")
             .CreaEAggiungiCampo("Ultimo_Pagamento_Data_Operazione", PerFieldType.ftStrBool, 1, False, True, "N")
         End With
+        Me.getCampo("Id_Anagrafica").EventManager.OnControlChange = New CFieldEventManager.ControlChangeEvent(AddressOf Cerca)
     End Sub
 
     Public Property LinkAnagrafica As CAnagrafica
@@ -100,6 +101,20 @@ Public Class CFattureFornitori
         lColl.Carica()
         Return lColl
     End Function
+
+    ''' <summary>The window's Cerca (and a supplier chosen in it): the invoices GetFatture finds, read into the window's list.</summary>
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lCerca As New CPerProcedura(Me)
+        lCerca.Nome = "Cerca"
+        lCerca.EventManager.OnEvent = Sub(vSender As Object) Cerca(vSender)
+        CType(Sender, CPerProcedureList).Add(lCerca)
+    End Sub
+
+    Public Sub Cerca(ByRef vSender As Object)
+        ' Read by the query (not added one by one): an added row would take the supplier of the list's join.
+        ElencoDettagli.TrovaDalNome("Fatture").CaricaDaQuery(GetFatture().CostruisciSql(), False, MainDB, GetType(CFattura))
+    End Sub
 
     ''' <summary>
     ''' The date of the last payment of pFattura's entry: of the operation with

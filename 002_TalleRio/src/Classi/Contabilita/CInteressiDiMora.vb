@@ -3,7 +3,7 @@
 ''' more than GiorniTolleranza days past its date, interest = balance x annual rate / 100 x days
 ''' late / 365 (days counted from the due date plus the grace days), rounded to the cent; only
 ''' amounts of at least ImportoMinimo per person count. AddebitaInteressi charges them as
-''' personal expenses.
+''' personal expenses (the window's Calcola lists them, its Salva charges them).
 ''' </summary>
 Public Class CInteressiDiMora
     Inherits CVirtualElement
@@ -120,7 +120,43 @@ Public Class CInteressiDiMora
                 fDettagli.AggiungiNuovo(lDett, -1, Nothing, True, Nothing, True)
             Next
         Next
+        Dim lElenco As CPerDetails = ElencoDettagli.TrovaDalNome("Interessi")
+        lElenco.Clear()
+        For Each lDett As CInteressiDiMora_Dettaglio In fDettagli
+            lElenco.AggiungiNuovo(lDett, -1, Nothing, True, Nothing, True)
+        Next
     End Sub
+
+    ''' <summary>The window's list: the late instalments with their interest, filled by Calcola.</summary>
+    Public Overrides Sub DoLoadDetails(ByVal vSender As Object)
+        MyBase.DoLoadDetails(vSender)
+        CType(vSender, CPerCollDetails).AggiungiDettagli(0, 0, GetType(CInteressiDiMora_Dettaglio), Nothing, "Interessi", False).AutoCaricamento = False
+    End Sub
+
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lCalcola As New CPerProcedura(Me)
+        lCalcola.Nome = "Calcola"
+        lCalcola.EventManager.OnEvent = Sub(vSender As Object) Calcola()
+        CType(Sender, CPerProcedureList).Add(lCalcola)
+    End Sub
+
+    ''' <summary>Saving the window charges the interest computed with the parameters written, as one entry dated AllaData.</summary>
+    Public Overrides Function salva(vControlloChiamante As Object, vCaller As Object, vMascheraInChiusura As Form, vParent As Object, vFormChiamante As Form,
+                                    e As FormClosingEventArgs) As Boolean
+        Calcola()
+        If Me.GetTotale() = 0 Then
+            MSMsgBox("Nessun interesse di mora da addebitare.", vMascheraInChiusura, MsgBoxStyle.Information)
+            Return False
+        End If
+        Dim lAddebito As CRegistrazioneContabile = AddebitaInteressi(Me.AllaData)
+        If lAddebito.Persisti(True, False) <> SqlRisultato.srOk Then
+            MSMsgBox("Addebito degli interessi non riuscito: " & MainDB.UltimoMessaggioErrore, vMascheraInChiusura, MsgBoxStyle.Exclamation)
+            Return False
+        End If
+        MSMsgBox("Interessi di mora addebitati: " & FormattaValuta(lAddebito.Importo, True) & " (registrazione n. " & lAddebito.Numero & ").", vMascheraInChiusura, MsgBoxStyle.Information)
+        Return True
+    End Function
 
     ''' <summary>The total interest.</summary>
     Public Function GetTotale() As Decimal

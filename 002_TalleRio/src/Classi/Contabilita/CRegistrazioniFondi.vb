@@ -84,6 +84,30 @@ Public Class CRegistrazioniFondi
         fRegistrazioni.CaricaDaQuery(lSql, False, MainDB, GetType(CRegistrazioneContabile))
     End Sub
 
+    ''' <summary>The window's list: the entries found, filled by Cerca.</summary>
+    Public Overrides Sub DoLoadDetails(ByVal vSender As Object)
+        MyBase.DoLoadDetails(vSender)
+        CType(vSender, CPerCollDetails).AggiungiDettagli(0, 0, GetType(CRegistrazioneContabile), Nothing, "Registrazioni", False).AutoCaricamento = False
+    End Sub
+
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lProcedura As New CPerProcedura(Me)
+        lProcedura.Nome = "Cerca"
+        lProcedura.EventManager.OnEvent = AddressOf Cerca
+        CType(Sender, CPerProcedureList).Add(lProcedura)
+    End Sub
+
+    ''' <summary>Reads the entries again with the filters written into the window's list.</summary>
+    Public Sub Cerca(ByVal vSender As Object)
+        Ricarica()
+        Dim lElenco As CPerDetails = ElencoDettagli.TrovaDalNome("Registrazioni")
+        lElenco.Clear()
+        For Each lReg As CRegistrazioneContabile In fRegistrazioni
+            lElenco.AggiungiNuovo(lReg, -1, Nothing, True, Nothing, True)
+        Next
+    End Sub
+
     ''' <summary>The total of the entries found.</summary>
     Public Function GetTotale() As Decimal
         Dim lTotale As Decimal = 0

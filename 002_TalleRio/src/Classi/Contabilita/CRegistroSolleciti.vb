@@ -16,6 +16,8 @@ Public Class CRegistroSolleciti
             .CreaEAggiungiCampo("Alla_Data", PerFieldType.ftDateTime, 0, False, True, Today.Date)
             .CreaEAggiungiCampo("Soglia", PerFieldType.ftCurrency, 0, False, True, 0)
             .CreaEAggiungiCampo("Mostra_Archiviati", PerFieldType.ftStrBool, 1, False, True, "N")
+            .CreaEAggiungiCampoLinker("Id_Tipo_Lettera", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo lettera", 0, True, False, 0, "TipiLettereSollecito")
+            .CreaEAggiungiCampo("Data_Scadenza", PerFieldType.ftDateTime, 0, False, True, "null")
         End With
         fEsercizi = New CPerCollection(GetType(CEsercizio))
     End Sub
@@ -44,6 +46,25 @@ Public Class CRegistroSolleciti
         End Get
         Set(value As Boolean)
             Me.getCampo("Mostra_Archiviati").AsBoolean = value
+        End Set
+    End Property
+
+    ''' <summary>The letter sent and the date by which to pay, recorded by Registra invio.</summary>
+    Public Property LinkTipoLettera As CCatalogo
+        Get
+            Return DirectCast(Me.getCampo("Id_Tipo_Lettera"), CPerLinkField).LinkedElement
+        End Get
+        Set(value As CCatalogo)
+            DirectCast(Me.getCampo("Id_Tipo_Lettera"), CPerLinkField).LinkedElement = value
+        End Set
+    End Property
+
+    Public Property DataScadenza As Date
+        Get
+            Return Me.getCampo("Data_Scadenza").AsDateTime
+        End Get
+        Set(value As Date)
+            Me.getCampo("Data_Scadenza").AsDateTime = value
         End Set
     End Property
 
@@ -99,6 +120,45 @@ Public Class CRegistroSolleciti
         fInviati = Nothing
         Return lInviato
     End Function
+
+    ''' <summary>The window's lists: the people in arrears and the reminders sent, filled by Cerca.</summary>
+    Public Overrides Sub DoLoadDetails(ByVal vSender As Object)
+        MyBase.DoLoadDetails(vSender)
+        CType(vSender, CPerCollDetails).AggiungiDettagli(0, 0, GetType(CMoroso), Nothing, "Morosi", False).AutoCaricamento = False
+        CType(vSender, CPerCollDetails).AggiungiDettagli(0, 0, GetType(CRegistroSolleciti_Inviato), Nothing, "Solleciti inviati", False).AutoCaricamento = False
+    End Sub
+
+    ''' <summary>Cerca reads both lists again; Registra invio records a reminder to each person left in the list of arrears.</summary>
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lCerca As New CPerProcedura(Me)
+        lCerca.Nome = "Cerca"
+        lCerca.EventManager.OnEvent = Sub(vSender As Object) Cerca()
+        CType(Sender, CPerProcedureList).Add(lCerca)
+        Dim lRegistra As New CPerProcedura(Me)
+        lRegistra.Nome = "Registra invio"
+        lRegistra.EventManager.OnEvent = Sub(vSender As Object)
+                                             For Each lMoroso As CMoroso In ElencoDettagli.TrovaDalNome("Morosi").Validi(True)
+                                                 RegistraInvio(lMoroso, Me.LinkTipoLettera, Me.DataScadenza)
+                                             Next
+                                             MostraElenco("Solleciti inviati", Me.Inviati)
+                                         End Sub
+        CType(Sender, CPerProcedureList).Add(lRegistra)
+    End Sub
+
+    Public Sub Cerca()
+        Ricalcola()
+        MostraElenco("Morosi", Me.Morosi)
+        MostraElenco("Solleciti inviati", Me.Inviati)
+    End Sub
+
+    Private Sub MostraElenco(ByVal pNome As String, ByVal pElementi As CPerCollection)
+        Dim lElenco As CPerDetails = ElencoDettagli.TrovaDalNome(pNome)
+        lElenco.Clear()
+        For Each lEl As CPerElement In pElementi
+            lElenco.AggiungiNuovo(lEl, -1, Nothing, True, Nothing, True)
+        Next
+    End Sub
 
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         Return "Registro solleciti al " & FormattaData(Me.AllaData, eTipoFormatoData.eTFD_Italiano)
