@@ -25,7 +25,7 @@ Public Class EsercizioTests
         Public Bianchi As CQuotaPersona
     End Class
 
-    Private Shared Function Salva(pElemento As CPerElement) As CPerElement
+    Friend Shared Function Salva(pElemento As CPerElement) As CPerElement
         pElemento.GestoreDb = MainDB
         Dim lEsito As SqlRisultato
         Dim lMessaggi As List(Of String) = ChiudendoIMessaggi(Sub() lEsito = pElemento.Persisti(True, False))
@@ -97,11 +97,11 @@ Public Class EsercizioTests
         Return c
     End Function
 
-    Private Shared Function QuotaDellUnità(pEsercizio As CEsercizio, pUI As CUnitàImmobiliare) As CQuotaPersona
+    Friend Shared Function QuotaDellUnità(pEsercizio As CEsercizio, pUI As CUnitàImmobiliare) As CQuotaPersona
         Return Assert.Single(pEsercizio.QuotePersona.Validi(True).Cast(Of CQuotaPersona).Where(Function(q) q.LinkUI.Id = pUI.Id))
     End Function
 
-    Private Shared Function TipoRegistrazione(pTipo As eTipoRegistrazioneContabile) As CCatalogo
+    Friend Shared Function TipoRegistrazione(pTipo As eTipoRegistrazioneContabile) As CCatalogo
         Return MainDB.TrovaCollezioneGlobale("TipiRegistrazione").TrovaIlPrimoDalValoreDelCampo("Valore", CStr(CInt(pTipo)))
     End Function
 
@@ -239,7 +239,7 @@ Public Class EsercizioTests
         Return lBollettino
     End Function
 
-    Private Shared Function NuovoGruppoRate(c As Condominio, pPrima As Date, pSeconda As Date) As CGruppoRate
+    Friend Shared Function NuovoGruppoRate(c As Condominio, pPrima As Date, pSeconda As Date) As CGruppoRate
         Dim lGruppo As New CGruppoRate
         lGruppo.GestoreDb = MainDB
         lGruppo.LinkEsercizio = c.Esercizio
@@ -257,7 +257,7 @@ Public Class EsercizioTests
     End Function
 
     ''' <summary>A saved entry of one line of pImporto on the sub-account (an expense) or on the quota (a collection).</summary>
-    Private Shared Function Registra(c As Condominio, pTipo As eTipoRegistrazioneContabile, pData As Date, pImporto As Decimal, Optional pQuota As CQuotaPersona = Nothing) As CRegistrazioneContabile
+    Friend Shared Function Registra(c As Condominio, pTipo As eTipoRegistrazioneContabile, pData As Date, pImporto As Decimal, Optional pQuota As CQuotaPersona = Nothing) As CRegistrazioneContabile
         Dim lReg As New CRegistrazioneContabile With {.LinkEsercizio = c.Esercizio, .LinkTipo = TipoRegistrazione(pTipo), .Data = pData, .Descrizione = pTipo.ToString, .Importo = pImporto}
         lReg.GestoreDb = MainDB
         Dim lRiga As CRegistrazioneContabile_Dettaglio = lReg.Dettagli.AggiungiNuovo()
