@@ -35,11 +35,20 @@ Public Class CGestoreServizi
 
 #Region "Inizializzazione e servizi"
     Public Sub Inizializza()
-        ResetServizi()
+        DimenticaServizi()
+    End Sub
+
+    ''' <summary>
+    ''' Servizi > Resetta stato servizi: clears the stored activation and confirmation codes of every service, then forgets
+    ''' the loaded services; the licence server's answer at the next start records them again.
+    ''' </summary>
+    Public Sub ResetServizi()
+        RevocaConferme(True)
+        DimenticaServizi()
     End Sub
 
     ''' <summary>Forgets the loaded services; they are read again from the archive on next use.</summary>
-    Public Sub ResetServizi()
+    Private Sub DimenticaServizi()
         mServizi = Nothing
         mConnessioneVerificata = False
     End Sub
@@ -335,7 +344,7 @@ Public Class CGestoreServizi
 
     ''' <summary>
     ''' True when the services can be reached: through the launcher, or when the services server answers (checked
-    ''' once, until ResetServizi).
+    ''' once, until the services are forgotten).
     ''' </summary>
     Public Function EsisteConnessioneConServer() As Boolean
         If gLauncherConnesso Then Return True
@@ -415,7 +424,7 @@ Public Class CGestoreServizi
     ''' <summary>Downloads the services again and reloads them.</summary>
     Public Function ScaricaDati() As Boolean
         Dim lOk As Boolean = ScaricaDatiOnline(False)
-        ResetServizi()
+        DimenticaServizi()
         Return lOk
     End Function
 
@@ -455,22 +464,27 @@ Public Class CGestoreServizi
             Case Else
                 RevocaConferme()
         End Select
-        ResetServizi()
+        DimenticaServizi()
         If pMostraLog Then MostraLogStatoServizi(Servizi, TITOLO)
         Return lOk
     End Function
 
-    ''' <summary>Takes back the server's confirmation of every recorded service and workstation.</summary>
-    Private Sub RevocaConferme()
+    ''' <summary>
+    ''' Takes back the server's confirmation of every recorded service and workstation; with pAncheAttivazione their
+    ''' activation codes too.
+    ''' </summary>
+    Private Sub RevocaConferme(Optional pAncheAttivazione As Boolean = False)
         For Each lServizio As CGestoreServizi_Principale In Servizi
             If lServizio.Id = 0 Then Continue For
-            If lServizio.CodiceVerifica <> "" Then
+            If lServizio.CodiceVerifica <> "" OrElse (pAncheAttivazione AndAlso lServizio.CodiceAttivazione <> "") Then
                 lServizio.CodiceVerifica = ""
+                If pAncheAttivazione Then lServizio.CodiceAttivazione = ""
                 lServizio.Persisti(True, False)
             End If
             For Each lDettaglio As CGestoreServizio In lServizio.Dettagli
-                If lDettaglio.CodiceVerifica <> "" Then
+                If lDettaglio.CodiceVerifica <> "" OrElse (pAncheAttivazione AndAlso lDettaglio.CodiceAttivazione <> "") Then
                     lDettaglio.CodiceVerifica = ""
+                    If pAncheAttivazione Then lDettaglio.CodiceAttivazione = ""
                     lDettaglio.Persisti(True, False)
                 End If
             Next

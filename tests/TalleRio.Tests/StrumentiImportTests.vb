@@ -1,0 +1,41 @@
+Imports System.IO
+Imports System.Windows.Forms
+
+''' <summary>
+''' The tools, services and imports of issue 27: the services reset, the update window, the CSV layouts, the handover
+''' import, the paid CSV invoices and the e-invoice enrolment check.
+''' </summary>
+<Collection("Archivio")>
+Public Class StrumentiImportTests
+
+    Private ReadOnly fArchivio As ArchivioDiProva
+
+    Public Sub New(pArchivio As ArchivioDiProva)
+        fArchivio = pArchivio
+    End Sub
+
+    Private Shared Function Conta(pSql As String, ParamArray pValori() As Object) As Integer
+        Return CInt(MainDB.LeggiDaSqlConParametri(pSql, pValori))
+    End Function
+
+    ''' <summary>Servizi > Resetta stato servizi (MainGestoreServizi.ResetServizi): the stored codes of every service go.</summary>
+    <Fact>
+    Public Sub IlResetDeiServiziCancellaICodiciRegistrati()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lServizio As CGestoreServizi_Principale = MainGestoreServizi.GetServizioPrincipale("EFATT")
+        lServizio.CodiceAttivazione = "ATT-PROVA"
+        lServizio.CodiceVerifica = "ATT-PROVA"
+        Assert.Equal(SqlRisultato.srOk, lServizio.Persisti(True, False))
+        Dim lPostazione As CGestoreServizio = lServizio.Dettagli.AggiungiNuovo
+        lPostazione.Codice = "PDL"
+        lPostazione.CodiceAttivazione = "PDL-PROVA"
+        lPostazione.CodiceVerifica = "PDL-PROVA"
+        Assert.Equal(SqlRisultato.srOk, lPostazione.Persisti(True, False))
+        Assert.Equal(2, Conta("SELECT COUNT(*) FROM GestoreServizi WHERE Codice_Attivazione LIKE '%-PROVA'"))
+
+        MainGestoreServizi.ResetServizi()
+
+        Assert.Equal(0, Conta("SELECT COUNT(*) FROM GestoreServizi WHERE COALESCE(Codice_Attivazione, '') <> '' OR COALESCE(Codice_Verifica, '') <> ''"))
+    End Sub
+
+End Class
