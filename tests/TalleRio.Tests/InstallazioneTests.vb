@@ -51,4 +51,21 @@ Public Class InstallazioneTests
         Next
         Assert.Equal("MP19", CType(MainDB.TrovaCollezioneGlobale("TipiPagamento").TrovaIlPrimoDalValoreDelCampo("Valore", "MP19"), CCatalogo).DescrizioneBreve)
     End Sub
+
+    <Fact>
+    Public Sub ICombiDelSessoDelleAssembleeEDelleSchedeLavoroDiUnArchivioNuovoOffronoIloroTipi()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' What each link field's combo offers (its list of choices), on the archive just installed.
+        For Each lCampo As Tuple(Of CPerElement, String) In {Tuple.Create(Of CPerElement, String)(New CAnagrafica, "Id_Sesso"),
+                                                              Tuple.Create(Of CPerElement, String)(New CAssemblea, "Id_Tipo"),
+                                                              Tuple.Create(Of CPerElement, String)(New CVerbale, "Id_Tipo"),
+                                                              Tuple.Create(Of CPerElement, String)(New CVotazioneVerbale, "Id_Tipo"),
+                                                              Tuple.Create(Of CPerElement, String)(New CSchedaLavoro, "Id_Priorita"),
+                                                              Tuple.Create(Of CPerElement, String)(New CSchedaLavoro, "Id_Esito")}
+            Dim lScelte As CPerCollection = CType(lCampo.Item1.getCampo(lCampo.Item2), CPerLinkField).ScegliDaCollection
+            Assert.True(lScelte.Count > 0, lCampo.Item1.GetType.Name & "." & lCampo.Item2)
+        Next
+        ' The sex is read by its value (eSesso) by the tax code and the fiscal forms.
+        Assert.Equal("Femmina", CType(Catalogo_GetCollSesso().TrovaIlPrimoDalValoreDelCampo("Valore", eSesso.Femmina), CCatalogo).Descrizione)
+    End Sub
 End Class

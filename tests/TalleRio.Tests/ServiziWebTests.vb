@@ -850,7 +850,7 @@ Public Class ServiziWebTests
         vPersona.DataNascita = New Date(1980, 1, 1)
         vPersona.LuogoNascita = "ROMA"
         vPersona.ProvinciaNascita = "RM"
-        vPersona.LinkSesso = CatalogoGlobale_Crea("Sesso", "M", "Maschio", True, Nothing, False, False, "1")
+        vPersona.LinkSesso = Catalogo_GetCollSesso().TrovaIlPrimoDalValoreDelCampo("Valore", eSesso.Maschio)
         Assert.Equal(SqlRisultato.srOk, vPersona.Persisti(True, False))
         Dim vRappresentante As New CAmministratore
         vRappresentante.GestoreDb = MainDB

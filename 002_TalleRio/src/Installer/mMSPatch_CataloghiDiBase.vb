@@ -5,7 +5,7 @@
 ''' banks "TipiBanca" = eTipoBanca; accounting entries "TipiRegistrazione" = eTipoRegistrazioneContabile), the courtesy title "Spettabile" ("TipiTitoliOnorifici", Valore "SP"), the agenda
 ''' types (the patches read "TipiAgenda" by Valore before the agenda patch is reached in their list) and the text layout
 ''' of the meeting notice ("TipiImpaginazioneTesto", Valore "CA", read by the patch that adds the default notice
-''' templates) and of the receipts ("TipiImpaginazione", Valore "RC"), the domains that patches add their own sub-domain to, and the unit, person and contact types that the
+''' templates) and of the receipts ("TipiImpaginazione", Valore "RC"), the domains that patches add their own sub-domain to, the unit, person and contact types, a person's sex and the assembly, minutes, vote and work order types that the
 ''' forms read by Valore. A new archive has an empty catalogue, so the installer fills these right after loading the global
 ''' lists; entries already present are kept.
 ''' </summary>
@@ -95,6 +95,20 @@ Partial Public Module mMSPatch
         ' only 1628, 6782 and the late-payment codes.
         For Each lCodice As String In {"1040", "1038", "1019", "1020"}
             If CatalogoGlobale_Crea("CodiciTributoF24", lCodice, lCodice, True, Nothing, True, False, lCodice, "", 0, True) Is Nothing Then lOk = False
+        Next
+        ' A person's sex (eSesso, read by Valore: "1" male, "2" female) for the tax code and the fiscal forms.
+        If Not CreaVociDaEnum("Sesso", GetType(eSesso)) Then lOk = False
+        ' The types of assemblies, minutes and votes and the work orders' priorities and outcomes that their combos offer
+        ' (the outcome "COMPL" is the one a work order gets when it is closed).
+        For Each lVoce As String() In {New String() {"TipiAssemblea", "ORD", "Ordinaria"}, New String() {"TipiAssemblea", "STRA", "Straordinaria"},
+                                       New String() {"TipiVerbali", "ASS", "Verbale di assemblea"}, New String() {"TipiVerbali", "CONS", "Verbale del consiglio di condominio"},
+                                       New String() {"TipiVotazioniVerbale", "SEMPL", "Maggioranza semplice"}, New String() {"TipiVotazioniVerbale", "QUAL", "Maggioranza qualificata"},
+                                       New String() {"TipiVotazioniVerbale", "UNAN", "Unanimità"},
+                                       New String() {CSchedaLavoro.NOME_CATALOGO_PRIORITA, "1", "Alta"}, New String() {CSchedaLavoro.NOME_CATALOGO_PRIORITA, "2", "Media"},
+                                       New String() {CSchedaLavoro.NOME_CATALOGO_PRIORITA, "3", "Bassa"},
+                                       New String() {CSchedaLavoro.NOME_CATALOGO_ESITI, "COMPL", "Completata"}, New String() {CSchedaLavoro.NOME_CATALOGO_ESITI, "ANN", "Annullata"}}
+            If Not CreaDominioCatalogo(lVoce(0)) Then lOk = False
+            If CatalogoGlobale_Crea(lVoce(0), lVoce(1), lVoce(2), True, Nothing, True, False, lVoce(1), "", 0, True) Is Nothing Then lOk = False
         Next
         Return lOk
     End Function
