@@ -576,6 +576,8 @@ Partial Public Class frmMain
 		' The service pack is loaded before MostraServicePack checks the open windows, so the load
 		' happens even when the update window is then refused.
 		vServicePack.Carica(TipoCaricamentoFigli.Delegato, Nothing, Nothing)
+		' The check the menu item names: the newest version on the update site, shown by the window.
+		vServicePack.LeggiVersioneSuSito(True)
 		MostraServicePack(vServicePack)
 	End Sub
 

@@ -38,4 +38,27 @@ Public Class StrumentiImportTests
         Assert.Equal(0, Conta("SELECT COUNT(*) FROM GestoreServizi WHERE COALESCE(Codice_Attivazione, '') <> '' OR COALESCE(Codice_Verifica, '') <> ''"))
     End Sub
 
+    ''' <summary>TalleRio > Verifica aggiornamenti: the window shows the newest version of the update site (the stand-in's packages).</summary>
+    <Fact>
+    Public Sub VerificaAggiornamentiMostraLUltimaVersioneDelSito()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lConfigurazione As CConfigurazioneVersione = gConfigurazioneVersione
+        Dim lIndirizzo As String = ""
+        Using lServer As StandIn = StandIn.AvviaServiziServer(lIndirizzo), lMain As New frmMain()
+            Try
+                gConfigurazioneVersione = New CConfigurazioneVersione
+                gConfigurazioneVersione.File.URL_Aggiornamenti = lIndirizzo
+                Directory.CreateDirectory(Path.Combine(lServer.CartellaDati, "versioni"))
+                File.WriteAllText(Path.Combine(lServer.CartellaDati, "versioni", "TalleRio_9.8.7.zip"), "")
+                Dim lVoce = GetType(frmMain).GetMethod("mnuVerificaAggiornamenti_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+
+                Dim lTesti As List(Of String) = StrumentiTests.RispondiAiDialoghi(DialogResult.Cancel, Sub() lVoce.Invoke(lMain, {lMain, EventArgs.Empty}))
+
+                Assert.Contains("9.8.7", lTesti)
+            Finally
+                gConfigurazioneVersione = lConfigurazione
+            End Try
+        End Using
+    End Sub
+
 End Class

@@ -25,7 +25,7 @@ Public Class StrumentiTests
     ''' Runs pAzione while every modal window it opens is answered with pRisposta; returns the texts those windows
     ''' showed (title, controls, list rows).
     ''' </summary>
-    Private Shared Function RispondiAiDialoghi(pRisposta As DialogResult, pAzione As Action, Optional pFile As String = Nothing) As List(Of String)
+    Friend Shared Function RispondiAiDialoghi(pRisposta As DialogResult, pAzione As Action, Optional pFile As String = Nothing) As List(Of String)
         Dim lTesti As New List(Of String)
         Dim lPrima As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Using lTimer As New Timer With {.Interval = 100}
