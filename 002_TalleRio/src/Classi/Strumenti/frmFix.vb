@@ -2,7 +2,7 @@ Imports System.Xml
 
 ''' <summary>
 ''' The maintenance panel (Ctrl+M): rebuilds the archive's structure from the classes, runs the archive patches
-''' again (optionally also those already run), opens the catalogue, the metadata structure and the exceptions, and
+''' again (optionally also those already run), opens the catalogue and the exceptions, and
 ''' shows the program log of the last days.
 ''' </summary>
 Public Class frmFix
@@ -12,7 +12,6 @@ Public Class frmFix
     Private WithEvents cmdPatch As New Button
     Private chkForzaPatch As New CheckBox
     Private WithEvents cmdCatalogo As New Button
-    Private WithEvents cmdMetadati As New Button
     Private WithEvents cmdEccezioni As New Button
     Private WithEvents cmdLog As New Button
     Private nudGiorniLog As New NumericUpDown
@@ -31,10 +30,9 @@ Public Class frmFix
         cmdPatch.Text = "Esegui patch" : cmdPatch.SetBounds(12, 46, 150, 28)
         chkForzaPatch.Text = "Anche quelle già eseguite" : chkForzaPatch.SetBounds(12, 78, 170, 22)
         cmdCatalogo.Text = "Catalogo" : cmdCatalogo.SetBounds(12, 110, 150, 28)
-        cmdMetadati.Text = "Struttura metadati" : cmdMetadati.SetBounds(12, 144, 150, 28)
-        cmdEccezioni.Text = "Eccezioni" : cmdEccezioni.SetBounds(12, 178, 150, 28)
-        cmdLog.Text = "Log degli ultimi giorni" : cmdLog.SetBounds(12, 212, 150, 28)
-        nudGiorniLog.SetBounds(12, 246, 60, 22) : nudGiorniLog.Minimum = 1 : nudGiorniLog.Maximum = 365 : nudGiorniLog.Value = 7
+        cmdEccezioni.Text = "Eccezioni" : cmdEccezioni.SetBounds(12, 144, 150, 28)
+        cmdLog.Text = "Log degli ultimi giorni" : cmdLog.SetBounds(12, 178, 150, 28)
+        nudGiorniLog.SetBounds(12, 212, 60, 22) : nudGiorniLog.Minimum = 1 : nudGiorniLog.Maximum = 365 : nudGiorniLog.Value = 7
         lblStato.SetBounds(190, 12, 558, 22)
         lblStato.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         lstPatch.SetBounds(190, 38, 558, 200)
@@ -44,7 +42,7 @@ Public Class frmFix
         txtLog.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right Or AnchorStyles.Bottom
         cmdChiudi.Text = "Chiudi" : cmdChiudi.SetBounds(673, 482, 75, 28)
         cmdChiudi.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
-        Controls.AddRange(New Control() {cmdStruttura, cmdPatch, chkForzaPatch, cmdCatalogo, cmdMetadati, cmdEccezioni, cmdLog, nudGiorniLog, lblStato, lstPatch, txtLog, cmdChiudi})
+        Controls.AddRange(New Control() {cmdStruttura, cmdPatch, chkForzaPatch, cmdCatalogo, cmdEccezioni, cmdLog, nudGiorniLog, lblStato, lstPatch, txtLog, cmdChiudi})
         CancelButton = cmdChiudi
     End Sub
 
@@ -73,11 +71,6 @@ Public Class frmFix
         lCatalogo.ListaOrdinamenti.Add("Dominio")
         lCatalogo.Carica()
         MainController.CreaForm(lCatalogo, Nothing, sender, MainController.MainForm)
-    End Sub
-
-    Private Sub cmdMetadati_Click(sender As Object, e As EventArgs) Handles cmdMetadati.Click
-        Dim lForm As New frmStrutturaMetaDati
-        lForm.Show()
     End Sub
 
     Private Sub cmdEccezioni_Click(sender As Object, e As EventArgs) Handles cmdEccezioni.Click
