@@ -61,4 +61,21 @@ Public Class StrumentiImportTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' CSV > Informazioni importazione opens the layouts shipped beside the program: one for each CSV import, with the
+    ''' columns its code reads (people by their names, invoices fields 0-24, condominiums fields 0-7).
+    ''' </summary>
+    <Fact>
+    Public Sub ITracciatiCSVSonoAccantoAlProgrammaConLeColonneCheLeImportazioniLeggono()
+        ' The program's folder of the layouts, beside this test's build.
+        Dim lCartella As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
+                                               MainInstaller.Applicazione_GetPathTracciatiCSV().Substring(MainInstaller.Applicazione_GetPath().Length + 1).Replace("\", "/"))
+        Dim Intestazioni = Function(pNome As String) File.ReadAllLines(Path.Combine(lCartella, pNome))(0).Split(";"c)
+
+        Dim lAnagrafiche() As String = Intestazioni("Anagrafiche.csv")
+        Assert.Equal(lAnagrafiche.Length, CSV_AssociaIntestazioniAnagrafiche(lAnagrafiche).Count)
+        Assert.Equal(25, Intestazioni("Fatture.csv").Length)
+        Assert.Equal(8, Intestazioni("Condomini.csv").Length)
+    End Sub
+
 End Class
