@@ -14,10 +14,6 @@ Public Class StrumentiImportTests
         fArchivio = pArchivio
     End Sub
 
-    Private Shared Function Conta(pSql As String, ParamArray pValori() As Object) As Integer
-        Return CInt(MainDB.LeggiDaSqlConParametri(pSql, pValori))
-    End Function
-
     ''' <summary>Servizi > Resetta stato servizi (MainGestoreServizi.ResetServizi): the stored codes of every service go.</summary>
     <Fact>
     Public Sub IlResetDeiServiziCancellaICodiciRegistrati()
@@ -31,11 +27,11 @@ Public Class StrumentiImportTests
         lPostazione.CodiceAttivazione = "PDL-PROVA"
         lPostazione.CodiceVerifica = "PDL-PROVA"
         Assert.Equal(SqlRisultato.srOk, lPostazione.Persisti(True, False))
-        Assert.Equal(2, Conta("SELECT COUNT(*) FROM GestoreServizi WHERE Codice_Attivazione LIKE '%-PROVA'"))
+        Assert.Equal(2, StrumentiTests.Conta("SELECT COUNT(*) FROM GestoreServizi WHERE Codice_Attivazione LIKE '%-PROVA'"))
 
         MainGestoreServizi.ResetServizi()
 
-        Assert.Equal(0, Conta("SELECT COUNT(*) FROM GestoreServizi WHERE COALESCE(Codice_Attivazione, '') <> '' OR COALESCE(Codice_Verifica, '') <> ''"))
+        Assert.Equal(0, StrumentiTests.Conta("SELECT COUNT(*) FROM GestoreServizi WHERE COALESCE(Codice_Attivazione, '') <> '' OR COALESCE(Codice_Verifica, '') <> ''"))
     End Sub
 
     ''' <summary>TalleRio > Verifica aggiornamenti: the window shows the newest version of the update site (the stand-in's packages).</summary>
@@ -77,5 +73,68 @@ Public Class StrumentiImportTests
         Assert.Equal(25, Intestazioni("Fatture.csv").Length)
         Assert.Equal(8, Intestazioni("Condomini.csv").Length)
     End Sub
+
+    ''' <summary>
+    ''' CSV > Importa fatture, a paid invoice: the cash account that the import gives the condominium is saved with it,
+    ''' so the payment is recorded on it.
+    ''' </summary>
+    <Fact>
+    Public Sub FattureCSV_LaFatturaPagataArrivaColSuoPagamentoInCassa()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCodice As String = StrumentiTests.Unico()
+        Dim lCondominio As CCondominio = StrumentiTests.CondominioConEdificio("FP" & lCodice)
+        lCondominio.LinkRappresentanteFiscale = StrumentiTests.Amministratore()
+        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
+        Dim lFornitore As New CAnagrafica With {.GestoreDb = MainDB, .RagioneSociale = "IDRAULICO " & lCodice, .PartitaIva = StrumentiTests.CodiceFiscaleCondominio(), .Fornitore = True}
+        Assert.Equal(SqlRisultato.srOk, lFornitore.Persisti(True, False))
+        ' Paid on 15/03/2026 (fields 14-15), no account given (field 24): the payment goes to the cash account.
+        Dim lFile As String = StrumentiTests.FileDiProva("fatture.csv",
+            File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CSV", "Tracciati importazione", "Fatture.csv")).TrimEnd() & vbCr &
+            "1;" & lCondominio.CodiceFiscale & ";IDRAULICO " & lCodice & ";;" & lFornitore.PartitaIva & ";10/03/2026;P" & lCodice & ";0;100;0;22;122;0;122;15/03/2026;122;;0;0;;;;;;" & vbCr)
+
+        Dim lTesti As String = String.Join(vbLf, StrumentiTests.RispondiAiDialoghi(DialogResult.OK, Sub() CSV_ImportaFatture(lFile, False, True)))
+
+        Assert.True(lTesti.Contains("Importate 1 fatture su 1"), lTesti)
+        Assert.DoesNotContain("impossibile trovare il conto standard", lTesti)
+        Assert.Equal(1, StrumentiTests.Conta("SELECT COUNT(*) FROM ContiCondominio p JOIN ContiCorrenti c ON c.Id = p.Id_Conto WHERE p.Id_Condominio = @p0", lCondominio.Id))
+        Assert.Equal(1, StrumentiTests.Conta("SELECT COUNT(*) FROM RegistrazioniContabiliPagamenti g JOIN Fatture f ON f.Id_Registrazione_Contabile = g.Id_Registrazione_Contabile " &
+                                             "WHERE f.Numero_Fattura = @p0 AND g.Importo = 122", "P" & lCodice))
+    End Sub
+
+
+    ''' <summary>
+    ''' Fatturazione elettronica > Verifica stato condomini, after its licence and service checks: the enrolment state of
+    ''' each condominium as the portal shows it (one enrolled, one pending), not its telematic address.
+    ''' </summary>
+    <Fact>
+    Public Async Function LoStatoDellAdesioneDeiCondominiSiLeggeDalPortale() As Task
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Using lPortale As New PortaleAdE.CPortale(PortaleAdE.CDatiPortale.Predefiniti())
+            Dim lImpostazioni As CGestoreGeCoWebScaping_Impostazioni = MainGestoreGeCoWebScaping.Impostazioni
+            Dim sPrecedente As String = lImpostazioni.URL_PortaleAdE
+            lImpostazioni.URL_PortaleAdE = lPortale.Indirizzo
+            Try
+                Dim lAmm As New CAmministratore
+                lAmm.MasterGuid = Guid.NewGuid.ToString
+                lAmm.SetId(900003)
+                lAmm.SetADE_Utente("AMMINISTRATORE1")
+                lAmm.SetADE_Password("Password.2025")
+                lAmm.SetADE_PIN("1234567890")
+                Dim lCondomini As New CPerCollection(GetType(CCondominio))
+                For Each lCF As String In {"80012345676", "91234567898"}
+                    lCondomini.AggiungiNuovo(New CCondominio With {.GestoreDb = MainDB, .Nome = "Condominio " & lCF, .CodiceFiscale = lCF})
+                Next
+
+                Dim lLog As List(Of CMessaggio) = Await MainGestoreGeCoWebScaping.VerificaAdesioneCondomini(MainGestoreGeCoWebScaping.InizializzaLogin(lAmm, Nothing), lCondomini, "Prova")
+
+                Dim lTesti As String = String.Join(vbLf, lLog.Select(Function(m) m.Testo))
+                Assert.True(lLog.Any(Function(m) m.Testo.StartsWith("80012345676 - Hai aderito in data 01/02/2024")), lTesti)
+                Assert.True(lLog.Any(Function(m) m.Testo.StartsWith("91234567898 - La richiesta di adesione è in corso di elaborazione")), lTesti)
+                Assert.DoesNotContain("ABC1234", lTesti)
+            Finally
+                lImpostazioni.URL_PortaleAdE = sPrecedente
+            End Try
+        End Using
+    End Function
 
 End Class

@@ -79,7 +79,7 @@ Public Class StrumentiTests
     End Sub
 
     ''' <summary>A tax code of a condominium (eleven digits, the last the check digit) not used before.</summary>
-    Private Shared Function CodiceFiscaleCondominio() As String
+    Friend Shared Function CodiceFiscaleCondominio() As String
         Dim lCifre As String = "9" & (New Random(Guid.NewGuid.GetHashCode)).Next(100000000, 999999999).ToString
         Dim lSomma As Integer = 0
         For i As Integer = 0 To 9
@@ -91,7 +91,7 @@ Public Class StrumentiTests
     End Function
 
     ''' <summary>A person's tax code with random letters for the name and its check letter.</summary>
-    Private Shared Function CodiceFiscalePersona() As String
+    Friend Shared Function CodiceFiscalePersona() As String
         Dim lCaso As New Random(Guid.NewGuid.GetHashCode)
         Dim lCodice As String = ""
         For i As Integer = 1 To 6
@@ -107,12 +107,12 @@ Public Class StrumentiTests
         Return lCodice & ChrW(65 + lSomma Mod 26)
     End Function
 
-    Private Shared Function Unico() As String
+    Friend Shared Function Unico() As String
         Return Guid.NewGuid.ToString("N").Substring(0, 8).ToUpperInvariant
     End Function
 
     ''' <summary>The one administrator of the archive (SelezionaAmministratore takes it without asking).</summary>
-    Private Shared Function Amministratore() As CAmministratore
+    Friend Shared Function Amministratore() As CAmministratore
         Dim lLista As New CPerCollection(True, Nothing, MainDB)
         lLista.CaricaElementi(GetType(CAmministratore), "", False, TipoCaricamentoFigli.Delegato, Nothing, 0, True, True)
         lLista.Carica(True, TipoCaricamentoFigli.Delegato, Nothing, UserGrant.UNKNOWN, False, True)
@@ -124,7 +124,7 @@ Public Class StrumentiTests
         Return lAmm
     End Function
 
-    Private Shared Function NuovoCondominio(pCF As String, pCodice As String) As CCondominio
+    Friend Shared Function NuovoCondominio(pCF As String, pCodice As String) As CCondominio
         Dim lCondominio As New CCondominio
         lCondominio.GestoreDb = MainDB
         lCondominio.Nome = "Condominio " & pCodice
@@ -134,7 +134,7 @@ Public Class StrumentiTests
         Return lCondominio
     End Function
 
-    Private Shared Function Conta(pSql As String, ParamArray pValori() As Object) As Integer
+    Friend Shared Function Conta(pSql As String, ParamArray pValori() As Object) As Integer
         Return CInt(MainDB.LeggiDaSqlConParametri(pSql, pValori))
     End Function
 
@@ -285,7 +285,7 @@ Public Class StrumentiTests
     End Sub
 
     ''' <summary>A file in the test's own temp folder.</summary>
-    Private Shared Function FileDiProva(pNome As String, pTesto As String) As String
+    Friend Shared Function FileDiProva(pNome As String, pTesto As String) As String
         Dim lCartella As String = Path.Combine(Path.GetTempPath(), "importa_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(lCartella)
         Dim lFile As String = Path.Combine(lCartella, pNome)
@@ -308,7 +308,7 @@ Public Class StrumentiTests
     End Function
 
     ''' <summary>A condominium as the PIGC import of condominiums leaves it: one building "_" with the staircase "?".</summary>
-    Private Shared Function CondominioConEdificio(pCodice As String) As CCondominio
+    Friend Shared Function CondominioConEdificio(pCodice As String) As CCondominio
         Dim lCondominio As New CCondominio
         lCondominio.GestoreDb = MainDB
         lCondominio.Nome = "Condominio " & pCodice

@@ -120,11 +120,23 @@ Public Class CPerDetails
 
     Protected Overrides Sub PreparaPersistenzaElemento(vEl As CPerElement)
         ImpostaLegami(vEl, True)
+        ' A new element set on another link of the child (the account added to a condominium with its bridge) is saved
+        ' first, so that the child's row gets its Id and not 0.
+        For Each vCampo As CField In vEl.ElencoCampi
+            Dim vLink As CPerLinkField = TryCast(vCampo, CPerLinkField)
+            If vLink IsNot Nothing AndAlso vLink.SalvaCollegatoNuovo(False, Nothing) <> SqlRisultato.srOk Then
+                Throw New InvalidOperationException("Salvataggio di " & vLink.Descrizione & " fallito: " & GestoreDb.UltimoMessaggioErrore)
+            End If
+        Next
     End Sub
 
-    ''' <summary>Rilegge i figli dal database (nessuno se il padre non è ancora salvato).</summary>
+    ''' <summary>
+    ''' Rilegge i figli dal database: nessuno se il padre non è ancora salvato e il legame ne legge un valore vuoto (il suo Id);
+    ''' un legame su un altro campo già impostato (i conti del condominio di un esercizio nuovo, per Id_Condominio) li legge.
+    ''' </summary>
     Public Overrides Sub Ricarica(Optional vSender As Object = Nothing, Optional p2 As Boolean = False)
-        If ParentElement IsNot Nothing AndAlso ParentElement.Id = 0 AndAlso Not ParentElement.VirtualDB AndAlso ListaJoins IsNot Nothing AndAlso ListaJoins.Count > 0 Then
+        If ParentElement IsNot Nothing AndAlso ParentElement.Id = 0 AndAlso Not ParentElement.VirtualDB AndAlso ListaJoins IsNot Nothing AndAlso ListaJoins.Count > 0 AndAlso
+           ListaJoins.Cast(Of CPerJoin).Any(Function(j) Convert.ToString(j.ValorePadre) = "" OrElse Convert.ToString(j.ValorePadre) = "0") Then
             fElementi.Clear()
             fCaricato = True
             Return

@@ -157,6 +157,12 @@ Public Class CPerLinkField
         End If
     End Sub
 
+    ''' <summary>Salva l'elemento nuovo (Id 0) assegnato al campo, nella transazione in corso: srOk anche se non ce n'è.</summary>
+    Friend Function SalvaCollegatoNuovo(vLog As Boolean, vSender As Object) As SqlRisultato
+        If fLinkedElement Is Nothing OrElse fLinkedElement.Id <> 0 OrElse IsLinkerTestuale OrElse fLinkedElement.VirtualDB OrElse TypeOf fLinkedElement Is CSetDiParametri Then Return SqlRisultato.srOk
+        Return fLinkedElement.Persisti(True, vLog, True, vSender)
+    End Function
+
     ''' <summary>L'elemento già in memoria che il campo collega (il padre di un figlio caricato): lo tiene senza cambiare il valore.</summary>
     Friend Sub ImpostaCollegatoCaricato(vEl As CPerElement)
         If vEl Is Nothing OrElse IsLinkerTestuale OrElse vEl.Id = 0 OrElse vEl.Id <> AsInteger Then Exit Sub

@@ -209,8 +209,37 @@ Public Class CGestoreGeCoWebScaping
     End Sub
 
     Public Async Sub VerificaStatoFatturazioneElettronicaSuSitoADE(pAmministratore As CAmministratore)
-        Await VerificaStatoCondomini(pAmministratore, "STATO FATTURAZIONE ELETTRONICA CONDOMINI", False)
+        Const cTitolo As String = "STATO FATTURAZIONE ELETTRONICA CONDOMINI"
+        Dim vServizio As CGestoreServizi_Principale_Condominiale = MainGestoreServizi.GetServizioPrincipale_Condominiale("ADEFT")
+        Dim vLogin As CGestoreGeCoWebScaping_Login = InizializzaLogin(pAmministratore, vServizio)
+        If Not IsLoginValida(vLogin, , cTitolo) Then Exit Sub
+        Dim vCondomini As CPerCollection = GetCondominiADE(pAmministratore)
+        If Not COLL_IsNotEmpty(vCondomini) Then Exit Sub
+        MostraLog(Await VerificaAdesioneCondomini(vLogin, vCondomini, cTitolo), cTitolo)
     End Sub
+
+    ''' <summary>
+    ''' Lo stato dell'adesione dei condomini al servizio di consultazione delle fatture elettroniche, letto sul portale
+    ''' dalla libreria (OttieniFattureXML in sola verifica, dalle pagine degli incaricati che lo mostrano): aderito, in
+    ''' elaborazione o mancante, una riga per condominio.
+    ''' </summary>
+    Friend Async Function VerificaAdesioneCondomini(pLogin As CGestoreGeCoWebScaping_Login, pCondomini As CPerCollection, pTitolo As String) As Task(Of List(Of CMessaggio))
+        Dim vLog As New List(Of CMessaggio)
+        Dim vSoggetti As New List(Of CSoggettoFiscale)
+        For Each vCondominio As CCondominio In pCondomini
+            vSoggetti.Add(New CSoggettoFiscale With {.cf_piva = vCondominio.CodiceFiscale, .accedi_comeEnum = AccediCome_Enum.Incaricato})
+        Next
+        Try
+            Dim vGestore As New CGestoreFatture(GetSessione(pLogin).Form)
+            Dim vEsito As CEsitoOperazione = Await vGestore.OttieniFattureXML(pLogin.Utente, pLogin.Password, pLogin.PIN, Nothing, Nothing, vSoggetti.Select(Function(s) s.cf_piva).ToList,
+                                                                              New List(Of String), New List(Of String), CancellationToken.None, "", "", False,
+                                                                              pMostraBrowser:=pLogin.SuggerisciMostraBrowser, pVerificaCondomini:=True, pTipologiaUtente:="CAF", pListaSoggettiFiscali:=vSoggetti)
+            AggiornaLogConEsito_Old(vEsito, vLog, pTitolo)
+        Catch ex As Exception
+            vLog.Add(New CMessaggio(My.Resources.Lvw_Errore16, ex.Message, pTitolo, "", False))
+        End Try
+        Return vLog
+    End Function
 
     ''' <summary>
     ''' Chiede sul portale le deleghe (incarichi) dei condomini scelti per l'amministratore scelto.
