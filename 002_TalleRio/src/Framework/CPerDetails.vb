@@ -120,14 +120,6 @@ Public Class CPerDetails
 
     Protected Overrides Sub PreparaPersistenzaElemento(vEl As CPerElement)
         ImpostaLegami(vEl, True)
-        ' A new element set on another link of the child (the account added to a condominium with its bridge) is saved
-        ' first, so that the child's row gets its Id and not 0.
-        For Each vCampo As CField In vEl.ElencoCampi
-            Dim vLink As CPerLinkField = TryCast(vCampo, CPerLinkField)
-            If vLink IsNot Nothing AndAlso vLink.SalvaCollegatoNuovo(False, Nothing) <> SqlRisultato.srOk Then
-                Throw New InvalidOperationException("Salvataggio di " & vLink.Descrizione & " fallito: " & GestoreDb.UltimoMessaggioErrore)
-            End If
-        Next
     End Sub
 
     ''' <summary>

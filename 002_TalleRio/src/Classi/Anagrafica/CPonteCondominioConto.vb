@@ -17,6 +17,17 @@ Public Class CPonteCondominioConto
         ElencoCampi.CreaEAggiungiCampo("Attivo", PerFieldType.ftStrBool, 1, False, True, "S", Nothing, "", Nothing, "")
     End Sub
 
+    ''' <summary>
+    ''' A new account set on the bridge (the cash account that the CSV invoice import adds to the condominium) is saved
+    ''' before the bridge, so that the bridge keeps its Id and not 0.
+    ''' </summary>
+    Public Overloads Overrides Function Persisti(vAncheFigli As Boolean, vLog As Boolean, Optional vNoTrans As Boolean = False, Optional vSender As Object = Nothing,
+                                                 Optional vOptimisticLock As Boolean = False, Optional vRefreshControls As Boolean = True,
+                                                 Optional pCaricaCache As Boolean = True) As SqlRisultato
+        If Valido AndAlso DirectCast(getCampo("Id_Conto"), CPerLinkField).SalvaCollegatoNuovo(vLog, vSender) <> SqlRisultato.srOk Then Return SqlRisultato.srErroreGenerico
+        Return MyBase.Persisti(vAncheFigli, vLog, vNoTrans, vSender, vOptimisticLock, vRefreshControls, pCaricaCache)
+    End Function
+
     Public Property Attivo As Boolean
         Get
             Return getCampo("Attivo").AsBoolean
