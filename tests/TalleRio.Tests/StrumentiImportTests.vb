@@ -137,4 +137,91 @@ Public Class StrumentiImportTests
         End Using
     End Function
 
+
+    Private Const VARIABILE_PASSAGGIO As String = "TALLERIO_PROVA_PASSAGGIO_CONSEGNE"
+
+    ''' <summary>
+    ''' Passaggio di consegne, behind its GECOCAN check: two condominiums exported with a person and their addresses (the
+    ''' studio's own address among them) are imported into a second archive, renumbered and with their own guids. A
+    ''' finished import ends the program (End), so the import runs in a test process of its own, on its own archive
+    ''' (PassaggioDiConsegne_ImportaNelSecondoArchivio).
+    ''' </summary>
+    <Fact>
+    Public Sub IlPassaggioDiConsegneEsportatoSiImportaInUnSecondoArchivio()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lAmm As CAmministratore = StrumentiTests.Amministratore()
+        Dim lCodici As New List(Of String)
+        For Each lNome As String In {"Parco Verde", "Via Roma 1"}
+            Dim lCondominio As New CCondominio With {.GestoreDb = MainDB, .CodiceFiscale = StrumentiTests.CodiceFiscaleCondominio(), .Codice = "PC" & StrumentiTests.Unico(),
+                                                     .Nome = "Condominio " & lNome, .LinkRappresentanteFiscale = lAmm}
+            CType(lCondominio.Indirizzi.AggiungiNuovo(), CIndirizzo).Indirizzo = "Via " & lNome
+            Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, True))
+            lCodici.Add(lCondominio.Codice)
+        Next
+        Dim lPersona As New CAnagrafica With {.GestoreDb = MainDB, .Cognome = "ROSSI", .Nome = "MARIO", .RagioneSociale = "ROSSI MARIO " & lCodici(0), .CodiceFiscale = StrumentiTests.CodiceFiscalePersona()}
+        CType(lPersona.Indirizzi.AggiungiNuovo(), CIndirizzo).Indirizzo = "Via dei Rossi 3"
+        Assert.Equal(SqlRisultato.srOk, lPersona.Persisti(True, True))
+        Dim lStudio As New CIndirizzo With {.GestoreDb = MainDB, .Indirizzo = "Via dello Studio 9"}
+        lStudio.getCampo("Id_Oggetto").AsString = "1-CAnagraficaStudio"
+        Assert.Equal(SqlRisultato.srOk, lStudio.Persisti(True, False))
+
+        ' Export (PassaggioConsegne_ApriEsportazione with every condominium, then the editor's Esporta).
+        Dim lCartella As String = Path.Combine(Path.GetTempPath(), "passaggio_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(lCartella)
+        Dim lFileSQL As String = Path.Combine(lCartella, "PassaggioConsegne.gcpc")
+        Dim lEsporta As New CPassaggioConsegne_Esporta
+        MainDB.PassaggioConsegne = New CPassaggioConsegne With {.Esporta = lEsporta}
+        For Each lCodice As String In lCodici
+            MainDB.PassaggioConsegne.Condomini.AggiungiNuovo(MainDB.CaricaOggettoDaCampoTesto(GetType(CCondominio), "Codice", lCodice, False))
+        Next
+        Dim lZip As String = ""
+        Dim lEsportato As Boolean
+        StrumentiTests.RispondiAiDialoghi(DialogResult.Yes, Sub() lEsportato = lEsporta.Esporta(lZip), lFileSQL)
+        MainDB.PassaggioConsegne = Nothing
+        Assert.True(lEsportato)
+
+        ' Import, in a second test process.
+        Dim lInfo As New ProcessStartInfo("dotnet", "test """ & Path.Combine(StandIn.CartellaRadice(), "tests", "TalleRio.Tests") & """ --no-build -m:1 --filter " &
+                                          "FullyQualifiedName=TalleRio.Tests.StrumentiImportTests.PassaggioDiConsegne_ImportaNelSecondoArchivio")
+        lInfo.UseShellExecute = False
+        lInfo.RedirectStandardOutput = True
+        lInfo.EnvironmentVariables(VARIABILE_PASSAGGIO) = lFileSQL
+        Dim lUscita As String
+        Using lProcesso As Process = Process.Start(lInfo)
+            lUscita = lProcesso.StandardOutput.ReadToEnd()
+            lProcesso.WaitForExit(300000)
+        End Using
+        Dim lEsito As String = Path.Combine(lCartella, "archivio.txt")
+        Assert.True(File.Exists(lEsito), lUscita)
+        Dim lArchivio As String = File.ReadAllText(lEsito).Trim
+        Assert.True(PostgresModelDB().EsisteDatabase(lArchivio), lUscita)
+        Dim lSecondo As New CGestoreDB With {.DbPath = "localhost", .DBPort = "5432", .DBName = lArchivio, .DBNomeUtenteDB = "postgres", .DBPasswordUtente = ArchivioDiProva.PasswordPostgres}
+        Try
+            For Each lNome As String In {"Condominio Parco Verde", "Condominio Via Roma 1"}
+                Assert.Equal(1, CInt(lSecondo.LeggiDaSqlConParametri("SELECT COUNT(*) FROM Condomini c JOIN Indirizzi i ON i.Id_Oggetto = c.Id || '-CCondominio' " &
+                                                                      "WHERE c.Id > 0 AND c.Nome = @p0 AND c.Master_Guid NOT LIKE 'PCTMP%' AND i.Indirizzo = @p1", lNome, lNome.Replace("Condominio", "Via"))))
+            Next
+            Assert.Equal(1, CInt(lSecondo.LeggiDaSqlConParametri("SELECT COUNT(*) FROM Anagrafica a JOIN Indirizzi i ON i.Id_Oggetto = a.Id || '-CAnagrafica' " &
+                                                                  "WHERE a.Id > 0 AND a.Ragione_Sociale = @p0 AND i.Indirizzo = 'Via dei Rossi 3'", lPersona.RagioneSociale)))
+            Assert.Equal(0, CInt(lSecondo.LeggiDaSqlConParametri("SELECT COUNT(*) FROM Condomini WHERE Id < 0")))
+        Finally
+            lSecondo.Close()
+            ArchivioDiProva.EliminaArchivio(lArchivio)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The import half of IlPassaggioDiConsegneEsportatoSiImportaInUnSecondoArchivio, run only in the process it starts
+    ''' (with the data file in VARIABILE_PASSAGGIO): the window's Importa with the administrator chosen and the file picked.
+    ''' </summary>
+    <Fact>
+    Public Sub PassaggioDiConsegne_ImportaNelSecondoArchivio()
+        Dim lFileSQL As String = Environment.GetEnvironmentVariable(VARIABILE_PASSAGGIO)
+        If String.IsNullOrEmpty(lFileSQL) Then Return
+        File.WriteAllText(Path.Combine(Path.GetDirectoryName(lFileSQL), "archivio.txt"), ArchivioDiProva.NOME_ARCHIVIO)
+        MainDB.PassaggioConsegne = New CPassaggioConsegne With {.Importa = New CPassaggioConsegne_Importa With {.LinkAmministratore = StrumentiTests.Amministratore()}}
+        Dim lTesti As List(Of String) = StrumentiTests.RispondiAiDialoghi(DialogResult.OK, Sub() ImportaOggetti(True), lFileSQL)
+        Assert.True(False, "Importazione non conclusa:" & vbLf & String.Join(vbLf, lTesti))
+    End Sub
+
 End Class

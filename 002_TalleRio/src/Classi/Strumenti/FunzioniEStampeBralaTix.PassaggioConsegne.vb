@@ -8,7 +8,7 @@ Partial Public Module FunzioniEStampeBralaTix
     ''' Writes every row that the export in progress (MainDB.PassaggioConsegne.Esporta) lets go as
     ''' "Insert Into Table (Id, ...) VALUES (-id, ...) ;;" (ids negated, master_guid marked as temporary). Every link
     ''' column is recorded as a modified field for the import to rewrite: a link to a row that goes too, to the
-    ''' studio's licence or to an administrator is written negated; a link to a row that stays behind is left empty.
+    ''' studio's licence or to an administrator (by number) is written negated; a link to a row that stays behind is left empty.
     ''' Then the info file and the zip of both; pFile gets the zip. With pUnioneArchivi the administrators go too.
     ''' </summary>
     Public Function EsportaOggetti(pDaPassaggioConsegne As Boolean, ByRef pFile As String, pUnioneArchivi As Boolean) As Boolean
@@ -148,7 +148,9 @@ Partial Public Module FunzioniEStampeBralaTix
                     pTabelleDiClasse.TryGetValue(lLink.ClasseElemento.Name, lTabellaEsterna)
                 End If
                 If lIdEsterno > 0 AndAlso lTabellaEsterna <> "" Then
-                    If pEsportati.IsEsportato(lTabellaEsterna, lIdEsterno) OrElse pTabelleEsterne.Contains(lTabellaEsterna) Then
+                    ' The import rewrites the links to the studio and the administrators with numbers ("set X = id where X < 0"):
+                    ' a text link to them (the studio's own address) stays behind like the row it names.
+                    If pEsportati.IsEsportato(lTabellaEsterna, lIdEsterno) OrElse (pTabelleEsterne.Contains(lTabellaEsterna) AndAlso Not lTestuale) Then
                         pCampiModificati.Aggiungi(New CPassaggioConsegne_CampoModificato With {
                             .IdElemento = lId, .TabellaElemento = pTabella, .IdEsterno = lIdEsterno, .TabellaEsterna = lTabellaEsterna,
                             .Campo = lNome, .IsLinkerTestuale = lTestuale})
