@@ -96,19 +96,26 @@ Partial Public Module mMSPatch
         For Each lCodice As String In {"1040", "1038", "1019", "1020"}
             If CatalogoGlobale_Crea("CodiciTributoF24", lCodice, lCodice, True, Nothing, True, False, lCodice, "", 0, True) Is Nothing Then lOk = False
         Next
-        ' A person's sex (eSesso, read by Valore: "1" male, "2" female) for the tax code and the fiscal forms.
-        If Not CreaVociDaEnum("Sesso", GetType(eSesso)) Then lOk = False
+        ' A person's sex (eSesso, read by Valore: "1" male, "2" female; the combo shows "M" or "F") for the tax code and the
+        ' fiscal forms.
+        If Not CreaDominioCatalogo("Sesso") Then lOk = False
+        For Each lSesso As eSesso In {eSesso.Maschio, eSesso.Femmina}
+            If CatalogoGlobale_Crea("Sesso", lSesso.ToString.Substring(0, 1), lSesso.ToString, True, Nothing, True, False, CStr(CInt(lSesso)), "", 0, True) Is Nothing Then lOk = False
+        Next
         ' The types of assemblies, minutes and votes and the work orders' priorities and outcomes that their combos offer
-        ' (the outcome "COMPL" is the one a work order gets when it is closed).
-        For Each lVoce As String() In {New String() {"TipiAssemblea", "ORD", "Ordinaria"}, New String() {"TipiAssemblea", "STRA", "Straordinaria"},
-                                       New String() {"TipiVerbali", "ASS", "Verbale di assemblea"}, New String() {"TipiVerbali", "CONS", "Verbale del consiglio di condominio"},
-                                       New String() {"TipiVotazioniVerbale", "SEMPL", "Maggioranza semplice"}, New String() {"TipiVotazioniVerbale", "QUAL", "Maggioranza qualificata"},
-                                       New String() {"TipiVotazioniVerbale", "UNAN", "Unanimità"},
-                                       New String() {CSchedaLavoro.NOME_CATALOGO_PRIORITA, "1", "Alta"}, New String() {CSchedaLavoro.NOME_CATALOGO_PRIORITA, "2", "Media"},
-                                       New String() {CSchedaLavoro.NOME_CATALOGO_PRIORITA, "3", "Bassa"},
-                                       New String() {CSchedaLavoro.NOME_CATALOGO_ESITI, "COMPL", "Completata"}, New String() {CSchedaLavoro.NOME_CATALOGO_ESITI, "ANN", "Annullata"}}
+        ' (the outcome "COMPL" is the one a work order gets when it is closed): list, short description, description, value.
+        For Each lVoce As String() In {New String() {"TipiAssemblea", "Ord.", "Ordinaria", "ORD"}, New String() {"TipiAssemblea", "Straord.", "Straordinaria", "STRA"},
+                                       New String() {"TipiVerbali", "Assemblea", "Verbale di assemblea", "ASS"},
+                                       New String() {"TipiVerbali", "Consiglio", "Verbale del consiglio di condominio", "CONS"},
+                                       New String() {"TipiVotazioniVerbale", "Semplice", "Maggioranza semplice", "SEMPL"},
+                                       New String() {"TipiVotazioniVerbale", "Qualificata", "Maggioranza qualificata", "QUAL"},
+                                       New String() {"TipiVotazioniVerbale", "Unanimità", "Unanimità", "UNAN"},
+                                       New String() {CSchedaLavoro.NOME_CATALOGO_PRIORITA, "Alta", "Alta", "1"}, New String() {CSchedaLavoro.NOME_CATALOGO_PRIORITA, "Media", "Media", "2"},
+                                       New String() {CSchedaLavoro.NOME_CATALOGO_PRIORITA, "Bassa", "Bassa", "3"},
+                                       New String() {CSchedaLavoro.NOME_CATALOGO_ESITI, "Completata", "Completata", "COMPL"},
+                                       New String() {CSchedaLavoro.NOME_CATALOGO_ESITI, "Annullata", "Annullata", "ANN"}}
             If Not CreaDominioCatalogo(lVoce(0)) Then lOk = False
-            If CatalogoGlobale_Crea(lVoce(0), lVoce(1), lVoce(2), True, Nothing, True, False, lVoce(1), "", 0, True) Is Nothing Then lOk = False
+            If CatalogoGlobale_Crea(lVoce(0), lVoce(1), lVoce(2), True, Nothing, True, False, lVoce(3), "", 0, True) Is Nothing Then lOk = False
         Next
         Return lOk
     End Function
