@@ -18,16 +18,11 @@ Public Class StrumentiImportTests
     <Fact>
     Public Sub IlResetDeiServiziCancellaICodiciRegistrati()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
-        Dim lServizio As CGestoreServizi_Principale = MainGestoreServizi.GetServizioPrincipale("EFATT")
-        lServizio.CodiceAttivazione = "ATT-PROVA"
-        lServizio.CodiceVerifica = "ATT-PROVA"
-        Assert.Equal(SqlRisultato.srOk, lServizio.Persisti(True, False))
-        Dim lPostazione As CGestoreServizio = lServizio.Dettagli.AggiungiNuovo
-        lPostazione.Codice = "PDL"
-        lPostazione.CodiceAttivazione = "PDL-PROVA"
-        lPostazione.CodiceVerifica = "PDL-PROVA"
-        Assert.Equal(SqlRisultato.srOk, lPostazione.Persisti(True, False))
-        Assert.Equal(2, StrumentiTests.Conta("SELECT COUNT(*) FROM GestoreServizi WHERE Codice_Attivazione LIKE '%-PROVA'"))
+        ' The services read once, then a service and its workstation stored with their codes (as an earlier session left them).
+        Assert.NotNull(MainGestoreServizi.Servizi)
+        Dim lId As Integer = 900000 + New Random().Next(99999)
+        MainDB.EseguiNonQuery("INSERT INTO GestoreServizi (Id, Codice, Codice_Attivazione, Codice_Verifica, Id_Servizio_Principale) VALUES (@p0, 'EFATT', 'ATT-PROVA', 'ATT-PROVA', 0), " &
+                              "(@p1, 'PDL', 'PDL-PROVA', 'PDL-PROVA', @p0)", lId, lId + 1)
 
         MainGestoreServizi.ResetServizi()
 

@@ -39,10 +39,11 @@ Public Class CGestoreServizi
     End Sub
 
     ''' <summary>
-    ''' Servizi > Resetta stato servizi: clears the stored activation and confirmation codes of every service, then forgets
-    ''' the loaded services; the licence server's answer at the next start records them again.
+    ''' Servizi > Resetta stato servizi: clears the stored activation and confirmation codes of every service as the archive
+    ''' holds it, then forgets the loaded services; the licence server's answer at the next start records them again.
     ''' </summary>
     Public Sub ResetServizi()
+        DimenticaServizi()
         RevocaConferme(True)
         DimenticaServizi()
     End Sub
