@@ -124,7 +124,7 @@ Public Class StrumentiTests
         Return lAmm
     End Function
 
-    Friend Shared Function NuovoCondominio(pCF As String, pCodice As String) As CCondominio
+    Private Shared Function NuovoCondominio(pCF As String, pCodice As String) As CCondominio
         Dim lCondominio As New CCondominio
         lCondominio.GestoreDb = MainDB
         lCondominio.Nome = "Condominio " & pCodice
