@@ -122,9 +122,13 @@ Public Class CPerDetails
         ImpostaLegami(vEl, True)
     End Sub
 
-    ''' <summary>Rilegge i figli dal database (nessuno se il padre non è ancora salvato).</summary>
+    ''' <summary>
+    ''' Rilegge i figli dal database: nessuno se il padre non è ancora salvato e il legame ne legge un valore vuoto (il suo Id);
+    ''' un legame su un altro campo già impostato (i conti del condominio di un esercizio nuovo, per Id_Condominio) li legge.
+    ''' </summary>
     Public Overrides Sub Ricarica(Optional vSender As Object = Nothing, Optional p2 As Boolean = False)
-        If ParentElement IsNot Nothing AndAlso ParentElement.Id = 0 AndAlso Not ParentElement.VirtualDB AndAlso ListaJoins IsNot Nothing AndAlso ListaJoins.Count > 0 Then
+        If ParentElement IsNot Nothing AndAlso ParentElement.Id = 0 AndAlso Not ParentElement.VirtualDB AndAlso ListaJoins IsNot Nothing AndAlso ListaJoins.Count > 0 AndAlso
+           ListaJoins.Cast(Of CPerJoin).Any(Function(j) Convert.ToString(j.ValorePadre) = "" OrElse Convert.ToString(j.ValorePadre) = "0") Then
             fElementi.Clear()
             fCaricato = True
             Return
