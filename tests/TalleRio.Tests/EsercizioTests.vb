@@ -16,7 +16,7 @@ Public Class EsercizioTests
 
     ''' <summary>A saved condominium with a year, two units of 600 and 400 millesimi, one owner each, and the chapter of
     ''' the table with one sub-account whose budget is pPreventivo.</summary>
-    Private Class Condominio
+    Friend Class Condominio
         Public Esercizio As CEsercizio
         Public Tabella As CTabellaMillesimale
         Public Capitolo As CCapitolo
@@ -25,7 +25,7 @@ Public Class EsercizioTests
         Public Bianchi As CQuotaPersona
     End Class
 
-    Private Shared Function Salva(pElemento As CPerElement) As CPerElement
+    Friend Shared Function Salva(pElemento As CPerElement) As CPerElement
         pElemento.GestoreDb = MainDB
         Dim lEsito As SqlRisultato
         Dim lMessaggi As List(Of String) = ChiudendoIMessaggi(Sub() lEsito = pElemento.Persisti(True, False))
@@ -35,7 +35,7 @@ Public Class EsercizioTests
         Return pElemento
     End Function
 
-    Private Shared Function NuovoCondominio(pCodice As String, pAnno As Integer, pPreventivo As Double) As Condominio
+    Friend Shared Function NuovoCondominio(pCodice As String, pAnno As Integer, pPreventivo As Double) As Condominio
         Dim c As New Condominio
         Dim lCondominio As New CCondominio With {.Codice = pCodice, .Nome = "Condominio " & pCodice}
         Salva(lCondominio)
@@ -97,17 +97,17 @@ Public Class EsercizioTests
         Return c
     End Function
 
-    Private Shared Function QuotaDellUnità(pEsercizio As CEsercizio, pUI As CUnitàImmobiliare) As CQuotaPersona
+    Friend Shared Function QuotaDellUnità(pEsercizio As CEsercizio, pUI As CUnitàImmobiliare) As CQuotaPersona
         Return Assert.Single(pEsercizio.QuotePersona.Validi(True).Cast(Of CQuotaPersona).Where(Function(q) q.LinkUI.Id = pUI.Id))
     End Function
 
-    Private Shared Function TipoRegistrazione(pTipo As eTipoRegistrazioneContabile) As CCatalogo
+    Friend Shared Function TipoRegistrazione(pTipo As eTipoRegistrazioneContabile) As CCatalogo
         Return MainDB.TrovaCollezioneGlobale("TipiRegistrazione").TrovaIlPrimoDalValoreDelCampo("Valore", CStr(CInt(pTipo)))
     End Function
 
     ''' <summary>Runs pAzione answering pRisposta to each message box or dialog it opens (closing the other windows); the
     ''' texts of the boxes (titles of the windows) are returned.</summary>
-    Private Shared Function ChiudendoIMessaggi(pAzione As Action, Optional pRisposta As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.Cancel) As List(Of String)
+    Friend Shared Function ChiudendoIMessaggi(pAzione As Action, Optional pRisposta As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.Cancel) As List(Of String)
         Dim lTesti As New List(Of String)
         Dim lGiàAperti = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
         Using lTimer As New System.Windows.Forms.Timer With {.Interval = 200}
@@ -239,7 +239,7 @@ Public Class EsercizioTests
         Return lBollettino
     End Function
 
-    Private Shared Function NuovoGruppoRate(c As Condominio, pPrima As Date, pSeconda As Date) As CGruppoRate
+    Friend Shared Function NuovoGruppoRate(c As Condominio, pPrima As Date, pSeconda As Date) As CGruppoRate
         Dim lGruppo As New CGruppoRate
         lGruppo.GestoreDb = MainDB
         lGruppo.LinkEsercizio = c.Esercizio
@@ -257,7 +257,7 @@ Public Class EsercizioTests
     End Function
 
     ''' <summary>A saved entry of one line of pImporto on the sub-account (an expense) or on the quota (a collection).</summary>
-    Private Shared Function Registra(c As Condominio, pTipo As eTipoRegistrazioneContabile, pData As Date, pImporto As Decimal, Optional pQuota As CQuotaPersona = Nothing) As CRegistrazioneContabile
+    Friend Shared Function Registra(c As Condominio, pTipo As eTipoRegistrazioneContabile, pData As Date, pImporto As Decimal, Optional pQuota As CQuotaPersona = Nothing) As CRegistrazioneContabile
         Dim lReg As New CRegistrazioneContabile With {.LinkEsercizio = c.Esercizio, .LinkTipo = TipoRegistrazione(pTipo), .Data = pData, .Descrizione = pTipo.ToString, .Importo = pImporto}
         lReg.GestoreDb = MainDB
         Dim lRiga As CRegistrazioneContabile_Dettaglio = lReg.Dettagli.AggiungiNuovo()

@@ -287,14 +287,20 @@ Public Class CFatturaStudio
 
     ''' <summary>
     ''' The amounts from the lines: taxable sum, surcharge on it, VAT of each line (and on the
-    ''' surcharge at the first line's rate), withholding on the taxable sum, stamp duty;
-    ''' Totale = taxable + surcharge + VAT + non-taxable + stamp, Netto = Totale - withholding.
+    ''' surcharge at the first taxable line's rate), withholding on the taxable sum, stamp duty;
+    ''' Totale = taxable + surcharge + VAT + lines out of the scope of VAT + non-taxable + stamp,
+    ''' Netto = Totale - withholding.
     ''' </summary>
     Public Sub CalcolaTotali()
         Dim lImponibile As Decimal = 0
         Dim lIVA As Decimal = 0
+        Dim lFuoriCampo As Decimal = 0
         Dim lPrimaAliquota As Double = -1
         For Each lDett As CFatturaStudio_Dettaglio In Me.Dettagli.Validi(True)
+            If lDett.FuoriCampoIVA Then
+                lFuoriCampo += lDett.Importo
+                Continue For
+            End If
             lImponibile += lDett.Importo
             lIVA += lDett.GetIVA()
             If lPrimaAliquota < 0 Then lPrimaAliquota = lDett.PercentualeIVA
@@ -305,17 +311,18 @@ Public Class CFatturaStudio
         Me.RitenutaPrevidenziale = lPrev
         Me.IVA = lIVA
         Me.RitenutaAcconto = Math.Round(lImponibile * CDec(Me.PercentualeRitenutaAcconto) / 100, 2, MidpointRounding.AwayFromZero)
-        Me.Totale = lImponibile + lPrev + lIVA + Me.ImportoNonImponibile + Me.ImportoBollo
+        Me.Totale = lImponibile + lPrev + lIVA + lFuoriCampo + Me.ImportoNonImponibile + Me.ImportoBollo
         Me.Netto = Me.Totale - Me.RitenutaAcconto
     End Sub
 
-    ''' <summary>The VAT summary: one entry per rate and nature, with its taxable amount and tax.</summary>
+    ''' <summary>The VAT summary: one entry per rate and nature, with its taxable amount and tax (lines out of the scope of VAT at rate 0).</summary>
     Public Function GetAliquoteIVA() As List(Of CEFATT_AliquotaIVA)
         Dim lLista As New List(Of CEFATT_AliquotaIVA)
         For Each lDett As CFatturaStudio_Dettaglio In Me.Dettagli.Validi(True)
-            Dim lAliquota As CEFATT_AliquotaIVA = lLista.Find(Function(x) x.Aliquota = lDett.PercentualeIVA AndAlso x.Natura_Codice = lDett.Natura)
+            Dim lPercentuale As Double = If(lDett.FuoriCampoIVA, 0, lDett.PercentualeIVA)
+            Dim lAliquota As CEFATT_AliquotaIVA = lLista.Find(Function(x) x.Aliquota = lPercentuale AndAlso x.Natura_Codice = lDett.Natura)
             If lAliquota Is Nothing Then
-                lAliquota = New CEFATT_AliquotaIVA With {.Aliquota = lDett.PercentualeIVA, .Natura_Codice = lDett.Natura}
+                lAliquota = New CEFATT_AliquotaIVA With {.Aliquota = lPercentuale, .Natura_Codice = lDett.Natura}
                 lLista.Add(lAliquota)
             End If
             lAliquota.ImponibileImporto += lDett.Importo

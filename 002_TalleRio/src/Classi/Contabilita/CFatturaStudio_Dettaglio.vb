@@ -64,8 +64,19 @@ Public Class CFatturaStudio_Dettaglio
         End Set
     End Property
 
-    ''' <summary>The VAT of the line, to the cent.</summary>
+    ''' <summary>A line out of the scope of VAT: it bears no VAT and is not taxable.</summary>
+    Public Property FuoriCampoIVA As Boolean
+        Get
+            Return Me.getCampo("Fuori_Campo_IVA").AsBoolean
+        End Get
+        Set(value As Boolean)
+            Me.getCampo("Fuori_Campo_IVA").AsBoolean = value
+        End Set
+    End Property
+
+    ''' <summary>The VAT of the line, to the cent (none out of the scope of VAT).</summary>
     Public Function GetIVA() As Decimal
+        If Me.FuoriCampoIVA Then Return 0
         Return Math.Round(Me.Importo * CDec(Me.PercentualeIVA) / 100, 2, MidpointRounding.AwayFromZero)
     End Function
 

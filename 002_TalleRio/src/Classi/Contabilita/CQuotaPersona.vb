@@ -170,7 +170,7 @@ Public Class CQuotaPersona
 
     ''' <summary>
     ''' The balance at the year end: the opening balance plus this quota's share of the last
-    ''' statement allocation of the year (or of its personal expenses when none was made), less
+    ''' statement allocation of the year (when one was made) and its personal expenses, less
     ''' what it paid. Positive is owed by the person.
     ''' </summary>
     Public Function SaldoFinaleCalcolato() As Decimal
@@ -179,11 +179,10 @@ Public Class CQuotaPersona
         If AssignedAndSet(Me.LinkEsercizio) Then lRiparto = Me.LinkEsercizio.RipartizioneRendiconto
         If Assigned(lRiparto) Then
             lSaldo += CDec(lRiparto.GetImportoQuotaPersona(Me))
-        Else
-            For Each lDettaglio As CRegistrazioneContabile_Dettaglio In Me.SpesePersonali
-                lSaldo += lDettaglio.Importo
-            Next
         End If
+        For Each lDettaglio As CRegistrazioneContabile_Dettaglio In Me.SpesePersonali
+            lSaldo += lDettaglio.Importo
+        Next
         For Each lVersamento As CRegistrazioneContabile_Dettaglio In Me.GetVersamenti(True)
             lSaldo -= lVersamento.Importo
         Next

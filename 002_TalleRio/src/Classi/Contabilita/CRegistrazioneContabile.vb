@@ -692,8 +692,10 @@ Public Class CRegistrazioneContabile
 
     Friend Overrides Function CheckDati(ByVal vFermaSuErrore As Boolean, ByVal vSender As Object) As Boolean
         If Me.Numero = 0 AndAlso AssignedAndSet(Me.LinkEsercizio) Then Me.Numero = Me.GetNuovoNumeroRegistrazione()
-        ' An entry built from its lines (an imported invoice) stores their total as its amount.
-        If Me.Importo = 0 Then Me.AggiornaCampiCalcolatiDaSalvare()
+        ' An entry built from its lines (an imported invoice) stores their total as its amount; one whose amount was
+        ' typed keeps it. Both store what was paid.
+        If Me.Importo = 0 Then Me.Importo = Me.GetImporto()
+        Me.ImportoPagato = Me.GetPagato(Date.MinValue, Date.MinValue, True)
         If Not VerificaElemento(vSender) Then Return False
         Return MyBase.CheckDati(vFermaSuErrore, vSender)
     End Function

@@ -183,13 +183,16 @@ Public Class CSottocapitolo
         Return False
     End Function
 
-    ''' <summary>The sum of the lines of expense entries charged to the sub-account between pDataI and pDataF (Date.MinValue: no bound).</summary>
+    ''' <summary>
+    ''' The sum of the lines of expense entries charged to the sub-account between pDataI and pDataF (Date.MinValue: no
+    ''' bound), less the lines charged to a person, which are that person's own and not shared by the table.
+    ''' </summary>
     Public Function GetTotaleConsuntivo(ByVal pDataI As Date, ByVal pDataF As Date) As Decimal
         Dim lSql As String
         Dim lValore As String
         lSql = "Select Sum(d.Importo) From RegistrazioniContabiliDettagli d, RegistrazioniContabili r, Catalogo c" &
                " Where d.Id_Registrazione_Contabile = r.Id And r.Id_Tipo = c.Id And c.Valore = @p0 And d.Id_Sottocapitolo = @p1" &
-               " And r.Data >= @p2 And r.Data <= @p3"
+               " And r.Data >= @p2 And r.Data <= @p3 And coalesce(d.Id_Quota_Persona, 0) = 0"
         If pDataI = Date.MinValue Then pDataI = New Date(1800, 1, 1)
         If pDataF = Date.MinValue Then pDataF = New Date(9998, 12, 31)
         lValore = Me.GestoreDb.LeggiDaSqlConParametri(lSql, CStr(CInt(eTipoRegistrazioneContabile.eTRC_Consuntivo)), Me.Id, pDataI, pDataF)
