@@ -1923,6 +1923,7 @@ Public Class CGruppoRate
 
 		With lProcedure
 			.Nome = "ElencoStampe"
+			.EventManager.OnEvent = AddressOf ElencoStampe
 			.EventManager.OnEnabled = AddressOf ElencoStampePossibile
 		End With
 		lElencoProcedure.Add(lProcedure)
@@ -1930,10 +1931,57 @@ Public Class CGruppoRate
 		lProcedure = New TalleRio.CPerProcedura(Me)
 		With lProcedure
 			.Nome = "EliminaRate"
-			.EventManager.OnEnabled = AddressOf ElencoStampePossibile
+			.EventManager.OnEvent = AddressOf EliminaRate
+			.EventManager.OnEnabled = AddressOf EliminaRatePossibile
 		End With
 		lElencoProcedure.Add(lProcedure)
 
+	End Sub
+
+	''' <summary>
+	''' Prints the slips of the group's instalments through CR_InizializzaBollettini (one a person and due date, with
+	''' its barcode; the barcodes are saved, so the slips can be collected by barcode) and shows them in the preview,
+	''' from which they are exported or printed.
+	''' </summary>
+	Public Sub ElencoStampe(ByVal vSender As Object)
+		Dim lCondominio As CCondominio = Me.LinkEsercizio.LinkCondominio
+		Dim lReport As New rptProspettoRateTriplo
+		Dim lOpzioni As COpzioniStampa = Stampa_InizializzaOpzioni(lReport, MainInstaller.AnagraficaStudio.Id, lCondominio, Me.LinkEsercizio, "BOLLETTINI RATE")
+		Dim lBollettini As New List(Of CCR_Anagrafica)
+		Dim lRate As New List(Of CCR_Item1)
+		Dim lBarCode As CPerCollection = Nothing
+		lOpzioni.SetTitoloEsportazione(lCondominio.Codice & " - Bollettini " & Me.CreaDescrizioneBreve())
+		CR_InizializzaBollettini(lOpzioni, lReport, lCondominio, Me.LinkEsercizio.LinkAmministratore, Me.LinkEsercizio.QuotePersona, Nothing, Me.Scadenze, lBollettini, lRate, lBarCode, eTipoDescrizioneInterniBollettiniRate.BollettinoTriplo)
+		If lBollettini.Count = 0 Then
+			MSMsgBox("Nessun bollettino da stampare...", Me, MsgBoxStyle.Exclamation)
+			Exit Sub
+		End If
+		lReport.Database.Tables("bollettini").SetDataSource(lBollettini)
+		lReport.Database.Tables("rate").SetDataSource(lRate)
+		lOpzioni.ApplicaAlReport(lReport)
+		Dim lViewer As New frmCRViewer
+		lViewer.MostraReport(lReport, lOpzioni)
+	End Sub
+
+	''' <summary>Deletes the group's instalments, once confirmed, and saves the group.</summary>
+	Public Sub EliminaRate(ByVal vSender As Object)
+		Dim lAna As CGruppoRate_Anagrafica
+		Dim lQP As CGruppoRate_QuotaPersona
+		Dim lIndex As Integer
+		If MSMsgBox("Eliminare le rate del gruppo " & Me.CreaDescrizioneBreve() & "?", Me, MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
+		For Each lAna In Me.Anagrafiche
+			For Each lQP In lAna.QuotePersona
+				For lIndex = lQP.Rate.Count - 1 To 0 Step -1
+					lQP.Rate.Invalida(lIndex)
+				Next
+				lQP.SetState(PerState.psDettagliModificati)
+			Next
+			lAna.SetState(PerState.psDettagliModificati)
+		Next
+		If Me.Persisti(True, False, False, vSender) <> SqlRisultato.srOk Then
+			MSMsgBox("Errore nell'eliminazione delle rate" & vbCrLf & GestoreDb.UltimoMessaggioErrore, Me, MsgBoxStyle.Exclamation)
+		End If
+		FunzioniEStampeBralaTix.MainController.RefreshControls(Me, vSender, True, True)
 	End Sub
 
 	Public Sub ElencoStampePossibile(ByVal vSender As Object)

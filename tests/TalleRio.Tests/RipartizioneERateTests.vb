@@ -83,4 +83,65 @@ Public Class RipartizioneERateTests
         Assert.Equal({300D, 300D}, {"importo", "importo_pagato"}.Select(Function(f) CDec(MainDB.LeggiDaSqlConParametri("SELECT " & f & " FROM registrazionicontabili WHERE id = @p0", lSpesa.Id))).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub IBollettiniDelGruppoDiRateSiStampanoColCodiceABarreEUnoSiIncassaDaQuelCodice()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As EsercizioTests.Condominio = EsercizioTests.NuovoCondominio("P74", 2026, 2000)
+        For Each lPersona As CAnagrafica In {c.Rossi.LinkAnagrafica, c.Bianchi.LinkAnagrafica}
+            Dim lPostale As CIndirizzoBase = If(lPersona.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Postale), lPersona.AggiungiIndirizzo(eTipoIndirizzo.eTI_Postale))
+            lPostale.Indirizzo = "Via Roma"
+            lPostale.NumeroCivico = CStr(lPersona.Id)
+            lPostale.Comune = "Torino"
+            EsercizioTests.Salva(lPersona)
+        Next
+        Dim lGruppo As CGruppoRate = EsercizioTests.NuovoGruppoRate(c, New Date(2026, 3, 1), New Date(2026, 9, 1))
+
+        ' The Rate window's ElencoStampe: a slip a person and due date goes to the preview, its barcode saved.
+        Dim lProcedura As CPerProcedura = lGruppo.ElencoOperazioni.TrovaDalNome("ElencoStampe")
+        Assert.True(lProcedura.Enabled)
+        EsercizioTests.ChiudendoIMessaggi(Sub() lProcedura.Esegui())
+        Dim lViewer As frmCRViewer = Assert.Single(System.Windows.Forms.Application.OpenForms.OfType(Of frmCRViewer))
+        Dim lOpzioni As COpzioniStampa = CType(GetType(frmCRViewer).GetField("mOpzioniStampa", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lViewer), COpzioniStampa)
+        lViewer.Close()
+        Dim lCodici As List(Of String) = MainDB.CaricaTabella("SELECT barcode FROM barcoderate WHERE id_condominio = @p0 ORDER BY scadenza, importo DESC", c.Esercizio.LinkCondominio.Id).
+            Rows.Cast(Of System.Data.DataRow).Select(Function(r) CStr(r(0))).ToList()
+        Assert.Equal(4, lCodici.Count)
+
+        ' Exported to PDF: each slip with its person, amount and barcode.
+        Dim lFile As String = IO.Path.Combine(StampeTests.NuovaCartella(), "Bollettini.pdf")
+        Assert.True(CR_EsportaReportSuDisco(lFile, False, CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, lOpzioni))
+        Dim lTesto As String = StampeTests.TestoPdf(lFile)
+        For Each lAtteso As String In lCodici.Concat({"Rossi Mario P74", "Bianchi Anna P74", "600,00", "400,00"})
+            Assert.Contains(lAtteso, lTesto)
+        Next
+
+        ' Bianchi's first slip read by barcode (Contabilità > Incasso rate con codice a barre) collects his 400.00.
+        Dim lIncasso As New CIncassoRateBarcode With {.BarCode = lCodici(1)}
+        lIncasso.GetDettagli(True)
+        lIncasso.RicaricaStatoPagamenti()
+        lIncasso.LinkBarcodeRate = lIncasso.GetBarcodeRataDaDettagli()
+        Dim lReg As CRegistrazioneContabile = Assert.Single(lIncasso.CreaIncassi(Nothing, Nothing, pData:=New Date(2026, 3, 5)).Cast(Of CRegistrazioneContabile))
+        EsercizioTests.Salva(lReg)
+        Dim lRiga As CRegistrazioneContabile_Dettaglio = Assert.Single(lReg.Dettagli.Validi(True).Cast(Of CRegistrazioneContabile_Dettaglio))
+        Assert.Equal({c.Bianchi.Id, 1}, {lRiga.LinkQuota.Id, lRiga.NumeroRata})
+        Assert.Equal(400D, lRiga.Importo)
+    End Sub
+
+    <Fact>
+    Public Sub EliminaRateTogliLeRateDelGruppoSoloSeConfermato()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As EsercizioTests.Condominio = EsercizioTests.NuovoCondominio("P75", 2026, 1000)
+        Dim lGruppo As CGruppoRate = EsercizioTests.NuovoGruppoRate(c, New Date(2026, 3, 1), New Date(2026, 9, 1))
+        Dim lConta As Func(Of Integer) = Function() CInt(MainDB.LeggiDaSqlConParametri("SELECT count(*) FROM rate r JOIN gruppiratequotepersone g ON g.id = r.id_gruppo_rate_quota_persona JOIN gruppirateanagrafica a ON a.id = g.id_gruppo_rate_anagrafica WHERE a.id_gruppo_rate = @p0", lGruppo.Id))
+        Assert.Equal(4, lConta())
+        Dim lProcedura As CPerProcedura = lGruppo.ElencoOperazioni.TrovaDalNome("EliminaRate")
+        Assert.True(lProcedura.Enabled)
+        For Each r In {(System.Windows.Forms.DialogResult.No, 4), (System.Windows.Forms.DialogResult.Yes, 0)}
+            Dim lMessaggi As List(Of String) = EsercizioTests.ChiudendoIMessaggi(Sub() lProcedura.Esegui(), r.Item1)
+            Assert.Contains(lMessaggi, Function(m) m.Contains("Eliminare le rate del gruppo"))
+            Assert.Equal(r.Item2, lConta())
+        Next
+        Assert.Empty(lGruppo.GetRate(False))
+    End Sub
+
 End Class
