@@ -31,6 +31,9 @@ Public Class RipartizioneERateTests
         ' The statement shares the 800.00 by millesimi; the 80.00 are Bianchi's alone.
         Dim lRiparto As CRipartizioni = c.Esercizio.CreaRipartoConsuntivo(pMostraLog:=False)
         Assert.Equal({480D, 320D}, {lRiparto.GetImportoQuotaPersona(c.Rossi), lRiparto.GetImportoQuotaPersona(c.Bianchi)})
+        ' Contabilità > Estratti conto, on the actual expenses: Rossi owes 50 + 480, Bianchi 320 + 80.
+        Dim lEstratto As New CEstrattoConto(eAmbitoEstrattoConto.eAEC_Consuntivo, eTipoEstrattoConto.eTEC_Personale) With {.LinkEsercizio = c.Esercizio}
+        Assert.Equal({530D, 400D}, lEstratto.Righe.Cast(Of CMoroso).Select(Function(r) r.Dovuto).ToArray())
 
         ' Rossi pays 1,250.00 and Bianchi 500.00; the year closed: 50 + 480 - 1,250 and 320 + 80 - 500.
         EsercizioTests.Registra(c, eTipoRegistrazioneContabile.eTRC_Incasso, New Date(2026, 10, 1), 1250D, c.Rossi)

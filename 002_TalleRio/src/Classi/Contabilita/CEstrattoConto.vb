@@ -69,7 +69,10 @@ Public Class CEstrattoConto
         End Get
     End Property
 
-    ''' <summary>Allocates the year's budget or actual expenses by quota and sets each quota's position.</summary>
+    ''' <summary>
+    ''' Allocates the year's budget or actual expenses by quota and sets each quota's position (on the actual
+    ''' expenses, with the quota's personal charges).
+    ''' </summary>
     Public Sub Calcola()
         fRighe = New CPerCollection(GetType(CMoroso))
         If Not AssignedAndSet(Me.LinkEsercizio) Then Exit Sub
@@ -89,6 +92,11 @@ Public Class CEstrattoConto
             lRiga.LinkTipoRuolo = lQP.LinkTipoRuolo
             If AssignedAndSet(lQP.LinkAnagrafica) Then lRiga.RagioneSociale = lQP.LinkAnagrafica.RagioneSociale
             lRiga.Dovuto = lQP.SaldoIniziale + If(lRiparto Is Nothing, 0D, lRiparto.GetImportoQuotaPersona(lQP))
+            If Me.Ambito = eAmbitoEstrattoConto.eAEC_Consuntivo Then
+                For Each lSpesa As CRegistrazioneContabile_Dettaglio In lQP.SpesePersonali
+                    lRiga.Dovuto += lSpesa.Importo
+                Next
+            End If
             Dim lVersato As Decimal = 0
             For Each lVers As CRegistrazioneContabile_Dettaglio In lQP.GetVersamenti(True)
                 lVersato += lVers.Importo
