@@ -439,9 +439,9 @@ Public Class CMD_FlussiWeb
                 Me.UltimoErroreAPI = ""
                 Dim risp As String
                 If pMultisend Then
-                    risp = MainPostalizzazione.ChiamaAPI(LinkLicenza.LinkFornitoreServizio, jsonReq, MainPostalizzazione.GetURL_MD_API_Multisend(True, True, LinkLicenza.ServerTest), Me.Timeout)
+                    risp = MainPostalizzazione.ChiamaAPI(LinkLicenza.LinkFornitoreServizio, jsonReq, LinkLicenza.GetURL_API(True), Me.Timeout)
                 Else
-                    risp = MainPostalizzazione.ChiamaAPI(LinkLicenza.LinkFornitoreServizio, jsonReq, MainPostalizzazione.GetURL_API(LinkLicenza.LinkFornitoreServizio, True, True, LinkLicenza.ServerTest), Me.Timeout)
+                    risp = MainPostalizzazione.ChiamaAPI(LinkLicenza.LinkFornitoreServizio, jsonReq, LinkLicenza.GetURL_API(), Me.Timeout)
                 End If
 
                 Dim jRisp As JSONReport_RispostaBase = JsonConvert.DeserializeObject(risp, GetType(JSONReport_RispostaBase))
@@ -675,6 +675,17 @@ Public Class CMD_FlussiWeb
         ' Automatic loading of the Reports detail is turned off; the list is built by GetReports
         ' from the API reply.
         cont.AggiungiDettagli(0, 0, GetType(CMD_FlussiWeb_Report), joins, "Reports").AutoCaricamento = False
+    End Sub
+
+    ''' <summary>The window's command Cerca: reads the sendings the filter selects again from the service (GetReports).</summary>
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lProcedure As CPerProcedureList = Sender
+        If Not Assigned(lProcedure) Then Exit Sub
+        Dim lProcedura As New CPerProcedura(Me)
+        lProcedura.Nome = "Cerca"
+        lProcedura.EventManager.OnEvent = Sub(s) GetReports(True)
+        lProcedure.Add(lProcedura)
     End Sub
 
 End Class

@@ -454,9 +454,9 @@ Public Class CPostalizzazione_FlussiWeb
                     ' Cleared before each call, so callers read only the error of this request.
                     UltimoErroreAPI = ""
                     If pMultisend Then
-                        mStrResponton = MainPostalizzazione.ChiamaAPI(LinkLicenza.LinkFornitoreServizio, mStrPostJson, MainPostalizzazione.GetURL_MD_API_Multisend(True, LinkLicenza.ServerTest = False, False), Timeout)
+                        mStrResponton = MainPostalizzazione.ChiamaAPI(LinkLicenza.LinkFornitoreServizio, mStrPostJson, If(LinkLicenza.HostAPI <> "", LinkLicenza.GetURL_API(True), MainPostalizzazione.GetURL_MD_API_Multisend(True, LinkLicenza.ServerTest = False, False)), Timeout)
                     Else
-                        mStrResponton = MainPostalizzazione.ChiamaAPI(LinkLicenza.LinkFornitoreServizio, mStrPostJson, MainPostalizzazione.GetURL_API(LinkLicenza.LinkFornitoreServizio, True, True, LinkLicenza.ServerTest), Timeout)
+                        mStrResponton = MainPostalizzazione.ChiamaAPI(LinkLicenza.LinkFornitoreServizio, mStrPostJson, LinkLicenza.GetURL_API(), Timeout)
                     End If
 
                     mRisposta = JsonConvert.DeserializeObject(mStrResponton, GetType(JSONReport_RispostaBase))

@@ -7,7 +7,8 @@
 //    --dati;
 //  - the condominium website (/sito/..., Sito.cs) keeps what is published and the owners' changes;
 //  - the postal dispatch REST API (/md/..., Multidialogo.cs) accepts dispatches and reports their state;
-//  - with --portale-ade N, the tax agency's portal stand-in (stubs/PortaleAdE) on 127.0.0.1:N.
+//  - with --portale-ade N, the tax agency's portal stand-in (stubs/PortaleAdE) on 127.0.0.1:N;
+//  - with --portale-bancoposta N, the BancoPosta portal stand-in (stubs/PortaleBancoPosta) on 127.0.0.1:N.
 // Replies use the services' text format: header "00|code|text" (code 0 = OK), then rows "01|", "02|", "03|".
 using System;
 using System.Collections.Generic;
@@ -25,13 +26,14 @@ namespace ServiziServer
 
         public static int Main(string[] args)
         {
-            int porta = 18080, portaTls = 0, portaAdE = 0;
+            int porta = 18080, portaTls = 0, portaAdE = 0, portaBancoPosta = 0;
             for (int i = 0; i < args.Length; i++)
             {
                 if (args[i] == "--dati" && i + 1 < args.Length) CartellaDati = args[++i];
                 else if (args[i] == "--porta" && i + 1 < args.Length) porta = int.Parse(args[++i]);
                 else if (args[i] == "--porta-tls" && i + 1 < args.Length) portaTls = int.Parse(args[++i]);
                 else if (args[i] == "--portale-ade" && i + 1 < args.Length) portaAdE = int.Parse(args[++i]);
+                else if (args[i] == "--portale-bancoposta" && i + 1 < args.Length) portaBancoPosta = int.Parse(args[++i]);
                 else if (int.TryParse(args[i], out int p)) porta = p;
             }
             CartellaDati = Path.GetFullPath(CartellaDati);
@@ -45,6 +47,9 @@ namespace ServiziServer
             // program's parameter URL_Portale_AdE (set "GeCoWebScraping").
             var portale = portaAdE > 0 ? new PortaleAdE.CPortale(PortaleAdE.CDatiPortale.Predefiniti(), portaAdE) : null;
             if (portale != null) Console.WriteLine("Portale AdE sostitutivo su " + portale.Indirizzo);
+            // The BancoPosta portal's stand-in (stubs/PortaleBancoPosta, its shipped data set), for URL_Portale_BancoPosta.
+            var bancoPosta = portaBancoPosta > 0 ? new PortaleBancoPosta.CPortaleBancoPosta(PortaleBancoPosta.CDatiBancoPosta.Predefiniti(), portaBancoPosta) : null;
+            if (bancoPosta != null) Console.WriteLine("Portale BancoPosta sostitutivo su " + bancoPosta.Indirizzo);
             Console.WriteLine($"ServiziServer in ascolto su http://127.0.0.1:{porta}/ (dati in {CartellaDati})");
             Console.Out.Flush();
             while (listener.IsListening)

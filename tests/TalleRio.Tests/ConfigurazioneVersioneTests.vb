@@ -30,4 +30,15 @@ Public Class ConfigurazioneVersioneTests
         Assert.True(vAltroMarchio.IsSitoCondominialeVisibile())
     End Sub
 
+    ''' <summary>
+    ''' The configuration shipped with the program, read as frmMain reads it: it enables PagoPA, so that started through
+    ''' the launcher (frmMain.3.vb: AbilitaPagoPA and the launcher connected) Flussi > PagoPA opens.
+    ''' </summary>
+    <Fact>
+    Public Sub LaConfigurazioneDistribuitaAbilitaPagoPAColLauncher()
+        Dim sFile As String = IO.Path.Combine(StandIn.CartellaRadice(), "002_TalleRio", "src", "data", "versione", FILECONFIGURAZIONE_NOME)
+        Dim vFile As CFileConfigurazioneVersione = Newtonsoft.Json.JsonConvert.DeserializeObject(Of CFileConfigurazioneVersione)(IO.File.ReadAllText(sFile))
+        Assert.True(vFile.AbilitaPagoPA)
+    End Sub
+
 End Class

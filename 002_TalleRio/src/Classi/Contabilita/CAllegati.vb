@@ -86,7 +86,7 @@ Public Class CAllegati
     ''' <summary>The attachment types searched (none: all).</summary>
     Public ReadOnly Property Tipi As New List(Of CCatalogo)
 
-    ''' <summary>The attachments found (searched on first use; Ricerca searches again).</summary>
+    ''' <summary>The attachments found (searched on first use; Ricerca, the window's Cerca, searches again).</summary>
     Public ReadOnly Property Dettagli As CPerDetails
         Get
             Dim lRicalcola As Boolean = Not Assigned(fDettagli)
@@ -95,6 +95,36 @@ Public Class CAllegati
             Return fDettagli
         End Get
     End Property
+
+    ''' <summary>The window's commands: Cerca lists the attachments the filter selects, Postalizza posts those ticked among them.</summary>
+    Friend Overrides Sub DoLoadProcedure(ByVal Sender As Object)
+        MyBase.DoLoadProcedure(Sender)
+        Dim lProcedure As CPerProcedureList = Sender
+        If Not Assigned(lProcedure) Then Exit Sub
+        Dim lProcedura As New CPerProcedura(Me)
+        lProcedura.Nome = "Cerca"
+        lProcedura.EventManager.OnEvent = Sub(s) Ricerca()
+        lProcedure.Add(lProcedura)
+        lProcedura = New CPerProcedura(Me)
+        lProcedura.Nome = "Postalizza"
+        lProcedura.EventManager.OnEvent = AddressOf Postalizza
+        lProcedure.Add(lProcedura)
+    End Sub
+
+    ''' <summary>Puts the attachments ticked among those listed into an open or new postal flow (ALLEGATI_Postalizza).</summary>
+    Public Sub Postalizza(ByVal vSender As Object)
+        Dim lForm As Form = If(TypeOf vSender Is Control, CType(vSender, Control).FindForm, Nothing)
+        Dim lAllegati As New CPerCollection(GetType(CAllegato), Nothing, MainDB)
+        For Each lDettaglio As CAllegati_Dettaglio In Dettagli
+            If AssignedAndSet(lDettaglio.LinkAllegato) Then lAllegati.AggiungiNuovo(lDettaglio.LinkAllegato, -1, Nothing, True, Nothing, True)
+        Next
+        If lAllegati.Count = 0 Then
+            MSMsgBox("Nessun allegato da postalizzare: cercare prima gli allegati", lForm, MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        Dim lScelti As CPerCollection = SelezionaGenericoDaCollection(lForm, lAllegati, Nothing, eTipoSceltaCollection.NonDefinito, "", "", GetType(CAllegato))
+        If COLL_IsNotEmpty(lScelti) Then ALLEGATI_Postalizza(lScelti, Nothing)
+    End Sub
 
     Public Sub Ricerca()
         If fDettagli Is Nothing Then ElencoDettagli.Carica(fDettagli, GetType(CAllegati_Dettaglio), True)

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Gli indirizzi dei portali usati dalla libreria di automazione (vuoti = portali reali), un set
-''' di parametri del programma. Una nuova installazione usa il portale AdE sostitutivo locale
-''' (ServiziServer --portale-ade 18444, come in avvia.sh); il parametro salvato lo sostituisce.
+''' di parametri del programma. Una nuova installazione usa i portali AdE e BancoPosta sostitutivi locali
+''' (ServiziServer --portale-ade 18444 --portale-bancoposta 18445, come in avvia.sh); il parametro salvato li sostituisce.
 ''' </summary>
 Public Class CGestoreGeCoWebScaping_Impostazioni
     Inherits CSetDiParametri
@@ -10,7 +10,7 @@ Public Class CGestoreGeCoWebScaping_Impostazioni
         MyBase.New()
         NomeSingolo = "Indirizzi dei portali"
         ElencoCampi.CreaEAggiungiCampo("URL_Portale_AdE", PerFieldType.ftString, 255, False, True, "http://127.0.0.1:18444", Nothing, "", Nothing, "")
-        ElencoCampi.CreaEAggiungiCampo("URL_Portale_BancoPosta", PerFieldType.ftString, 255, False, True, "", Nothing, "", Nothing, "")
+        ElencoCampi.CreaEAggiungiCampo("URL_Portale_BancoPosta", PerFieldType.ftString, 255, False, True, "http://127.0.0.1:18445", Nothing, "", Nothing, "")
     End Sub
 
     Public Overrides Function GetValoreChiave() As String

@@ -8,7 +8,7 @@ Imports TalleRio.RestMultidialogoClient.MD_Dto
 ''' Una licenza (utenza) del servizio di postalizzazione, tabella MultidialogoLicenze: il fornitore
 ''' (catalogo MD_FornitoreServizio, "MD" o "DP"), l'amministratore, le credenziali, la cartella in
 ''' cui archiviare i flussi e le opzioni di invio. Tiene in memoria il token delle API REST.
-''' L'indirizzo del server REST è Host_API (vuoto = indirizzo del fornitore).
+''' L'indirizzo del server REST e delle API di report e credito è Host_API (vuoto = indirizzo del fornitore).
 ''' </summary>
 Public Class CMultidialogo_Licenza
     Inherits CPerElement
@@ -323,6 +323,13 @@ Public Class CMultidialogo_Licenza
         Return MainPostalizzazione.GetURL_Base(LinkFornitoreServizio, True, True, ServerTest, True)
     End Function
 
+    ''' <summary>The address of the report/credit API (multisend: its own page): on Host_API when set, else the provider's.</summary>
+    Public Function GetURL_API(Optional pMultisend As Boolean = False) As String
+        If HostAPI <> "" Then Return HostAPI.TrimEnd("/"c) & If(pMultisend, "/api/index_pref.php", "/api/index.php")
+        If pMultisend Then Return MainPostalizzazione.GetURL_MD_API_Multisend(True, True, ServerTest)
+        Return MainPostalizzazione.GetURL_API(LinkFornitoreServizio, True, True, ServerTest)
+    End Function
+
     ''' <summary>Le credenziali delle API report: {username, password}.</summary>
     Public Function MDJson_SetAuth() As Dictionary(Of String, String)
         Dim aAuth As New Dictionary(Of String, String)
@@ -380,7 +387,7 @@ Public Class CMultidialogo_Licenza
         aRichiesta.Add("auth", MDJson_SetAuth())
         aRichiesta.Add("iomode", "json")
         If AssignedAndSet(pCondominio) Then aRichiesta.Add("cf", pCondominio.CodiceFiscale)
-        Dim sRisposta As String = MainPostalizzazione.ChiamaAPI(LinkFornitoreServizio, "_args=" & JsonConvert.SerializeObject(aRichiesta), MainPostalizzazione.GetURL_API(LinkFornitoreServizio, True, True, ServerTest))
+        Dim sRisposta As String = MainPostalizzazione.ChiamaAPI(LinkFornitoreServizio, "_args=" & JsonConvert.SerializeObject(aRichiesta), GetURL_API())
         Dim aRisultato As MD_Json_Get = Nothing
         Try
             If sRisposta <> "" Then aRisultato = JsonConvert.DeserializeObject(Of MD_Json_Get)(sRisposta)
