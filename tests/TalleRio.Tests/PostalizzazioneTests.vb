@@ -167,8 +167,8 @@ Public Class PostalizzazioneTests
     End Class
 
     ''' <summary>
-    ''' Contabilità > Allegati > Elenco completo: its Cerca lists the attachments of the period (two dated today), newest
-    ''' first, and one dated before the period is left out.
+    ''' Contabilità > Allegati > Elenco completo: its Cerca lists the attachments of the period (two dated today); one
+    ''' dated before the period is left out.
     ''' </summary>
     <Fact>
     Public Sub LElencoDegliAllegatiMostraConCercaQuelliDelPeriodo()
@@ -190,8 +190,8 @@ Public Class PostalizzazioneTests
     End Sub
 
     ''' <summary>
-    ''' A circular letter for two owners (one page each, with its recipient's tag), attached to the condominium: from the
-    ''' attachments list Postalizza puts it, split per owner, into a new flow with each owner at his postal address; the
+    ''' A circular letter for two owners, each one's copy (with its recipient's tag) attached to him: from the attachments
+    ''' list Postalizza puts both into a new flow, each owner with his copy at his postal address; the
     ''' flow is sent as a letter to the postal stand-in (its Host_API, credit read from it), and the web sendings' list
     ''' (Cerca) shows it with its state, read from the stand-in's report API with both recipients.
     ''' </summary>
@@ -217,11 +217,14 @@ Public Class PostalizzazioneTests
             Assert.Equal(SqlRisultato.srOk, lLicenza.Persisti(True, False))
             MainPostalizzazione.Licenze.Carica()
 
-            Dim sLettera As String = Path.Combine(lServer.CartellaDati, "Circolare.pdf")
-            ScriviPdf(sLettera, lDati.Proprietari.Select(Function(p) CR_CreaIntestazioneDocumentoMuldialogo(p, lDati.Condominio, lDati.Esercizio) & " Gentile condomino, lunedi si pulisce la scala.").ToArray)
-            NuovoAllegato(lDati.Condominio, "Circolare " & lDati.Condominio.Codice, sLettera)
+            ' The letter as the print's export attaches it: split per owner, each owner's copy attached to him.
+            For Each lProprietario As CAnagrafica In lDati.Proprietari
+                Dim sLettera As String = Path.Combine(lServer.CartellaDati, "Circolare " & lProprietario.RagioneSociale & ".pdf")
+                ScriviPdf(sLettera, CR_CreaIntestazioneDocumentoMuldialogo(lProprietario, lDati.Condominio, lDati.Esercizio) & " Gentile condomino, lunedi si pulisce la scala.")
+                NuovoAllegato(lProprietario, "Circolare " & lDati.Condominio.Codice, sLettera)
+            Next
 
-            ' Elenco completo > Cerca > Postalizza, choosing the letter.
+            ' Elenco completo > Cerca > Postalizza, choosing both copies.
             Dim lElenco As CAllegati = ElencoAllegati()
             lElenco.Descrizione = "Circolare " & lDati.Condominio.Codice
             Comando(lElenco, "Cerca")
