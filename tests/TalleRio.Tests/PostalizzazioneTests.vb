@@ -248,13 +248,20 @@ Public Class PostalizzazioneTests
                 Dim lInvio As New CMD_Invio
                 lInvio.Inizializza(lFlusso)
                 lInvio.CreditoAutorizzato = True
-                Dim lCompito As Task(Of Boolean) = lInvio.InviaFlusso()
-                Dim lLimite As Date = Now.AddSeconds(60)
-                Do Until lCompito.IsCompleted OrElse Now > lLimite
-                    Application.DoEvents()
-                    Threading.Thread.Sleep(20)
-                Loop
-                Assert.True(lCompito.IsCompleted AndAlso lCompito.Result, lInvio.UltimaRispostaAPI)
+                ' The sending's continuations run on the thread pool: the window context the test thread got from the
+                ' windows it opened is not a pumped window thread (under Mono, after other tests, it loses them).
+                Dim lContesto As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+                Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+                Using lFinestre As New SceltaEChiusura
+                    Dim lCompito As Task(Of Boolean) = lInvio.InviaFlusso()
+                    Dim lLimite As Date = Now.AddSeconds(60)
+                    Do Until lCompito.IsCompleted OrElse Now > lLimite
+                        Application.DoEvents()
+                        Threading.Thread.Sleep(20)
+                    Loop
+                    Assert.True(lCompito.IsCompleted AndAlso lCompito.Result, lInvio.UltimaRispostaAPI & String.Join(" / ", lFinestre.Titoli))
+                End Using
+                Threading.SynchronizationContext.SetSynchronizationContext(lContesto)
                 Assert.NotEqual("", lFlusso.SendCodePosta)
 
                 ' Postalizzazione > Flussi web: Cerca lists the sending with its state; its report has both owners.

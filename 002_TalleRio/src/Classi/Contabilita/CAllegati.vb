@@ -119,7 +119,7 @@ Public Class CAllegati
             If AssignedAndSet(lDettaglio.LinkAllegato) Then lAllegati.AggiungiNuovo(lDettaglio.LinkAllegato, -1, Nothing, True, Nothing, True)
         Next
         If lAllegati.Count = 0 Then
-            MSMsgBox("Nessun allegato da postalizzare: cercare prima gli allegati", lForm, MsgBoxStyle.Exclamation)
+            MSMsgBox("Nessun allegato trovato da postalizzare: cambiare i criteri di ricerca", lForm, MsgBoxStyle.Exclamation)
             Exit Sub
         End If
         Dim lScelti As CPerCollection = SelezionaGenericoDaCollection(lForm, lAllegati, Nothing, eTipoSceltaCollection.NonDefinito, "", "", GetType(CAllegato))
