@@ -553,6 +553,8 @@ Module FunzioniFrameWorkMS
 
         vCollRecapiti = New CPerCollection(True, Nothing, MainDB)
         vCollRecapiti.CaricaElementi(GetType(CRecapito))
+        ' A working list filled below from pRecapiti: it is never loaded from the table, even when nothing is added.
+        vCollRecapiti.ForzaStatoDopoCaricamentoManuale()
 
         If pTipo = "" Then
             For Each vTipo In MainDB.TrovaCollezioneGlobale("TipiRecapiti")

@@ -546,6 +546,8 @@ Public Class CPerElement
             If vLink IsNot Nothing Then vLink.AllineaIdCollegato()
         Next
         If MasterGuid = "" Then getCampo("Master_Guid").ImpostaValore(Guid.NewGuid.ToString, False)
+        ' An empty SysUtils is stored as null: the program selects the rows without one by "SysUtils is null".
+        If SysUtils = "" Then getCampo("SysUtils").ImpostaValore(Nothing, False)
         Dim vOra As Date = Now
         vOra = vOra.AddTicks(-(vOra.Ticks Mod TimeSpan.TicksPerMillisecond))
         getCampo("Data_Agg").ImpostaValore(vOra.Date, False)

@@ -491,7 +491,7 @@ Public Class CBaseController
     Private ReadOnly fFormElementi As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
         {"CMD_Invio", "frmMultidialogo_InviaFlusso"}}
     Private ReadOnly fFormCollezioni As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
-        {"CMAV_Testa", "frmMAV_Teste"}}
+        {"CMAV_Testa", "frmMAV_Teste"}, {"CRitenutaDaContabilizzare", "frmRitenuteDaContabilizzare"}}
 
     ''' <summary>Makes CreaForm open the form pNomeForm for the elements (or the collections, with pPerCollezioni) of a class.</summary>
     Public Sub RegistraForm(pNomeClasse As String, pNomeForm As String, Optional pPerCollezioni As Boolean = False)

@@ -233,7 +233,7 @@ Public Class frmEditorGenerico
             vControllo = vTesto
         ElseIf pCampo.Linker AndAlso pCampo.ClasseElemento IsNot Nothing Then
             If UsaCombo(pCampo) Then
-                Dim vCmb As New ComboBox
+                Dim vCmb As New MSControls.MSComboBox
                 vCmb.DropDownStyle = ComboBoxStyle.DropDownList
                 vCmb.FormattingEnabled = True
                 AddHandler vCmb.Format, AddressOf FormattaVoce
@@ -282,10 +282,14 @@ Public Class frmEditorGenerico
         Return vControllo
     End Function
 
-    ''' <summary>Links to a catalogue or a global list are chosen in a combo; the others with the list of their class.</summary>
+    ''' <summary>
+    ''' Links to a catalogue or a global list, or narrowed by their own filters (a reading's tables of its year), are chosen
+    ''' in a combo, which the elements' checks read (no choice: index -1); the others with the list of their class.
+    ''' </summary>
     Private Shared Function UsaCombo(pCampo As CField) As Boolean
         Dim vLink As CPerLinkField = TryCast(pCampo, CPerLinkField)
         If vLink IsNot Nothing AndAlso vLink.NomeCollezioneGlobale <> "" Then Return True
+        If vLink IsNot Nothing AndAlso vLink.OggettoFiltro IsNot Nothing Then Return True
         Return pCampo.ClasseElemento Is GetType(CCatalogo)
     End Function
 

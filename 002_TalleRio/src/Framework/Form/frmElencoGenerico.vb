@@ -59,6 +59,11 @@ Public Class frmElencoGenerico
     ''' above or left of the screen: it is moved back into it.</summary>
     Protected Overrides Sub OnShown(e As EventArgs)
         If Left < 0 OrElse Top < 0 Then Location = New Point(Math.Max(0, Left), Math.Max(0, Top))
+        ' A modal list that is not a picker is confirmed with OK (its caller goes on only then); Chiudi cancels.
+        If Modal AndAlso Not fScelta Then
+            cmdScegli.Text = "OK"
+            cmdScegli.Visible = True
+        End If
         MyBase.OnShown(e)
     End Sub
 
@@ -183,7 +188,10 @@ Public Class frmElencoGenerico
     End Function
 
     Private Sub cmdScegli_Click(sender As Object, e As EventArgs) Handles cmdScegli.Click
-        If Not fScelta Then Exit Sub
+        If Not fScelta Then
+            If Modal Then Me.DialogResult = DialogResult.OK
+            Exit Sub
+        End If
         grdElenco.EndEdit()
         fColl.SetTuttiSelezionati(False)
         If fMulti Then
