@@ -1314,6 +1314,8 @@ Public Class CBaseController
     ''' </summary>
     Private Shared Sub RicaricaCollezione(pColl As CPerCollection)
         If pColl.State = PerState.psNuovo Then Exit Sub
+        ' Elements not yet saved (the quotas that "Importa Quote Persona" just gave a saved year) stay: a reload would drop them.
+        If pColl.Cast(Of CPerElement).Any(Function(e) e.Id = 0 AndAlso e.Valido) Then Exit Sub
         If TypeOf pColl Is CPerDetails Then
             If CType(pColl, CPerDetails).AutoCaricamento Then pColl.Ricarica()
             Exit Sub
