@@ -42,4 +42,26 @@ Public Class AnomalieResidueTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A person's new bank account from its IBAN (as the CSV import of people and the e-invoice import give it): the
+    ''' account is saved with the person and the person's bridge keeps it, not link 0.
+    ''' </summary>
+    <Fact>
+    Public Sub IlNuovoContoDellaPersonaDaIBANSiSalvaColSuoPonte()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lPersona As New CAnagrafica With {.GestoreDb = MainDB, .RagioneSociale = "Verdi Luca " & StrumentiTests.Unico()}
+        Dim lEsito As SqlRisultato
+        Dim lMessaggi = EsercizioTests.ChiudendoIMessaggi(
+            Sub()
+                Dim lConto As CContoCorrente = CC_CreaNuovoDaIBAN("IT60X0542811101000000123456", lPersona.RagioneSociale, Nothing)
+                CType(lPersona.PontiContiCorrenti.AggiungiNuovo(), CPonteAnagraficaConto).LinkConto = lConto
+                lEsito = lPersona.Persisti(True, False)
+            End Sub)
+
+        Assert.True(SqlRisultato.srOk = lEsito, String.Join("; ", lMessaggi))
+
+        Assert.Equal(1, StrumentiTests.Conta("SELECT COUNT(*) FROM PontiAnagraficheConti p JOIN ContiCorrenti c ON c.Id = p.Id_Conto " &
+                                             "WHERE p.Id_Anagrafica = @p0 AND c.IBAN = 'IT60X0542811101000000123456'", lPersona.Id))
+    End Sub
+
 End Class

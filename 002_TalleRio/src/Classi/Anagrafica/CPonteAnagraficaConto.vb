@@ -15,6 +15,17 @@ Public Class CPonteAnagraficaConto
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Conto", PerFieldType.ftInteger, GetType(CContoCorrente), "Conto corrente", 0, False, False, 0, "", "")
     End Sub
 
+    ''' <summary>
+    ''' A new account set on the bridge (the one made from an IBAN by the imports of people and invoices) is saved before
+    ''' the bridge, so that the bridge keeps its Id and not 0.
+    ''' </summary>
+    Public Overloads Overrides Function Persisti(vAncheFigli As Boolean, vLog As Boolean, Optional vNoTrans As Boolean = False, Optional vSender As Object = Nothing,
+                                                 Optional vOptimisticLock As Boolean = False, Optional vRefreshControls As Boolean = True,
+                                                 Optional pCaricaCache As Boolean = True) As SqlRisultato
+        If Valido AndAlso DirectCast(getCampo("Id_Conto"), CPerLinkField).SalvaCollegatoNuovo(vLog, vSender) <> SqlRisultato.srOk Then Return SqlRisultato.srErroreGenerico
+        Return MyBase.Persisti(vAncheFigli, vLog, vNoTrans, vSender, vOptimisticLock, vRefreshControls, pCaricaCache)
+    End Function
+
     Public Property LinkAnagrafica As CAnagrafica
         Get
             Return DirectCast(getCampo("Id_Anagrafica"), CPerLinkField).LinkedElement
