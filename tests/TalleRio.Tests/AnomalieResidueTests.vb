@@ -1,9 +1,8 @@
-Imports System.IO
 Imports System.Windows.Forms
 
 ''' <summary>
 ''' Faults seen while walking the jobs as a new user, outside the items of the other parts: the owners' quotas imported into
-''' a saved year from its editor, a person's new bank account and the CSV import of condominiums.
+''' a saved year from its editor, and a person's new bank account made from an IBAN.
 ''' </summary>
 <Collection("Archivio")>
 Public Class AnomalieResidueTests
