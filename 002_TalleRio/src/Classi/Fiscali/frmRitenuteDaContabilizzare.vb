@@ -43,7 +43,7 @@ Public Class frmRitenuteDaContabilizzare
         lColl.CaricaElementi(GetType(CRitenutaDaContabilizzare), "", True, TipoCaricamentoFigli.Delegato)
         For Each lR As CRitenutaDaContabilizzare In lColl
             Dim lFornitore As String = ""
-            If AssignedAndSet(lR.LinkFattura) AndAlso AssignedAndSet(lR.LinkFattura.LinkAnagrafica) Then lFornitore = lR.LinkFattura.LinkAnagrafica.RagioneSociale
+            If AssignedAndSet(lR.LinkFattura) AndAlso AssignedAndSet(lR.LinkFattura.LinkAnagrafica) Then lFornitore = lR.LinkFattura.LinkAnagrafica.GetRagioneSociale()
             Dim lIndice As Integer = grdRitenute.Rows.Add(False, lR.LinkCondominio.Nome, lFornitore, lR.CreaDescrizioneBreve,
                                                           FormattaValuta(lR.Pagato, True), FormattaValuta(lR.GetRitenutaDaContabilizzare, True))
             grdRitenute.Rows(lIndice).Tag = lR

@@ -61,7 +61,7 @@ Public Class frmRitenuteDaVersare
             Dim lFattura As String = ""
             If AssignedAndSet(lR.LinkFattura) Then
                 lFattura = lR.LinkFattura.Numero & " del " & FormattaData(lR.LinkFattura.Data, eTipoFormatoData.eTFD_Italiano)
-                If AssignedAndSet(lR.LinkFattura.LinkAnagrafica) Then lFornitore = lR.LinkFattura.LinkAnagrafica.RagioneSociale
+                If AssignedAndSet(lR.LinkFattura.LinkAnagrafica) Then lFornitore = lR.LinkFattura.LinkAnagrafica.GetRagioneSociale()
             End If
             Dim lCondominio As String = ""
             If AssignedAndSet(lR.LinkCondominio) Then lCondominio = lR.LinkCondominio.Nome

@@ -64,7 +64,7 @@ Public Class frmRitenutePagate
             Dim lFornitore As String = ""
             Dim lReg As CRegistrazioneContabile = lPag.LinkRegistrazioneContabile
             If AssignedAndSet(lReg) AndAlso AssignedAndSet(lReg.LinkFatturaRitenutaAcconto) AndAlso AssignedAndSet(lReg.LinkFatturaRitenutaAcconto.LinkAnagrafica) Then
-                lFornitore = lReg.LinkFatturaRitenutaAcconto.LinkAnagrafica.RagioneSociale
+                lFornitore = lReg.LinkFatturaRitenutaAcconto.LinkAnagrafica.GetRagioneSociale()
             End If
             Dim lTributo As String = ""
             If AssignedAndSet(lPag.LinkCodiceTributo) Then lTributo = lPag.LinkCodiceTributo.Valore
