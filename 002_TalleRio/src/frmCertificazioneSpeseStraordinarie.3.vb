@@ -108,6 +108,8 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 
 	Private Sub frmCertificazioneSpeseStraordinarie_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 		mCertificazione = MainController().TrovaCaller(Me)
+		' The list reloads once the typed year has reached the certification's field.
+		mCertificazione.getCampo("Anno_Fiscale").EventManager.OnControlChange = Sub(ByRef pCampo As Object) txtAnnoFiscale_TextChanged(txtAnnoFiscale, EventArgs.Empty)
 
 		' All three panels fill the same bottom panel. VisualizzaPannello chooses the visible one
 		' by bringing it to the front.
@@ -585,7 +587,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 		End If
 	End Sub
 
-	Private Sub txtAnnoFiscale_TextChanged(sender As Object, e As EventArgs) Handles txtAnnoFiscale.TextChanged
+	Private Sub txtAnnoFiscale_TextChanged(sender As Object, e As EventArgs)
 		' Val returns 0 for non-numeric text, and a partial year such as "20" is below the
 		' threshold. Neither triggers a reload.
 		If CDbl(Val(Me.txtAnnoFiscale.Text)) > 1900 Then CaricaLvwRegistrazioni()
