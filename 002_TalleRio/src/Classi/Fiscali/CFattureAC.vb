@@ -17,6 +17,14 @@ Public Class CFattureAC
             .CreaEAggiungiCampoLinker("Id_Anagrafica", PerFieldType.ftInteger, GetType(CAnagrafica), "Fornitore", 0, True, False, 0, "", "")
             .CreaEAggiungiCampo("Anno_Fiscale", PerFieldType.ftInteger, 0, False, True, 0, Nothing, "Anno fiscale")
         End With
+        getCampo("Id_Anagrafica").EventManager.OnControlChange = New CFieldEventManager.ControlChangeEvent(AddressOf FiltroCambiato)
+        getCampo("Anno_Fiscale").EventManager.OnControlChange = New CFieldEventManager.ControlChangeEvent(AddressOf FiltroCambiato)
+    End Sub
+
+    ''' <summary>Un fornitore o un anno scelto nella maschera: le sue fatture vengono rilette.</summary>
+    Private Sub FiltroCambiato(ByRef vSender As Object)
+        ElencoDettagli.Carica(fCollFatture, GetType(CFattura))
+        If Assigned(fCollFatture) Then fCollFatture.Ricarica()
     End Sub
 
     Public Property LinkAnagrafica As CAnagrafica
