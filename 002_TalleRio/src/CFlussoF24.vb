@@ -746,6 +746,7 @@ Public Class CFlussoF24
 			xColl.Add(xProc)
 			xProc = New CPerProcedura(Me)
 			xProc.Nome = "Crea file Entratel"
+			xProc.EventManager.OnEvent = AddressOf ChiediTipoECreaFileEntratel
 			xProc.EventManager.OnEnabled = AddressOf CreaFilePossibile
 			xColl.Add(xProc)
 		End If
@@ -917,6 +918,23 @@ Public Class CFlussoF24
 			Exit Sub
 		End Try
 
+	End Sub
+
+	''' <summary>
+	''' The procedure "Crea file Entratel": asks whether the file is sent by an intermediary (chosen
+	''' among the studio's administrators, as the presentation data of the fiscal files name it) or by
+	''' the taxpayer, then writes it.
+	''' </summary>
+	Public Sub ChiediTipoECreaFileEntratel(Sender As Object)
+		Select Case MSMsgBox("Il file Entratel viene inviato da un intermediario?" & vbNewLine & vbNewLine &
+							 "Scegliere ""NO"" per crearlo come contribuente...", Me, MsgBoxStyle.Question Or MsgBoxStyle.YesNoCancel)
+			Case MsgBoxResult.Yes
+				Dim xAmministratore As CAmministratore = SelezionaAmministratore()
+				If Not AssignedAndSet(xAmministratore) OrElse Not AssignedAndSet(xAmministratore.LinkAnagrafica) Then Exit Sub
+				CreaFileEntratel(eTipoF24Entratel.Intermediario, xAmministratore.LinkAnagrafica)
+			Case MsgBoxResult.No
+				CreaFileEntratel(eTipoF24Entratel.Contribuente, Nothing)
+		End Select
 	End Sub
 
 	Public Sub CreaFilePossibile(Sender As Object)

@@ -23,6 +23,8 @@ Public Class CDisposizione10_F24
         ElencoCampi.CreaEAggiungiCampo("Nome_Contribuente", PerFieldType.ftString, 73, False, True, "")
         ElencoCampi.CreaEAggiungiCampo("break_out", PerFieldType.ftString, 1, False, False, "-")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_F24", PerFieldType.ftInteger, GetType(CF24), "F24", 0, True)
+        ElencoCampi.CreaEAggiungiCampo("Data_Annullamento", PerFieldType.ftDateTime, 0, False, True)
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Annullato", PerFieldType.ftInteger, GetType(CDisposizione10_F24), "", 0, True, False, 0)
     End Sub
 
     Public Overrides Sub DoLoadDetails(vSender As Object)
