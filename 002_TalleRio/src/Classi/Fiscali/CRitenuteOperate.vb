@@ -157,6 +157,65 @@ Public Class CRitenuteOperate
         Return FISCALI_InizializzaModelliPerCondominio(Of CFiscali_Modello_CU)(pDettagli, GetType(CRitenuteOperate_Dettaglio), AnnoFiscale)
     End Function
 
+    ''' <summary>
+    ''' Saving the choices of Fiscali > Certificazione ritenuta d'acconto prints the certifications.
+    ''' </summary>
+    Public Overrides Function salva(vControlloChiamante As Object, vCaller As Object, vMascheraInChiusura As Form, vParent As Object, vFormChiamante As Form,
+                                    e As FormClosingEventArgs) As Boolean
+        If Not MyBase.salva(vControlloChiamante, vCaller, vMascheraInChiusura, vParent, vFormChiamante, e) Then Return False
+        If StampaCertificazioni() Is Nothing Then MSMsgBox("Nessuna ritenuta operata nel " & AnnoFiscale & "...", Nothing, MsgBoxStyle.Exclamation, Nothing)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The certification of the withholding operated in the year (rptLetteraCertificazioneRitAcc), as the CU
+    ''' counts it: a letter per supplier and condominium (the withholding agent, Testo1 and its fiscal code
+    ''' Testo2) with the invoices paid (Testo3), the gross amount paid in the year (Importo1: the taxable and
+    ''' non-taxable part of each invoice in proportion to the net paid) and the withholding operated
+    ''' (Importo2), shown in the viewer. Nothing when there is no row to print.
+    ''' </summary>
+    Public Function StampaCertificazioni() As COpzioniStampa
+        Dim lRighe As New List(Of CCR_Anagrafica)
+        Dim lIntestazioni As New List(Of CCR_Item1)
+        Dim lCondominiIntestati As New HashSet(Of Integer)
+        Dim lReport As New rptLetteraCertificazioneRitAcc
+        Dim lTitolo As String = "Certificazione ritenute d'acconto " & AnnoFiscale
+        Dim lOpzioni As COpzioniStampa = Stampa_InizializzaOpzioni(lReport, MainInstaller.AnagraficaStudio.Id, Nothing, Nothing, lTitolo.ToUpper)
+        lOpzioni.SetTitoloEsportazione(lTitolo)
+
+        Dim lDettagli = GetDettagli(True, eTipoOrdinamento.eTO_Fornitore).Cast(Of CRitenuteOperate_Dettaglio).
+            Where(Function(d) d.Tipo = eTipoDettaglioRitenutaOperata.eNormale AndAlso AssignedAndSet(d.LinkFattura) AndAlso AssignedAndSet(d.LinkFattura.LinkAnagrafica))
+        For Each lGruppo In lDettagli.GroupBy(Function(d) d.LinkCondominio.Id & "_" & d.LinkFattura.LinkAnagrafica.Id)
+            Dim lPrimo As CRitenuteOperate_Dettaglio = lGruppo.First
+            Dim lCondominio As CCondominio = lPrimo.LinkCondominio
+            Dim lFornitore As CAnagrafica = lPrimo.LinkFattura.LinkAnagrafica
+            Dim lRiga As CCR_Anagrafica = CR_CreaDettaglioAnagraficaV1(lFornitore, eTipoIndirizzo.eTI_Residenza, lCondominio)
+            If lRiga.RagioneSociale = "" Then lRiga.RagioneSociale = lFornitore.GetRagioneSociale()
+            lRiga.Id1 = lRighe.Count + 1
+            lRiga.CodiceFiscale = lFornitore.GetCF_IVA_PerFiscali
+            lRiga.Testo1 = lCondominio.Nome
+            lRiga.Testo2 = lCondominio.CodiceFiscale
+            lRiga.Double1 = AnnoFiscale
+            For Each lD As CRitenuteOperate_Dettaglio In lGruppo
+                Dim lQuota As Decimal = 1
+                If lD.NettoFattura <> 0 AndAlso lD.CompensoPagato < lD.NettoFattura Then lQuota = lD.CompensoPagato / lD.NettoFattura
+                lRiga.Importo1 += CDbl(Math.Round((lD.ImponibileFattura + lD.NonImponibileFattura) * lQuota, 2, MidpointRounding.AwayFromZero))
+                lRiga.Importo2 += CDbl(lD.RitenutaOperata)
+                lRiga.Testo3 = Txt_ConcatenaStringa(lRiga.Testo3, "Fatt. n. " & lD.LinkFattura.Numero & " del " & FormattaData(lD.LinkFattura.Data, eTipoFormatoData.eTFD_Italiano), ", ")
+            Next
+            lRighe.Add(lRiga)
+            If lCondominiIntestati.Add(lCondominio.Id) Then lIntestazioni.Add(CR_InizializzaIntestazione(lOpzioni, lCondominio))
+        Next
+        If lRighe.Count = 0 Then Return Nothing
+
+        lReport.Database.Tables("anagrafiche").SetDataSource(lRighe)
+        lReport.OpenSubreport("rptIntestazione.rpt").Database.Tables("intestazioni").SetDataSource(lIntestazioni)
+        lOpzioni.ApplicaAlReport(lReport, FunzioniEStampeBralaTix.eLingua.Italiano)
+        Dim lViewer As New frmCRViewer
+        lViewer.MostraReport(lReport, lOpzioni)
+        Return lOpzioni
+    End Function
+
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         Return "Ritenute operate " & AnnoFiscale
     End Function
