@@ -42,4 +42,43 @@ Public Class CStudiDiSettore
         lColl.Carica()
         Return lColl
     End Function
+
+    ''' <summary>
+    ''' Saving the choices of Fiscali > Studi di settore shows the condominiums administered in the year.
+    ''' </summary>
+    Public Overrides Function salva(vControlloChiamante As Object, vCaller As Object, vMascheraInChiusura As Form, vParent As Object, vFormChiamante As Form,
+                                    e As FormClosingEventArgs) As Boolean
+        If Not MyBase.salva(vControlloChiamante, vCaller, vMascheraInChiusura, vParent, vFormChiamante, e) Then Return False
+        Dim lFrm As New frmMessaggio
+        lFrm.Carica(eTipoFrmMessaggio.eMSGeventi, GetRiepilogo(), "STUDI DI SETTORE " & AnnoFiscale, "Condomini amministrati nell'anno fiscale")
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The data of the sector study for the year: a line per condominium of GetCondomini with a year enabled
+    ''' for sector studies in the fiscal year (its fiscal code, its units and those years), then the totals of
+    ''' condominiums and units.
+    ''' </summary>
+    Public Function GetRiepilogo() As List(Of CMessaggio)
+        Dim lRit As New List(Of CMessaggio)
+        Dim lInizio As New Date(AnnoFiscale, 1, 1)
+        Dim lFine As New Date(AnnoFiscale, 12, 31)
+        Dim lCondomini As Integer = 0
+        Dim lUnità As Integer = 0
+        For Each lCondominio As CCondominio In GetCondomini()
+            Dim lEsercizi As New List(Of String)
+            For Each lEs As CEsercizio In lCondominio.Esercizi.Validi(True)
+                If lEs.AbilitaStudiDiSettore AndAlso lEs.DataInizio <= lFine AndAlso (lEs.DataFine = Date.MinValue OrElse lEs.DataFine >= lInizio) Then lEsercizi.Add(lEs.Nome)
+            Next
+            If lEsercizi.Count = 0 Then Continue For
+            Dim lNumeroUnità As Integer = lCondominio.UnitàImmobiliari(True).Count
+            lCondomini += 1
+            lUnità += lNumeroUnità
+            lRit.Add(New CMessaggio(Nothing, lCondominio.Nome & " - C.F. " & lCondominio.CodiceFiscale & " - unità immobiliari: " & lNumeroUnità &
+                                    " - esercizi: " & String.Join(", ", lEsercizi), "Condomini"))
+        Next
+        lRit.Add(New CMessaggio(Nothing, "Condomini amministrati: " & lCondomini, "Totali"))
+        lRit.Add(New CMessaggio(Nothing, "Unità immobiliari amministrate: " & lUnità, "Totali"))
+        Return lRit
+    End Function
 End Class
