@@ -731,6 +731,16 @@ Public Class CFlussoF24
 		Return False
 	End Function
 	Public Function GetF24Scelti() As CPerCollection
+		' A flow read again from the archive: its F24 are those of its 10 records, as PreparaIDati collects them.
+		If Not Assigned(fCollF24Scelti) AndAlso Id <> 0 AndAlso Disposizioni.Count > 0 Then
+			fCollF24Scelti = New CPerCollection(True, Me)
+			fCollF24Scelti.ClasseElementi = GetType(CF24)
+			For Each xDisp10 As CDisposizionePagamentoF24 In Disposizioni
+				For Each xRecDisp10 As CDisposizione10_F24 In xDisp10.Disposizioni10
+					fCollF24Scelti.AggiungiNuovo(xRecDisp10.LinkF24)
+				Next
+			Next
+		End If
 		Return fCollF24Scelti
 	End Function
 

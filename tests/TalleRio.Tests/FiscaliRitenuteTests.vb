@@ -359,12 +359,21 @@ Public Class FiscaliRitenuteTests
         Assert.Equal("", lEsito)
         Assert.Equal(SqlRisultato.srOk, lFlusso.Persisti(True, True))
 
-        ' Its procedure "Crea file Entratel": not sent by an intermediary (the taxpayer's file), saved where the user says.
+        ' Later the flow is opened again from the list (read from the archive) and its "Crea file Entratel" pressed: not
+        ' sent by an intermediary (the taxpayer's file), saved where the user says; then the editor is left.
+        FunzioniEStampeBralaTix.MainGarbage.Rimuovi()
+        Dim lRiletto As CFlussoF24 = MainDB.CaricaOggettoDaCampoNumerico(GetType(CFlussoF24), "id", lFlusso.Id, True)
         Dim lFile As String = Path.Combine(StampeTests.NuovaCartella(), "flusso.f24")
-        Dim lViste As List(Of String) = Rispondendo(Sub() lFlusso.ElencoOperazioni.Cast(Of CPerProcedura).Single(Function(p) p.Nome = "Crea file Entratel").Esegui(),
+        Dim lViste As List(Of String) = Rispondendo(Sub() lRiletto.RichiamaModificaModale(Nothing, Nothing),
                                                     Sub(f)
-                                                        If Not SalvaCome(f, lFile) AndAlso Not Premi(f, "No") Then Premi(f, "OK")
+                                                        If Not Premi(f, If(TypeOf f Is frmEditorGenerico, "Annulla", "No")) Then Premi(f, "OK")
                                                     End Sub)
+        Assert.DoesNotContain(lViste, Function(t) t.Contains("Nessun elemento"))
+        Assert.Contains(lViste, Function(t) t.StartsWith("Flusso pagamenti F24"))
+        lViste = Rispondendo(Sub() lRiletto.ElencoOperazioni.Cast(Of CPerProcedura).Single(Function(p) p.Nome = "Crea file Entratel").Esegui(),
+                             Sub(f)
+                                 If Not SalvaCome(f, lFile) AndAlso Not Premi(f, "No") Then Premi(f, "OK")
+                             End Sub)
         Assert.True(File.Exists(lFile), String.Join(" | ", lViste))
         Assert.Contains(lViste, Function(t) t.Contains("intermediario"))
         Dim lEntratel As String() = File.ReadAllLines(lFile)
