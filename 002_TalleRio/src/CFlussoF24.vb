@@ -731,6 +731,16 @@ Public Class CFlussoF24
 		Return False
 	End Function
 	Public Function GetF24Scelti() As CPerCollection
+		' A flow read again from the archive: its F24 are those of its 10 records, as PreparaIDati collects them.
+		If Not Assigned(fCollF24Scelti) AndAlso Id <> 0 AndAlso Disposizioni.Count > 0 Then
+			fCollF24Scelti = New CPerCollection(True, Me)
+			fCollF24Scelti.ClasseElementi = GetType(CF24)
+			For Each xDisp10 As CDisposizionePagamentoF24 In Disposizioni
+				For Each xRecDisp10 As CDisposizione10_F24 In xDisp10.Disposizioni10
+					fCollF24Scelti.AggiungiNuovo(xRecDisp10.LinkF24)
+				Next
+			Next
+		End If
 		Return fCollF24Scelti
 	End Function
 
@@ -746,6 +756,7 @@ Public Class CFlussoF24
 			xColl.Add(xProc)
 			xProc = New CPerProcedura(Me)
 			xProc.Nome = "Crea file Entratel"
+			xProc.EventManager.OnEvent = AddressOf ChiediTipoECreaFileEntratel
 			xProc.EventManager.OnEnabled = AddressOf CreaFilePossibile
 			xColl.Add(xProc)
 		End If
@@ -917,6 +928,23 @@ Public Class CFlussoF24
 			Exit Sub
 		End Try
 
+	End Sub
+
+	''' <summary>
+	''' The procedure "Crea file Entratel": asks whether the file is sent by an intermediary (chosen
+	''' among the studio's administrators, as the presentation data of the fiscal files name it) or by
+	''' the taxpayer, then writes it.
+	''' </summary>
+	Public Sub ChiediTipoECreaFileEntratel(Sender As Object)
+		Select Case MSMsgBox("Il file Entratel viene inviato da un intermediario?" & vbNewLine & vbNewLine &
+							 "Scegliere ""NO"" per crearlo come contribuente...", Me, MsgBoxStyle.Question Or MsgBoxStyle.YesNoCancel)
+			Case MsgBoxResult.Yes
+				Dim xAmministratore As CAmministratore = SelezionaAmministratore()
+				If Not AssignedAndSet(xAmministratore) OrElse Not AssignedAndSet(xAmministratore.LinkAnagrafica) Then Exit Sub
+				CreaFileEntratel(eTipoF24Entratel.Intermediario, xAmministratore.LinkAnagrafica)
+			Case MsgBoxResult.No
+				CreaFileEntratel(eTipoF24Entratel.Contribuente, Nothing)
+		End Select
 	End Sub
 
 	Public Sub CreaFilePossibile(Sender As Object)
