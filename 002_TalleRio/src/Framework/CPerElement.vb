@@ -320,6 +320,8 @@ Public Class CPerElement
                 If vId IsNot Nothing AndAlso IsNumeric(vId) AndAlso CInt(vId) <> vCampo.AsInteger Then vCampo.AsInteger = CInt(vId)
                 Return vCampo.LinkedElement
             End If
+            ' A yes/no text field (S/N) asked for its value, as CFlussoF24.CreaTesto does: its Boolean.
+            If vCampo.FieldType = PerFieldType.ftStrBool Then Return vCampo.GetControlValueBooleanoValido()
         End If
         Return vCampo.GetControlValueValido()
     End Function
