@@ -98,6 +98,11 @@ Public Class CPerDetails
             If vCampo Is Nothing Then Continue For
             Dim v As Object = CGestoreDB.ValoreDaDb(vCampo, ValoreLegame(vJoin, vCampo))
             If Not Object.Equals(vCampo.ValoreMemorizzato, v) Then vCampo.ImpostaValore(v, vSegnaModifica)
+            ' Un figlio che accanto all'Id_Oggetto scrive la classe del proprietario (un allegato: Classe_Elemento) prende quella del padre.
+            Dim vClasse As CField = vEl.getCampo("Classe_Elemento")
+            Dim vProprietario As CPerElement = If(vJoin.CampoPadre?.ParentElement, ParentElement)
+            If vClasse IsNot Nothing AndAlso vProprietario IsNot Nothing AndAlso String.Equals(vJoin.CampoFiglio, "Id_Oggetto", StringComparison.OrdinalIgnoreCase) AndAlso
+               vClasse.AsString <> vProprietario.GetType.Name Then vClasse.ImpostaValore(vProprietario.GetType.Name, vSegnaModifica)
             ' Legato per Id: il figlio punta anche in memoria al padre (che può non essere ancora salvato).
             Dim vLink As CPerLinkField = TryCast(vCampo, CPerLinkField)
             If vLink Is Nothing OrElse vJoin.CampoPadre Is Nothing OrElse Not String.Equals(vJoin.CampoPadre.FieldName, "Id", StringComparison.OrdinalIgnoreCase) Then Continue For
