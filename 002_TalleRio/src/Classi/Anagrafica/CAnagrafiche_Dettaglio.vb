@@ -68,6 +68,8 @@ Public Class CAnagrafiche_Dettaglio
             Return False
         End If
         LinkAnagrafica = vNuovo
+        ' The row shows the one saved by its card, as a row of the search (Cerca) does: nothing left for the list to save.
+        SetState(PerState.psNoModificato)
         Return True
     End Function
 

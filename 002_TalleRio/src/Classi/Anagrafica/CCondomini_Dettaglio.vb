@@ -66,6 +66,8 @@ Public Class CCondomini_Dettaglio
             Return False
         End If
         LinkCondominio = vNuovo
+        ' The row shows the one saved by its card, as a row of the search (Cerca) does: nothing left for the list to save.
+        SetState(PerState.psNoModificato)
         Return True
     End Function
 

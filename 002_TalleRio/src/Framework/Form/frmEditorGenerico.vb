@@ -21,7 +21,7 @@ Public Class frmEditorGenerico
     Private ReadOnly fGriglie As New Dictionary(Of DataGridView, CPerCollection)
     Private ReadOnly fProcedure As New Dictionary(Of Button, CPerProcedura)
     Private fAggiornamentoInCorso As Boolean
-    ''' <summary>The values of the fields when the editor opened: a new element left as it was is closed without asking.</summary>
+    ''' <summary>The values of the fields when the editor opened: an element left as it was (its fields, no detail row left to save) is closed without asking.</summary>
     Private fValoriIniziali As List(Of Object)
 
     Private ReadOnly pnlCampi As New TableLayoutPanel
@@ -756,7 +756,8 @@ Public Class frmEditorGenerico
         If Not ChiusuraConfermata AndAlso e.CloseReason = CloseReason.UserClosing Then
             ScriviTuttiICampi(False)
             If fElemento.State <> PerState.psNoModificato AndAlso
-               Not (fElemento.State = PerState.psNuovo AndAlso ValoriDeiCampi().SequenceEqual(fValoriIniziali)) Then
+               Not ((fElemento.State = PerState.psNuovo OrElse fElemento.State = PerState.psDettagliModificati) AndAlso ValoriDeiCampi().SequenceEqual(fValoriIniziali) AndAlso
+                    Not fElemento.ElencoDettagli.CiSonoModifiche()) Then
                 Select Case MSMsgBox("Salvare le modifiche a " & NomeElemento(fElemento) & "?", Me, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question)
                     Case MsgBoxResult.Yes
                         If Not Salva(Me, e) Then
