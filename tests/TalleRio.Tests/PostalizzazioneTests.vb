@@ -285,4 +285,40 @@ Public Class PostalizzazioneTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Elenco completo > Cerca > Postalizza of two people's letters: the flow's window, the flow not saved yet, lists each
+    ''' recipient by name with his postal address (not "* mancante").
+    ''' </summary>
+    <Fact>
+    Public Sub IlFlussoNonAncoraSalvatoMostraNomeEIndirizzoDiOgniDestinatario()
+        Dim lDati = NuovoCondominio("Rossi", "Gialli")
+        ' The kinds of flow, as the program's patches create them at installation.
+        CatalogoGlobale_Crea("MD_Tipo_Flusso", "POSTA", "Posta tradizionale", True, Nothing, True, False, "sendposta", "", 0, False)
+        CatalogoGlobale_Crea("MD_Tipo_Flusso", "EMAIL", "Email semplice", True, Nothing, True, False, "sendemail", "", 0, False)
+        CatalogoGlobale_Crea("MD_Tipo_Flusso", "SMS", "SMS", True, Nothing, True, False, "sendsms", "", 0, False)
+        CatalogoGlobale_Crea("MD_Tipo_Flusso", "MULTI", "Invio multiplo", True, Nothing, True, False, "multisend", "", 0, False)
+        Dim sCartella As String = Path.Combine(Path.GetTempPath, "Avvisi " & lDati.Condominio.Codice)
+        Directory.CreateDirectory(sCartella)
+        For Each lProprietario As CAnagrafica In lDati.Proprietari
+            Dim sAvviso As String = Path.Combine(sCartella, lProprietario.RagioneSociale & ".pdf")
+            ScriviPdf(sAvviso, CR_CreaIntestazioneDocumentoMuldialogo(lProprietario, lDati.Condominio, lDati.Esercizio) & " Avviso di pulizia.")
+            NuovoAllegato(lProprietario, "Avviso " & lDati.Condominio.Codice, sAvviso)
+        Next
+        Dim lElenco As CAllegati = ElencoAllegati()
+        lElenco.Descrizione = "Avviso " & lDati.Condominio.Codice
+        Comando(lElenco, "Cerca")
+        Using New SceltaEChiusura
+            Comando(lElenco, "Postalizza")
+        End Using
+        ChiudiFinestra(lElenco)
+        Dim lFinestra As frmMultidialogo_Flusso = Application.OpenForms.OfType(Of frmMultidialogo_Flusso).Single()
+        Try
+            Dim lRighe = lFinestra.lvwDettagliPosta.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(0).Text & " | " & i.SubItems(1).Text).OrderBy(Function(r) r)
+            Assert.Equal({lDati.Proprietari(1).RagioneSociale & " | Via Verdi 2 - 10100 Torino (TO)", lDati.Proprietari(0).RagioneSociale & " | Via Verdi 1 - 10100 Torino (TO)"}, lRighe)
+        Finally
+            lFinestra.Close()
+            Directory.Delete(sCartella, True)
+        End Try
+    End Sub
+
 End Class

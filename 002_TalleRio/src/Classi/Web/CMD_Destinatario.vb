@@ -37,36 +37,41 @@ Public Class CMD_Destinatario
         ElencoCampiNonPersistenti.getCampo("Calc_DocumentoConNumeroDestinatariConControlloPath").EventManager.OnCalcolaCampo = New CFieldEventManager.CalcolaCampoEvent(AddressOf CalcolaDocumentoConNumeroDestinatari)
     End Sub
 
+    ''' <summary>Vero se il collegamento pCampo indica un elemento, anche di un flusso non ancora salvato (Id 0, in memoria).</summary>
+    Private Function Collegato(pCampo As String) As Boolean
+        Return Not DirectCast(getCampo(pCampo), CPerLinkField).Vuoto
+    End Function
+
     Private Function GetNominativo() As String
-        If AssignedAndSet(LinkDestinatario) AndAlso AssignedAndSet(LinkDestinatario.LinkAnagrafica) Then Return LinkDestinatario.LinkAnagrafica.RagioneSociale
+        If Collegato("Id_Destinatario") AndAlso AssignedAndSet(LinkDestinatario.LinkAnagrafica) Then Return LinkDestinatario.LinkAnagrafica.RagioneSociale
         Return ""
     End Function
 
     ''' <summary>Il recapito (email o cellulare) o l'indirizzo del destinatario; "*" se manca.</summary>
     Private Sub CalcolaInviareA(ByRef Sender As Object)
         Dim sInviareA As String = ""
-        If AssignedAndSet(LinkDestinatario) Then sInviareA = LinkDestinatario.GetInviareA
+        If Collegato("Id_Destinatario") Then sInviareA = LinkDestinatario.GetInviareA
         Sender = If(sInviareA = "", "* mancante", sInviareA)
     End Sub
 
     ''' <summary>Il nominativo, col recapito preferenziale se assegnato.</summary>
     Private Sub CalcolaRagioneSocialeConMulticerta(ByRef Sender As Object)
         Dim sTesto As String = GetNominativo()
-        If AssignedAndSet(LinkDestinatario) AndAlso LinkDestinatario.GetRecapitoMulticerta() <> "" Then sTesto &= " [" & LinkDestinatario.GetRecapitoMulticerta() & "]"
+        If Collegato("Id_Destinatario") AndAlso LinkDestinatario.GetRecapitoMulticerta() <> "" Then sTesto &= " [" & LinkDestinatario.GetRecapitoMulticerta() & "]"
         Sender = sTesto
     End Sub
 
     ''' <summary>Nominativo e "inviare a", col numero di documenti che riceve nel gruppo.</summary>
     Private Sub CalcolaRagioneSocialeInviareAConNumeroDocumenti(ByRef Sender As Object)
         Dim iDocumenti As Integer = 0
-        If AssignedAndSet(LinkOggettiDestinatari) Then iDocumenti = LinkOggettiDestinatari.Oggetti.Validi.Count
-        Dim sInviareA As String = If(AssignedAndSet(LinkDestinatario), LinkDestinatario.GetInviareA, "")
+        If Collegato("Id_Oggetti_Destinatari") Then iDocumenti = LinkOggettiDestinatari.Oggetti.Validi.Count
+        Dim sInviareA As String = If(Collegato("Id_Destinatario"), LinkDestinatario.GetInviareA, "")
         Sender = Txt_ConcatenaStringa(GetNominativo(), sInviareA, " - ", False) & " (" & Txt_SingolarePlurale(iDocumenti, "documento", "documenti", "", True) & ")"
     End Sub
 
     ''' <summary>Il percorso del documento, segnalando se non esiste più.</summary>
     Private Sub CalcolaPercorsoDocumentoConControlloPath(ByRef Sender As Object)
-        If AssignedAndSet(LinkDocumento) AndAlso LinkDocumento.Percorso <> "" Then
+        If Collegato("Id_Documento") AndAlso LinkDocumento.Percorso <> "" Then
             Sender = LinkDocumento.Percorso & If(LinkDocumento.EsisteAncoraSuDisco(), "", " (FILE NON TROVATO)")
         Else
             Sender = GetNomeOggetto()
@@ -76,21 +81,21 @@ Public Class CMD_Destinatario
     ''' <summary>Il documento col numero dei suoi destinatari, segnalando se non esiste più.</summary>
     Private Sub CalcolaDocumentoConNumeroDestinatari(ByRef Sender As Object)
         Dim iDestinatari As Integer = 0
-        If AssignedAndSet(LinkOggettiDestinatari) Then iDestinatari = LinkOggettiDestinatari.Destinatari.Validi.Count
+        If Collegato("Id_Oggetti_Destinatari") Then iDestinatari = LinkOggettiDestinatari.Destinatari.Validi.Count
         Dim sTesto As String = GetNomeOggetto()
-        If AssignedAndSet(LinkDocumento) AndAlso LinkDocumento.Percorso <> "" AndAlso Not LinkDocumento.EsisteAncoraSuDisco() Then sTesto &= " (FILE NON TROVATO)"
+        If Collegato("Id_Documento") AndAlso LinkDocumento.Percorso <> "" AndAlso Not LinkDocumento.EsisteAncoraSuDisco() Then sTesto &= " (FILE NON TROVATO)"
         Sender = sTesto & " (" & Txt_SingolarePlurale(iDestinatari, "destinatario", "destinatari", "", True) & ")"
     End Sub
 
     ''' <summary>Ordinamento per nominativo del destinatario e poi per documento.</summary>
     Private Sub CalcolaOrdinamento(ByRef Sender As Object)
         Dim sDest As String = ""
-        If AssignedAndSet(LinkDestinatario) AndAlso AssignedAndSet(LinkDestinatario.LinkAnagrafica) Then sDest = LinkDestinatario.LinkAnagrafica.RagioneSociale
+        If Collegato("Id_Destinatario") AndAlso AssignedAndSet(LinkDestinatario.LinkAnagrafica) Then sDest = LinkDestinatario.LinkAnagrafica.RagioneSociale
         Sender = sDest.ToLower & "|" & GetNomeOggetto().ToLower
     End Sub
 
     Private Sub CalcolaDestinatario(ByRef Sender As Object)
-        If AssignedAndSet(LinkDestinatario) Then
+        If Collegato("Id_Destinatario") Then
             Sender = LinkDestinatario.CreaDescrizioneBreve(False)
         Else
             Sender = ""
@@ -102,8 +107,8 @@ Public Class CMD_Destinatario
     End Sub
 
     Private Function GetNomeOggetto() As String
-        If AssignedAndSet(LinkDocumento) Then Return LinkDocumento.GetSoloNomeFile
-        If AssignedAndSet(LinkTesto) Then Return LinkTesto.Testo
+        If Collegato("Id_Documento") Then Return LinkDocumento.GetSoloNomeFile
+        If Collegato("Id_Testo") Then Return LinkTesto.Testo
         Return ""
     End Function
 
