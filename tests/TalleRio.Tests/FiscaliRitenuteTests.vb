@@ -293,8 +293,11 @@ Public Class FiscaliRitenuteTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub IlFlussoF24TrovaGliF24DaPagareEScriveIlFileEntratelConLeRigheTributo()
+    ''' <summary>
+    ''' Flussi > Modelli F24 telematici, a new sending flow saved with the F24 to pay of the two withholdings (1040, March 200
+    ''' and April 100) of a condominium whose bank account has IBAN and SIA.
+    ''' </summary>
+    Private Function FlussoF24DelleDueRitenute() As CFlussoF24
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Assert.True(mMSPatch.PatchCreaCatalogoF24(Nothing, Nothing))
         Dim lEsercizio As CEsercizio = FiscaliTests.NuovoEsercizioCondominio("Condominio Flusso F24", "91000000017", 2025)
@@ -358,6 +361,12 @@ Public Class FiscaliRitenuteTests
         End Try
         Assert.Equal("", lEsito)
         Assert.Equal(SqlRisultato.srOk, lFlusso.Persisti(True, True))
+        Return lFlusso
+    End Function
+
+    <Fact>
+    Public Sub IlFlussoF24TrovaGliF24DaPagareEScriveIlFileEntratelConLeRigheTributo()
+        Dim lFlusso As CFlussoF24 = FlussoF24DelleDueRitenute()
 
         ' Later the flow is opened again from the list (read from the archive) and its "Crea file Entratel" pressed: not
         ' sent by an intermediary (the taxpayer's file), saved where the user says; then the editor is left.
@@ -381,6 +390,25 @@ Public Class FiscaliRitenuteTests
         Assert.StartsWith("A" & Space(14) & "F24A0", lEntratel(0))
         Assert.Contains("1040" & "0003" & "2025" & "000000000020000", lEntratel(2))
         Assert.Contains("1040" & "0004" & "2025" & "000000000010000", lEntratel(2))
+    End Sub
+
+    <Fact>
+    Public Sub IlFlussoF24ScriveIlFileCBIConLeDueRigheTributo()
+        ' The flow read again from the archive and its "Crea file CBI" pressed (no bank asked), saved where the user says.
+        Dim lFlusso As CFlussoF24 = FlussoF24DelleDueRitenute()
+        FunzioniEStampeBralaTix.MainGarbage.Rimuovi()
+        Dim lRiletto As CFlussoF24 = MainDB.CaricaOggettoDaCampoNumerico(GetType(CFlussoF24), "id", lFlusso.Id, True)
+        Dim lFile As String = Path.Combine(StampeTests.NuovaCartella(), "flusso.txt")
+        Dim lViste As List(Of String) = Rispondendo(Sub() lRiletto.ElencoOperazioni.Cast(Of CPerProcedura).Single(Function(p) p.Nome = "Crea file CBI").Esegui(),
+                                                    Sub(f)
+                                                        If Not SalvaCome(f, lFile) AndAlso Not Premi(f, "No") Then Premi(f, "OK")
+                                                    End Sub)
+        Assert.True(File.Exists(lFile), String.Join(" | ", lViste))
+        ' Its tax records (40): the two 1040 lines, March 200 and April 100 of 2025.
+        Dim lTributi As String() = File.ReadAllLines(lFile).Where(Function(r) r.StartsWith(" 40")).ToArray()
+        Assert.Equal(2, lTributi.Length)
+        Assert.Contains("1040" & "0003" & "2025" & "000000000020000", lTributi(0))
+        Assert.Contains("1040" & "0004" & "2025" & "000000000010000", lTributi(1))
     End Sub
 
 End Class
