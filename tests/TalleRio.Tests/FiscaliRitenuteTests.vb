@@ -411,4 +411,26 @@ Public Class FiscaliRitenuteTests
         Assert.Contains("1040" & "0004" & "2025" & "000000000010000", lTributi(1))
     End Sub
 
+    <Fact>
+    Public Sub LaSchedaDelFornitoreSalvaLaRitenutaDAccontoEIl770Spuntati()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' Archivi > Anagrafiche, Aggiungi: a supplier, its fiscal data "Ritenuta d'acconto" 20% and "770 / Certificazione unica" ticked.
+        Dim lPersona As New CAnagrafica
+        lPersona.GestoreDb = MainDB
+        Dim lScheda = CType(MainController.CreaForm(lPersona, vModale:=False), frmAnagrafica)
+        lScheda.txtCognome.Text = "Verdi"
+        lScheda.txtNome.Text = "Luigi"
+        lScheda.txtCodiceFiscale.Text = "VRDLGU75C15F205O"
+        lScheda.chkFornitore.Checked = True
+        lScheda.chkRitenutaAcconto.Checked = True
+        lScheda.txtRitenutaAcconto.Text = "20"
+        lScheda.chk770Unico.Checked = False
+        lScheda.chk770Unico.Checked = True
+        Dim lSalva = CType(GetType(frmAnagrafica).GetField("cmdSalvaEChiudi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lScheda), Button)
+        EsercizioTests.ChiudendoIMessaggi(Sub() lSalva.PerformClick())
+        Assert.NotEqual(0, lPersona.Id)
+        Assert.Equal("S", CStr(MainDB.LeggiDaSqlConParametri("SELECT Soggetto_Rit_Acc FROM Anagrafica WHERE Id = @p0", lPersona.Id)))
+        Assert.Equal("S", CStr(MainDB.LeggiDaSqlConParametri("SELECT Abilita_Modelli_Fiscali FROM Anagrafica WHERE Id = @p0", lPersona.Id)))
+    End Sub
+
 End Class

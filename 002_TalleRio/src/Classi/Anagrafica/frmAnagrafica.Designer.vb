@@ -334,6 +334,7 @@ Partial Public Class frmAnagrafica
         Me.chk770Unico.Text = "770 / Certificazione unica"
         Me.chk770Unico.AutoSize = True
         Me.chk770Unico.Name = "chk770Unico"
+        Me.chk770Unico.Tag = "Abilita_Modelli_Fiscali"
         Me.chkElencoFornitori.Text = "Elenco fornitori"
         Me.chkElencoFornitori.AutoSize = True
         Me.chkElencoFornitori.Name = "chkElencoFornitori"
@@ -380,6 +381,7 @@ Partial Public Class frmAnagrafica
         Me.chkRitenutaAcconto.Text = "Ritenuta d'acconto"
         Me.chkRitenutaAcconto.AutoSize = True
         Me.chkRitenutaAcconto.Name = "chkRitenutaAcconto"
+        Me.chkRitenutaAcconto.Tag = "Soggetto_Rit_Acc"
         Me.lblRitenutaAcconto.Text = "%"
         Me.lblRitenutaAcconto.AutoSize = True
         Me.lblRitenutaAcconto.Margin = New Padding(3, 7, 3, 3)
