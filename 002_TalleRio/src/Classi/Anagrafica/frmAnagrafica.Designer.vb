@@ -338,9 +338,11 @@ Partial Public Class frmAnagrafica
         Me.chkElencoFornitori.Text = "Elenco fornitori"
         Me.chkElencoFornitori.AutoSize = True
         Me.chkElencoFornitori.Name = "chkElencoFornitori"
+        Me.chkElencoFornitori.Tag = "Abilita_Clienti_Fornitori"
         Me.chkRegimeMinimi.Text = "Regime dei minimi"
         Me.chkRegimeMinimi.AutoSize = True
         Me.chkRegimeMinimi.Name = "chkRegimeMinimi"
+        Me.chkRegimeMinimi.Tag = "Regime_Minimi"
         Me.cmdApplicaRegimeMinimi.Text = "Applica alle fatture"
         Me.cmdApplicaRegimeMinimi.AutoSize = True
         Me.cmdApplicaRegimeMinimi.Name = "cmdApplicaRegimeMinimi"
