@@ -142,10 +142,10 @@ Public Class FrameworkEditorTests
     <Fact>
     Public Sub LaRicercaDeiCondominiTrovaCodiceENome()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
-        Dim lCondominio As New CCondominio With {.Codice = "F84", .Nome = "Condominio Parco Verde F84"}
+        Dim lCondominio As New CCondominio With {.Codice = "QZ84", .Nome = "Condominio Parco Verde QZ84"}
         lCondominio.GestoreDb = MainDB
         Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
-        For Each lTesto As String In {"parco verde f84", "F84"}
+        For Each lTesto As String In {"parco verde qz84", "QZ84"}
             Dim lElenco As New CCondomini With {.LikeSysutils = lTesto}
             Assert.Equal({lCondominio.Id}, lElenco.CaricaCondomini(eTipoOrdinamento.eTO_Nome).Cast(Of CPerElement).Select(Function(x) x.Id).ToArray())
         Next
