@@ -18,6 +18,8 @@ Public Class CFileConfigurazioneVersione
     Public AbilitaPagoPA As Boolean = False
     Public ColoreBackground As String
     Public NomeCartellaAllegati As String
+    ''' <summary>Server names the code writes (e.g. URL_Aggiornamenti) → the address on this machine that answers for them.</summary>
+    Public ServerSuQuestaMacchina As Dictionary(Of String, String)
 End Class
 
 Public Class CConfigurazioneVersione

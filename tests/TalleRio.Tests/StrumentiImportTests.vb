@@ -29,7 +29,8 @@ Public Class StrumentiImportTests
         Assert.Equal(0, StrumentiTests.Conta("SELECT COUNT(*) FROM GestoreServizi WHERE COALESCE(Codice_Attivazione, '') <> '' OR COALESCE(Codice_Verifica, '') <> ''"))
     End Sub
 
-    ''' <summary>TalleRio > Verifica aggiornamenti: the window shows the newest version of the update site (the stand-in's packages).</summary>
+    ''' <summary>TalleRio > Verifica aggiornamenti: the window shows the newest version of the update site (the stand-in's packages), reached
+    ''' through the setting that points the site's name, as the archive's patch writes it, at this machine.</summary>
     <Fact>
     Public Sub VerificaAggiornamentiMostraLUltimaVersioneDelSito()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
@@ -38,7 +39,9 @@ Public Class StrumentiImportTests
         Using lServer As StandIn = StandIn.AvviaServiziServer(lIndirizzo), lMain As New frmMain()
             Try
                 gConfigurazioneVersione = New CConfigurazioneVersione
-                gConfigurazioneVersione.File.URL_Aggiornamenti = lIndirizzo
+                ' What the archive's first patch writes (PatchAggiornaURL_Aggiornamento), pointed at the stand-in by the setting.
+                gConfigurazioneVersione.File.URL_Aggiornamenti = "download.gestionale.example"
+                gConfigurazioneVersione.File.ServerSuQuestaMacchina = New Dictionary(Of String, String) From {{"download.gestionale.example", lIndirizzo}}
                 Directory.CreateDirectory(Path.Combine(lServer.CartellaDati, "versioni"))
                 File.WriteAllText(Path.Combine(lServer.CartellaDati, "versioni", "TalleRio_9.8.7.zip"), "")
                 Dim lVoce = GetType(frmMain).GetMethod("mnuVerificaAggiornamenti_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)

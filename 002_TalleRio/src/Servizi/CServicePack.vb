@@ -44,12 +44,17 @@ Public Class CServicePack
         End Get
     End Property
 
-    ''' <summary>Address of the versions folder: URL_Aggiornamenti as it is when it has its scheme, otherwise over https.</summary>
+    ''' <summary>
+    ''' Address of the versions folder: URL_Aggiornamenti (or the address on this machine ServerSuQuestaMacchina gives
+    ''' for it) as it is when it has its scheme, otherwise over https.
+    ''' </summary>
     Public Function GetURLVersioni() As String
         Dim lUrl As String = If(gConfigurazioneVersione.File.URL_Aggiornamenti, "").Trim.TrimEnd("/"c)
+        Dim lSuQuestaMacchina As String = Nothing
+        If gConfigurazioneVersione.File.ServerSuQuestaMacchina?.TryGetValue(lUrl, lSuQuestaMacchina) Then lUrl = lSuQuestaMacchina.Trim.TrimEnd("/"c)
         If lUrl = "" Then Return ""
         If lUrl.Contains("://") Then Return lUrl & "/versioni"
-        Return MainInstaller.Applicazione_GetURLAggiornamenti(True)
+        Return "https://" & lUrl & "/versioni"
     End Function
 
     ''' <summary>
