@@ -20,6 +20,13 @@ Public Class CFileConfigurazioneVersione
     Public NomeCartellaAllegati As String
     ''' <summary>Server names the code writes (e.g. URL_Aggiornamenti) → the address on this machine that answers for them.</summary>
     Public ServerSuQuestaMacchina As Dictionary(Of String, String)
+
+    ''' <summary>URL_Aggiornamenti, or the address on this machine that ServerSuQuestaMacchina gives for it.</summary>
+    Public Function URL_AggiornamentiSuQuestaMacchina() As String
+        Dim lIndirizzo As String = Nothing
+        If URL_Aggiornamenti IsNot Nothing AndAlso ServerSuQuestaMacchina IsNot Nothing AndAlso ServerSuQuestaMacchina.TryGetValue(URL_Aggiornamenti.Trim.TrimEnd("/"c), lIndirizzo) Then Return lIndirizzo
+        Return URL_Aggiornamenti
+    End Function
 End Class
 
 Public Class CConfigurazioneVersione

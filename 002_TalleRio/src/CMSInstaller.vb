@@ -216,9 +216,9 @@ Partial Public Class CMSInstaller
         Dim vStringa_http As String = IIf(pIncludiHTTP, "https://", "")
 
         If pUsaPercorsoFileTest Then
-            Return vStringa_http & gConfigurazioneVersione.File.URL_Aggiornamenti & "/versioni/test/" & MainInstaller.AnagraficaStudio.CodiceCliente
+            Return vStringa_http & gConfigurazioneVersione.File.URL_AggiornamentiSuQuestaMacchina & "/versioni/test/" & MainInstaller.AnagraficaStudio.CodiceCliente
         Else
-            Return vStringa_http & gConfigurazioneVersione.File.URL_Aggiornamenti & "/versioni"
+            Return vStringa_http & gConfigurazioneVersione.File.URL_AggiornamentiSuQuestaMacchina & "/versioni"
         End If
     End Function
 
@@ -226,10 +226,10 @@ Partial Public Class CMSInstaller
         Dim vStringa_http As String = IIf(pIncludiHTTP, "https://", "")
 
         If gConfigurazioneVersione.File.Versione = eBrand.GeCoMAX Then
-            Return vStringa_http & gConfigurazioneVersione.File.URL_Aggiornamenti & "/versioni"
+            Return vStringa_http & gConfigurazioneVersione.File.URL_AggiornamentiSuQuestaMacchina & "/versioni"
 
         ElseIf gConfigurazioneVersione.File.Versione = eBrand.QuiCondominio Then
-            Return vStringa_http & gConfigurazioneVersione.File.URL_Aggiornamenti
+            Return vStringa_http & gConfigurazioneVersione.File.URL_AggiornamentiSuQuestaMacchina
 
         Else
             If MainController().IsDebugging Then
@@ -244,13 +244,13 @@ Partial Public Class CMSInstaller
     Public Function Applicazione_GetURLAssistenzaRemota(Optional pIncludiHTTP As Boolean = True) As String
         Dim vStringa_http As String = IIf(pIncludiHTTP, "https://", "")
 
-        Return vStringa_http & gConfigurazioneVersione.File.URL_Aggiornamenti
+        Return vStringa_http & gConfigurazioneVersione.File.URL_AggiornamentiSuQuestaMacchina
     End Function
 
     Public Function Applicazione_GetURLDocumenti(Optional pIncludiHTTP As Boolean = True) As String
         Dim vStringa_http As String = IIf(pIncludiHTTP, "https://", "")
 
-        Return vStringa_http & gConfigurazioneVersione.File.URL_Aggiornamenti & "/documenti"
+        Return vStringa_http & gConfigurazioneVersione.File.URL_AggiornamentiSuQuestaMacchina & "/documenti"
     End Function
 
     Private fCRDriversInstallato As String

@@ -49,12 +49,10 @@ Public Class CServicePack
     ''' for it) as it is when it has its scheme, otherwise over https.
     ''' </summary>
     Public Function GetURLVersioni() As String
-        Dim lUrl As String = If(gConfigurazioneVersione.File.URL_Aggiornamenti, "").Trim.TrimEnd("/"c)
-        Dim lSuQuestaMacchina As String = Nothing
-        If gConfigurazioneVersione.File.ServerSuQuestaMacchina?.TryGetValue(lUrl, lSuQuestaMacchina) Then lUrl = lSuQuestaMacchina.Trim.TrimEnd("/"c)
+        Dim lUrl As String = If(gConfigurazioneVersione.File.URL_AggiornamentiSuQuestaMacchina, "").Trim.TrimEnd("/"c)
         If lUrl = "" Then Return ""
         If lUrl.Contains("://") Then Return lUrl & "/versioni"
-        Return "https://" & lUrl & "/versioni"
+        Return MainInstaller.Applicazione_GetURLAggiornamenti(True)
     End Function
 
     ''' <summary>
