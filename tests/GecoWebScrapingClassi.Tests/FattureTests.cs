@@ -114,16 +114,16 @@ namespace GecoWebScrapingClassi.Tests
 
                 // A range reaching past today ends today; the blocks follow each other without gaps.
                 ambiente.Form.Log.Clear();
-                DateTime inizio = DateTime.Today.AddMonths(-7).AddDays(-3);
+                DateTime oggi = DateTime.Today, inizio = oggi.AddMonths(-7).AddDays(-3);
                 var gestore = new CGestoreFatture(ambiente.Form) { estraiSoloCondominiAmministrati = true };
                 await gestore.OttieniFattureXML(CAmbienteProva.Utente, CAmbienteProva.Password, CAmbienteProva.Pin,
-                    inizio, DateTime.Today.AddYears(1), new List<string>(), new List<string>(), new List<string>(), CancellationToken.None, "", "", false);
+                    inizio, oggi.AddYears(1), new List<string>(), new List<string>(), new List<string>(), CancellationToken.None, "", "", false);
                 string[] periodi = ambiente.Form.Log.Where(r => r.Contains(" periodo: ")).Select(r => r.Substring(r.IndexOf("periodo: ") + 9)).ToArray();
                 Assert.Equal(new[]
                 {
                     inizio.ToString("dd/MM/yyyy") + " - " + inizio.AddMonths(3).AddDays(-1).ToString("dd/MM/yyyy"),
                     inizio.AddMonths(3).ToString("dd/MM/yyyy") + " - " + inizio.AddMonths(3).AddMonths(3).AddDays(-1).ToString("dd/MM/yyyy"),
-                    inizio.AddMonths(3).AddMonths(3).ToString("dd/MM/yyyy") + " - " + DateTime.Today.ToString("dd/MM/yyyy"),
+                    inizio.AddMonths(3).AddMonths(3).ToString("dd/MM/yyyy") + " - " + oggi.ToString("dd/MM/yyyy"),
                 }, periodi);
             }
         }

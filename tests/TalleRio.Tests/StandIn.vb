@@ -47,21 +47,28 @@ Public Class StandIn
         End SyncLock
     End Sub
 
-    ''' <summary>The services server stand-in on a free 127.0.0.1 port, ready to answer (its ping answered).</summary>
-    Public Shared Function AvviaServiziServer(ByRef pIndirizzo As String) As StandIn
+    ''' <summary>
+    ''' The services server stand-in on a free 127.0.0.1 port, ready to answer (its ping answered); started again on
+    ''' another port (pTentativi times in all) when it ends at once: the port, free when chosen, was taken before it listened.
+    ''' </summary>
+    Public Shared Function AvviaServiziServer(ByRef pIndirizzo As String, Optional pTentativi As Integer = 3) As StandIn
         Dim vAscolto As New TcpListener(IPAddress.Loopback, 0)
         vAscolto.Start()
         Dim vPorta As Integer = CType(vAscolto.LocalEndpoint, IPEndPoint).Port
         vAscolto.Stop()
         pIndirizzo = "http://127.0.0.1:" & vPorta
         Dim vServer As New StandIn("ServiziServer", vPorta.ToString)
-        Dim vLimite As Date = Now.AddSeconds(20)
+        Dim vLimite As Date = Now.AddSeconds(60)
         Do
             Try
                 Using vClient As New WebClient
                     If vClient.DownloadString(pIndirizzo & "/servizi/ping.php").StartsWith("00|") Then Return vServer
                 End Using
             Catch ex As WebException
+                If vServer.Processo.HasExited AndAlso pTentativi > 1 Then
+                    vServer.Dispose()
+                    Return AvviaServiziServer(pIndirizzo, pTentativi - 1)
+                End If
                 If vServer.Processo.HasExited OrElse Now > vLimite Then
                     vServer.Dispose()
                     Throw New TimeoutException("Il server dei servizi sostitutivo non risponde su " & pIndirizzo, ex)

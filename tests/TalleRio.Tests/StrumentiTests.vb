@@ -78,9 +78,12 @@ Public Class StrumentiTests
         Next
     End Sub
 
+    ''' <summary>The number behind the run's tax codes: a random start, then one more each time, so no code comes twice in a run.</summary>
+    Private Shared sProgressivo As Integer = (New Random(Guid.NewGuid.GetHashCode)).Next(100000000, 900000000)
+
     ''' <summary>A tax code of a condominium (eleven digits, the last the check digit) not used before.</summary>
     Friend Shared Function CodiceFiscaleCondominio() As String
-        Dim lCifre As String = "9" & (New Random(Guid.NewGuid.GetHashCode)).Next(100000000, 999999999).ToString
+        Dim lCifre As String = "9" & Threading.Interlocked.Increment(sProgressivo).ToString
         Dim lSomma As Integer = 0
         For i As Integer = 0 To 9
             Dim lCifra As Integer = AscW(lCifre(i)) - 48
@@ -90,12 +93,13 @@ Public Class StrumentiTests
         Return lCifre & ((10 - lSomma Mod 10) Mod 10).ToString
     End Function
 
-    ''' <summary>A person's tax code with random letters for the name and its check letter.</summary>
+    ''' <summary>A person's tax code, not used before in the run, with its check letter.</summary>
     Friend Shared Function CodiceFiscalePersona() As String
-        Dim lCaso As New Random(Guid.NewGuid.GetHashCode)
+        Dim lNumero As Integer = Threading.Interlocked.Increment(sProgressivo)
         Dim lCodice As String = ""
         For i As Integer = 1 To 6
-            lCodice &= ChrW(AscW("A"c) + lCaso.Next(26))
+            lCodice &= ChrW(AscW("A"c) + lNumero Mod 26)
+            lNumero \= 26
         Next
         lCodice &= "80A01L219"
         Dim lDispari() As Integer = {1, 0, 5, 7, 9, 13, 15, 17, 19, 21, 2, 4, 18, 20, 11, 3, 6, 8, 12, 14, 16, 10, 22, 25, 24, 23}
