@@ -246,12 +246,12 @@ Public Class FlussiTests
     <Fact>
     Public Sub UnFlussoDiFattureDiUnFornitoreSiImportaESiContabilizza()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
-        Dim lEsercizio As CEsercizio = NuovoCondominio("UT1", "90012345691", 2047)
+        Dim lEsercizio As CEsercizio = NuovoCondominio("UT1", "90012345717", 2047)
         Dim lFornitore As CAnagrafica = NuovoFornitore("Luce e Gas Spa", "01122334459")
         NuovaRegola(lEsercizio, "Luce scale", "POD-IT001E1234")
         Dim lFile As String = FileFlussoGenerico(CartellaProva(),
-            "POD-IT001E1234;Condominio UT1;90012345691;15/02/2047;L-101;Luce scale gennaio;0,00;100,00;0,00;10,00;110,00;0,00;110,00;01/01/2047;31/01/2047;;",
-            "POD-IT001E1234;Condominio UT1;90012345691;15/03/2047;L-102;Luce scale febbraio;0,00;50,50;0,00;5,05;55,55;0,00;55,55;01/02/2047;28/02/2047;;")
+            "POD-IT001E1234;Condominio UT1;90012345717;15/02/2047;L-101;Luce scale gennaio;0,00;100,00;0,00;10,00;110,00;0,00;110,00;01/01/2047;31/01/2047;;",
+            "POD-IT001E1234;Condominio UT1;90012345717;15/03/2047;L-102;Luce scale febbraio;0,00;50,50;0,00;5,05;55,55;0,00;55,55;01/02/2047;28/02/2047;;")
 
         Dim lFlusso As New CFlussoFatture
         lFlusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.SingoloFornitore
