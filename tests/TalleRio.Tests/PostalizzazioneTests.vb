@@ -72,7 +72,7 @@ Public Class PostalizzazioneTests
         Dim lCondominio As New CCondominio
         lCondominio.GestoreDb = MainDB
         lCondominio.Nome = "Condominio Posta " & sSuffisso
-        lCondominio.Codice = "P" & sSuffisso.Substring(0, 4)
+        lCondominio.Codice = "P" & sSuffisso
         Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
         Dim lEsercizio As CEsercizio = AnagraficaTests.EsercizioInMemoria(2042)
         lEsercizio.LinkCondominio = lCondominio
@@ -267,7 +267,7 @@ Public Class PostalizzazioneTests
                 ' Postalizzazione > Flussi web: Cerca lists the sending with its state; its report has both owners.
                 Dim lWeb As New CMD_FlussiWeb
                 lWeb.LinkLicenza = lLicenza
-                lWeb.DataInizio = Today
+                lWeb.DataInizio = Today.AddDays(-1)
                 lWeb.NascondiInviiSenzaFlussoLocale = False
                 Comando(lWeb, "Cerca")
                 Dim lReport As CMD_FlussiWeb_Report = Righe(lWeb, "Reports").Cast(Of CMD_FlussiWeb_Report).Single()

@@ -67,7 +67,7 @@ Public Class ServiziWebTests
     ''' <summary>The services stand-in with its https side (--porta-tls), ready to answer.</summary>
     Private Shared Function AvviaServerConHttps(ByRef pIndirizzo As String, ByRef pPortaTls As Integer) As StandIn
         Dim iPorta As Integer = PortaLibera()
-        pPortaTls = PortaLibera()
+        Do : pPortaTls = PortaLibera() : Loop While pPortaTls = iPorta
         pIndirizzo = "http://127.0.0.1:" & iPorta
         Dim vServer As New StandIn("ServiziServer", iPorta & " --porta-tls " & pPortaTls)
         Dim vLimite As Date = Now.AddSeconds(20)
@@ -602,6 +602,7 @@ Public Class ServiziWebTests
             Assert.Contains(vFornitore.CodiceFiscale & ": la richiesta è stata accetta ma non ancora elaborata", Testi(MainGestoreServizi.LOG))
 
             MainGestoreServizi.LOG.Clear()
+            File.WriteAllText(Path.Combine(mServer.CartellaDati, "durc", vFornitore.CodiceFiscale & ".scadenza"), "2099-04-30")
             Assert.True(Scarica(Richieste(vFornitore)))
             Assert.Contains(vFornitore.CodiceFiscale & " - " & vFornitore.RagioneSociale & ": DURC aggiornato con successo", Testi(MainGestoreServizi.LOG))
             Threading.Thread.Sleep(600)
@@ -609,9 +610,9 @@ Public Class ServiziWebTests
         End Using
 
         Dim vLetto As CAnagrafica = MainDB.CaricaOggettoDaCampoNumerico(GetType(CAnagrafica), "Id", vFornitore.Id, True)
-        Assert.Equal(Today.AddDays(120), vLetto.DataScadenzaDURC)
+        Assert.Equal(New Date(2099, 4, 30), vLetto.DataScadenzaDURC)
         Assert.Equal(eStatoDURC.Ok, DURC_GetStato(vLetto))
-        Assert.Equal("DURC valido fino al " & FormattaData(Today.AddDays(120), eTipoFormatoData.eTFD_Italiano), DURC_GetTooltip(DURC_GetStato(vLetto), vLetto.DataScadenzaDURC))
+        Assert.Equal("DURC valido fino al " & FormattaData(New Date(2099, 4, 30), eTipoFormatoData.eTFD_Italiano), DURC_GetTooltip(DURC_GetStato(vLetto), vLetto.DataScadenzaDURC))
         Dim vAllegato As CAllegato = vLetto.Allegati.Cast(Of CAllegato).Where(Function(a) a.IdEsterno.StartsWith("DURC_" & vFornitore.CodiceFiscale)).Single()
         Assert.StartsWith("%PDF", IO.File.ReadAllText(vAllegato.Percorso))
     End Sub
@@ -625,13 +626,13 @@ Public Class ServiziWebTests
         Dim sCartella As String = Path.Combine(mServer.CartellaDati, "durc")
         Directory.CreateDirectory(sCartella)
         File.WriteAllText(Path.Combine(sCartella, "richieste.json"), "{""" & vScaduto.CodiceFiscale & """:""2040-01-01""}")
-        File.WriteAllText(Path.Combine(sCartella, vScaduto.CodiceFiscale & ".scadenza"), Today.AddDays(-3).ToString("yyyy-MM-dd"))
+        File.WriteAllText(Path.Combine(sCartella, vScaduto.CodiceFiscale & ".scadenza"), "2020-01-10")
         File.WriteAllText(Path.Combine(sCartella, "non_disponibili.txt"), vNonDisponibile.CodiceFiscale)
 
         Using vChiudi As New ChiudiFinestre
             Assert.True(Scarica(Richieste(vScaduto, vNonDisponibile)))
             Dim sLog As String = Testi(MainGestoreServizi.LOG)
-            Assert.Contains(" - N.B. il DURC è scaduto il " & FormattaData(Today.AddDays(-3), eTipoFormatoData.eTFD_Italiano), sLog)
+            Assert.Contains(" - N.B. il DURC è scaduto il " & FormattaData(New Date(2020, 1, 10), eTipoFormatoData.eTFD_Italiano), sLog)
             Assert.Contains(vNonDisponibile.CodiceFiscale & ": DURC non disponibile", sLog)
             Assert.StartsWith("Sono presenti anomalie", sLog)
             Dim vLetto As CAnagrafica = MainDB.CaricaOggettoDaCampoNumerico(GetType(CAnagrafica), "Id", vScaduto.Id, True)
