@@ -346,23 +346,23 @@ Public Class AssembleeTests
     <Fact>
     Public Sub LaFineDellEsercizioELaScadenzaDiUnIncaricoSonoInAgendaEIlPromemoriaArrivaSullaFinestraPrincipale()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
-        ' A year ending in four days and an assignment due in two: both fall within the default notice of 7 days.
-        Dim lAnno As Integer = Today.AddDays(4).Year
+        ' A year ending in four days and an assignment due in two (one reading of Today): both within the default notice of 7 days.
+        Dim lOggi As Date = Today, lAnno As Integer = lOggi.AddDays(4).Year
         Dim lEsercizio As CEsercizio = AnagraficaTests.EsercizioInMemoria(lAnno)
-        lEsercizio.DataInizio = Today.AddDays(4).AddYears(-1).AddDays(1)
-        lEsercizio.DataFine = Today.AddDays(4)
+        lEsercizio.DataInizio = lOggi.AddDays(4).AddYears(-1).AddDays(1)
+        lEsercizio.DataFine = lOggi.AddDays(4)
         Dim lCondominio As CCondominio = NuovoCondominio("AGE1")
         lEsercizio.LinkCondominio = lCondominio
         lEsercizio.NomeEsteso = "Ordinario in chiusura"
         Assert.Equal(SqlRisultato.srOk, lEsercizio.Persisti(True, False))
-        Dim lScheda As CSchedaLavoro = NuovaScheda(lEsercizio, NuovaPersona("Idraulica Rapida snc"), Today.AddDays(2), AnagraficaTests.NuovaUI(9301, "Int. 9"))
+        Dim lScheda As CSchedaLavoro = NuovaScheda(lEsercizio, NuovaPersona("Idraulica Rapida snc"), lOggi.AddDays(2), AnagraficaTests.NuovaUI(9301, "Int. 9"))
         Assert.Equal(SqlRisultato.srOk, lScheda.Persisti(True, False))
 
         Dim lAgenda As New CMSAgenda
-        lAgenda.DataInizio = Today
+        lAgenda.DataInizio = lOggi
         lAgenda.LinkCondominio = lCondominio
         Dim lRighe = lAgenda.GetDettagli(True).Cast(Of CMSAgenda_VirtualDettaglio).ToList()
-        Assert.Equal({Today.AddDays(2), Today.AddDays(4)}, lRighe.Select(Function(r) r.Data).ToArray())
+        Assert.Equal({lOggi.AddDays(2), lOggi.AddDays(4)}, lRighe.Select(Function(r) r.Data).ToArray())
         Assert.Equal(lScheda.Incarichi(0).Id, lRighe(0).LinkElementoAgenda.LinkOggetto.Id)
         Assert.Same(lEsercizio.GetType, lRighe(1).LinkElementoAgenda.LinkOggetto.GetType)
         Assert.Equal(lEsercizio.Id, lRighe(1).LinkElementoAgenda.LinkOggetto.Id)
