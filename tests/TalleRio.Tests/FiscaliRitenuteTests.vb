@@ -67,18 +67,10 @@ Public Class FiscaliRitenuteTests
         Return lTitoli
     End Function
 
-    Private Shared Function Controlli(pControllo As Control) As IEnumerable(Of Control)
-        Dim lRis As New List(Of Control)
-        For Each c As Control In pControllo.Controls
-            lRis.Add(c)
-            lRis.AddRange(Controlli(c))
-        Next
-        Return lRis
-    End Function
 
     ''' <summary>Presses the button of pForm whose text is pTesto (a message box's Sì/No, a form's OK); False when it has none.</summary>
     Private Shared Function Premi(pForm As Form, ParamArray pTesti As String()) As Boolean
-        Dim lPulsante As Button = Controlli(pForm).OfType(Of Button).FirstOrDefault(Function(b) pTesti.Contains(b.Text.Replace("&", "")))
+        Dim lPulsante As Button = MaschereGenerateTests.Discendenti(pForm).OfType(Of Button).FirstOrDefault(Function(b) pTesti.Contains(b.Text.Replace("&", "")))
         If lPulsante Is Nothing Then Return False
         lPulsante.PerformClick()
         Return True
@@ -98,7 +90,7 @@ Public Class FiscaliRitenuteTests
     End Function
 
     Private Shared Function Griglia(pForm As Form) As DataGridView
-        Return Controlli(pForm).OfType(Of DataGridView).Single()
+        Return MaschereGenerateTests.Discendenti(pForm).OfType(Of DataGridView).Single()
     End Function
 
     <Fact>
@@ -160,10 +152,7 @@ Public Class FiscaliRitenuteTests
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         ' A saved studio with its address, which heads the letters and the condominiums created from now on.
         Dim lStudioPrecedente As CAnagraficaStudio = MainInstaller.AnagraficaStudio
-        Dim lStudio As New CAnagraficaStudio With {.GestoreDb = MainDB, .RagioneSociale = "STUDIO DELLE RITENUTE"}
-        lStudio.CodiceCliente = lStudio.GetCodiceDEMO()
-        CType(lStudio.Indirizzi.AggiungiNuovo(), CIndirizzo).Indirizzo = "Via degli Amministratori"
-        Assert.Equal(SqlRisultato.srOk, lStudio.Persisti(True, True))
+        Dim lStudio As CAnagraficaStudio = StampeTests.StudioSalvato("STUDIO DELLE RITENUTE", "Via degli Amministratori")
         MainInstaller.AnagraficaStudio = lStudio
         Try
             Dim lEsercizio As CEsercizio = FiscaliTests.NuovoEsercizioCondominio("Condominio Certificazione RA", "91000000017", 2025)

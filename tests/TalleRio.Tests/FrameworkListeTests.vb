@@ -23,14 +23,6 @@ Public Class FrameworkListeTests
         Return lRecapito
     End Function
 
-    Private Shared Iterator Function Discendenti(pControllo As Control) As IEnumerable(Of Control)
-        For Each lFiglio As Control In pControllo.Controls
-            Yield lFiglio
-            For Each lNipote In Discendenti(lFiglio)
-                Yield lNipote
-            Next
-        Next
-    End Function
 
     ''' <summary>
     ''' Answers the modal windows as a user does, by their visible buttons: a generic list with its OK (else Chiudi), a
@@ -47,7 +39,7 @@ Public Class FrameworkListeTests
             AddHandler fTimer.Tick, Sub()
                                         For Each lForm As Form In Application.OpenForms.Cast(Of Form).ToList()
                                             If Not lForm.Modal OrElse Not fViste.Add(lForm) Then Continue For
-                                            Dim lPulsanti = Discendenti(lForm).OfType(Of Button).Where(Function(b) b.Visible).ToList()
+                                            Dim lPulsanti = MaschereGenerateTests.Discendenti(lForm).OfType(Of Button).Where(Function(b) b.Visible).ToList()
                                             Dim lModulo As Form = lForm
                                             If TypeOf lForm Is frmElencoGenerico Then
                                                 Dim lPulsante As Button = If(lPulsanti.FirstOrDefault(Function(b) b.Text = "OK"), lPulsanti.First(Function(b) b.Text = "Chiudi"))
@@ -183,7 +175,7 @@ Public Class FrameworkListeTests
             Dim lCombo = Assert.IsAssignableFrom(Of MSControls.MSComboBox)(lLettura.getCampo("Id_Tabella_Millesimale").Editor)
             Assert.Equal(-1, lCombo.SelectedIndex)
             Using lRisposte As New RispostaUtente()
-                Discendenti(lEditor).OfType(Of Button).Single(Function(b) b.Text = "Salva").PerformClick()
+                MaschereGenerateTests.Discendenti(lEditor).OfType(Of Button).Single(Function(b) b.Text = "Salva").PerformClick()
                 Assert.Contains(lRisposte.Messaggi, Function(m) m.Contains("Selezionare la tabella millesimale da collegare a questa lettura"))
             End Using
             Assert.False(lEditor.IsDisposed)
@@ -218,14 +210,14 @@ Public Class FrameworkListeTests
                 lMain.MostraRitenuteDaContabilizzare()
                 Dim lFinestra As frmRitenuteDaContabilizzare = Application.OpenForms.OfType(Of frmRitenuteDaContabilizzare).Single()
                 Try
-                    Dim lGriglia As DataGridView = Discendenti(lFinestra).OfType(Of DataGridView).Single()
+                    Dim lGriglia As DataGridView = MaschereGenerateTests.Discendenti(lFinestra).OfType(Of DataGridView).Single()
                     Dim lNostre = Function() lGriglia.Rows.Cast(Of DataGridViewRow).Where(Function(r) lFatture.Contains(CType(r.Tag, CRitenutaDaContabilizzare).LinkFattura.Id)).ToList()
                     Assert.Equal(2, lNostre().Count)
                     For Each lRiga In lNostre()
                         lRiga.Cells("colScelta").Value = True
                     Next
                     Using New RispostaUtente()
-                        Discendenti(lFinestra).OfType(Of Button).Single(Function(b) b.Text = "Contabilizza").PerformClick()
+                        MaschereGenerateTests.Discendenti(lFinestra).OfType(Of Button).Single(Function(b) b.Text = "Contabilizza").PerformClick()
                     End Using
                     Assert.Empty(lNostre())
                 Finally

@@ -123,14 +123,6 @@ Public Class FrameworkTests
         Assert.Equal(lEs2029.Id, lCampo.AsInteger)
     End Sub
 
-    Private Shared Iterator Function Discendenti(pControllo As System.Windows.Forms.Control) As IEnumerable(Of System.Windows.Forms.Control)
-        For Each lFiglio As System.Windows.Forms.Control In pControllo.Controls
-            Yield lFiglio
-            For Each lNipote In Discendenti(lFiglio)
-                Yield lNipote
-            Next
-        Next
-    End Function
 
     ''' <summary>
     ''' Opens the out-of-year payments list as frmMain's Contabilità menu does, ticks off "Esercizi attivi" when pCambia,
@@ -142,7 +134,7 @@ Public Class FrameworkTests
         lElenco.RichiamaModifica(Nothing, Nothing)
         Dim lEditor = System.Windows.Forms.Application.OpenForms.OfType(Of frmEditorGenerico).Except(lPrecedenti).Single()
         Assert.Equal("Pagamenti fuori esercizio (nuovo)", lEditor.Text)
-        If pCambia Then Discendenti(lEditor).OfType(Of System.Windows.Forms.CheckBox).Single().Checked = False
+        If pCambia Then MaschereGenerateTests.Discendenti(lEditor).OfType(Of System.Windows.Forms.CheckBox).Single().Checked = False
         Dim lDomande As New List(Of String)
         Using lTimer As New System.Windows.Forms.Timer With {.Interval = 100}
             AddHandler lTimer.Tick, Sub()

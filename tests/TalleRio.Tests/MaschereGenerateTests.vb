@@ -14,7 +14,8 @@ Public Class MaschereGenerateTests
         fArchivio = pArchivio
     End Sub
 
-    Private Shared Iterator Function Discendenti(pControllo As Control) As IEnumerable(Of Control)
+    ''' <summary>Every control inside pControllo, at any depth (the tests find a window's buttons, grids and boxes with it).</summary>
+    Friend Shared Iterator Function Discendenti(pControllo As Control) As IEnumerable(Of Control)
         For Each lFiglio As Control In pControllo.Controls
             Yield lFiglio
             For Each lNipote As Control In Discendenti(lFiglio)

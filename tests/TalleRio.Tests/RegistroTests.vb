@@ -290,10 +290,7 @@ Public Class RegistroTests
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         ' A saved studio with its address, which heads the print and the condominiums created from now on.
         Dim lStudioPrecedente As CAnagraficaStudio = MainInstaller.AnagraficaStudio
-        Dim lStudio As New CAnagraficaStudio With {.GestoreDb = MainDB, .RagioneSociale = "STUDIO DELLE DELIBERE"}
-        lStudio.CodiceCliente = lStudio.GetCodiceDEMO()
-        CType(lStudio.Indirizzi.AggiungiNuovo(), CIndirizzo).Indirizzo = "Via degli Amministratori"
-        Assert.Equal(SqlRisultato.srOk, lStudio.Persisti(True, True))
+        Dim lStudio As CAnagraficaStudio = StampeTests.StudioSalvato("STUDIO DELLE DELIBERE", "Via degli Amministratori")
         MainInstaller.AnagraficaStudio = lStudio
         Dim lOpzioni As COpzioniStampa
         Try

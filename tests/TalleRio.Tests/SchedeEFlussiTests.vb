@@ -38,14 +38,6 @@ Public Class SchedeEFlussiTests
         Assert.IsType(Of CAnagrafica)(lRiletto.LinkOggetto)
     End Sub
 
-    Private Shared Iterator Function Discendenti(pControllo As Control) As IEnumerable(Of Control)
-        For Each lFiglio As Control In pControllo.Controls
-            Yield lFiglio
-            For Each lNipote In Discendenti(lFiglio)
-                Yield lNipote
-            Next
-        Next
-    End Function
 
     ''' <summary>
     ''' Anagrafiche as frmMain opens it: Aggiungi twice, the new card once left with Annulla and once filled and saved
@@ -59,7 +51,7 @@ Public Class SchedeEFlussiTests
         lElenco.Nominativo = ""
         lElenco.RichiamaModifica()
         Dim lEditor = Application.OpenForms.OfType(Of frmEditorGenerico).Except(lPrecedenti).Single()
-        Dim lAggiungi As Button = Discendenti(lEditor).OfType(Of Button).Single(Function(b) b.Text = "Aggiungi")
+        Dim lAggiungi As Button = MaschereGenerateTests.Discendenti(lEditor).OfType(Of Button).Single(Function(b) b.Text = "Aggiungi")
         Dim lMessaggi As New List(Of String)
         Dim bSalva As Boolean = False
         Using lTimer As New Timer With {.Interval = 100}
@@ -73,7 +65,7 @@ Public Class SchedeEFlussiTests
                                                     lScheda.BeginInvoke(New Action(Sub()
                                                                                        If Not bSalva Then lScheda.Close() : Exit Sub
                                                                                        lScheda.txtCognome.Text = pCognome
-                                                                                       Discendenti(lScheda).OfType(Of Button).Single(Function(b) b.Text = "Salva e chiudi").PerformClick()
+                                                                                       MaschereGenerateTests.Discendenti(lScheda).OfType(Of Button).Single(Function(b) b.Text = "Salva e chiudi").PerformClick()
                                                                                    End Sub))
                                                 End If
                                                 Continue For

@@ -18,14 +18,7 @@ Public Class StampeContabiliTests
     Public Sub New(pArchivio As ArchivioDiProva)
         fArchivio = pArchivio
         ' The studio that heads the prints, with its address as the installer makes it (other tests set a bare one).
-        If fStudio Is Nothing Then
-            fStudio = New CAnagraficaStudio
-            fStudio.GestoreDb = MainDB
-            fStudio.CodiceCliente = fStudio.GetCodiceDEMO()
-            fStudio.RagioneSociale = "STUDIO CONTABILE DI PROVA"
-            CType(fStudio.Indirizzi.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True), CIndirizzo).Indirizzo = "Via dei Conti"
-            Assert.Equal(SqlRisultato.srOk, fStudio.Persisti(True, True))
-        End If
+        If fStudio Is Nothing Then fStudio = StampeTests.StudioSalvato("STUDIO CONTABILE DI PROVA", "Via dei Conti")
         MainInstaller.AnagraficaStudio = fStudio
     End Sub
 

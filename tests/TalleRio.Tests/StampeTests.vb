@@ -19,16 +19,18 @@ Public Class StampeTests
     Public Sub New(pArchivio As ArchivioDiProva)
         fArchivio = pArchivio
         ' The studio that heads the prints, saved with its address as the installer makes it (other tests set a bare one).
-        If fStudio Is Nothing Then
-            fStudio = New CAnagraficaStudio
-            fStudio.GestoreDb = MainDB
-            fStudio.CodiceCliente = fStudio.GetCodiceDEMO()
-            fStudio.RagioneSociale = "STUDIO DI PROVA"
-            CType(fStudio.Indirizzi.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True), CIndirizzo).Indirizzo = "Via degli Amministratori"
-            Assert.Equal(SqlRisultato.srOk, fStudio.Persisti(True, True))
-        End If
+        If fStudio Is Nothing Then fStudio = StudioSalvato("STUDIO DI PROVA", "Via degli Amministratori")
         MainInstaller.AnagraficaStudio = fStudio
     End Sub
+
+    ''' <summary>A saved demo studio named pRagioneSociale with its address pIndirizzo, as the installer makes it.</summary>
+    Friend Shared Function StudioSalvato(pRagioneSociale As String, pIndirizzo As String) As CAnagraficaStudio
+        Dim lStudio As New CAnagraficaStudio With {.GestoreDb = MainDB, .RagioneSociale = pRagioneSociale}
+        lStudio.CodiceCliente = lStudio.GetCodiceDEMO()
+        CType(lStudio.Indirizzi.AggiungiNuovo(), CIndirizzo).Indirizzo = pIndirizzo
+        Assert.Equal(SqlRisultato.srOk, lStudio.Persisti(True, True))
+        Return lStudio
+    End Function
 
     ''' <summary>A condominium (code pCodice) with one building, one staircase, one unit per owner and the owners as its proprietors.</summary>
     Friend Shared Function CondominioConProprietari(pCodice As String, ParamArray pProprietari() As String) As CCondominio
@@ -355,7 +357,7 @@ Public Class StampeTests
                                                 lForm.Tag = "visto"
                                                 Finestre.Add(lForm.GetType.Name & ": " & lForm.Text)
                                                 If TypeOf lForm Is frmChiediTesto Then
-                                                    Dim lTesto As TextBox = Discendenti(lForm).OfType(Of TextBox).First()
+                                                    Dim lTesto As TextBox = MaschereGenerateTests.Discendenti(lForm).OfType(Of TextBox).First()
                                                     lTesto.Text = If(lTesto.Multiline, Testo, Oggetto)
                                                     Dim lOK As Button = CType(lForm.AcceptButton, Button)
                                                     lForm.BeginInvoke(New Action(Sub() lOK.PerformClick()))
@@ -369,10 +371,6 @@ Public Class StampeTests
             End Using
             Me.Close()
         End Sub
-
-        Private Shared Function Discendenti(pControllo As Control) As IEnumerable(Of Control)
-            Return pControllo.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Discendenti(c)))
-        End Function
     End Class
 
     <Fact>
