@@ -131,7 +131,7 @@ Public Class FrameworkEditorTests
         ' The condominium's type, the studio invoice's SDI state, the supplier's F24 withholding code and the other lists of
         ' the supplier's tax data.
         For Each c In {(CType(New CCondominio, CPerElement), "Id_Tipo", "TipiDicitura"), (New CFatturaStudio, "Id_Stato_SDI", "SDI_StatoXML"),
-                       (New CAnagrafica, "Id_Codice_Ritenuta_Acconto", "CodiciTributoF24"), (New CAnagrafica, "Id_Tipo_Ritenuta_Acconto", "TipoRitenutaAcconto"),
+                       (New CAnagrafica, "Id_Codice_Tributo_F24", "CodiciTributoF24"), (New CAnagrafica, "Id_Tipo_Ritenuta_Acconto", "TipoRitenutaAcconto"),
                        (New CAnagrafica, "Id_Regime_Fiscale", "RegimeFiscale"), (New CAnagrafica, "Id_Tipo_Cassa_Previdenziale", "TipoCassaPrevidenziale"),
                        (New CAnagrafica, "Id_Causale_Fattura", "TipiCausale")}
             c.Item1.GestoreDb = MainDB

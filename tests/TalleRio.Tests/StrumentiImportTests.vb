@@ -74,7 +74,8 @@ Public Class StrumentiImportTests
 
     ''' <summary>
     ''' CSV > Importa fatture, a paid invoice: the cash account that the import gives the condominium is saved with it,
-    ''' so the payment is recorded on it.
+    ''' so the payment is recorded on it. A paid invoice with a withholding code gives the supplier that code, and the
+    ''' rows after it are imported too.
     ''' </summary>
     <Fact>
     Public Sub FattureCSV_LaFatturaPagataArrivaColSuoPagamentoInCassa()
@@ -85,18 +86,22 @@ Public Class StrumentiImportTests
         Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
         Dim lFornitore As New CAnagrafica With {.GestoreDb = MainDB, .RagioneSociale = "IDRAULICO " & lCodice, .PartitaIva = StrumentiTests.CodiceFiscaleCondominio(), .Fornitore = True}
         Assert.Equal(SqlRisultato.srOk, lFornitore.Persisti(True, False))
-        ' Paid on 15/03/2026 (fields 14-15), no account given (field 24): the payment goes to the cash account.
+        ' Paid on 15/03/2026 (fields 14-15), no account given (field 24): the payment goes to the cash account. Then one paid
+        ' with 60.00 withheld, paid in April with code 1040 for March (fields 16-20), and one unpaid.
         Dim lFile As String = StrumentiTests.FileDiProva("fatture.csv",
             File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CSV", "Tracciati importazione", "Fatture.csv")).TrimEnd() & vbCr &
-            "1;" & lCondominio.CodiceFiscale & ";IDRAULICO " & lCodice & ";;" & lFornitore.PartitaIva & ";10/03/2026;P" & lCodice & ";0;100;0;22;122;0;122;15/03/2026;122;;0;0;;;;;;" & vbCr)
+            "1;" & lCondominio.CodiceFiscale & ";IDRAULICO " & lCodice & ";;" & lFornitore.PartitaIva & ";10/03/2026;P" & lCodice & ";0;100;0;22;122;0;122;15/03/2026;122;;0;0;;;;;;" & vbCr &
+            "2;" & lCondominio.CodiceFiscale & ";;;" & lFornitore.PartitaIva & ";11/03/2026;R" & lCodice & ";0;300;0;0;240;60;300;15/03/2026;240;16/04/2026;60;0;1040;3;;;;" & vbCr &
+            "3;" & lCondominio.CodiceFiscale & ";;;" & lFornitore.PartitaIva & ";12/03/2026;S" & lCodice & ";0;50;0;11;61;0;61;;;;0;0;;;;;;" & vbCr)
 
         Dim lTesti As String = String.Join(vbLf, StrumentiTests.RispondiAiDialoghi(DialogResult.OK, Sub() CSV_ImportaFatture(lFile, False, True)))
 
-        Assert.True(lTesti.Contains("Importate 1 fatture su 1"), lTesti)
+        Assert.True(lTesti.Contains("Importate 3 fatture su 3"), lTesti)
         Assert.DoesNotContain("impossibile trovare il conto standard", lTesti)
         Assert.Equal(1, StrumentiTests.Conta("SELECT COUNT(*) FROM ContiCondominio p JOIN ContiCorrenti c ON c.Id = p.Id_Conto WHERE p.Id_Condominio = @p0", lCondominio.Id))
         Assert.Equal(1, StrumentiTests.Conta("SELECT COUNT(*) FROM RegistrazioniContabiliPagamenti g JOIN Fatture f ON f.Id_Registrazione_Contabile = g.Id_Registrazione_Contabile " &
                                              "WHERE f.Numero_Fattura = @p0 AND g.Importo = 122", "P" & lCodice))
+        Assert.Equal(1, StrumentiTests.Conta("SELECT COUNT(*) FROM Anagrafica a JOIN Catalogo c ON c.Id = a.Id_Codice_Tributo_F24 WHERE a.Id = @p0 AND c.Valore = '1040'", lFornitore.Id))
     End Sub
 
 

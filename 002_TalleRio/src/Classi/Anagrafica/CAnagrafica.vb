@@ -22,7 +22,7 @@ Public Class CAnagrafica
         ElencoCampi.CreaEAggiungiCampo("Abilita_Clienti_Fornitori", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Abilita_Modelli_Fiscali", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
         ElencoCampi.CreaEAggiungiCampo("Soggetto_Rit_Acc", PerFieldType.ftStrBool, 1, False, True, "N", Nothing, "", Nothing, "")
-        ElencoCampi.CreaEAggiungiCampoLinker("Id_Codice_Ritenuta_Acconto", PerFieldType.ftInteger, GetType(CCatalogo), "Codice tributo ritenuta", 0, True, False, 0, "CodiciTributoF24", "")
+        ElencoCampi.CreaEAggiungiCampoLinker("Id_Codice_Tributo_F24", PerFieldType.ftInteger, GetType(CCatalogo), "Codice tributo ritenuta", 0, True, False, 0, "CodiciTributoF24", "")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Tipo_Ritenuta_Acconto", PerFieldType.ftInteger, GetType(CCatalogo), "Tipo ritenuta", 0, True, False, 0, "TipoRitenutaAcconto", "")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Regime_Fiscale", PerFieldType.ftInteger, GetType(CCatalogo), "Regime fiscale", 0, True, False, 0, "RegimeFiscale", "")
         ElencoCampi.CreaEAggiungiCampoLinker("Id_Tipo_Cassa_Previdenziale", PerFieldType.ftInteger, GetType(CCatalogo), "Cassa previdenziale", 0, True, False, 0, "TipoCassaPrevidenziale", "")
@@ -275,10 +275,10 @@ Public Class CAnagrafica
 
     Public Property LinkCodiceRitenutaAcconto As CCatalogo
         Get
-            Return DirectCast(getCampo("Id_Codice_Ritenuta_Acconto"), CPerLinkField).LinkedElement
+            Return DirectCast(getCampo("Id_Codice_Tributo_F24"), CPerLinkField).LinkedElement
         End Get
         Set(value As CCatalogo)
-            DirectCast(getCampo("Id_Codice_Ritenuta_Acconto"), CPerLinkField).LinkedElement = value
+            DirectCast(getCampo("Id_Codice_Tributo_F24"), CPerLinkField).LinkedElement = value
         End Set
     End Property
 

@@ -326,7 +326,7 @@ Partial Public Class frmAnagrafica
         Me.pnlAliquote.Name = "pnlAliquote"
         Me.cmbCodiceF24.DropDownStyle = ComboBoxStyle.DropDownList
         Me.cmbCodiceF24.Width = 220
-        Me.cmbCodiceF24.Tag = "Id_Codice_Ritenuta_Acconto"
+        Me.cmbCodiceF24.Tag = "Id_Codice_Tributo_F24"
         Me.cmbCodiceF24.Name = "cmbCodiceF24"
         Me.cmdAnnullaCodiceF24.Text = "X"
         Me.cmdAnnullaCodiceF24.AutoSize = True
