@@ -43,13 +43,18 @@ Public Class ArchivioDiProva
         MainController.NomeFileXMLIni = "MSInfoXMLIni.xml"
         MainController.NomeFileXMLLog = "MSInfoXMLLog.xml"
 
+        _InstallazioneRiuscita = Installa()
+        _MessaggioInstallazione = MainInstaller.UltimoMessaggio
+    End Sub
+
+    ''' <summary>A start of the installation on this archive, through the global collections.</summary>
+    Public Function Installa() As Boolean
         Dim lProcedura As New CPerProcedura(MainInstaller)
         lProcedura.ListaParametri("Start") = InstallStep.Inizio
         lProcedura.ListaParametri("End") = InstallStep.InizializzaCollezioniGlobali
         MainInstaller.DoCompletaInstallazione(lProcedura, Nothing, Nothing, Nothing)
-        _InstallazioneRiuscita = lProcedura.Risultato
-        _MessaggioInstallazione = MainInstaller.UltimoMessaggio
-    End Sub
+        Return lProcedura.Risultato
+    End Function
 
     ''' <summary>The log the installer and the framework wrote, for the failure messages.</summary>
     Public Function TestoLog() As String

@@ -53,6 +53,17 @@ Public Class InstallazioneTests
     End Sub
 
     <Fact>
+    Public Sub UnNuovoAvvioDopoLaPatchCheRinominaITipiDiPagamentoNonRicreaVociDiCatalogo()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' The e-invoice patch as the installer's patch list runs it (and records it), then the installation started again.
+        mMSPatch.EseguiPatch(Nothing, Nothing, Nothing, Nothing, True, False, AddressOf mMSPatch.PatchAggiornaTipoPagamentoPerFatturaElettronica, "Tipo pagamento per fattura elettronica", "Installer", "Catalogo", "Tipo pagamenti")
+        Dim lUltimoId As String = MainDB.LeggiDaSqlConParametri("Select Max(Id) From Catalogo")
+        MainDB.CollezioniGlobali.Clear() ' a new start is a new process: no global list loaded yet
+        Assert.True(fArchivio.Installa(), MainInstaller.UltimoMessaggio)
+        Assert.Equal("", MainDB.LeggiDaSqlConParametri("Select string_agg(Valore || ' ' || Descrizione, ', ') From Catalogo Where Id > @p0", CLng(lUltimoId)))
+    End Sub
+
+    <Fact>
     Public Sub ICombiDelSessoDelleAssembleeEDelleSchedeLavoroDiUnArchivioNuovoOffronoIloroTipi()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         ' What each link field's combo offers (its list of choices), on the archive just installed.

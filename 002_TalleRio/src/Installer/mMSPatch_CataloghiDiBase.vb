@@ -21,11 +21,14 @@ Partial Public Module mMSPatch
         If CatalogoGlobale_Crea("TipiOperazioniPagamento", "Gen.", "Generale", True, Nothing, True, False, CStr(eOperazioneRegistrazioneContabilePagamento.eORCP_Generale), "", 0, True) Is Nothing Then lOk = False
         ' The payment types of the first lists, that the e-invoice patch finds by Valore and renames to their codes: "2"
         ' cash (MP01), "1" cheque (MP02), "3" bank transfer (MP05, read by the certifications and the transfer flows),
-        ' "5" MAV (MP13), "6" bank slip (MP07).
-        For Each lTipo As String() In {New String() {"2", "Contanti"}, New String() {"1", "Assegno"}, New String() {"3", "Bonifico"},
-                                       New String() {"5", "MAV"}, New String() {"6", "Bollettino"}}
-            If CatalogoGlobale_Crea("TipiPagamento", "", lTipo(1), True, Nothing, True, False, lTipo(0), "", 0, True) Is Nothing Then lOk = False
-        Next
+        ' "5" MAV (MP13), "6" bank slip (MP07). Made only while that patch is not recorded as run (Gruppo 'PATCH', Sotto_Gruppo
+        ' its name): after the renaming their old values are missing, and each start would add them again.
+        If MainDB.LeggiDaSqlConParametri("Select Count(*) From Parametri Where Gruppo = @p0 And Sotto_Gruppo = @p1", "PATCH", NameOf(PatchAggiornaTipoPagamentoPerFatturaElettronica)) = "0" Then
+            For Each lTipo As String() In {New String() {"2", "Contanti"}, New String() {"1", "Assegno"}, New String() {"3", "Bonifico"},
+                                           New String() {"5", "MAV"}, New String() {"6", "Bollettino"}}
+                If CatalogoGlobale_Crea("TipiPagamento", "", lTipo(1), True, Nothing, True, False, lTipo(0), "", 0, True) Is Nothing Then lOk = False
+            Next
+        End If
         ' The origins of the instalment slips that the flows and the slip print find by Valore (the patches add RH, BPP, CSV).
         If Not CreaDominioCatalogo("OrigineBarcode") Then lOk = False
         For Each lOrigine As String() In {New String() {"MAV", "MAV"}, New String() {"FR", "Freccia"}, New String() {"BOL", "Prospetto rate"}}
