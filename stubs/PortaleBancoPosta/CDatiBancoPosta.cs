@@ -10,7 +10,7 @@ namespace PortaleBancoPosta
         public List<CUtenteBancoPosta> Utenti { get; } = new List<CUtenteBancoPosta>();
         public List<CMovimentoBancoPosta> Movimenti { get; } = new List<CMovimentoBancoPosta>();
 
-        public const string IbanViaRoma = "IT60X0760103200000012345678";
+        public const string IbanViaRoma = "IT66X0760103200000012345678";
 
         public static CDatiBancoPosta Predefiniti()
         {

@@ -1,7 +1,8 @@
 // Part of the stand-in for Microsoft.Web.WebView2 (WebView2 runtime is Windows-only): the engine behind
-// the stand-in browser, Debian's chromium, headless, with an empty profile of its own, started once per
-// process at the first browser made and ended with the process. The machine may have no network: the
-// flags keep chromium from calling out on its own.
+// the stand-in browser, Debian's chromium, with an empty profile of its own, started once per process at
+// the first browser made and ended with the process. On a display each page has a window of its own, kept
+// off screen until the page is shown (WebView2.Show); with no display chromium runs headless. The machine
+// may have no network: the flags keep chromium from calling out on its own.
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -57,7 +58,7 @@ namespace Microsoft.Web.WebView2.Core
             _cartellaProfilo = Path.Combine(Path.GetTempPath(), "webview2-chromium-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(_cartellaProfilo);
             var avvio = new ProcessStartInfo(eseguibile,
-                "--headless --no-sandbox --disable-gpu --disable-quic --no-first-run --disable-background-networking " +
+                (Environment.GetEnvironmentVariable("DISPLAY") == null ? "--headless" : "--no-startup-window --window-position=-32000,-32000") + " --no-sandbox --disable-gpu --disable-quic --no-first-run --disable-background-networking " +
                 "--disable-component-update --disable-sync --remote-debugging-port=0 --user-data-dir=\"" + _cartellaProfilo + "\" about:blank")
             {
                 UseShellExecute = false,

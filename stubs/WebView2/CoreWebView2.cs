@@ -1,6 +1,6 @@
 // Stand-in for Microsoft.Web.WebView2.Core.CoreWebView2 (the WebView2 runtime is Windows-only and its
 // types cannot be built outside it). Each browser is a page of its own in a separate context (cookies,
-// localStorage) of the headless chromium started by CProcessoChromium, driven over the DevTools protocol.
+// localStorage) of the chromium started by CProcessoChromium, driven over the DevTools protocol.
 // Every request of the page is held (Fetch domain): it raises WebResourceRequested, and requests for the
 // hosts in IndirizziLocali are answered from the local address, so the page keeps the portal's address.
 // ExecuteScriptAsync keeps WebView2's contract: the result comes back as JSON ("null" when undefined
@@ -49,7 +49,7 @@ namespace Microsoft.Web.WebView2.Core
             {
                 CClienteCdp browser = CProcessoChromium.Browser;
                 JObject contesto = await browser.InviaAsync("Target.createBrowserContext").ConfigureAwait(false);
-                JObject target = await browser.InviaAsync("Target.createTarget", new { url = "about:blank", browserContextId = (string)contesto["browserContextId"] }).ConfigureAwait(false);
+                JObject target = await browser.InviaAsync("Target.createTarget", new { url = "about:blank", browserContextId = (string)contesto["browserContextId"], background = true }).ConfigureAwait(false);
                 string id = (string)target["targetId"];
                 CClienteCdp pagina = await CClienteCdp.ConnettiAsync("ws://127.0.0.1:" + CProcessoChromium.Porta + "/devtools/page/" + id).ConfigureAwait(false);
                 var core = new CoreWebView2(pagina, id);
@@ -58,6 +58,17 @@ namespace Microsoft.Web.WebView2.Core
                 await pagina.InviaAsync("Network.enable").ConfigureAwait(false);
                 await pagina.InviaAsync("Fetch.enable", new { patterns = new[] { new { urlPattern = "*", requestStage = "Request" } } }).ConfigureAwait(false);
                 return core;
+            }).GetAwaiter().GetResult();
+        }
+
+        /// <summary>Gives the page's window the keyboard and brings it on the display, at its top left corner.</summary>
+        internal void MostraFinestra()
+        {
+            Task.Run(async () =>
+            {
+                await CProcessoChromium.Browser.InviaAsync("Target.activateTarget", new { targetId = _idFrame }).ConfigureAwait(false);
+                JObject finestra = await CProcessoChromium.Browser.InviaAsync("Browser.getWindowForTarget", new { targetId = _idFrame }).ConfigureAwait(false);
+                await CProcessoChromium.Browser.InviaAsync("Browser.setWindowBounds", new { windowId = (int)finestra["windowId"], bounds = new { left = 0, top = 0 } }).ConfigureAwait(false);
             }).GetAwaiter().GetResult();
         }
 

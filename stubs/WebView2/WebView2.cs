@@ -1,7 +1,7 @@
 // Stand-in for the Microsoft.Web.WebView2.WinForms.WebView2 control (the WebView2 runtime is
-// Windows-only): the browser object without a window, with the members GecoWebScraping uses. Its
-// CoreWebView2 is made at first use (a page of the headless chromium); when chromium cannot be
-// started the error says why.
+// Windows-only): the browser object, with the members GecoWebScraping uses. Its CoreWebView2 is made
+// at first use (a page of chromium, whose window stays off the display until Show); when chromium
+// cannot be started the error says why.
 using System;
 using System.Threading.Tasks;
 using Microsoft.Web.WebView2.Core;
@@ -30,6 +30,11 @@ namespace Microsoft.Web.WebView2.WinForms
         public Task EnsureCoreWebView2Async()
         {
             return Task.FromResult(CoreWebView2);
+        }
+
+        public void Show()
+        {
+            CoreWebView2.MostraFinestra();
         }
 
         public Task<string> ExecuteScriptAsync(string script)

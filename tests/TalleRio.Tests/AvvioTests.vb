@@ -28,19 +28,23 @@ Public Class AvvioTests
         Return lCopia
     End Function
 
+    ''' <summary>What xdotool prints for pArgomenti (on the test display).</summary>
+    Friend Shared Function Xdotool(pArgomenti As String) As String
+        Dim lAvvio As New ProcessStartInfo("xdotool", pArgomenti)
+        lAvvio.UseShellExecute = False
+        lAvvio.RedirectStandardOutput = True
+        Using lProcesso As Process = Process.Start(lAvvio)
+            Dim lUscita As String = lProcesso.StandardOutput.ReadToEnd()
+            lProcesso.WaitForExit()
+            Return lUscita
+        End Using
+    End Function
+
     ''' <summary>The names of the windows on the display that contain pTesto, waiting for one up to pSecondi.</summary>
     Private Shared Function AttendiFinestre(pTesto As String, pSecondi As Integer) As List(Of String)
         Dim lLimite As Date = Now.AddSeconds(pSecondi)
         Do
-            Dim lNomi As New List(Of String)
-            Dim lCerca As New ProcessStartInfo("xdotool", "search --name """ & pTesto & """ getwindowname %@")
-            lCerca.UseShellExecute = False
-            lCerca.RedirectStandardOutput = True
-            Using lProcesso As Process = Process.Start(lCerca)
-                Dim lUscita As String = lProcesso.StandardOutput.ReadToEnd()
-                lProcesso.WaitForExit()
-                lNomi.AddRange(lUscita.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
-            End Using
+            Dim lNomi As List(Of String) = Xdotool("search --name """ & pTesto & """ getwindowname %@").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).ToList()
             If lNomi.Count > 0 OrElse Now > lLimite Then Return lNomi
             Threading.Thread.Sleep(1000)
         Loop

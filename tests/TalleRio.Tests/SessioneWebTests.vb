@@ -10,7 +10,7 @@ Imports PortaleBancoPosta
 ''' (CFiscali_Cassetto, CVerificaIndirizzoTelematico, CImpostaIndirizzoTelematico, GS_VerificaDatiCatastali,
 ''' frmMain's BancoPosta download): credentials from the administrator's card through MainGestoreGeCoWebScaping,
 ''' the session with the portal addresses of the settings, the result put into the program's log. The portals are
-''' their local stand-ins; the browser is headless chromium.
+''' their local stand-ins; the browser is chromium, whose pages stay off the display unless a job shows them.
 ''' </summary>
 <Collection("Archivio")>
 Public Class SessioneWebTests
@@ -132,11 +132,17 @@ Public Class SessioneWebTests
                 lCondominio.AggiungiContoCorrente(CDatiBancoPosta.IbanViaRoma, PosteBPIOLTipoDocumento.EstrattoDelConto, #1/15/2025#, #2/28/2025#, lFile)
                 Dim lLavoro As Task(Of CEsitoOperazione) = lSessione.Form.DownloadDatiBPIOLAsync(lRichiesta, New CancellationTokenSource, "", "", False, TipoLoginEnum.BancoPostaOnline, True, False, New Progress(Of CProgressoElaborazione), 30)
 
-                ' The user logs in in the browser window.
-                Assert.True(Await lSessione.Form.WaitForVisibility("#login", 30))
-                Await lSessione.Form.ImpostaTestoCampoForm("username", "studio.rossi")
-                Await lSessione.Form.ImpostaTestoCampoForm("password", "Poste.2025")
-                Await lSessione.Form.querySelectorAllClick("#accedi")
+                ' The job brings its page on the display in a window, where the user logs in by hand (keys typed into it).
+                Dim lFinestra As String = ""
+                Dim lLimite As Date = Now.AddSeconds(30)
+                Do Until Text.RegularExpressions.Regex.IsMatch(lFinestra, "^X=\d+\nY=\d+$", Text.RegularExpressions.RegexOptions.Multiline) OrElse Now > lLimite
+                    Await Task.Delay(500)
+                    lFinestra = AvvioTests.Xdotool("search --onlyvisible --name ""^BancoPosta Impresa Online"" getwindowgeometry --shell %1")
+                Loop
+                Assert.Matches("(?m)^X=\d+\nY=\d+$", lFinestra)
+                AvvioTests.Xdotool("key Tab type studio.rossi")
+                AvvioTests.Xdotool("key Tab type Poste.2025")
+                AvvioTests.Xdotool("key Return")
                 Dim lEsito As CEsitoOperazione = Await lLavoro
 
                 Dim lLog As New List(Of CMessaggio)
@@ -146,6 +152,8 @@ Public Class SessioneWebTests
                 Assert.Equal(lFile, lRisposta.Condomini.Single().ContiCorrenti.Single().FileOutput)
                 Assert.Equal("SALDO INIZIALE;15/01/2025;350.00", File.ReadAllLines(lFile)(0))
             Finally
+                ' The user closes the browser window (chromium's Ctrl+W), so it covers nothing on the display after the test.
+                AvvioTests.Xdotool("search --onlyvisible --name ""^BancoPosta Impresa Online"" windowfocus --sync %1 key ctrl+w")
                 MainGestoreGeCoWebScaping.Impostazioni.URL_PortaleBancoPosta = ""
                 Directory.Delete(lCartella, True)
             End Try

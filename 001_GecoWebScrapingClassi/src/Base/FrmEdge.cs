@@ -43,6 +43,7 @@ namespace GecoWebScraping.Classi
         public void MostraFinestraBrowser(bool pModale)
         {
             BrowserVisibile = true;
+            _browser.Show();
         }
 
         public bool AbilitatoUsoCaf()
