@@ -245,9 +245,11 @@ Partial Public Class frmMain
         MainPostalizzazione.RichiamaModifica(Me, Nothing)
         MainController.FixFormCheNonSiApre(MainPostalizzazione)
 
-        ' The postal-service menu state is refreshed after the licence form closes, since its data
+        ' The postal-service menu state is refreshed now and after the licence form (not modal) closes, since its data
         ' may have changed.
         AggiornaStatoMenuPostalizzazione()
+        Dim vForm As Form = MainController.TrovaMascheraDiUnOggetto(MainPostalizzazione)
+        If vForm IsNot Nothing Then AddHandler vForm.FormClosed, Sub() AggiornaStatoMenuPostalizzazione()
 
     End Sub
 

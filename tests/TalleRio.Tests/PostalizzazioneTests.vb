@@ -54,6 +54,19 @@ Public Class PostalizzazioneTests
         Return pElemento.ElencoDettagli.TrovaDalNome(pNome).Cast(Of CPerElement).ToList()
     End Function
 
+    ''' <summary>A postal licence of the MD provider, saved.</summary>
+    Private Shared Function NuovaLicenza(pUtente As String, Optional pHostAPI As String = "", Optional pCartella As String = "") As CMultidialogo_Licenza
+        Dim lLicenza As New CMultidialogo_Licenza
+        lLicenza.GestoreDb = MainDB
+        lLicenza.LinkFornitoreServizio = MainPostalizzazione.GetCatalogoFornitoreServizioMD
+        lLicenza.Utente = pUtente
+        lLicenza.Password = "segreta"
+        lLicenza.HostAPI = pHostAPI
+        lLicenza.CartellaArchivio = pCartella
+        Assert.Equal(SqlRisultato.srOk, lLicenza.Persisti(True, False))
+        Return lLicenza
+    End Function
+
     Private Shared Function NuovoAllegato(pOggetto As CPerElement, pDescrizione As String, pPercorso As String) As CAllegato
         Dim lAllegato As New CAllegato
         lAllegato.GestoreDb = MainDB
@@ -207,14 +220,7 @@ Public Class PostalizzazioneTests
             CatalogoGlobale_Crea("MD_Tipo_Flusso", "MULTI", "Invio multiplo", True, Nothing, True, False, "multisend", "", 0, False)
             CatalogoGlobale_Crea("MD_Stato", "A", "Attesa", True, Nothing, True, False, "", "", 0, False)
             CatalogoGlobale_Crea("MD_Stato", "C", "Consegnato", True, Nothing, True, False, "", "", 0, False)
-            Dim lLicenza As New CMultidialogo_Licenza
-            lLicenza.GestoreDb = MainDB
-            lLicenza.LinkFornitoreServizio = MainPostalizzazione.GetCatalogoFornitoreServizioMD
-            lLicenza.Utente = "studio" & lDati.Condominio.Codice
-            lLicenza.Password = "segreta"
-            lLicenza.HostAPI = lIndirizzo & "/md"
-            lLicenza.CartellaArchivio = Path.Combine(lServer.CartellaDati, "archivio")
-            Assert.Equal(SqlRisultato.srOk, lLicenza.Persisti(True, False))
+            Dim lLicenza As CMultidialogo_Licenza = NuovaLicenza("studio" & lDati.Condominio.Codice, lIndirizzo & "/md", Path.Combine(lServer.CartellaDati, "archivio"))
             MainPostalizzazione.Licenze.Carica()
 
             ' The letter as the print's export attaches it: split per owner, each owner's copy attached to him.
@@ -281,6 +287,45 @@ Public Class PostalizzazioneTests
             Finally
                 lFinestra.Close()
                 lLicenza.Elimina()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Postalizzazione > Licenza: a licence saved while the window is open, then the window saved (it closes); Postalizzazione >
+    ''' Nuovo flusso opens the flow's window on that licence. With a second licence, the one set as this computer's default
+    ''' (IdLicenza) is taken.
+    ''' </summary>
+    <Fact>
+    Public Sub NuovoFlussoApreIlFlussoSullaLicenzaSalvataNellaSessione()
+        ' The demo studio, as the program runs here: it may use the postal service, so a licence enables the menu.
+        Dim lStudio As CAnagraficaStudio = MainInstaller.AnagraficaStudio
+        Dim lDemo As New CAnagraficaStudio
+        lDemo.CodiceCliente = lDemo.GetCodiceDEMO()
+        MainInstaller.AnagraficaStudio = lDemo
+        Dim lDefault As CParametroSistema = MainInstaller.GetParametroLocale("frmMultidialogo_Flusso", "IdLicenza")
+        Dim lLicenze As New List(Of CMultidialogo_Licenza)
+        Using lMain As New frmMain()
+            Dim lNuovoFlusso As Func(Of String) = Function()
+                                                      lMain.mnuMultidialogo_NuovoFlusso.PerformClick()
+                                                      Dim lFinestra As frmMultidialogo_Flusso = Application.OpenForms.OfType(Of frmMultidialogo_Flusso).Single()
+                                                      Dim lFlusso As CMultidialogo_Flusso = MainController.TrovaCaller(lFinestra)
+                                                      lFinestra.Close()
+                                                      Return lFlusso.LinkLicenza.Utente
+                                                  End Function
+            Try
+                lMain.mnuMultidialogo_Licenza.PerformClick()
+                lLicenze.Add(NuovaLicenza("prima"))
+                Comando(MainPostalizzazione, "Salva")
+                Assert.Equal("prima", lNuovoFlusso())
+
+                lLicenze.Add(NuovaLicenza("seconda"))
+                lDefault.ValoreNumerico = lLicenze(1).Id
+                Assert.Equal("seconda", lNuovoFlusso())
+            Finally
+                lDefault.ValoreNumerico = 0
+                lLicenze.ForEach(Sub(l) l.Elimina())
+                MainInstaller.AnagraficaStudio = lStudio
             End Try
         End Using
     End Sub
