@@ -1,4 +1,4 @@
-Imports System.IO
+﻿Imports System.IO
 Imports System.Threading
 Imports System.Threading.Tasks
 Imports GecoWebScraping.Classi
@@ -152,8 +152,10 @@ Public Class SessioneWebTests
                 Assert.Equal(lFile, lRisposta.Condomini.Single().ContiCorrenti.Single().FileOutput)
                 Assert.Equal("SALDO INIZIALE;15/01/2025;350.00", File.ReadAllLines(lFile)(0))
             Finally
-                ' The user closes the browser window (chromium's Ctrl+W), so it covers nothing on the display after the test.
-                AvvioTests.Xdotool("search --onlyvisible --name ""^BancoPosta Impresa Online"" windowfocus --sync %1 key ctrl+w")
+                ' The user closes the browser window (chromium's Ctrl+W), so it covers nothing on the display after the test. The
+                ' keys are let go by a second call: the window is gone before the first could, and a held W repeats into later windows.
+                AvvioTests.Xdotool("search --onlyvisible --name ""^BancoPosta Impresa Online"" windowfocus --sync %1 keydown ctrl+w")
+                AvvioTests.Xdotool("keyup ctrl+w")
                 MainGestoreGeCoWebScaping.Impostazioni.URL_PortaleBancoPosta = ""
                 Directory.Delete(lCartella, True)
             End Try
