@@ -844,4 +844,51 @@ Public Class FlussiTests
         Assert.Equal("122.00", CStr(lImporti))
     End Sub
 
+    ''' <summary>
+    ''' J24 Scarica da BancoPosta: the code typed on the condominium's card (Codice azienda BancoPosta) is what the download finds
+    ''' the condominium by among the administrator's Poste accounts and sends to the portal; shown again when the card opens, and
+    ''' cleared on the card it leaves the condominium out.
+    ''' </summary>
+    <Fact>
+    Public Sub IlCodiceBancoPostaScrittoNellaSchedaDelCondominioLoPortaNelloScaricoDaBancoPosta()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lAmministratore As New CAmministratore With {.GestoreDb = MainDB, .LinkAnagrafica = NuovoFornitore("Studio Poste srl", "01234567897")}
+        Assert.Equal(SqlRisultato.srOk, lAmministratore.Persisti(True, False))
+        Dim lCondomini As New List(Of CCondominio)
+        For Each lCodice As String In {"BPA", "BPB"}
+            Dim lCondominio As CCondominio = NuovoCondominio(lCodice, "80012345676", 2049).LinkCondominio
+            lCondominio.LinkRappresentanteFiscale = lAmministratore
+            Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
+            Dim lConto As CContoCorrente = NuovoConto("07601", "03200", "000012345678", "IT66X0760103200000012345678", "Condominio " & lCodice)
+            lConto.LinkFiliale.LinkBanca.LinkTipo = MainDB.TrovaCollezioneGlobale("TipiBanca").TrovaIlPrimoDalValoreDelCampo("Valore", CStr(CInt(eTipoBanca.eTB_Posta)))
+            Dim lPonte As New CPonteCondominioConto With {.LinkCondominio = lCondominio, .LinkConto = lConto}
+            For Each lEl As CPerElement In New CPerElement() {lConto.LinkFiliale.LinkBanca, lConto.LinkFiliale, lConto, lPonte}
+                lEl.GestoreDb = MainDB
+                Assert.Equal(SqlRisultato.srOk, lEl.Persisti(True, False))
+            Next
+            lCondomini.Add(lCondominio)
+        Next
+        Dim lSchedaSalvata = Function(pCondominio As CCondominio, pCodice As String) As String
+                                 Dim lScheda = CType(MainController.CreaForm(MainDB.CreaECaricaElemento(GetType(CCondominio), pCondominio.Id), vModale:=False), frmCondominio)
+                                 Dim lControlli = MaschereGenerateTests.Discendenti(lScheda).ToList()
+                                 Dim lEtichetta = lControlli.OfType(Of System.Windows.Forms.Label).Single(Function(l) l.Text = "Codice azienda BancoPosta")
+                                 Dim lTesto = CType(lControlli(lControlli.IndexOf(lEtichetta) + 1), System.Windows.Forms.TextBox)
+                                 Dim lPrima As String = lTesto.Text
+                                 lTesto.Text = pCodice
+                                 lControlli.OfType(Of System.Windows.Forms.Button).Single(Function(b) b.Text = "Salva").PerformClick()
+                                 Assert.True(lScheda.IsDisposed)
+                                 Return lPrima
+                             End Function
+        Assert.Equal("", lSchedaSalvata(lCondomini(0), " A0012345 "))
+        Assert.Equal("", lSchedaSalvata(lCondomini(1), "B0099999"))
+        ' Opened again, each card shows its code; the second is cleared (a mistake undone).
+        Assert.Equal("A0012345", lSchedaSalvata(lCondomini(0), "A0012345"))
+        Assert.Equal("B0099999", lSchedaSalvata(lCondomini(1), ""))
+        Assert.DoesNotContain("AziendaBP", CStr(MainDB.LeggiDaSqlConParametri("SELECT SysUtils FROM Condomini WHERE Id = @p0", lCondomini(1).Id)))
+
+        Dim lPonti As CPerCollection = MainGestoreFlussiTelematici().GetPontiContiCondominioPerBancoPosta(lAmministratore, True)
+        Assert.Equal({lCondomini(0).Id}, lPonti.Cast(Of CPonteCondominioConto).Select(Function(p) p.LinkCondominio.Id).ToArray())
+        Assert.Equal("A0012345", CType(lPonti(0), CPonteCondominioConto).LinkCondominio.GetCodiceAziendaBP())
+    End Sub
+
 End Class

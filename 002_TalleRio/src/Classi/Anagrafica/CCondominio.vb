@@ -595,6 +595,18 @@ Public Class CCondominio
         Return vCodice
     End Function
 
+    ''' <summary>
+    ''' Registra il codice BancoPosta del condominio in SysUtils (chiave "AziendaBP"); un codice vuoto toglie
+    ''' la chiave, e il condominio resta fuori dallo scarico da BancoPosta.
+    ''' </summary>
+    Public Sub SetCodiceAziendaBP(pValore As String)
+        If pValore = "" Then
+            SysUtils = TestoValore_RimuoviNome(SysUtils, "AziendaBP")
+        Else
+            SysUtils = TestoValore_SetValore(SysUtils, "AziendaBP", pValore)
+        End If
+    End Sub
+
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         If vFromEditor Then
             Return Txt_ConcatenaStringa(CStr(getCampo("Codice").GetControlValueValido), CStr(getCampo("Nome").GetControlValueValido), " - ")
