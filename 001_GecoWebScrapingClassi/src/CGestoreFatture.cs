@@ -250,9 +250,9 @@ namespace GecoWebScraping.Classi
 			DateTime pFineIntervallo = pInizio;
 			DateTime inizioIntervallo = pInizio;
 
-			// The test is strict, so when pInizio equals pFine the loop never runs and
-			// listaPeriodi stays empty. No search is then made for a one-day range.
-			while (pFineIntervallo < pFine)
+			// The loop runs while the next block starts on or before pFine, so a one-day range
+			// gives a single period.
+			while (inizioIntervallo <= pFine)
 			{
 				// Splits the range into consecutive blocks of three calendar months less one day,
 				// with the last block capped at pFine. For example, a start on the 1st of January
@@ -882,12 +882,13 @@ namespace GecoWebScraping.Classi
 							int indiceFatturaAssoluto = (indicePagina * 50) + indiceFattura;
 							if (progress != null)
 							{
+								int totaleSoggetti = _parametriLancio.listaSoggettiFiscali?.Count ?? listaCondomini.Count;
 								progress.Report(new CProgressoElaborazione
 								{
 									NumeroElemento = _counter,
-									PercentualeAvanzamento = _counter * 100 / listaCondomini.Count,
-									TotaleElementi = listaCondomini.Count,
-									MessaggioPersonalizzato = "Elaborazione soggetto fiscale " + cfCondominio + " " + string.Format("({0} di {1}) ", _counter, listaCondomini.Count) + string.Format("Fattura {0} di {1}", indiceFatturaAssoluto, quanteFattureTotali)
+									PercentualeAvanzamento = _counter * 100 / totaleSoggetti,
+									TotaleElementi = totaleSoggetti,
+									MessaggioPersonalizzato = "Elaborazione soggetto fiscale " + cfCondominio + " " + string.Format("({0} di {1}) ", _counter, totaleSoggetti) + string.Format("Fattura {0} di {1}", indiceFatturaAssoluto, quanteFattureTotali)
 								});
 							}
 							var riga = await EstraiCampiRigaCommercialisti(indiceFattura);
@@ -950,7 +951,7 @@ namespace GecoWebScraping.Classi
 								if (_parametriLancio.listaPIVAFornitori.Count > 0)
 								{
 									//escludi se non è presente in lista
-									if (_parametriLancio.listaPIVAFornitori.Any(e => !riga.IdentificativoFornitore.Contains(e)))
+									if (!_parametriLancio.listaPIVAFornitori.Any(e => riga.IdentificativoFornitore.Contains(e)))
 									{
 										Logga("Fattura non elaborata perché la partiva iva del fornitore (" + riga.IdentificativoFornitore + ") non è da includere", LogGravitaEnum.dettagliato);
 										continue;
@@ -1544,12 +1545,13 @@ namespace GecoWebScraping.Classi
 								int indiceFatturaAssoluto = (indicePagina * 50) + indiceFattura + 1;
 								if (progress != null)
 								{
+									int totaleSoggetti = _parametriLancio.listaSoggettiFiscali?.Count ?? listaCondomini.Count;
 									progress.Report(new CProgressoElaborazione
 									{
 										NumeroElemento = _counter,
-										PercentualeAvanzamento = _counter * 100 / listaCondomini.Count,
-										TotaleElementi = listaCondomini.Count,
-										MessaggioPersonalizzato = "Elaborazione soggetto fiscale " + cfCondominio + " " + string.Format("({0} di {1}) ", _counter, listaCondomini.Count) + string.Format("Fattura {0} di {1}", indiceFatturaAssoluto, quanteFattureTotali)
+										PercentualeAvanzamento = _counter * 100 / totaleSoggetti,
+										TotaleElementi = totaleSoggetti,
+										MessaggioPersonalizzato = "Elaborazione soggetto fiscale " + cfCondominio + " " + string.Format("({0} di {1}) ", _counter, totaleSoggetti) + string.Format("Fattura {0} di {1}", indiceFatturaAssoluto, quanteFattureTotali)
 									});
 								}
 								Logga(string.Format("Elaborazione fatture, riga: {0} fattura: {1}", indiceFattura, riga.ChiaveFatturaPerLog), LogGravitaEnum.per_utente);
@@ -1565,7 +1567,7 @@ namespace GecoWebScraping.Classi
 								if (_parametriLancio.listaPIVAFornitori.Count > 0)
 								{
 									//escludi se non è presente in lista
-									if (_parametriLancio.listaPIVAFornitori.Any(e => !riga.IdentificativoFornitore.Contains(e)))
+									if (!_parametriLancio.listaPIVAFornitori.Any(e => riga.IdentificativoFornitore.Contains(e)))
 									{
 										Logga("Fattura '" + riga.ChiaveFatturaPerLog + "' non elaborata perché fornitore '" + riga.IdentificativoFornitore + "' è incluso tra i fornitori da escludere", LogGravitaEnum.dettagliato);
 										continue;
