@@ -115,8 +115,16 @@ namespace GecoWebScraping.Classi
             {
                 await InizializzaWebBrowser("https://portale.agenziaentrate.gov.it/PortaleWeb/home");
 
-                // Leftover CSVs from an earlier run on the same day are removed first. A file that
-                // is locked stops the import before any parsing happens.
+                if (_request.TipoFile == OrigineDatiImportDatiGecoEnum.DaFileCLPC && _listaCondomini.Count == 0)
+                {
+                    CEsitoOperazione<List<CCondominio>> esitoCondominiFile = GetListaCondominiNelFile(_request.PercorsoFileDaImportare);
+                    esitoOperazione.AggiungiSottoEsito(esitoCondominiFile, true);
+                    if (!esitoOperazione.IsOk)
+                        return esitoOperazione;
+                }
+
+                // Leftover CSVs from an earlier run on the same day are removed next. A file that
+                // is locked stops the import before the main parsing happens.
                 CEsitoOperazione esitoElimina = await EliminaFiles();
                 if (!esitoElimina.IsOk)
                 {
@@ -776,6 +784,7 @@ namespace GecoWebScraping.Classi
                         string cognomeRappresentante = ValoreCampo(riga, 47, 24);
                         string nomeRappresentante = ValoreCampo(riga, 71, 20);
                         string denominazione = ValoreCampo(riga, 142, 60);
+                        _annoRif = Int32.Parse(ValoreCampo(riga, 26, 4));
                         if(!String.IsNullOrEmpty(cognomeRappresentante) && !String.IsNullOrEmpty(nomeRappresentante))
                             condominio.amministratore = nomeRappresentante + " " + cognomeRappresentante;
                         else if(!string.IsNullOrEmpty(denominazione))
