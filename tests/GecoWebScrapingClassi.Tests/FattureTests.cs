@@ -42,6 +42,27 @@ namespace GecoWebScrapingClassi.Tests
         }
 
         [Fact]
+        public async Task OttieniFattureXML_UnSoloGiornoEUnFiltroDiPiuFornitori()
+        {
+            using (var ambiente = new CAmbienteProva())
+            {
+                // A range of one day is searched: the invoice of 5 March alone.
+                var gestore = new CGestoreFatture(ambiente.Form);
+                CEsitoOperazione esito = await gestore.OttieniFattureXML(CAmbienteProva.Utente, CAmbienteProva.Password, CAmbienteProva.Pin,
+                    new DateTime(2025, 3, 5), new DateTime(2025, 3, 5), new List<string> { "80012345676" }, new List<string>(), new List<string>(), CancellationToken.None, "", "", false);
+                Assert.True(esito.IsOk, esito.ToString());
+                Assert.Equal(new[] { "345" }, gestore.listaFatture.Select(f => f.NumeroFattura).ToArray());
+
+                // A filter of two suppliers keeps the invoices of either one, and only those.
+                gestore = new CGestoreFatture(ambiente.Form);
+                esito = await gestore.OttieniFattureXML(CAmbienteProva.Utente, CAmbienteProva.Password, CAmbienteProva.Pin,
+                    new DateTime(2025, 1, 1), new DateTime(2025, 3, 31), new List<string> { "80012345676" }, new List<string> { "09876543217", "05566778899" }, new List<string>(), CancellationToken.None, "", "", false);
+                Assert.True(esito.IsOk, esito.ToString());
+                Assert.Equal(new[] { "12/A" }, gestore.listaFatture.Select(f => f.NumeroFattura).ToArray());
+            }
+        }
+
+        [Fact]
         public async Task OttieniFattureXML_ScaricaLeFattureEmesseDallaConsultazione()
         {
             using (var ambiente = new CAmbienteProva())

@@ -105,6 +105,26 @@ namespace GecoWebScrapingClassi.Tests
         }
 
         [Fact]
+        public async Task ImportazioneClpc_SenzaCondominiLiLeggeDalFile()
+        {
+            using (var ambiente = new CAmbienteProva())
+            {
+                var richiesta = new CReqImportDatiPerGeco
+                {
+                    TipoFile = OrigineDatiImportDatiGecoEnum.DaFileCLPC,
+                    PercorsoFileDaImportare = FileClpc(ambiente.Cartella),
+                    Condomini = new List<CCondominio>(),
+                    EffettuaVerificheCatastoAdE = false,
+                };
+                CEsitoOperazione esito = await new CGestoreImportDatiGeco(ambiente.Form).ImportazioneDatiDaAltroGestionale(richiesta, "", "", "", "", "", "", false, false, CancellationToken.None);
+
+                Assert.True(esito.IsOk, esito.ToString());
+                Assert.Equal("80012345676", Assert.Single(LeggiCsv(Path.Combine((string)esito.datoAggiuntivo, "Condomini.csv")))["c_fisc"]);
+                Assert.Equal(6, LeggiCsv(Path.Combine((string)esito.datoAggiuntivo, "Ui.csv")).Count);
+            }
+        }
+
+        [Fact]
         public async Task ImportazioneClpc_QuoteDiProprietaSommano100PerUnitaERuolo()
         {
             var (esito, ambiente) = await Importa();
