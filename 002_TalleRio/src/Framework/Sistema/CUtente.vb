@@ -1,6 +1,6 @@
 ''' <summary>
 ''' A user of the program (table Utenti). The password is stored encrypted with the user's
-''' MasterGuid as the key (mMSPatch.13.vb:253-283); Password reads and writes it in clear.
+''' MasterGuid as the key (mMSPatch.TipologieFornitori.vb:253-283); Password reads and writes it in clear.
 ''' The rights (eDirittiUtente) are kept in the Diritti column as a list of names separated
 ''' by ";", and a user also holds the rights of its group (CGruppoUtente).
 ''' </summary>

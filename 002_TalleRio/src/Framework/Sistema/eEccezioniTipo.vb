@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The kinds of exception (CEccezione.LinkTipo). Each kind is a row of the global catalogue
 ''' "TipiEccezioni" whose Valore is the member's number, as the patches create them
-''' (mMSPatch.8.vb:160-176, mMSPatch.17.vb:124); CGestoreEccezioni.GetCatalogoTipo finds it.
+''' (mMSPatch.Eccezioni.vb:160-176, mMSPatch.CatalogoREA.vb:124); CGestoreEccezioni.GetCatalogoTipo finds it.
 ''' </summary>
 Public Enum eEccezioniTipo
     InvioSollecito = 1
