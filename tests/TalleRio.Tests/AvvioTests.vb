@@ -5,7 +5,7 @@ Imports System.IO
 ''' build folder, on the test display, against the services stand-in; frmMain's title tells what the start-up chain
 ''' reached (archive, licence state, logged-in user). Started by the launcher's stand-in, its call-in message opens the
 ''' person's form. Each copy runs with a home of its own (an empty Mono registry: a machine where the program never
-''' ran), so its first start goes as frmMain.3.vb has it: the server's postgres password is changed, written into the
+''' ran), so its first start goes as frmMain.Avvio.vb has it: the server's postgres password is changed, written into the
 ''' copy's ini and a restart asked for; the test answers, starts the program again, and at the end gives the server the
 ''' tests' password back.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The edition read from the configuration file decides which menus frmMain shows (frmMain.3.vb, CConfigurazioneVersione.vb).
+''' The edition read from the configuration file decides which menus frmMain shows (frmMain.Avvio.vb, CConfigurazioneVersione.vb).
 ''' </summary>
 Public Class ConfigurazioneVersioneTests
 
@@ -32,7 +32,7 @@ Public Class ConfigurazioneVersioneTests
 
     ''' <summary>
     ''' The configuration shipped with the program, read as frmMain reads it: it enables PagoPA, so that started through
-    ''' the launcher (frmMain.3.vb: AbilitaPagoPA and the launcher connected) Flussi > PagoPA opens.
+    ''' the launcher (frmMain.Avvio.vb: AbilitaPagoPA and the launcher connected) Flussi > PagoPA opens.
     ''' </summary>
     <Fact>
     Public Sub LaConfigurazioneDistribuitaAbilitaPagoPAColLauncher()

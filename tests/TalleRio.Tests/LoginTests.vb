@@ -1,5 +1,5 @@
 ''' <summary>
-''' Login (CBaseController.LogIn, as frmMain.3.vb calls it with user management on) against the user the installer
+''' Login (CBaseController.LogIn, as frmMain.Avvio.vb calls it with user management on) against the user the installer
 ''' creates (CMSInstaller.CreaUtenteAdmin): the right password logs the user in, a wrong one or an unknown user is refused.
 ''' </summary>
 <Collection("Archivio")>

@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The three Buffetti import items of frmMain reach the methods written for them (frmMain.12.vb).
+''' The three Buffetti import items of frmMain reach the methods written for them (frmMain.BancoPosta.vb).
 ''' </summary>
 Public Class MenuPrincipaleTests
 

@@ -1,5 +1,5 @@
 ' Stand-in for TMaxNamedPipes.CNamedPipesClient, the older name of the launcher's named-pipe client (the library is not
-' available). The program creates the client under this name (FRMMAIN.13.VB:22) and keeps it in a field typed with the
+' available). The program creates the client under this name (frmMain.Asincroni.vb:22) and keeps it in a field typed with the
 ' newer name (FunzioniEStampeBralaTix.vb:70), so this one inherits all of DalriNixNamedPipes.CNamedPipesClient.
 Namespace Global.TMaxNamedPipes
 

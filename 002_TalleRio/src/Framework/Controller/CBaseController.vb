@@ -41,7 +41,7 @@ Public Class CBaseController
     ''' <summary>With user management on, LogIn requires a user and its password.</summary>
     Public Property AttivaGestioneUtenti As Boolean
 
-    ''' <summary>Set at start-up once the licence checks are to be applied (frmMain.3.vb:424).</summary>
+    ''' <summary>Set at start-up once the licence checks are to be applied (frmMain.Avvio.vb:424).</summary>
     Public Property AttivaControlloLicenze As Boolean
 
     ''' <summary>The type of the splash and login form that LogIn shows when it has no credentials.</summary>
@@ -173,7 +173,7 @@ Public Class CBaseController
             Return True
         End If
         ScriviLog(TipoLog.Notifica, "Accesso rifiutato", UltimoMessaggio)
-        ' The start-up shows the installer's message when the login fails (frmMain.3.vb:515).
+        ' The start-up shows the installer's message when the login fails (frmMain.Avvio.vb:515).
         MainInstaller.UltimoMessaggio = UltimoMessaggio
         Return False
     End Function

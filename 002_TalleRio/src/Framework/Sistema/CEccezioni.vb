@@ -1,5 +1,5 @@
 ''' <summary>
-''' The exceptions log (menu Eccezioni, frmmain.6.vb:406): the exceptions of a kind
+''' The exceptions log (menu Eccezioni, frmMain.MenuStrumenti.vb:406): the exceptions of a kind
 ''' (LinkTipo) and condominium (LinkCondominio), or all of them when these are not set.
 ''' RichiamaModifica opens it in frmEccezioni.
 ''' </summary>

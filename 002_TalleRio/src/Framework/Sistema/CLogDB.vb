@@ -1,5 +1,5 @@
 ''' <summary>
-''' The program's log (menu Log, frmMain.9.vb:227-231): the entries that
+''' The program's log (menu Log, frmMain.CassettoFiscale.vb:227-231): the entries that
 ''' MainController.ScriviLog wrote in the XML log from DataInizio onwards. RichiamaModifica
 ''' opens it in frmLogDB.
 ''' </summary>
