@@ -1,4 +1,4 @@
-' Members of CEsercizio named by its first-commit parts (CEsercizio.vb, CEsercizio.4.vb): the calculated
+' Members of CEsercizio named by its first-commit parts (CEsercizio.vb, CEsercizio.Proprieta.vb): the calculated
 ' fields hooked in DoAssegnaEventiACampi, the "Patrimoniale_Ordinaria" flag, the filtered quotas and
 ' the "AggiungiPersone" procedure of the quota list.
 Partial Public Class CEsercizio

@@ -1,5 +1,5 @@
-' Accounting members of CEsercizio (its other parts are CEsercizio.vb - CEsercizio.5.vb): the period,
-' the detail lists declared in DoLoadDetails (CEsercizio.4.vb), the chart of accounts and the lookups
+' Accounting members of CEsercizio (its other parts are CEsercizio.vb, .ImportaSaldi.vb, .Riparti.vb, .Proprieta.vb and .QuotePersona.vb): the period,
+' the detail lists declared in DoLoadDetails (CEsercizio.Proprieta.vb), the chart of accounts and the lookups
 ' that move entries between years.
 Partial Public Class CEsercizio
 
