@@ -1,5 +1,6 @@
 ' The expense-entry helpers of the data import of CImportaDati_PIGC (its other parts are
-' CImportaDati_PIGC.vb - .7.vb and CImportaDati_PIGC_Spese.vb).
+' CImportaDati_PIGC.vb, .Condomini.vb, .Rate.vb, .LibroCassa.vb, .Preventivo.vb, .Incassi.vb, .RegistroAnagrafe.vb
+' and CImportaDati_PIGC_Spese.vb).
 Partial Public Class CImportaDati_PIGC
 
     ''' <summary>
