@@ -113,7 +113,7 @@ Public Class CUtente
         End Set
     End Property
 
-    ''' <summary>Set while the program initializes its own data (CMSInstaller.4.vb:68-77): every right is granted.</summary>
+    ''' <summary>Set while the program initializes its own data (CMSInstaller.CompletaInstallazione.vb:68-77): every right is granted.</summary>
     Public Property InInizializzazione As Boolean
         Get
             Return fInInizializzazione
