@@ -1,4 +1,4 @@
-' The layout of frmResidui (its code is in frmResidui.vb - .3.vb and frmResidui.4.vb): the filters
+' The layout of frmResidui (its code is in frmResidui.vb, .Filtri.vb, .DURC.vb and frmResidui.Elenco.vb): the filters
 ' (condominium, year, dates, supplier, kinds of entries), the grouping, the list of residuals and
 ' its commands. The code's handlers are wired here.
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>

@@ -1,4 +1,4 @@
-' The list loading of frmResidui (its other parts are frmResidui.vb - .3.vb and frmResidui.Designer.vb).
+' The list loading of frmResidui (its other parts are frmResidui.vb, .Filtri.vb, .DURC.vb and frmResidui.Designer.vb).
 Partial Public Class frmResidui
 
     ''' <summary>False while the form sets its filters, so that they do not reload the list one by one.</summary>
