@@ -1893,7 +1893,7 @@ namespace GecoWebScraping.Classi
 			return cc;
 		}
 
-		private string getUrlDownloadFattura(CRigaElencoFatture riga, bool pCommercialisti, int posDa, int posA)
+		private string getUrlDownloadFattura(CRigaElencoFatture riga, bool pCommercialisti, int posDa, int lunghezza)
 		{
 			string urlAPIDownloadFattura = "";
 			if (pCommercialisti)
@@ -1908,15 +1908,15 @@ namespace GecoWebScraping.Classi
 			if (pCommercialisti) riferimentoAlDettaglio = riferimentoAlDettaglioCommercialisti;
 			else riferimentoAlDettaglio = riferimentoAlDettaglioAmministratori;
 			// The link comes from the row's href. Removing the detail prefix leaves the invoice
-			// identifier, of which only the window posDa..posDa+posA is put into the file API
+			// identifier, of which only the window posDa..posDa+lunghezza is put into the file API
 			// path.
 			string link = riga.Link.Replace(riferimentoAlDettaglio, "");
 			// Clamps the length so that Substring stays inside the link. For example, with a
-			// 12-character link, posDa 1 and posA 13 (1 + 13 > 12), the length becomes 11 and the
+			// 12-character link, posDa 1 and lunghezza 13 (1 + 13 > 12), the length becomes 11 and the
 			// call takes characters 1 to 11.
-			if (posDa + posA > link.Length) posA = link.Length - posDa;
-			var urlReferer = link.Substring(posDa, posA);
-			string queryParams = String.Format(urlAPIDownloadFattura + "{0}?tipoFile=FILE_FATTURA&download=1&v={1}", urlReferer, CIstanzaScraping.GetUnixTime());
+			if (posDa + lunghezza > link.Length) lunghezza = link.Length - posDa;
+			var idFattura = link.Substring(posDa, lunghezza);
+			string queryParams = String.Format(urlAPIDownloadFattura + "{0}?tipoFile=FILE_FATTURA&download=1&v={1}", idFattura, CIstanzaScraping.GetUnixTime());
 			
 			return queryParams;
 		}

@@ -1154,11 +1154,11 @@ namespace GecoWebScraping.Classi
                 .ToList();
 
             // Correzione dell'eventuale differenza dovuta agli arrotondamenti
-            decimal differenzaTotale = listaCorretti.Sum();
+            decimal totaleCorretti = listaCorretti.Sum();
 
-            if(differenzaTotale != pValoreTotale)
+            if(totaleCorretti != pValoreTotale)
             {
-                decimal differenzaDaDistibuire = pValoreTotale - differenzaTotale;
+                decimal differenzaDaDistibuire = pValoreTotale - totaleCorretti;
 
                 // La differenza (pochi centesimi) va tutta al valore maggiore
                 listaCorretti[listaCorretti.IndexOf(listaCorretti.Max())] += differenzaDaDistibuire;
