@@ -279,7 +279,7 @@ namespace GecoWebScraping.Classi
                     };
                     string idUI = GetIdUI(coordinateUICatasto);
                     if (!String.IsNullOrEmpty(idUI))
-                        ui.Id = idUI.ToString();
+                        ui.Id = idUI;
                     else
                         throw new Exception($"Errore nel recupero dell'id univoco per l'unità immobiliare {ui.codice_fiscale}");
                     ui.interno = coordinateUICatasto.interno.ToString();
@@ -371,7 +371,7 @@ namespace GecoWebScraping.Classi
         {
             string checkString = String.Empty;
             string coordinateString = pCoordinate.sezione + pCoordinate.foglio + pCoordinate.particella + pCoordinate.est_particella + pCoordinate.sub;
-            string hash = CUtility.GeneraHashNumerico(coordinateString, 18).ToString();
+            string hash = CUtility.GeneraHashNumerico(coordinateString, 18);
             checkString = hash?.ToUpper() ?? "";
             return hash;
         }
@@ -680,7 +680,7 @@ namespace GecoWebScraping.Classi
             // The id is a 9-digit numeric hash of the tax code, VAT number, name and address, so
             // identical data always produces the same id, as in "N" followed by the digits.
             string checkString = pNominativo.CodiceFiscale + pNominativo.PartitaIva + pNominativo.RagioneSociale + pNominativo.Indirizzo;
-            string hash = CUtility.GeneraHashNumerico(checkString, 9).ToString();
+            string hash = CUtility.GeneraHashNumerico(checkString, 9);
 
             // The ?? applies to the whole concatenation, which is never null, so it has no effect.
             pNominativo.Id = "N" + hash?.ToUpper() ?? "";
@@ -689,7 +689,7 @@ namespace GecoWebScraping.Classi
         private void AssegnaCodiceEsercizio(CEsercizio pEsercizio)
         {
             string checkString = pEsercizio.id_condominio + pEsercizio.NomeBreve + pEsercizio.NomeEsteso + pEsercizio.DataInizio + pEsercizio.DataFine;
-            string hash = CUtility.GeneraHashNumerico(checkString, 18).ToString();
+            string hash = CUtility.GeneraHashNumerico(checkString, 18);
 
             pEsercizio.id = "E" + hash?.ToUpper() ?? "";
         }
@@ -846,7 +846,7 @@ namespace GecoWebScraping.Classi
                         };
                         string idUI = GetIdUI(coordinateUICatasto);
                         if (!String.IsNullOrEmpty(idUI))
-                            ui.Id = idUI.ToString();
+                            ui.Id = idUI;
                         else
                             throw new Exception($"Errore nel recupero dell'id univoco per l'unità immobiliare {ui.codice_fiscale}");
 
