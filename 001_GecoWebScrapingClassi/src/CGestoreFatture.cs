@@ -1916,9 +1916,7 @@ namespace GecoWebScraping.Classi
 			// call takes characters 1 to 11.
 			if (posDa + lunghezza > link.Length) lunghezza = link.Length - posDa;
 			var idFattura = link.Substring(posDa, lunghezza);
-			string queryParams = String.Format(urlAPIDownloadFattura + "{0}?tipoFile=FILE_FATTURA&download=1&v={1}", idFattura, CIstanzaScraping.GetUnixTime());
-			
-			return queryParams;
+			return String.Format(urlAPIDownloadFattura + "{0}?tipoFile=FILE_FATTURA&download=1&v={1}", idFattura, CIstanzaScraping.GetUnixTime());
 		}
 
 		private string getNomeFileFattura(string pPivaCF, CRigaElencoFatture riga)
@@ -1948,8 +1946,7 @@ namespace GecoWebScraping.Classi
 				{
 					AggiungiTutteLeHeaderAmministratori(client);
 					// Send a GET request
-					var result = await client.GetAsync(baseAddress);
-					return result;
+					return await client.GetAsync(baseAddress);
 				}
 			}
 			catch (Exception)
@@ -2090,10 +2087,9 @@ namespace GecoWebScraping.Classi
 			_numeroFattureScaricate = 0;
 			await InizializzaWebBrowser("https://portale.agenziaentrate.gov.it/PortaleWeb/home");
 
-            string filter = "*";
             // The "*" filter routes every request in every context through WebResourceRequested.
             // That is what lets the token headers be captured before any download is attempted.
-            formRef.getBrowser().CoreWebView2.AddWebResourceRequestedFilter(filter, CoreWebView2WebResourceContext.All);
+            formRef.getBrowser().CoreWebView2.AddWebResourceRequestedFilter("*", CoreWebView2WebResourceContext.All);
 			formRef.getBrowser().CoreWebView2.WebResourceRequested += CoreWebView2_WebResourceRequested;
 
             CEsitoOperazione esitoLogin = await _gestoreLogin.EseguiLoginSeNecessario(loginData, true);

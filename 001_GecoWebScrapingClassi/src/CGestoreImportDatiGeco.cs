@@ -369,11 +369,8 @@ namespace GecoWebScraping.Classi
 
         private string GetIdUIDaCoordinateCatastali(CCoordinateCatasto pCoordinate)
         {
-            string checkString = String.Empty;
             string coordinateString = pCoordinate.sezione + pCoordinate.foglio + pCoordinate.particella + pCoordinate.est_particella + pCoordinate.sub;
-            string hash = CUtility.GeneraHashNumerico(coordinateString, 18);
-            checkString = hash?.ToUpper() ?? "";
-            return hash;
+            return CUtility.GeneraHashNumerico(coordinateString, 18);
         }
 
         private int GetProssimoInterno()
@@ -385,8 +382,7 @@ namespace GecoWebScraping.Classi
                 // The maximum is taken over all stored units, so interno stays unique even when
                 // GetIdUI is called for several files in a row without clearing _chiaviUI.
                 int maxValue = _chiaviUI.Max(x => x.Value.interno);
-                int prossimoValore = maxValue + 1;
-                return prossimoValore;
+                return maxValue + 1;
             }        
         }
 
@@ -670,9 +666,8 @@ namespace GecoWebScraping.Classi
 
         private void AssegnaCodiceCondominio(CCondominio pCondominio)
         {
-            string pNomeBreve = pCondominio.c_fisc;
             // The ?? applies to the whole concatenation, so a null c_fisc produces just "C".
-            pCondominio.codice = "C" + pNomeBreve?.ToUpper() ?? "";
+            pCondominio.codice = "C" + pCondominio.c_fisc?.ToUpper() ?? "";
         }
 
         private void AssegnaCodiceNominativo(CNominativo pNominativo)
@@ -1002,7 +997,6 @@ namespace GecoWebScraping.Classi
                 List<CNominativo> nominativiNonCondomini = _request.AnagraficheUlteriori.Where(x => !cfAggiunti.Contains(x.CodiceFiscale)).ToList();
                 foreach (var nominativo in nominativiNonCondomini)
                 {
-                    int riga = _listaNominativi.Count + 1;
                     AssegnaCodiceNominativo(nominativo);
                     _listaNominativi.Add(nominativo);
                 }
@@ -1221,7 +1215,6 @@ namespace GecoWebScraping.Classi
                 CNominativo nominativoCheck = _listaNominativi.FirstOrDefault(x => x.CodiceFiscale.Equals(nominativo.CodiceFiscale));
                 if (nominativoCheck == null)
                 {
-                    int riga = _listaNominativi.Count + 1;
                     AssegnaCodiceNominativo(nominativo);
                     _listaNominativi.Add(nominativo);
                 }
@@ -1505,8 +1498,7 @@ namespace GecoWebScraping.Classi
             // Positions follow the 1-based fixed-record layout of the file. Substring throws if a
             // line is shorter than start plus length, and the caller's catch then aborts the whole
             // parse.
-            string valore = pRiga.Substring(pPosizioneInizio - 1, pLunghezza).Trim();
-            return valore;
+            return pRiga.Substring(pPosizioneInizio - 1, pLunghezza).Trim();
         }
 
         private string FormattaDecimal(decimal pValore)
@@ -1517,8 +1509,7 @@ namespace GecoWebScraping.Classi
             format.NumberGroupSeparator = "";
             // Format "N" gives two decimals with a comma and no grouping, so 1234.5 becomes
             // "1234,50". Redefining NumberDecimalSeparator restates the existing it-IT value.
-            string percentuale = pValore.ToString("N", format);
-            return percentuale;
+            return pValore.ToString("N", format);
         }
 
         private void AssegnaStringheAMillesimi(CUnitaImmobiliare pUnita)
