@@ -155,7 +155,7 @@ namespace ServiziServer
                     r.LeggiQuery(uri.Query);
                     Risposta risposta;
                     try { risposta = Program.Instrada(r); }
-                    catch (Exception ex) { risposta = Risposta.Testo(Servizi.Intestazione(4, "Errore del server: " + ex.Message), false); }
+                    catch (Exception ex) { risposta = Risposta.Testo(Servizi.Intestazione(Servizi.ERRORE_SERVER, "Errore del server: " + ex.Message), false); }
                     Console.WriteLine($"{DateTime.Now:HH:mm:ss} (https) {r.Metodo} {r.Percorso} -> {risposta.Stato} {risposta.Descrizione}");
                     string stato = risposta.Stato == 200 ? "OK" : risposta.Stato == 400 ? "Bad Request" : "Not Found";
                     var intestazioneRisposta = Encoding.ASCII.GetBytes($"HTTP/1.1 {risposta.Stato} {stato}\r\nContent-Type: {risposta.TipoContenuto}\r\nContent-Length: {risposta.Corpo.Length}\r\nConnection: close\r\n\r\n");

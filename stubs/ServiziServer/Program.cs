@@ -71,7 +71,7 @@ namespace ServiziServer
             }
             catch (Exception ex)
             {
-                risposta = Risposta.Testo(Servizi.Intestazione(4, "Errore del server: " + ex.Message), false);
+                risposta = Risposta.Testo(Servizi.Intestazione(Servizi.ERRORE_SERVER, "Errore del server: " + ex.Message), false);
             }
             Console.WriteLine($"{DateTime.Now:HH:mm:ss} {req.HttpMethod} {req.Url.AbsolutePath} -> {risposta.Stato} {risposta.Descrizione}");
             try
@@ -98,7 +98,7 @@ namespace ServiziServer
 
             switch (nome)
             {
-                case "ping.php": return Risposta.Testo(Servizi.Intestazione(0, "OK"), false);
+                case "ping.php": return Risposta.Testo(Servizi.Intestazione(Servizi.OK, "OK"), false);
                 case "scarica_servizi.php":
                 case "aggiorna_postazione.php":
                 case "invia_condomini.php":
