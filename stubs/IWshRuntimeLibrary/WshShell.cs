@@ -4,7 +4,7 @@ namespace IWshRuntimeLibrary
 {
     public class WshShell
     {
-        /// <summary>The shortcut at pPathLink: read back from the file when it exists, new otherwise.</summary>
+        /// <summary>The shortcut at PathLink: read back from the file when it exists, new otherwise.</summary>
         public IWshShortcut CreateShortcut(string PathLink)
         {
             return new WshShortcut(PathLink);

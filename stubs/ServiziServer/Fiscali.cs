@@ -48,7 +48,7 @@ namespace ServiziServer
             return Risposta.Testo(Servizi.Righe(Servizi.Intestazione(Servizi.OK, "OK"), "01|" + nome + "|" + r.File.Length), true);
         }
 
-        /// <summary>The 11-digit code (condominium) nearest before pCf in the file, or "".</summary>
+        /// <summary>The 11-digit code (condominium) nearest before cf in the file, or "".</summary>
         static string CondominioDi(string testo, string cf)
         {
             int pos = testo.ToUpperInvariant().IndexOf(cf, StringComparison.Ordinal);
