@@ -380,7 +380,7 @@ window.addEventListener('hashchange', vista); vista();";
         public static XDocument XmlFattura(CFatturaPortale f)
         {
             XNamespace p = "http://ivaservizi.agenziaentrate.gov.it/docs/xsd/fatture/v1.2";
-            var it = CultureInfo.InvariantCulture;
+            var invariante = CultureInfo.InvariantCulture;
             return new XDocument(new XDeclaration("1.0", "UTF-8", null),
                 new XElement(p + "FatturaElettronica", new XAttribute("versione", "FPR12"), new XAttribute(XNamespace.Xmlns + "p", p),
                     new XElement("FatturaElettronicaHeader",
@@ -398,13 +398,13 @@ window.addEventListener('hashchange', vista); vista();";
                     new XElement("FatturaElettronicaBody",
                         new XElement("DatiGenerali", new XElement("DatiGeneraliDocumento",
                             new XElement("TipoDocumento", f.TipoDocumento), new XElement("Divisa", "EUR"),
-                            new XElement("Data", f.Data.ToString("yyyy-MM-dd", it)), new XElement("Numero", f.Numero),
-                            new XElement("ImportoTotaleDocumento", (f.Imponibile + f.Imposta).ToString("0.00", it)))),
+                            new XElement("Data", f.Data.ToString("yyyy-MM-dd", invariante)), new XElement("Numero", f.Numero),
+                            new XElement("ImportoTotaleDocumento", (f.Imponibile + f.Imposta).ToString("0.00", invariante)))),
                         new XElement("DatiBeniServizi",
                             new XElement("DatiRiepilogo",
-                                new XElement("AliquotaIVA", f.Aliquota.ToString("0.00", it)),
-                                new XElement("ImponibileImporto", f.Imponibile.ToString("0.00", it)),
-                                new XElement("Imposta", f.Imposta.ToString("0.00", it)))))));
+                                new XElement("AliquotaIVA", f.Aliquota.ToString("0.00", invariante)),
+                                new XElement("ImponibileImporto", f.Imponibile.ToString("0.00", invariante)),
+                                new XElement("Imposta", f.Imposta.ToString("0.00", invariante)))))));
         }
 
         private static string FormDelega(string pErrore, string pCfCondominio, string pCfRappresentante)

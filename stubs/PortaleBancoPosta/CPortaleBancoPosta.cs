@@ -124,25 +124,25 @@ namespace PortaleBancoPosta
             if (errore != null) return CRispostaHttp.Errore(400, errore);
             Periodo(r, out DateTime dal, out DateTime al);
             string iban = r.Campo("iban");
-            var it = CultureInfo.InvariantCulture;
+            var invariante = CultureInfo.InvariantCulture;
             var movimenti = Dati.Movimenti.Where(m => m.Iban == iban && m.Data >= dal && m.Data <= al).OrderBy(m => m.Data).ToList();
             var sb = new StringBuilder();
             switch (r.Campo("tipo"))
             {
                 case "Mod896":
                     foreach (var m in movimenti.Where(x => x.Bollettino != ""))
-                        sb.AppendLine(string.Join(";", iban, m.Data.ToString("dd/MM/yyyy", it), m.Bollettino, m.Importo.ToString("0.00", it), m.Descrizione));
+                        sb.AppendLine(string.Join(";", iban, m.Data.ToString("dd/MM/yyyy", invariante), m.Bollettino, m.Importo.ToString("0.00", invariante), m.Descrizione));
                     break;
                 case "EstrattoDelConto":
                     decimal saldo = Dati.Movimenti.Where(m => m.Iban == iban && m.Data < dal).Sum(m => m.Importo);
-                    sb.AppendLine("SALDO INIZIALE;" + dal.ToString("dd/MM/yyyy", it) + ";" + saldo.ToString("0.00", it));
+                    sb.AppendLine("SALDO INIZIALE;" + dal.ToString("dd/MM/yyyy", invariante) + ";" + saldo.ToString("0.00", invariante));
                     foreach (var m in movimenti)
-                        sb.AppendLine(string.Join(";", m.Data.ToString("dd/MM/yyyy", it), m.DataValuta.ToString("dd/MM/yyyy", it), m.Importo.ToString("0.00", it), m.Descrizione));
-                    sb.AppendLine("SALDO FINALE;" + al.ToString("dd/MM/yyyy", it) + ";" + (saldo + movimenti.Sum(m => m.Importo)).ToString("0.00", it));
+                        sb.AppendLine(string.Join(";", m.Data.ToString("dd/MM/yyyy", invariante), m.DataValuta.ToString("dd/MM/yyyy", invariante), m.Importo.ToString("0.00", invariante), m.Descrizione));
+                    sb.AppendLine("SALDO FINALE;" + al.ToString("dd/MM/yyyy", invariante) + ";" + (saldo + movimenti.Sum(m => m.Importo)).ToString("0.00", invariante));
                     break;
                 default:
                     foreach (var m in movimenti)
-                        sb.AppendLine(string.Join(";", m.Data.ToString("dd/MM/yyyy", it), m.Importo.ToString("0.00", it), m.Descrizione));
+                        sb.AppendLine(string.Join(";", m.Data.ToString("dd/MM/yyyy", invariante), m.Importo.ToString("0.00", invariante), m.Descrizione));
                     break;
             }
             var risposta = new CRispostaHttp { TipoContenuto = "text/plain; charset=utf-8", Corpo = Encoding.UTF8.GetBytes(sb.ToString()) };
