@@ -1,5 +1,5 @@
 ' Layout of frmMain, the MDI main window: the designer code that the first commit's designer files
-' (frmMain.designer.vb, frmMain.2.Designer.vb, frmMain.3.Designer.vb) leave out. They and the other partial
+' (frmMain.designer.vb, frmMain.MenuFiscali.Designer.vb, frmMain.MenuServizi.Designer.vb) leave out. They and the other partial
 ' files declare the fields; this file creates the controls, gives the menus their places and captions,
 ' and declares the controls that the code uses but no file declared.
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
