@@ -6,7 +6,7 @@ set -euo pipefail
 cd "$(dirname "$0")"
 service postgresql start >/dev/null
 dotnet build TalleRio.sln -v q -nologo >/dev/null
-exe=002_TalleRio/src/bin/Debug/net48/TalleRio.exe
+exe=TalleRio/src/bin/Debug/net48/TalleRio.exe
 # The password the program's ini beside it holds; the program may change both at its first start.
 if grep -q 'DB_Password="postgres"' "$(dirname "$exe")/MSInfoXMLIni.xml"; then
   su postgres -c "psql -qc \"ALTER USER postgres PASSWORD 'postgres'\"" >/dev/null

@@ -14,7 +14,7 @@ Public Class AvvioTests
 
     ''' <summary>A copy of the program's build folder whose ini and configuration point at the archive and the stand-in.</summary>
     Private Shared Function CopiaProgramma(pArchivio As String, pIndirizzoServizi As String) As String
-        Dim lOrigine As String = Path.Combine(StandIn.CartellaRadice(), "002_TalleRio", "src", "bin", "Debug", "net48")
+        Dim lOrigine As String = Path.Combine(StandIn.CartellaRadice(), "TalleRio", "src", "bin", "Debug", "net48")
         Dim lCopia As String = Path.Combine(Path.GetTempPath(), "tallerio-avvio-" & Guid.NewGuid.ToString("N"))
         For Each lFile As String In Directory.GetFiles(lOrigine, "*", SearchOption.AllDirectories)
             Dim lDestinazione As String = Path.Combine(lCopia, lFile.Substring(lOrigine.Length + 1))

@@ -36,7 +36,7 @@ Public Class ConfigurazioneVersioneTests
     ''' </summary>
     <Fact>
     Public Sub LaConfigurazioneDistribuitaAbilitaPagoPAColLauncher()
-        Dim sFile As String = IO.Path.Combine(StandIn.CartellaRadice(), "002_TalleRio", "src", "data", "versione", FILECONFIGURAZIONE_NOME)
+        Dim sFile As String = IO.Path.Combine(StandIn.CartellaRadice(), "TalleRio", "src", "data", "versione", FILECONFIGURAZIONE_NOME)
         Dim vFile As CFileConfigurazioneVersione = Newtonsoft.Json.JsonConvert.DeserializeObject(Of CFileConfigurazioneVersione)(IO.File.ReadAllText(sFile))
         Assert.True(vFile.AbilitaPagoPA)
     End Sub
