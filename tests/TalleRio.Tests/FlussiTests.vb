@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' The telematic flows (issue 13): e-invoices read from FatturaPA XML and signed P7M files, matched to their supplier and
+''' The telematic flows: e-invoices read from FatturaPA XML and signed P7M files, matched to their supplier and
 ''' posted as expenses; utility invoice flows; bank flows (transfers, F24, MAV, reporting of collections, PagoPA). The
 ''' per-service licence checks stay in force and the program runs in demo: each job is called from behind its check.
 ''' </summary>
@@ -112,7 +112,7 @@ Public Class FlussiTests
     End Function
 
     ''' <summary>
-    ''' J24 transfers: a supplier's invoice paid from the condominium's account becomes a CBI transfer order (flow of
+    ''' Transfers: a supplier's invoice paid from the condominium's account becomes a CBI transfer order (flow of
     ''' payments, order to the bank, disposition 10 filled from the payment by RecuperaDati) and the CBI text the flow
     ''' writes to its file: PC header, records 10-70 of the disposition, EF footer, every record 120 characters.
     ''' </summary>
@@ -239,7 +239,7 @@ Public Class FlussiTests
     End Function
 
     ''' <summary>
-    ''' J23, generic utility flow (mnuFlussoFattureGenerico): a supplier's CSV with two invoices for the condominium is
+    ''' Generic utility flow (mnuFlussoFattureGenerico): a supplier's CSV with two invoices for the condominium is
     ''' read (ImportaFile), each row finds its rule by its flow code, and the confirmed settings post them as expenses
     ''' (Contabilizza). The supplier is the one the user picks in VerificaRequisitiFlusso.
     ''' </summary>
@@ -372,7 +372,7 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
-    ''' J24 PagoPA, through the launcher: the request for the state of the PagoPA slips goes over the pipe to the
+    ''' PagoPA, through the launcher: the request for the state of the PagoPA slips goes over the pipe to the
     ''' launcher (its stand-in), and its answer comes back to the user in the PagoPA summary; the stand-in grants no
     ''' licensed service, so the answer is the refusal and nothing is updated.
     ''' </summary>
@@ -403,7 +403,7 @@ Public Class FlussiTests
     End Function
 
     ''' <summary>
-    ''' J24 bank reporting (Flussi telematici > Rendicontazione RH, CFlussoTelematicoRendicontazioneRH): a movement report is read back
+    ''' Bank reporting (Flussi telematici > Rendicontazione RH, CFlussoTelematicoRendicontazioneRH): a movement report is read back
     ''' into its group and movements, each movement with the payment code of its 63 ID1 record (the slip's barcode);
     ''' a file whose lines break the record sequence is refused at the line that breaks it, and one that does not start
     ''' with its header is refused at its first line, with the messages of the code.
@@ -485,7 +485,7 @@ Public Class FlussiTests
     End Function
 
     ''' <summary>
-    ''' J22: two FatturaPA invoices chosen by hand (frmMain's manual import through IAF_FatturaElettronica_ImportaFiles),
+    ''' Two FatturaPA invoices chosen by hand (frmMain's manual import through IAF_FatturaElettronica_ImportaFiles),
     ''' one of them signed as P7M, are read, matched to the supplier of the archive by VAT number and posted as expenses
     ''' of the condominium's year. The import starts after its licence check (Inizializza), as the program runs in demo.
     ''' </summary>
@@ -597,7 +597,7 @@ Public Class FlussiTests
     End Function
 
     ''' <summary>
-    ''' J24 bank reporting, collections of Freccia slips (Flussi telematici > Rendicontazione RH, "Incassa Freccia",
+    ''' Bank reporting, collections of Freccia slips (Flussi telematici > Rendicontazione RH, "Incassa Freccia",
     ''' IncassaFreccia then IncassaBollettini): a ZT movement whose payment code is the code of a saved slip for an
     ''' owner's instalment becomes, once confirmed, the collection of that instalment; the instalment is then paid.
     ''' </summary>
@@ -650,7 +650,7 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
-    ''' J24 F24 telematic file (Modelli F24 telematici, CFlussoF24): the delegation of an F24 for withholdings paid from
+    ''' F24 telematic file (Modelli F24 telematici, CFlussoF24): the delegation of an F24 for withholdings paid from
     ''' the condominium's account is the CBI record 10 (taxpayer, date, balance in cents), one record 40/01 per tax line
     ''' (code, month, year, debit and credit in cents) and the record 50/01 of the debited account, 120 characters each;
     ''' the balance is the debits less the credits offset. For the revenue agency file the same delegation is one V
@@ -703,7 +703,7 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
-    ''' J09/J24 MAV (Contabilità > MAV, mnuMAV: frmMAV_Teste, "Importa flusso" through CMAV_Flusso.ImportaFile): a bank's MAV
+    ''' MAV (Contabilità > MAV, mnuMAV: frmMAV_Teste, "Importa flusso" through CMAV_Flusso.ImportaFile): a bank's MAV
     ''' return file is read into one flow (record IM) with its MAVs (record 14: due date, causal, amount in cents) and
     ''' their creditor (20), debtor (30) and slip code (51), saved, read back and listed in the MAV window as the menu
     ''' opens it. A record 20 before any record 14 refuses the file at its line.
@@ -764,7 +764,7 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
-    ''' J24 collections from a CSV list (Flussi telematici, origin "Incassi CSV": CFlussoTelematicoIncassiCSV.ImportaFlusso):
+    ''' Collections from a CSV list (Flussi telematici, origin "Incassi CSV": CFlussoTelematicoIncassiCSV.ImportaFlusso):
     ''' each row after the header finds its condominium by tax code (column 0), the year by name (2), the owner by name
     ''' (1) and the unit by its number (10); with the owner's share in that unit it is ready to be collected (amount in
     ''' column 4, decimal comma) and the user is asked to create the collections; rows whose condominium, owner or unit
@@ -802,7 +802,7 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
-    ''' J23 ENEL flow (mnuImportaENEL, CFlussoFatture with the ENEL layout): each row after the header is an invoice by
+    ''' ENEL flow (mnuImportaENEL, CFlussoFatture with the ENEL layout): each row after the header is an invoice by
     ''' its columns (0 number, 2 date, 3 due date, 4 period, 6 supply code, 10 condominium tax code, 22 total, 31 taxable,
     ''' 32 VAT, 35 out of VAT scope); the supply code finds the rule of its meter, and the invoice is posted for its total.
     ''' </summary>
@@ -845,7 +845,7 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
-    ''' J24 Scarica da BancoPosta: the code typed on the condominium's card (Codice azienda BancoPosta) is what the download finds
+    ''' Scarica da BancoPosta: the code typed on the condominium's card (Codice azienda BancoPosta) is what the download finds
     ''' the condominium by among the administrator's Poste accounts and sends to the portal; shown again when the card opens, and
     ''' cleared on the card it leaves the condominium out.
     ''' </summary>

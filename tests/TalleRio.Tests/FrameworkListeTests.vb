@@ -126,7 +126,7 @@ Public Class FrameworkListeTests
     End Sub
 
     ''' <summary>
-    ''' J23, generic utility flow: two invoices read from the supplier's file are posted once the user confirms the
+    ''' Generic utility flow: two invoices read from the supplier's file are posted once the user confirms the
     ''' settings list (CFlussoFatture.Contabilizza opens it modal as no picker) with its OK button.
     ''' </summary>
     <Fact>

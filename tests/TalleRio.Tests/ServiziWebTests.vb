@@ -224,7 +224,7 @@ Public Class ServiziWebTests
         End Using
     End Sub
 
-#Region "Sito condominiale (J26)"
+#Region "Sito condominiale"
 
     <Fact>
     Public Sub IlCondominioVaSulSitoELaModificaDelCondominoTornaDaApprovareEApprovataSiApplica()
@@ -376,7 +376,7 @@ Public Class ServiziWebTests
 
 #End Region
 
-#Region "Postalizzazione (J25)"
+#Region "Postalizzazione"
 
     ''' <summary>
     ''' A letter flow of the condominium: one document for its owners, each at his postal address, on a postal licence
@@ -718,7 +718,7 @@ Public Class ServiziWebTests
 
 #End Region
 
-#Region "Servizi AdE (J21)"
+#Region "Servizi AdE"
 
     ''' <summary>
     ''' Strumenti professionali > Verifica dati catastali > Esegui, and the portal checks of the condominiums (e-invoicing

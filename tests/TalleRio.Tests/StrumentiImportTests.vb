@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The tools, services and imports of issue 27: the services reset, the update window, the CSV layouts, the handover
+''' The tools, services and imports: the services reset, the update window, the CSV layouts, the handover
 ''' import, the paid CSV invoices and the e-invoice enrolment check.
 ''' </summary>
 <Collection("Archivio")>

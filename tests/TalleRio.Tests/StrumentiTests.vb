@@ -173,7 +173,7 @@ Public Class StrumentiTests
 
 #End Region
 
-#Region "J27 importazione CSV"
+#Region "Importazione CSV"
 
     <Fact>
     Public Sub ICondominiDelCSVGiaInArchivioNonSonoDuplicatiEINuoviSonoFermatiDallaLicenzaDemo()
@@ -559,7 +559,7 @@ Public Class StrumentiTests
 
 #End Region
 
-#Region "J28 passaggio di consegne"
+#Region "Passaggio di consegne"
 
     <Fact>
     Public Sub IlCondominioEsportatoColPassaggioDiConsegneSiRitrovaNeiFileDaConsegnare()
@@ -600,7 +600,7 @@ Public Class StrumentiTests
 
 #End Region
 
-#Region "J30 utenti"
+#Region "Utenti"
 
     Private Shared Function NuovoUtente(pNome As String) As CUtente
         Dim lUtente As New CUtente
@@ -690,7 +690,7 @@ Public Class StrumentiTests
 
 #End Region
 
-#Region "J31 backup"
+#Region "Backup"
 
     <Fact>
     Public Sub IlBackupFattoERipristinatoRiportaLArchivioAlloStatoDelBackup()
@@ -737,7 +737,7 @@ Public Class StrumentiTests
 
 #End Region
 
-#Region "J33 opzioni"
+#Region "Opzioni"
 
     Private Shared Function Spunta(pForm As Form, pTesto As String) As CheckBox
         Dim lTrovate As New List(Of CheckBox)
@@ -773,7 +773,7 @@ Public Class StrumentiTests
 
 #End Region
 
-#Region "J36 manutenzione"
+#Region "Manutenzione"
 
     <Fact>
     Public Sub CtrlMMostraGliStrumentiDiManutenzioneNascosti()
