@@ -1742,9 +1742,9 @@ Public Class CGruppoRate
 		Dim lGrQuotaPersona As CGruppoRate_QuotaPersona
 		Dim lVal As Double
 		Dim lRata As CRata
-		Dim lTrastotta As Boolean
+		Dim lApprossimaConTroncamento As Boolean
 
-		lTrastotta = FunzioniFrameWorkMS.GetParametroProgramma("Rate", "ApprossimaConTroncamento").ValoreBooleano
+		lApprossimaConTroncamento = FunzioniFrameWorkMS.GetParametroProgramma("Rate", "ApprossimaConTroncamento").ValoreBooleano
 
 		pTotalePreventivo = Nothing
 		pTotaleAcconti = Nothing
