@@ -273,11 +273,11 @@ Partial Public Module FunzioniEStampeBralaTix
 		Dim Rif As String
 
 		If TypeOf (pAllegatoA) Is CGecoonline_Documento Then
-			Rif = (CType(pAllegatoA, CPerElement).NomeSingolo)
+			Rif = (pAllegatoA.NomeSingolo)
 		Else
-			Rif = (CType(pAllegatoA, CPerElement).NomeSingolo)
+			Rif = (pAllegatoA.NomeSingolo)
 			If Not pUsaSoloDescrizioneTipoOggetto Then
-				Rif &= " - " & (CType(pAllegatoA, CPerElement)).CreaDescrizioneLunga
+				Rif &= " - " & pAllegatoA.CreaDescrizioneLunga
 			End If
 
 		End If

@@ -1225,8 +1225,8 @@ Public Class CUnitàImmobiliare
                 If Not vErroriSeDate Then
                     ' ToOADate of Date.MinValue is 0, so this test treats a window date that was
                     ' never set as empty.
-                    If CDate(vDataInizio).ToOADate = 0 Or vDataInizio > vEl.getCampo("Data_Inizio").AsDateTime Then vDataInizio = vEl.getCampo("Data_Inizio").AsDateTime
-                    If CDate(vDataFine).ToOADate = 0 Or vDataFine < vEl.getCampo("Data_Fine").AsDateTime Then vDataFine = vEl.getCampo("Data_Fine").AsDateTime
+                    If vDataInizio.ToOADate = 0 Or vDataInizio > vEl.getCampo("Data_Inizio").AsDateTime Then vDataInizio = vEl.getCampo("Data_Inizio").AsDateTime
+                    If vDataFine.ToOADate = 0 Or vDataFine < vEl.getCampo("Data_Fine").AsDateTime Then vDataFine = vEl.getCampo("Data_Fine").AsDateTime
                     If vDataFine < vEl.getCampo("Data_Inizio").AsDateTime Then vDataFine = vEl.getCampo("Data_Inizio").AsDateTime
                 End If
             Next

@@ -269,15 +269,15 @@ Partial Public Module mMSPatch
 				' with several payments the month is not guessed and the record is left as it is.
 				If vRitenuta.LinkRegistrazioneContabile.LinkFatturaRitenutaAcconto.LinkRegistrazioneContabile.Pagamenti.Count = 1 Then
 					For Each vPagPrecedente In vRitenuta.LinkRegistrazioneContabile.LinkFatturaRitenutaAcconto.LinkRegistrazioneContabile.Pagamenti.Validi(True)
-						If CDate(vData) < vPagPrecedente.Data Then
+						If vData < vPagPrecedente.Data Then
 							vData = vPagPrecedente.Data
 						End If
 					Next
 					' The month is taken only when the payment falls in the withholding year. For
 					' example, AnnoRitAcc 2013 with a payment on 15/05/2013 gives month 5, while a
 					' payment dated 2014 changes nothing.
-					If CDate(vData) <> Nothing AndAlso vRitenuta.AnnoRitAcc = CDate(vData).Year Then
-						vMese = CDate(vData).Month
+					If vData <> Nothing AndAlso vRitenuta.AnnoRitAcc = vData.Year Then
+						vMese = vData.Month
 					End If
 					If vMese <> -1 Then
 						vRitenuta.MeseRiferimento = vMese

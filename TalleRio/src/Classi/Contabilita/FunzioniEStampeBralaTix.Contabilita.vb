@@ -217,8 +217,8 @@ Partial Public Module FunzioniEStampeBralaTix
     ''' matching it as a pattern with * or % wildcards; with pAncheConLikeInverso also when either
     ''' contains the other.</summary>
     Private Function REGOLARIPARTIZIONE_CodiceCorrisponde(ByVal pCodiceRegola As String, ByVal pCodice As String, ByVal pAncheConLikeInverso As Boolean) As Boolean
-        Dim lRegola As String = CStr(pCodiceRegola).Trim.ToUpper
-        Dim lCodice As String = CStr(pCodice).Trim.ToUpper
+        Dim lRegola As String = pCodiceRegola.Trim.ToUpper
+        Dim lCodice As String = pCodice.Trim.ToUpper
         If lRegola = "" OrElse lCodice = "" Then Return False
         If lRegola = lCodice Then Return True
         If lRegola.Contains("*") OrElse lRegola.Contains("%") Then
@@ -270,7 +270,7 @@ Partial Public Module FunzioniEStampeBralaTix
     ''' pSoloConDettagli skips rules without lines. Nothing when none fits.
     ''' </summary>
     Public Function REGOLARIPARTIZIONE_Trova(ByVal pCondominio As CCondominio, ByVal pCodiceFlusso As String, ByVal pEsercizio As CEsercizio, Optional ByVal pSoloConDettagli As Boolean = False, Optional ByVal pAncheConLikeInverso As Boolean = False, Optional ByVal pData As Date = Nothing, Optional ByVal pSoloEserciziConQuestoCC As CContoCorrente = Nothing) As CRegolaDiRipartizione
-        If CStr(pCodiceFlusso).Trim = "" Then Return Nothing
+        If pCodiceFlusso.Trim = "" Then Return Nothing
         Dim lEsercizi As List(Of CEsercizio) = REGOLARIPARTIZIONE_Esercizi(pCondominio, pEsercizio, pData, pSoloEserciziConQuestoCC)
         ' Exact (or wildcard) matches first, in any year; the looser match only afterwards.
         For Each lInverso As Boolean In New Boolean() {False, True}
