@@ -191,8 +191,7 @@ Partial  Public Module FunzioniEStampeBralaTix
     End Function
 
     Public Function Catalogo_GetTipoRecapito(pTipo As String) As CCatalogo
-        Dim mRis As CCatalogo = CType(MainDB.TrovaCollezioneGlobale("TipiRecapiti").TrovaIlPrimoDalValoreDelCampo("Valore", pTipo, False, "", False, ""), CCatalogo)
-        Return mRis
+        Return CType(MainDB.TrovaCollezioneGlobale("TipiRecapiti").TrovaIlPrimoDalValoreDelCampo("Valore", pTipo, False, "", False, ""), CCatalogo)
     End Function
 
     Public Function Catalogo_GetCollSesso() As CPerCollection

@@ -111,8 +111,7 @@ Public Class CSceltaIncassi
 
     ''' <summary>The WHERE conditions of this kind of choice, on the entry alias r (and catalogo alias tr for its type).</summary>
     Private Function CondizioniTipo() As String
-        Dim lSql As String = " And tr.valore = " & MainDB.SqlString("1")
-        Return lSql
+        Return " And tr.valore = " & MainDB.SqlString("1")
     End Function
 
     Public Sub RicaricaRegistrazioni()
