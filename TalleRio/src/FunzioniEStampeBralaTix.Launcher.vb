@@ -51,7 +51,7 @@ Partial Public Module FunzioniEStampeBralaTix
         mRichiesta.applicativo = pApplicativo
         mRichiesta.cod_fiscale = pCodiciFiscali
 
-        Return Await gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRispostaDurc)(mRichiesta, 15)
+        Return Await gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRispostaDurc)(mRichiesta, NP_SECONDI_ATTESA)
     End Function
 
     ''' <summary>
@@ -65,7 +65,7 @@ Partial Public Module FunzioniEStampeBralaTix
         mRichiesta.committenti = pCommittenti
         mRichiesta.prestatori = pPrestatori
 
-        Return Await gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRispostaElencoFatture)(mRichiesta, 15)
+        Return Await gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRispostaElencoFatture)(mRichiesta, NP_SECONDI_ATTESA)
     End Function
     Public Async Function Launcher_EFatt_SaveFattura(pPercorsoXML As String, pCodSync As String, pIsTest As Boolean, pCheckSchema As Boolean) As Task(Of CEsitoOperazione(Of CMessaggioRispostaSaveFattura))
         Dim mRichiesta = Launcher_InizializzaMessaggio(Of CMessaggioRichiestaSaveFattura)()
@@ -74,7 +74,7 @@ Partial Public Module FunzioniEStampeBralaTix
         mRichiesta.istest = pIsTest
         mRichiesta.PercorsoXmlFattura = pPercorsoXML
 
-        Return Await gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRispostaSaveFattura)(mRichiesta, 15)
+        Return Await gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRispostaSaveFattura)(mRichiesta, NP_SECONDI_ATTESA)
     End Function
 
     Public Async Function Launcher_EFatt_DownloadListaFatture(pListaIdFatture As List(Of String), pDecodificaP7M As Boolean, pPercorsoFileRisultato As String) As Task(Of CEsitoOperazione(Of CMessaggioRispostaDownloadFatture))
@@ -85,7 +85,7 @@ Partial Public Module FunzioniEStampeBralaTix
         mRichiesta.NomeFileZip = pPercorsoFileRisultato
         mRichiesta.ListaIdFatture = pListaIdFatture
 
-        Return Await gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRispostaDownloadFatture)(mRichiesta, 15)
+        Return Await gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRispostaDownloadFatture)(mRichiesta, NP_SECONDI_ATTESA)
     End Function
 
 #End Region

@@ -69,7 +69,7 @@ Partial Public Class frmMain
         Dim lEsitoBackup As Boolean = False
         Dim lMess As New CMessaggioRichiestaBackup
 
-        Dim lEsito As CEsitoOperazione(Of CMessaggioRichiestaBackup) = Await FunzioniEStampeBralaTix.gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRichiestaBackup)(lMess, 15)
+        Dim lEsito As CEsitoOperazione(Of CMessaggioRichiestaBackup) = Await FunzioniEStampeBralaTix.gMainNamedPipes.InviaMessaggioEAttendiRisposta(Of CMessaggioRichiestaBackup)(lMess, NP_SECONDI_ATTESA)
         Dim lTest As String = "Fai backup"
 
         FunzioniEStampeBralaTix.Launcher_MostraEsitoGlobale_Old(lEsito, lTest, Nothing, "", True)
