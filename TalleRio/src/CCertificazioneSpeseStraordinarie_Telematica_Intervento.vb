@@ -561,7 +561,7 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Intervento
 
             ' The type 18 subcode is required exactly when the type is "18" and must be empty for
             ' every other type.
-            If CStr(LinkTipo.Valore) = "18" Then
+            If LinkTipo.Valore = "18" Then
                 If CodiceTipoIntervento18 = "" Then
                     vElementoDominio = New CLPC_VerificaCampoDaInviare
                     vElementoDominio.ValoreAttuale = "Non impostato"

@@ -804,7 +804,7 @@ Public Class CAnagrafica
     ''' </summary>
     Public ReadOnly Property IsCassaPrevidenzialeProfessionale As Boolean
         Get
-            Return AssignedAndSet(LinkTipoCassaPrevidenziale) AndAlso CStr(LinkTipoCassaPrevidenziale.Valore).ToUpper <> "TC22"
+            Return AssignedAndSet(LinkTipoCassaPrevidenziale) AndAlso LinkTipoCassaPrevidenziale.Valore.ToUpper <> "TC22"
         End Get
     End Property
 

@@ -132,7 +132,7 @@ Public Class CContoCorrente
     Public Function IsBancaPosta() As Boolean
         If Not AssignedAndSet(LinkFiliale) OrElse Not AssignedAndSet(LinkFiliale.LinkBanca) Then Return False
         If LinkFiliale.LinkBanca.ABI = "07601" Then Return True
-        If AssignedAndSet(LinkFiliale.LinkBanca.LinkTipo) AndAlso CStr(LinkFiliale.LinkBanca.LinkTipo.Valore) = CStr(CInt(eTipoBanca.eTB_Posta)) Then Return True
+        If AssignedAndSet(LinkFiliale.LinkBanca.LinkTipo) AndAlso LinkFiliale.LinkBanca.LinkTipo.Valore = CStr(CInt(eTipoBanca.eTB_Posta)) Then Return True
         Return False
     End Function
 

@@ -31,7 +31,7 @@ Public Class CPercentualiUI
         Dim vNuova As CPercentualeRuoli
 
         For Each vPerc As CPercentualeRuoli In Validi(True)
-            If AssignedAndSet(vPerc.LinkTipoRuolo) AndAlso CStr(vPerc.LinkTipoRuolo.Valore).ToLower = pValoreRuolo.ToLower Then
+            If AssignedAndSet(vPerc.LinkTipoRuolo) AndAlso vPerc.LinkTipoRuolo.Valore.ToLower = pValoreRuolo.ToLower Then
                 Return vPerc
             End If
         Next

@@ -103,7 +103,7 @@ Public Class CRecapito
     ''' Il tipo in minuscolo ("tel", "email"...), "" se non impostato.
     ''' </summary>
     Public Function GetTipo() As String
-        If AssignedAndSet(LinkTipoRecapito) Then Return CStr(LinkTipoRecapito.Valore).ToLower
+        If AssignedAndSet(LinkTipoRecapito) Then Return LinkTipoRecapito.Valore.ToLower
         Return ""
     End Function
 

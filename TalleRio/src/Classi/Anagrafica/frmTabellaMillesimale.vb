@@ -45,7 +45,7 @@ Public Class frmTabellaMillesimale
         vTotale = Math.Round(vTabella.GetTotaleMillesimi_DaMillesimiUI(dtpDataTotale.Value.Date), 5)
         lblTotale.Text = FormattaNumero(CDec(vTotale), 5, True, False, ",")
         If pAvvisa Then
-            If AssignedAndSet(vTabella.LinkTipo) AndAlso CStr(vTabella.LinkTipo.Valore) = CStr(CInt(eTipoTabellaMillesimale.eTTM_Consumo)) Then
+            If AssignedAndSet(vTabella.LinkTipo) AndAlso vTabella.LinkTipo.Valore = CStr(CInt(eTipoTabellaMillesimale.eTTM_Consumo)) Then
                 MSMsgBox("Il totale della tabella al " & FormattaData(dtpDataTotale.Value.Date) & " è " & lblTotale.Text & ".", Nothing, MsgBoxStyle.Information, Nothing)
             ElseIf vTotale = 1000 Then
                 MSMsgBox("Il totale dei millesimi al " & FormattaData(dtpDataTotale.Value.Date) & " è 1000.", Nothing, MsgBoxStyle.Information, Nothing)

@@ -279,7 +279,7 @@ Public Class CFattura
     ''' <summary>An occasional service (withholding causal "M"), not a professional invoice.</summary>
     Public ReadOnly Property IsPrestazioneOccasionale As Boolean
         Get
-            Return AssignedAndSet(Me.LinkTipoCausale) AndAlso CStr(Me.LinkTipoCausale.Valore).ToUpper = "M"
+            Return AssignedAndSet(Me.LinkTipoCausale) AndAlso Me.LinkTipoCausale.Valore.ToUpper = "M"
         End Get
     End Property
 

@@ -9,7 +9,7 @@ Partial Public Module FunzioniEStampeBralaTix
     ''' <summary>True for the credit note document types (TD04, TD08).</summary>
     Public Function FATTURA_IsNotaCredito(ByVal pTipo As CCatalogo) As Boolean
         If Not AssignedAndSet(pTipo) Then Return False
-        Select Case CStr(pTipo.Valore).ToUpper
+        Select Case pTipo.Valore.ToUpper
             Case "TD04", "TD08", "NC"
                 Return True
             Case Else

@@ -225,7 +225,7 @@ Public Class CCertificazioneSpeseStraordinarie
                 Continue For
             End If
             If lTipo.IsObsoleto Then lRit.PresenzaTipoPagamentoObsoleto = True
-            Select Case CStr(lTipo.Valore).ToUpper
+            Select Case lTipo.Valore.ToUpper
                 Case "MP05"
                     lRit.ImportoBonifici += lR.ImportoPagato
                     Dim lTipoBanca As CCatalogo = lR.LinkTipoBanca
@@ -262,7 +262,7 @@ Public Class CCertificazioneSpeseStraordinarie
             If pAnno = 2024 Then Return 70
             Return 65
         End If
-        Select Case CStr(pTipoIntervento.Valore).TrimStart("0"c)
+        Select Case pTipoIntervento.Valore.TrimStart("0"c)
             Case "1", "2", "19", "20"
                 Return 65
             Case "3", "12", "23", "24", "25", "29", "30"
@@ -292,7 +292,7 @@ Public Class CCertificazioneSpeseStraordinarie
     ''' <summary>Companies (VAT numbers) can deduct every intervention but building renovation (code 3).</summary>
     Public Function IsDetraibilePerAzienda(ByVal pTipoIntervento As CCatalogo) As Boolean
         If Not AssignedAndSet(pTipoIntervento) Then Return False
-        Select Case CStr(pTipoIntervento.Valore).TrimStart("0"c)
+        Select Case pTipoIntervento.Valore.TrimStart("0"c)
             Case "3", "12", "23", "24", "25"
                 Return False
             Case Else
@@ -302,7 +302,7 @@ Public Class CCertificazioneSpeseStraordinarie
 
     Public Function IsCessionePossibile(ByVal pTipoIntervento As CCatalogo, ByVal pSuperbonus As Boolean) As Boolean
         If Not AssignedAndSet(pTipoIntervento) Then Return False
-        If AnnoFiscale >= 2024 Then Return pSuperbonus OrElse CStr(pTipoIntervento.Valore).TrimStart("0"c) = "22"
+        If AnnoFiscale >= 2024 Then Return pSuperbonus OrElse pTipoIntervento.Valore.TrimStart("0"c) = "22"
         Return True
     End Function
 
@@ -320,7 +320,7 @@ Public Class CCertificazioneSpeseStraordinarie
     ''' </summary>
     Public Function IsInterventoDaAccorparePerCodice(ByVal pTipoIntervento As CCatalogo) As Boolean
         If Not AssignedAndSet(pTipoIntervento) Then Return False
-        Select Case CStr(pTipoIntervento.Valore).TrimStart("0"c)
+        Select Case pTipoIntervento.Valore.TrimStart("0"c)
             Case "1", "2", "19", "20"
                 Return True
             Case Else

@@ -84,7 +84,7 @@ Public Class CCertificazioneSpeseStraordinarie_Registrazione
     Public Property CodiceTipoCertificazione As String
         Get
             If mCodiceTipoCertificazione IsNot Nothing Then Return mCodiceTipoCertificazione
-            If AssignedAndSet(LinkTipoIntervento) Then Return CStr(LinkTipoIntervento.Valore)
+            If AssignedAndSet(LinkTipoIntervento) Then Return LinkTipoIntervento.Valore
             Return ""
         End Get
         Set(value As String)
@@ -106,7 +106,7 @@ Public Class CCertificazioneSpeseStraordinarie_Registrazione
     Public Property CodiceTipoIntervento18 As String
         Get
             If mCodiceTipoIntervento18 IsNot Nothing Then Return mCodiceTipoIntervento18
-            If AssignedAndSet(LinkRegistrazioneContabile.LinkTipoIntervento18) Then Return CStr(LinkRegistrazioneContabile.LinkTipoIntervento18.Valore)
+            If AssignedAndSet(LinkRegistrazioneContabile.LinkTipoIntervento18) Then Return LinkRegistrazioneContabile.LinkTipoIntervento18.Valore
             Return ""
         End Get
         Set(value As String)

@@ -345,8 +345,8 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Dettaglio
             If LinkCLPDettaglioPersonale IsNot Nothing Then
                 For Each lC As CCLPC_CreditoCeduto In LinkCLPDettaglioPersonale.CreditiCeduti.Validi(True)
                     If Not lC.Accettato Then Continue For
-                    Dim lTipoSconto As Boolean = AssignedAndSet(lC.LinkTipoCessione) AndAlso CStr(lC.LinkTipoCessione.Valore) = "SCO"
-                    Dim lCessionarioFornitore As Boolean = AssignedAndSet(lC.LinkTipoCessionario) AndAlso CStr(lC.LinkTipoCessionario.Valore) = "FOR"
+                    Dim lTipoSconto As Boolean = AssignedAndSet(lC.LinkTipoCessione) AndAlso lC.LinkTipoCessione.Valore = "SCO"
+                    Dim lCessionarioFornitore As Boolean = AssignedAndSet(lC.LinkTipoCessionario) AndAlso lC.LinkTipoCessionario.Valore = "FOR"
                     If lTipoSconto OrElse lCessionarioFornitore Then lFornitori = True Else lAltri = True
                 Next
             End If

@@ -61,7 +61,7 @@ Public Class CCreaF24_Compensazioni_Dettaglio
 
     Public Function GetDescrizioneCredito() As String
         Dim lCodice As String = ""
-        If AssignedAndSet(LinkTributo) Then lCodice = CStr(LinkTributo.Valore)
+        If AssignedAndSet(LinkTributo) Then lCodice = LinkTributo.Valore
         Select Case lCodice
             Case "6782"
                 Return "Credito del modello 770"

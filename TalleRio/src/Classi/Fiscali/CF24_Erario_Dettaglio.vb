@@ -36,7 +36,7 @@ Public Class CF24_Erario_Dettaglio
     ''' </summary>
     Public Function GetStringaGruppo(ByVal pRaggruppamento As CCatalogo, ByVal pFattura As CFattura) As String
         If Not AssignedAndSet(pRaggruppamento) OrElse Not AssignedAndSet(pFattura) Then Return ""
-        Select Case CStr(pRaggruppamento.Valore)
+        Select Case pRaggruppamento.Valore
             Case "FORN"
                 If AssignedAndSet(pFattura.LinkAnagrafica) Then Return pFattura.LinkAnagrafica.CodiceFiscale
                 Return ""
@@ -64,7 +64,7 @@ Public Class CF24_Erario_Dettaglio
     ''' </summary>
     Friend Function GetChiaveRaggruppamento() As String
         Dim lCodice As String = ""
-        If AssignedAndSet(LinkCodiceTributo) Then lCodice = CStr(LinkCodiceTributo.Valore)
+        If AssignedAndSet(LinkCodiceTributo) Then lCodice = LinkCodiceTributo.Valore
         Return lCodice & "|" & AnnoRiferimento & "|" & MeseRiferimento & "|" & Gruppo
     End Function
 

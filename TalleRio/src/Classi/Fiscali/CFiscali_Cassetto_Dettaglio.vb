@@ -76,7 +76,7 @@ Public Class CFiscali_Cassetto_Dettaglio
 
     Public Overrides Function CreaDescrizioneBreve(Optional vFromEditor As Boolean = False) As String
         Dim lCodice As String = ""
-        If AssignedAndSet(LinkCodiceTributo) Then lCodice = CStr(LinkCodiceTributo.Valore)
+        If AssignedAndSet(LinkCodiceTributo) Then lCodice = LinkCodiceTributo.Valore
         Return FormattaData(Data, eTipoFormatoData.eTFD_Italiano) & " - tributo " & lCodice & " - " & Format(Mese, "00") & "/" & Anno
     End Function
 End Class

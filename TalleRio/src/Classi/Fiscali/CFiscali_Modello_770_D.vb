@@ -23,7 +23,7 @@ Public Class CFiscali_Modello_770_D
     ''' </summary>
     Public Function EsisteDettaglioST(ByVal pPagamento As CRegistrazioneContabile_Pagamento) As CFiscali_Modello_770_ST
         Dim lCodice As String = ""
-        If AssignedAndSet(pPagamento.LinkCodiceTributo) Then lCodice = CStr(pPagamento.LinkCodiceTributo.Valore)
+        If AssignedAndSet(pPagamento.LinkCodiceTributo) Then lCodice = pPagamento.LinkCodiceTributo.Valore
         For Each lST As CFiscali_Modello_770_ST In ST
             If lST.Anno = pPagamento.AnnoRitAcc AndAlso lST.Mese = pPagamento.MeseRiferimento AndAlso lST.Data.Date = pPagamento.Data.Date Then
                 If lCodice = "" OrElse lST.GetCodiceTributo = lCodice Then Return lST

@@ -32,7 +32,7 @@ Public Class CFiscali_Modello_770_ST
     End Sub
 
     Public Function GetCodiceTributo() As String
-        If AssignedAndSet(LinkCodiceTributo) Then Return CStr(LinkCodiceTributo.Valore)
+        If AssignedAndSet(LinkCodiceTributo) Then Return LinkCodiceTributo.Valore
         Return ""
     End Function
 

@@ -77,7 +77,7 @@ Public Class CFiscali_Modello_CIR
             End If
             If lCIR.ProtocolloTelematicoSostAnn <> "" Then lCampi.Add(CreaCampoNonPosizionale("CI001002", lCIR.ProtocolloTelematicoSostAnn & lCIR.ProgressivoInvioSostAnn, False))
             If lCIR.ProtocolloTelematicoPrimoSAL <> "" Then lCampi.Add(CreaCampoNonPosizionale("CI001003", lCIR.ProtocolloTelematicoPrimoSAL & lCIR.ProgressivoInvioPrimoSAL, False))
-            If AssignedAndSet(lCIR.LinkTipoIntervento) Then lCampi.Add(CreaCampoNonPosizionale("CI002001", CStr(lCIR.LinkTipoIntervento.Valore), False))
+            If AssignedAndSet(lCIR.LinkTipoIntervento) Then lCampi.Add(CreaCampoNonPosizionale("CI002001", lCIR.LinkTipoIntervento.Valore, False))
             lCampi.Add(CreaCampoNonPosizionale("CI002002", CStr(lCIR.AnnoSpesa), True))
             lCampi.Add(CreaCampoNonPosizionale("CI002003", FISCALI_ImportoNP(lCIR.ImportoSpesaSostenuta), True))
             If lCIR.Superbonus Then lCampi.Add(CreaCampoNonPosizionale("CI002004", "1", True))
@@ -104,11 +104,11 @@ Public Class CFiscali_Modello_CIR
                 lCampi.Add(CreaCampoNonPosizionale("CC002001", lD.Soggetto_CF.ToUpper, False))
                 lCampi.Add(CreaCampoNonPosizionale("CC002002", FISCALI_ImportoNP(lD.Soggetto_ImportoOpzione), True))
                 Dim lTipoOpzione As String = "1"
-                If AssignedAndSet(lD.LinkTipoCessione) AndAlso CStr(lD.LinkTipoCessione.Valore) = "SCO" Then lTipoOpzione = "2"
+                If AssignedAndSet(lD.LinkTipoCessione) AndAlso lD.LinkTipoCessione.Valore = "SCO" Then lTipoOpzione = "2"
                 lCampi.Add(CreaCampoNonPosizionale("CC003001", lTipoOpzione, True))
                 lCampi.Add(CreaCampoNonPosizionale("CC003002", lD.Fornitore_CF.ToUpper, False))
                 lCampi.Add(CreaCampoNonPosizionale("CC003003", FISCALI_DataNP(lD.Fornitore_DataCessione), False))
-                If AssignedAndSet(lD.LinkTipoCessionario) Then lCampi.Add(CreaCampoNonPosizionale("CC003004", CStr(lD.LinkTipoCessionario.Valore), False))
+                If AssignedAndSet(lD.LinkTipoCessionario) Then lCampi.Add(CreaCampoNonPosizionale("CC003004", lD.LinkTipoCessionario.Valore, False))
                 lRecord = FISCALI_CreaRecord("C" & FISCALI_CampoAN(lCF, 16) & FISCALI_CampoNU(lNumero, 8) & FISCALI_CampoNU(lOpzione, 8), lCampi)
                 If lRecord Is Nothing Then Return ""
                 lTesto &= lRecord

@@ -123,7 +123,7 @@ Public Class CFiscali_Modello_CLPC
             Dim lInt As CCertificazioneSpeseStraordinarie_Telematica_Intervento = lUI.LinkIntervento
             lNumero += 1
             lCampi = New List(Of String)
-            lCampi.Add(CreaCampoNonPosizionale("CP002001", CStr(lInt.LinkTipo.Valore), False))
+            lCampi.Add(CreaCampoNonPosizionale("CP002001", lInt.LinkTipo.Valore, False))
             lCampi.Add(CreaCampoNonPosizionale("CP002002", CStr(lInt.AnnoInizio), True))
             lCampi.Add(CreaCampoNonPosizionale("CP002003", FISCALI_ImportoNP(lInt.ImportoBonifici), True))
             lCampi.Add(CreaCampoNonPosizionale("CP002004", FISCALI_ImportoNP(lInt.ImportoAltri), True))

@@ -96,7 +96,7 @@ Public Class CRitenuteDaVersare
         For Each lR As CRitenutaDaVersare In pRitenute
             Dim lCodice As String = ""
             Dim lCat As CCatalogo = lR.GetCatalogoCodiceTributo
-            If AssignedAndSet(lCat) Then lCodice = CStr(lCat.Valore)
+            If AssignedAndSet(lCat) Then lCodice = lCat.Valore
             If lCodice <> "" AndAlso Not FISCALI_IsTributoDaIncludereInVerificaSoglia(lCodice) Then Continue For
             Dim lChiave As String = lR.getCampo("Id_Condominio").AsInteger & "|" & lCodice
             If Not lGruppi.ContainsKey(lChiave) Then lGruppi(lChiave) = New List(Of CRitenutaDaVersare)

@@ -41,9 +41,9 @@ Partial Module FunzioniEStampeBralaTix
     Public Function FISCALI_GetCausalePercipiente(ByVal pAnagrafica As CAnagrafica, ByVal pTipoCausale As CCatalogo, ByVal pRegimeMinimi As Boolean,
                                                   ByVal pImpostazioni As CFiscali_ImpostazioniGlobali) As String
         If pRegimeMinimi Then Return pImpostazioni.CausaleH_Minimi
-        If AssignedAndSet(pTipoCausale) AndAlso CStr(pTipoCausale.Valore).ToUpper = "OCC" Then Return pImpostazioni.CausaleH_PrestazioneOccasionale
+        If AssignedAndSet(pTipoCausale) AndAlso pTipoCausale.Valore.ToUpper = "OCC" Then Return pImpostazioni.CausaleH_PrestazioneOccasionale
         If AssignedAndSet(pAnagrafica) AndAlso AssignedAndSet(pAnagrafica.LinkCodiceRitenutaAcconto) Then
-            Select Case CStr(pAnagrafica.LinkCodiceRitenutaAcconto.Valore).Trim
+            Select Case pAnagrafica.LinkCodiceRitenutaAcconto.Valore.Trim
                 Case "1019", "1020"
                     Return pImpostazioni.CausaleH_1019_1020
             End Select

@@ -140,7 +140,7 @@ Public Module FunzioniFiscali
             MSMsgBox("Nessun condominio con il servizio di invio attivo", , MsgBoxStyle.Information)
             Exit Sub
         End If
-        FISCALI_MostraRiepilogoInvii(CStr(pServizio.LinkTipo.Valore), pAnnoFiscale, pTitolo, lCondomini)
+        FISCALI_MostraRiepilogoInvii(pServizio.LinkTipo.Valore, pAnnoFiscale, pTitolo, lCondomini)
     End Sub
 
     ''' <summary>

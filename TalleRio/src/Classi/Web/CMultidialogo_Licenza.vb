@@ -272,7 +272,7 @@ Public Class CMultidialogo_Licenza
             MSMsgBox("Fornitore del servizio di postalizzazione non impostato nella licenza " & Utente, , MsgBoxStyle.Exclamation)
             Return Nothing
         End If
-        Return MainGestoreServizi.GetServizioPrincipale("POST" & CStr(LinkFornitoreServizio.Valore).ToUpper, True, True)
+        Return MainGestoreServizi.GetServizioPrincipale("POST" & LinkFornitoreServizio.Valore.ToUpper, True, True)
     End Function
 
     ''' <summary>
