@@ -115,6 +115,8 @@ namespace GecoWebScraping.Classi
             {
                 await InizializzaWebBrowser("https://portale.agenziaentrate.gov.it/PortaleWeb/home");
 
+                // Condominiums are read from the B records only when the caller supplied none. The
+                // work folder and ParsingFileCLPC then need at least one entry.
                 if (_request.TipoFile == OrigineDatiImportDatiGecoEnum.DaFileCLPC && _listaCondomini.Count == 0)
                 {
                     CEsitoOperazione<List<CCondominio>> esitoCondominiFile = GetListaCondominiNelFile(_request.PercorsoFileDaImportare);
@@ -198,17 +200,6 @@ namespace GecoWebScraping.Classi
                 if (!result.IsOk)
                     return result;
                 string testoFileCLPC = esitoLetturaFile.datoAggiuntivo;
-
-                // Condominiums are read from the B records only when the caller supplied none.
-                // ParsingFileCLPC then needs at least one entry.
-                if (_listaCondomini.Count == 0)
-                {
-                    CEsitoOperazione<List<CCondominio>> esitoCondomini = this.GetListaCondominiNelFile(_request.PercorsoFileDaImportare);
-                    result.AggiungiSottoEsito(esitoCondomini, true);
-                    if (!result.IsOk)
-                        return result;
-                }
-                
 
                 CEsitoOperazione esitoParsing = ParsingFileCLPC(testoFileCLPC);
                 result.AggiungiSottoEsito(esitoParsing, true);
