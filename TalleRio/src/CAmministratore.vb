@@ -78,19 +78,19 @@ Public Class CAmministratore
     ''' * account non PEC
     ''' </summary>
     Public Function GetAccountEmailPredefinito(pIncludiPEC As Boolean, pIncludiNonPEC As Boolean) As CEmail_Account
+        If pIncludiPEC Then
+            Dim vEmailPEC = New CPerCollection(GetType(CEmail_Account))
+            vEmailPEC.AggiungiSottoCollezione(AccountEmail.TrovaDalValoreDelCampo("Is_PEC", "S"))
+            If vEmailPEC.Count > 0 Then
+                Return vEmailPEC(0)
+            End If
+        End If
         If pIncludiPEC AndAlso
             pIncludiNonPEC Then
             If AccountEmail.Count > 0 Then
                 Return AccountEmail(0)
             Else
                 Return Nothing
-            End If
-        End If
-        If pIncludiPEC Then
-            Dim vEmailPEC = New CPerCollection(GetType(CEmail_Account))
-            vEmailPEC.AggiungiSottoCollezione(AccountEmail.TrovaDalValoreDelCampo("Is_PEC", "S"))
-            If vEmailPEC.Count > 0 Then
-                Return vEmailPEC(0)
             End If
         End If
         If pIncludiNonPEC Then
