@@ -820,6 +820,10 @@ Public Class CAnagraficaBase
 
         lTipo = MainDB.TrovaCollezioneGlobale("TipiRecapiti").TrovaIlPrimoDalValoreDelCampo("Valore", pTipo)
 
+        If Not Assigned(lTipo) Then
+            Return New CPerCollection(GetType(CRecapito), Nothing, Nothing)
+        End If
+
         Return Recapiti.Validi.TrovaDalValoreDelCampo("Id_Tipo_Recapito", lTipo.Id)
 
     End Function
