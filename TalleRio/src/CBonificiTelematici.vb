@@ -134,7 +134,7 @@ Class CBonificiTelematici
 			End If
 			vQueryqry_pagamentiInn = vQueryqry_pagamentiInn & _
 															 " ) As qry," & _
-															 " (select id, id_registrazione_contabile, confermato, '%x' || registrazionicontabilipagamenti.id || 'x%' as testopag" & _
+															 " (select id, id_registrazione_contabile, confermato, '%x' " & MainDB.SqlConcat & " registrazionicontabilipagamenti.id " & MainDB.SqlConcat & " 'x%' as testopag" & _
 															 " From registrazionicontabilipagamenti" & _
 															 " Where (id <> 0)"
 			' With this filter only 'N' payments join, so min_confermato is 'N' on every row.
