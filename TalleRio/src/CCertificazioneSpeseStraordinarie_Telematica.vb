@@ -742,6 +742,7 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica
 
         End If
 
+        If Not Me.LinkCertificazioneStraordinaria Is Nothing Then
         For Each vPagamentoNonTrattabile As CRegistrazioneContabile_Pagamento In Me.LinkCertificazioneStraordinaria.GetPagamentiAnnoDataValutaDiversoAnnoDataOperazione
 
             Dim vTestoPagamento As String
@@ -782,6 +783,7 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica
             LOG_AggiungiMessaggio(LOG, vMessaggio)
 
         Next
+        End If
 
         Dim vTotaliComplessivi As New CCertificazioneSpeseStraordinarie_Telematica_TotaliDaInviare
 
