@@ -243,7 +243,7 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Intervento
     ''' Superbonus flag.
     ''' </summary>
     Public Function IsCessioneOppureScontoPossibile() As Boolean
-        If LinkCertificazioneRegistrazione.LinkCertificazioneStraordinaria.IsCessioneOppureScontoPossibile(LinkTipo,
+        If LinkTesta.LinkCertificazioneStraordinariaTelematica.LinkCertificazioneStraordinaria.IsCessioneOppureScontoPossibile(LinkTipo,
                                                                                                            Superbonus) Then
             Return True
         Else
@@ -452,7 +452,7 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Intervento
         ' and amount checks further down run in every case.
         If Not AssignedAndSet(LinkTipo) Then
             vElementoDominio = New CLPC_VerificaCampoDaInviare
-            vElementoDominio.ValoreAttuale = LinkTipo.Descrizione
+            vElementoDominio.ValoreAttuale = "Non impostato"
             vElementoDominio.Tipo = eCLPC_TipoCampo.Intervento_Tipo
             vElementoDominio.Icona = My.Resources.Lvw_Errore16
             vElementoDominio.Nome = "Tipologia intervento"
@@ -927,7 +927,7 @@ Public Class CCertificazioneSpeseStraordinarie_Telematica_Intervento
             ' The loop has no exit, so if several entries are linked to the same principal unit,
             ' the last one wins.
             For Each vUI In UI
-                If vUI.LinkUI.Id = pUIGeco.LinkUIPrincipale.Id Then
+                If AssignedAndSet(vUI.LinkUI) AndAlso vUI.LinkUI.Id = pUIGeco.LinkUIPrincipale.Id Then
                     vRisultato = vUI
                 End If
             Next
