@@ -469,6 +469,7 @@ Public Class CContatore_Lettura
       ' The transaction starts after the in-memory table has been reset. From here, every path
       ' ends either in the commit at 515 or in the rollback at 525.
       vTrans = MainDB.IniziaTransazione(Me)
+      Try
 
       'assegno al "saldo"(la % che è riportata in tabella)
       vPos = 0
@@ -555,7 +556,7 @@ Public Class CContatore_Lettura
       vRis = MyBase.Persisti(vAncheFigli, vLog, , vSender, vOptimisticLock)
 
       If vRis = SqlRisultato.srOK Then
-        vRis = vTab.Persisti(vAncheFigli, vLog, , vOptimisticLock)
+        vRis = vTab.Persisti(vAncheFigli, vLog, , vSender, vOptimisticLock)
         If vRis <> SqlRisultato.srOK Then
           vTotPrecedeneTabella = True
           vMessaggio = New CMessaggio(My.Resources.Lvw_Errore16, "Errore nel salvataggio dei dati della tabella... operazione annullata", vTitoloMessaggio)
@@ -575,8 +576,13 @@ Public Class CContatore_Lettura
         Else
           vMessaggio = New CMessaggio(My.Resources.Lvw_Errore16, "Errore nella conferma della transazione... operazione annullata", vTitoloMessaggio)
           vMessaggi.Add(vMessaggio)
+          vTotPrecedeneTabella = True
         End If
       End If
+      Catch
+        MainDB.AnnullaTransazione()
+        Throw
+      End Try
 
       If vRis <> SqlRisultato.srOK Then MainDB.AnnullaTransazione()
 
