@@ -43,7 +43,7 @@ Public Class CContatore_Lettura_Fascia
     ' The reading is taken before deletion, so the remaining bands' limits can still be
     ' recalculated once this band is gone.
     lMrUnico = Me.LinkContatore_Lettura
-    If MSMsgBox("Si desidera eliminare la fascia """ & Me.Nome & """?", , MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+    If Not vAskConfirm OrElse MSMsgBox("Si desidera eliminare la fascia """ & Me.Nome & """?", , MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
       ' Limits are recalculated only when Elimina returns 0. A declined prompt or any other result
       ' returns False.
       If Me.Elimina(True, False, vSender) = 0 Then
