@@ -197,10 +197,11 @@ Public Class CContatore_Lettura_UI
     Public Property ImportoRettifica() As Decimal
         Get
             If Me.ServeRicalcoloImporti Then
-                ' Only this getter resets the flag, and it does so before reading anything. After
+                ' Only this getter resets the flag, and it does so right after reading Consumo. After
                 ' this, Consumo and ImportoDaLettura return their cached values. ImportoDaLettura
                 ' must therefore already have been computed while the flag was True, which is why
                 ' ImportoTotale reads it before ImportoRettifica.
+                Dim lConsumoUI As Decimal = Me.Consumo
                 Me.ServeRicalcoloImporti = False
                 Dim lImportoRettifica As Decimal = 0
                 'Devo distribuire l'eventuale importo di rettifica su tutte le unità con letture (per il contatore) anchel senza letture perche esenti.
@@ -217,7 +218,7 @@ Public Class CContatore_Lettura_UI
                                 If Me.LinkContatore_Lettura.TotaleConsumoDaLetture <> 0 Then
                                     ' Example: a unit with 12 of 48 total consumption takes 12/48
                                     ' × 40.00 = 10.00. A zero total leaves the adjustment at 0.
-                                    lImportoRettifica = (Me.Consumo / Me.LinkContatore_Lettura.TotaleConsumoDaLetture) * lDifferenzaDaDistribuire
+                                    lImportoRettifica = (lConsumoUI / Me.LinkContatore_Lettura.TotaleConsumoDaLetture) * lDifferenzaDaDistribuire
                                 End If
                                 'Se il criterio di rettifica è ad addebiti allora la rettifica diventa la quota dell'importo dell'unità sul totale degli importi delle letture, per differenza.
                                 'Questo non è immediato perchè un qualunque coefficiente può influire sul risultato finale, e quindi non è possibile ragionare in termini "di consumo" ma solo in termini di importo.
@@ -303,7 +304,7 @@ Public Class CContatore_Lettura_UI
                         ' match apart. When nothing matches, consumption becomes 0 and the unit
                         ' gets no consumption charge.
                         If Assigned(mlmUI) AndAlso lCoefficienteTrovato Then
-                            If lConTabellaMillesimaleSuccessivaMoltiplicazione Then
+                            If lConTabellaMillesimaleSuccessivaMoltiplicazione AndAlso Not lConTabellaMillesimaleSuccessiva Then
                                 lConsumo = lConsumo * mlmUI.Millesimi
                             Else
                                 lConsumo += mlmUI.Millesimi
