@@ -647,10 +647,11 @@ Public Class CCreaF24
           For mInt As Integer = 0 To mModello.Erario.Count - 1
             mErario = CType(mModello.Erario(mInt), CF24_Erario_Dettaglio)
 
-            ' A form is reusable for this withholding when the withholding has no forced date,
-            ' or when the form's payment date equals that forced date. This keeps forms from
+            ' A form is reusable for this withholding when the forms are unconfirmed (they all
+            ' take the date entered here), when the withholding has no forced date, or when the
+            ' form's payment date equals that forced date. This keeps confirmed forms from
             ' mixing different forced dates.
-            If mRitenuta.DataVersamentoForzata = Nothing OrElse mModello.DataVersamento = mRitenuta.DataVersamentoForzata Then
+            If Not Me.Confermati OrElse mRitenuta.DataVersamentoForzata = Nothing OrElse mModello.DataVersamento = mRitenuta.DataVersamentoForzata Then
               If mErario.LinkRegistrazioneContabile.LinkFatturaRitenutaAcconto.LinkAnagrafica.Id = mRitenuta.LinkFattura.LinkAnagrafica.Id Then
                 If LinkRaggruppamentoCreazioneModello.Valore = "FATT" Then
                   If mErario.LinkRegistrazioneContabile.LinkFatturaRitenutaAcconto.Id = mRitenuta.LinkFattura.Id Then
@@ -693,7 +694,7 @@ Public Class CCreaF24
         For Each mModello In fModelliF24
           If mModello.LinkPonteCC.Id = mCCCondominio.Id Then
             'mi proteggo dalle ritenute senza data
-            If mRitenuta.DataVersamentoForzata = Nothing OrElse mModello.DataVersamento = mRitenuta.DataVersamentoForzata Then
+            If Not Me.Confermati OrElse mRitenuta.DataVersamentoForzata = Nothing OrElse mModello.DataVersamento = mRitenuta.DataVersamentoForzata Then
               If mModello.GetErarioRaggruppato.Count <= MassimoNumeroRigheErario Then
                 mErario = CType(mModello.Erario.AggiungiNuovo(), CF24_Erario_Dettaglio)
                 InizializzaErarioDaRitenutaDaVersare(mErario, mRitenuta, mAssocia.LinkContoScelto)
@@ -781,9 +782,9 @@ Public Class CCreaF24
               End If
             End If
           Next
-
-          AggiornaLogDatiCompensazioniConImporti(mElementiDiLog, mElencoCompensazioniF24, pSoloValoreIniziale:=False)
         Next
+
+        AggiornaLogDatiCompensazioniConImporti(mElementiDiLog, mElencoCompensazioniF24, pSoloValoreIniziale:=False)
 
       Else
         Dim mMessaggio As New CMessaggio(My.Resources.Lvw_Warning16, "Non sono stati trovati importi da compensare nell'anno fiscale indicato", "Importi da compensare", "")
