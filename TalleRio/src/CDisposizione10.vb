@@ -1045,7 +1045,8 @@ Public Class CDisposizione10
 
 		'fornitore
 		wFornitore = GetFornitore()
-		wIndirizzo = CType(wFornitore.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza), CIndirizzo)
+		wIndirizzo = Nothing
+		If Assigned(wFornitore) Then wIndirizzo = CType(wFornitore.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza), CIndirizzo)
 		With wIndirizzo
 			' The postal address is written only when the supplier's residence address has a
 			' street. Each of the other parts is written only when it is non-empty.
