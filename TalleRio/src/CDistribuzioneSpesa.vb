@@ -437,7 +437,7 @@ Public Class CDistribuzioneSpesa
                 If Me.Descrizione <> "" Then lDett.Descrizione = Me.Descrizione
             Next
 
-            REG_AddebitaScarto(GetDettagliValidiPerScarto, Importo - Dettagli.SommaDiCampo("Importo", False), CType(FunzioniFrameWorkMS.GetParametroProgramma("Arrotondamenti", "Criterio").ValoreStringa, FunzioniEStampeBralaTix.eCriterioAddebitoScarto))
+            REG_AddebitaScarto(GetDettagliValidiPerScarto, Importo - lCollDettagli.SommaDiCampo("Importo", False), CType(FunzioniFrameWorkMS.GetParametroProgramma("Arrotondamenti", "Criterio").ValoreStringa, FunzioniEStampeBralaTix.eCriterioAddebitoScarto))
         End If
 
     End Sub
@@ -732,7 +732,7 @@ Public Class CDistribuzioneSpesa
 
     Public Function GetSottocapitoli() As CPerCollection
 
-        Dim lCollCapitoli As New CPerCollection(GetType(CQuotaPersona))
+        Dim lCollCapitoli As New CPerCollection(GetType(CSottocapitolo))
 
         For Each lDettaglio As CRegistrazioneContabile_Dettaglio In Dettagli
             If AssignedAndSet(lDettaglio.LinkSottocapitolo) Then
