@@ -245,7 +245,9 @@ Public Class CDuplicaDatiEsercizio
                 ' The Tag is cleared on every origin subchapter before cloning; see the pairing
                 ' below.
                 vSottocapitolo.Tag = 0
-                VerificaPresenzaTabella(vSottocapitolo.LinkTabellaMillesimale, pLog)
+                If AssignedAndSet(vSottocapitolo.LinkTabellaMillesimale) Then
+                    VerificaPresenzaTabella(vSottocapitolo.LinkTabellaMillesimale, pLog)
+                End If
             Next
         Next
 
