@@ -177,8 +177,9 @@ Partial Public Class CEsercizio
                     ' is given, whoever the person is.
                     Me.AssegnaFiltriGetQuotePersonaCorrispondenti(lQuotePersona, Me, lData, pQuotaPersonaOriginale.LinkUI, Nothing, pAssegnaAQuestoRuoloSeMancante_PrimaScelta)
                     lQuotePersona.Carica()
-                    If AssignedAndSet(pAssegnaAQuestoRuoloSeMancante_SecondaScelta) Then
+                    If lQuotePersona.Count = 0 AndAlso AssignedAndSet(pAssegnaAQuestoRuoloSeMancante_SecondaScelta) Then
                         'Se non riusciamo neanche a trovare a chi attribuire il residuo, cerchiamo un altro inquilino
+                        lQuotePersona = New CPerCollection(GetType(CQuotaPersona))
                         Me.AssegnaFiltriGetQuotePersonaCorrispondenti(lQuotePersona, Me, lData, pQuotaPersonaOriginale.LinkUI, Nothing, pAssegnaAQuestoRuoloSeMancante_SecondaScelta)
                         lQuotePersona.Carica()
                         ' The result can hold several shares here. GetQuotaCorrispondente
