@@ -601,7 +601,7 @@ Public Class CFattureTelematiche_Fattura
         ' An undated payment leaves vDataMin at Nothing, so the next dated payment replaces it.
         ' Undated payments are effectively skipped unless all are undated.
         For Each vPag As CFattureTelematiche_Pagamento In Me.Pagamenti
-            If vDataMin = Nothing OrElse vPag.Data < vDataMin Then vDataMin = vPag.Data
+            If vPag.Data <> Nothing AndAlso (vDataMin = Nothing OrElse vPag.Data < vDataMin) Then vDataMin = vPag.Data
         Next
         Return vDataMin
     End Function
@@ -636,7 +636,7 @@ Public Class CFattureTelematiche_Fattura
             End If
         Next
 
-        If pPermettiAssegnamentoDefault Then
+        If pPermettiAssegnamentoDefault AndAlso vModPag Is Nothing Then
             Return Catalogo_TrovaPredefinito("TipiPagamento")
         Else
             Return vModPag
@@ -1244,7 +1244,7 @@ Public Class CFattureTelematiche_Fattura
                     If vListaPermessi.Count > 0 Then
                         For Each vDirittoC In vListaPermessi
                             Dim vDiritto = CType(vDirittoC, CDiritto)
-                            If vDiritto.IdOggetto = pEsercizioDaAssegnare.Id Then
+                            If vDiritto.IdOggetto = vIdEsercizioNew Then
                                 vCorretto = True '1709
                                 Exit For
                             End If
