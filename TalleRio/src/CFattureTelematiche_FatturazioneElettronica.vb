@@ -585,8 +585,8 @@ Public Class CFattureTelematiche_FatturazioneElettronica
                         lRet.ImportoNonImponibile += lDett.Importo
                     End If
                     If lDett.Descrizione <> "" Then
-                        If Not lDescrizioniDettaglioOrdinario.Contains(lDett.Descrizione) Then
-                            lNodoTipoDocumento = lDett.Descrizione.Replace(vbLf, " ")
+                        lNodoTipoDocumento = lDett.Descrizione.Replace(vbLf, " ")
+                        If Not lDescrizioniDettaglioOrdinario.Contains(lNodoTipoDocumento) Then
                             lDescrizioniDettaglioOrdinario.Add(lNodoTipoDocumento)
                         End If
                     End If
@@ -710,9 +710,9 @@ Public Class CFattureTelematiche_FatturazioneElettronica
                         If lPercentualeIva = -1 Then
                             ' Stored as a fraction, so 22 becomes 0.22. Different non-zero rates
                             ' give 0, as for the withholding.
-                            lPercentualeIva = CType(lNodoTipoDocumento, Double) / 100
+                            lPercentualeIva = CSV_LeggiCampoNumericoConPuntoDecimale(lNodoTipoDocumento) / 100
                         Else
-                            If CType(lPercentualeIva, Double) <> CType(lNodoTipoDocumento, Double) / 100 Then
+                            If CType(lPercentualeIva, Double) <> CSV_LeggiCampoNumericoConPuntoDecimale(lNodoTipoDocumento) / 100 Then
                                 'Non posso decidere sulla percentuale
                                 lPercentualeIva = 0
                             End If
@@ -846,7 +846,7 @@ Public Class CFattureTelematiche_FatturazioneElettronica
                             lNodoTipoDocumento = XML_InnerText(lDettaglioPagamento, "IBAN")
                             If lNodoTipoDocumento <> "" Then
                                 If Not lRet.IBAN_In_XML.Contains(IBAN_GetPulito(lNodoTipoDocumento)) Then
-                                    lRet.IBAN_In_XML.Add(lNodoTipoDocumento)
+                                    lRet.IBAN_In_XML.Add(IBAN_GetPulito(lNodoTipoDocumento))
                                 End If
                             End If
 
@@ -1332,6 +1332,7 @@ Public Class CFattureTelematiche_FatturazioneElettronica
                                 FattureGiàRegistrate.AggiungiNuovo(lFattura)
                                 lIgnora = True
                             Else
+                                lIgnora = True
                                 If MainController.IsDebugging Then
                                     Stop
                                 End If
@@ -1360,7 +1361,7 @@ Public Class CFattureTelematiche_FatturazioneElettronica
                             ' unreadable. It selects the archive year folder.
                             lFlussoGiàAcquisito.Anno = CStr(CSV_LeggiCampoData(lValori(10), Today.Date).Year)
                             lFlussoGiàAcquisito.IdentificativoPrestatore = GetIdentificatoreFornitore(lFlussoGiàAcquisito.CF_Prestatore, lFlussoGiàAcquisito.PIVA_Prestatore)
-                            lFlussoGiàAcquisito.Data = lValori(10)
+                            lFlussoGiàAcquisito.Data = CSV_LeggiCampoData(lValori(10), Today.Date)
                             Dim lRiferimento As String = ""
                             Dim lCat As CCatalogo = lCataloghiTipo.TrovaIlPrimoDalValoreDelCampo("Valore", lValori(6))
                             If AssignedAndSet(lCat) Then lRiferimento = Txt_ConcatenaStringa(lRiferimento, lCat.DescrizioneBreve, " ")
@@ -2070,7 +2071,7 @@ Public Class CFattureTelematiche_FatturazioneElettronica
 
                             End If
                         End If
-                        If Not lAggiornaDAta Then
+                        If Not lAggiornaDAta AndAlso lSDI_Certo Then
                             lFWeb.AggiornaStatoSDI(CSV_LeggiCampoData(lCampi(6), Nothing), lStatoSDI, lCampi(7).Replace(cSOSTITUTO_SEPARATORE, "|"), CInt(CSV_LeggiCampoNumerico(lCampi(8))), lCampi(4), lCampi(9), True, LOG, pGruppoLog)
                         End If
                     End If
