@@ -320,6 +320,7 @@ Public Class CFiscali_Cassetto
                 End If
 
             Catch ex As Exception
+                vOkPerProcedere = False
                 vMsg = New CMessaggio(My.Resources.Lvw_Errore16, "Errore durante il collegamento al cassetto fiscale", pGruppoLog)
                 Log.Add(vMsg)
                 vMsg = New CMessaggio(My.Resources.Lvw_Errore16, ex.Message, pGruppoLog)
