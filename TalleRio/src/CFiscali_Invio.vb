@@ -417,10 +417,10 @@ Public Class CFiscali_Invio
         Rit = Nothing
         For Each Modello In Modelli
             Firmatario = Modello.GetFirmatario
+            If Not AssignedAndSet(Firmatario) Then Return Nothing
             If Rit Is Nothing Then
                 Rit = Firmatario
             Else
-                If Not AssignedAndSet(Firmatario) Then Return Nothing
                 If Rit.Id <> Firmatario.Id Then Return Nothing
             End If
         Next
@@ -827,8 +827,7 @@ Public Class CFiscali_Invio
 
             PercorsoFileLog = GetPercorsoFileLog(pPercorso)
 
-            If pCreaFileLog Then
-                If FILE_Delete(PercorsoFileLog, "", Log, GruppoLog, True) Then
+                If Not pCreaFileLog OrElse FILE_Delete(PercorsoFileLog, "", Log, GruppoLog, True) Then
                     Esito = False
 
                     Testo = CreaTesta(GetGruppoLogInformazioni)
@@ -856,7 +855,7 @@ Public Class CFiscali_Invio
                                 ' this method's failure flag.
                                 Esito = Not FILE_WriteAllText(pPercorso, Testo, False, "", Encoding, Log, GruppoLog)
 
-                                If Not Esito Then
+                                If Not Esito AndAlso pCreaFileLog Then
                                     ' LogElaboraDati is the snapshot taken in ElaboraDati, so the
                                     ' log file records the verification messages, not the
                                     ' file-creation messages.
@@ -876,7 +875,6 @@ Public Class CFiscali_Invio
                         Esito = True
                     End If
                 End If
-            End If
 
             If Log.Count > 0 Then
                 Dim Frm As frmMessaggio
@@ -884,7 +882,8 @@ Public Class CFiscali_Invio
                 Frm.Carica(eTipoFrmMessaggio.Eccezione, Log, "CREAZIONE FILE " & GetNomeModello(), "", "Dettagli del messaggio", "Dettagli", Nothing, "", False, False, "", False, Nothing, Nothing, False, Nothing, Nothing)
             End If
 
-            ' Presentation data and creation dates are saved only after both files were written.
+            ' Presentation data and creation dates are saved only after the data file, and the log
+            ' file when requested, were written.
             If Not Esito Then SalvaDatiDopoCreazioneFile(pPercorso)
         End If
 
