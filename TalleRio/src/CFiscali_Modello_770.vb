@@ -11,7 +11,7 @@ Public Class CFiscali_Modello_770
     Private mRegistrazioni As CPerCollection
 
     Public Sub New()
-        Call ElencoCampi.CreaEAggiungiCampoLinker("Id_RecordB", PerFieldType.ftInteger, GetType(CFiscali_Modello_CU_B), "", 0, False, False, 0)
+        Call ElencoCampi.CreaEAggiungiCampoLinker("Id_RecordB", PerFieldType.ftInteger, GetType(CFiscali_Modello_770_B), "", 0, False, False, 0)
         Call ElencoCampi.CreaEAggiungiCampo("Verifica_F24_Non_Associati", PerFieldType.ftBoolean, 1, False, True, True)
         Call ElencoCampi.CreaEAggiungiCampo("Ignora_Verifiche_Aggiuntive", PerFieldType.ftBoolean, 1, False, True, False)
 
