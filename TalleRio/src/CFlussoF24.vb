@@ -291,6 +291,8 @@ Public Class CFlussoF24
 					Next
 					If Not xErroreAnagrafica Then
 						xContatoreProgressivoN += 1
+					Else
+						Exit For
 					End If
 				Next
 				' An M or V failure stops all remaining files, and the list is emptied below.
@@ -498,11 +500,13 @@ Public Class CFlussoF24
 			If AssignedAndSet(pAnagrafica) Then
 				.Add(Txt_Fill(pAnagrafica.Cognome, , 24))
 				.Add(Txt_Fill(pAnagrafica.Nome, , 20))
-				Dim xGenere As String
-				If pAnagrafica.LinkSesso.Valore = 2 Then
-					xGenere = "F"
-				ElseIf pAnagrafica.LinkSesso.Valore = 1 Then
-					xGenere = "M"
+				Dim xGenere As String = " "
+				If AssignedAndSet(pAnagrafica.LinkSesso) Then
+					If pAnagrafica.LinkSesso.Valore = 2 Then
+						xGenere = "F"
+					ElseIf pAnagrafica.LinkSesso.Valore = 1 Then
+						xGenere = "M"
+					End If
 				End If
 				.Add(xGenere)
 				.Add(Txt_Fill(FormattaData(pAnagrafica.DataNascita, eTipoFormatoData.eFTD_LungaNoSimboli), "0", 8))
@@ -715,7 +719,7 @@ Public Class CFlussoF24
 			Dim xPos As Integer
 			xPos = vString.IndexOf(" A4")
 
-			vString.Remove(0, xPos - 1)
+			If xPos > 0 Then vString = vString.Remove(0, xPos - 1)
 			Dim xElencoEsiti As List(Of String)
 			xElencoEsiti = SplitInList(vString, " A4")
 			For I = 0 To xElencoEsiti.Count - 1
@@ -724,7 +728,7 @@ Public Class CFlussoF24
 				Else
 					xEsito = DirectCast(EsitiAccettazione(I), CEsitoAccettazioneF24)
 				End If
-				xEsito.LeggiDati(xElencoEsiti)
+				xEsito.LeggiDati(xElencoEsiti.GetRange(I, 1))
 			Next
 			Return True
 		End If
@@ -912,7 +916,7 @@ Public Class CFlussoF24
 					Dim xFileName As String
 					For Each xFileEntratel In xRitorno
 						xFileName = FILE_FixNamePerEntratel(Id & "-" & pTipo & "-" & xFileEntratel.Identificativo)
-						If FILE_Delete(xFileName, xStringa) Then
+						If FILE_Delete(xFolder & "\" & xFileName & ".f24", xStringa) Then
 							My.Computer.FileSystem.WriteAllText(xFolder & "\" & xFileName & ".f24", xFileEntratel.Testo, False, System.Text.ASCIIEncoding.ASCII)
 						End If
 					Next
@@ -1039,6 +1043,7 @@ Public Class CFlussoF24
 					End If
 					If xDataVersamento = Date.MinValue Then
 						xErrori = True
+						Exit For
 					Else
 						xF24Scelto.DataVersamento = xDataVersamento
 						If xF24Scelto.getCampo("Data_Versamento").SelfUpdate(False) <> SqlRisultato.srSuccesso Then
@@ -1156,6 +1161,7 @@ Public Class CFlussoF24
 						xRevoca = New CRevocaF24
 						xDisposizione10 = DirectCast(fCollDisposizioni10AccettateScelte(I), CDisposizione10_F24)
 						xRevoca.RecuperaDati(xDisposizione10)
+						Revoche.AggiungiNuovo(xRevoca)
 					Next
 				End If
 				Return True
