@@ -485,7 +485,7 @@ Public Class CFlussoFatture
         Dim vEntrato As Boolean
 
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -496,6 +496,8 @@ Public Class CFlussoFatture
 
             If vNumeroRighe <= 10 Then
                 vMostraBarra = False
+            Else
+                vMostraBarra = True
             End If
 
             Dim vBarra As frmProgressBar
@@ -632,7 +634,7 @@ Public Class CFlussoFatture
         Dim i As Integer
         Dim vSplittato() As String
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -796,7 +798,7 @@ Public Class CFlussoFatture
         Dim i As Integer
         Dim vSplittato() As String
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -807,6 +809,8 @@ Public Class CFlussoFatture
 
             If vNumeroRighe <= 10 Then
                 vMostraBarra = False
+            Else
+                vMostraBarra = True
             End If
 
             Dim vBarra As frmProgressBar
@@ -927,7 +931,7 @@ Public Class CFlussoFatture
         Dim i As Integer
         Dim vSplittato() As String
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -938,6 +942,8 @@ Public Class CFlussoFatture
 
             If vNumeroRighe <= 10 Then
                 vMostraBarra = False
+            Else
+                vMostraBarra = True
             End If
 
             Dim vBarra As frmProgressBar
@@ -1047,7 +1053,7 @@ Public Class CFlussoFatture
 
         Dim vSplittato() As String
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -1067,6 +1073,8 @@ Public Class CFlussoFatture
 
                 If vNumeroRighe <= 10 Then
                     vMostraBarra = False
+                Else
+                    vMostraBarra = True
                 End If
 
                 Dim vBarra As frmProgressBar
@@ -1199,7 +1207,7 @@ Public Class CFlussoFatture
 
         Dim vSplittato() As String
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -1218,6 +1226,8 @@ Public Class CFlussoFatture
 
                 If vNumeroRighe <= 10 Then
                     vMostraBarra = False
+                Else
+                    vMostraBarra = True
                 End If
 
                 Dim vBarra As frmProgressBar
@@ -1342,7 +1352,7 @@ Public Class CFlussoFatture
 
         Dim vSplittato() As String
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -1361,6 +1371,8 @@ Public Class CFlussoFatture
 
                 If vNumeroRighe <= 10 Then
                     vMostraBarra = False
+                Else
+                    vMostraBarra = True
                 End If
 
                 Dim vBarra As frmProgressBar
@@ -1476,7 +1488,7 @@ Public Class CFlussoFatture
         Dim i As Integer
         Dim vSplittato() As String
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -1641,7 +1653,7 @@ Public Class CFlussoFatture
 
         Dim vSplittato() As String
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -1658,6 +1670,8 @@ Public Class CFlussoFatture
             Else
                 If vNumeroRighe <= 10 Then
                     vMostraBarra = False
+                Else
+                    vMostraBarra = True
                 End If
 
                 Dim vBarra As frmProgressBar
@@ -1784,7 +1798,7 @@ Public Class CFlussoFatture
         Dim vSplittato() As String
 
         Dim vRes As Boolean = True
-        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.UTF7)
+        vTestoFile = FILE_ReadAllText(Percorso, System.Text.Encoding.GetEncoding("iso-8859-1"))
         If vTestoFile <> "" Then
             Dim vRighe() As String
             Dim vNumeroRighe As Integer
@@ -1808,6 +1822,8 @@ Public Class CFlussoFatture
 
             If vConta <= 10 Then
                 vMostraBarra = False
+            Else
+                vMostraBarra = True
             End If
 
             Dim vBarra As frmProgressBar
@@ -2538,13 +2554,15 @@ Public Class CFlussoFatture
                                 vErAll = New CMessaggio(, " - allegato file " & vAll.Percorso, vOwner, )
                                 vErAll.SeparatorePagina = vDett.Gruppo
                             Catch ex As Exception
-                                vEr = New CMessaggio(My.Resources.Lvw_Errore16, "Errore nel salvataggio del documento", vOwner, )
-                                vEr.SeparatorePagina = vDett.Gruppo
-                                Log.Add(vEr)
+                                vReg.Allegati.Remove(vAll)
+                                Dim vErEx As CMessaggio
+                                vErEx = New CMessaggio(My.Resources.Lvw_Errore16, "Errore nel salvataggio del documento", vOwner, )
+                                vErEx.SeparatorePagina = vDett.Gruppo
+                                Log.Add(vErEx)
 
-                                vEr = New CMessaggio(, ex.Message, vOwner, )
-                                vEr.SeparatorePagina = vDett.Gruppo
-                                Log.Add(vEr)
+                                vErEx = New CMessaggio(, ex.Message, vOwner, )
+                                vErEx.SeparatorePagina = vDett.Gruppo
+                                Log.Add(vErEx)
 
                             End Try
                         End If
