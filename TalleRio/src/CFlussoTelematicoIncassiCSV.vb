@@ -385,6 +385,7 @@ Public Class CFlussoTelematicoIncassiCSV
             ' False.
             If MainController.IsDebugging Then Stop
             vMsg = New CMessaggio(My.Resources.Resources.Lvw_Errore16, ex.Message, "Errore lettura file")
+            LOG.Add(vMsg)
             vNomeEsercizio = ex.Message & vbCrLf & vbCrLf &
                 "Riga: " & vLinea
             MSMsgBox(vNomeEsercizio, , MsgBoxStyle.Critical)
