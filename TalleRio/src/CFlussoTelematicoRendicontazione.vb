@@ -287,6 +287,7 @@ Public Class CFlussoTelematicoRendicontazione
         Dim wDisposizione As CFlussoTelematico_Disposizione
         Dim wNumeriIDConfermati As String
         Dim wF24Associabili As CPerCollection
+        Dim wMsgRiepilogo As CMessaggio
         Dim wMsg As CMessaggio
         Dim wTotaleOperazioni As Integer
         Dim wDisposizioneDaElaborare As CFlussoTelematico_Disposizione_DaElaborare_PagamentoF24
@@ -320,6 +321,7 @@ Public Class CFlussoTelematicoRendicontazione
             wImageDaElaborare = My.Resources.F2416
             wMsg = New CMessaggio(wImageDaElaborare, "Importazione pagamenti F24", "Verifica importazione", "", False)
             LOG.Add(wMsg)
+            wMsgRiepilogo = wMsg
 
             For Each wDisposizione In pDisposizioni
                 wDisposizioneDaElaborare = New CFlussoTelematico_Disposizione_DaElaborare_PagamentoF24
@@ -346,7 +348,8 @@ Public Class CFlussoTelematicoRendicontazione
                     For wIdxDisposizione = wIdxTest + 1 To wDaElaborare.Count - 1
 
                         wDisposizioneDaElaborareTest = wDaElaborare.Item(wIdxDisposizione)
-                        If wDisposizioneDaElaborare.LinkDisposizione.GetDataValuta(True) = wDisposizioneDaElaborareTest.LinkDisposizione.GetDataValuta(True) AndAlso
+                        If wDisposizioneDaElaborareTest.Stato = eFlussoTelematicoStatoVerificaElaborazione.Non_Definito AndAlso
+                           wDisposizioneDaElaborare.LinkDisposizione.GetDataValuta(True) = wDisposizioneDaElaborareTest.LinkDisposizione.GetDataValuta(True) AndAlso
                            wDisposizioneDaElaborare.LinkDisposizione.GetImporto = wDisposizioneDaElaborareTest.LinkDisposizione.GetImporto AndAlso
                            wDisposizioneDaElaborare.LinkDisposizione.LinkCondominio.Id = wDisposizioneDaElaborareTest.LinkDisposizione.LinkCondominio.Id Then
 
@@ -367,13 +370,13 @@ Public Class CFlussoTelematicoRendicontazione
                             wDisposizioneDaElaborareTest = wF24Collegati.Item(wIdxDisposizione)
                             wDisposizioneDaElaborareTest.LinkF24 = wF24Associabili.Item(wIdxDisposizione)
                             wDisposizioneDaElaborareTest.Stato = eFlussoTelematicoStatoVerificaElaborazione.Elaborabile
-                            wNumeriIDConfermati = Txt_ConcatenaStringa(wNumeriIDConfermati, wDisposizioneDaElaborare.LinkF24.Id, ", ")
+                            wNumeriIDConfermati = Txt_ConcatenaStringa(wNumeriIDConfermati, wDisposizioneDaElaborareTest.LinkF24.Id, ", ")
                             wMessaggio = "Pagamenti pronti da registrare"
                             wImageDaElaborare = My.Resources.Lvw_Info16
                             wMsg = New CMessaggio(wImageDaElaborare, wDisposizioneDaElaborare.LinkDisposizione.LinkCondominio.Nome, wMessaggio, "", False)
                             LOG.Add(wMsg)
                             wImageDaElaborare = Nothing
-                            wMsg = New CMessaggio(wImageDaElaborare, " - " & wDisposizioneDaElaborare.Riferimento, wMessaggio, "", False)
+                            wMsg = New CMessaggio(wImageDaElaborare, " - " & wDisposizioneDaElaborareTest.Riferimento, wMessaggio, "", False)
                             LOG.Add(wMsg)
                             wTotaleOperazioni += 1
                         Next
@@ -392,7 +395,7 @@ Public Class CFlussoTelematicoRendicontazione
                     End If
                 End If
             Next
-            wMsg.Testo = " - creazione di " & Txt_SingolarePlurale(wTotaleOperazioni, "un pagamento", "pagamenti", , True) & " F24 su " & pDisposizioni.Count & " selezionati"
+            wMsgRiepilogo.Testo = " - creazione di " & Txt_SingolarePlurale(wTotaleOperazioni, "un pagamento", "pagamenti", , True) & " F24 su " & pDisposizioni.Count & " selezionati"
 
 
             If LOG.Count > 0 Then
@@ -489,6 +492,7 @@ Public Class CFlussoTelematicoRendicontazione
         Dim wDisposizione As CFlussoTelematico_Disposizione
         Dim wCassaAttesaNecessaria As CPerCollection
         Dim wCassaAttesaPossibile As CPerCollection
+        Dim wMsgRiepilogo As CMessaggio
         Dim wMsg As CMessaggio
         Dim wDisposizioneDaElaborare As CFlussoTelematico_Disposizione_DaElaborare_MovimentoGenerico
         Dim wDaElaborare As CPerCollection
@@ -527,6 +531,7 @@ Public Class CFlussoTelematicoRendicontazione
             wImageDaElaborare = My.Resources.Incasso16
             wMsg = New CMessaggio(wImageDaElaborare, "Creazione movimenti generici", "Verifica importazione", "", False)
             LOG.Add(wMsg)
+            wMsgRiepilogo = wMsg
 
             For Each wDisposizione In pDisposizioni
                 wDisposizioneDaElaborare = New CFlussoTelematico_Disposizione_DaElaborare_MovimentoGenerico
@@ -625,7 +630,7 @@ Public Class CFlussoTelematicoRendicontazione
                 End If
             Next
 
-            wMsg.Testo = " - creazione di " & Txt_SingolarePlurale(wIdxDisposizione, "un movimento generico", "movimenti generici", , True) & " su " & pDisposizioni.Count & " selezionati"
+            wMsgRiepilogo.Testo = " - creazione di " & Txt_SingolarePlurale(wIdxDisposizione, "un movimento generico", "movimenti generici", , True) & " su " & pDisposizioni.Count & " selezionati"
 
 
             If LOG.Count > 0 Then
@@ -1560,10 +1565,10 @@ Public Class CFlussoTelematicoRendicontazione
                     If wDisposizioniRigetate.Count > 0 Then
                         ' Runs the whole procedure again on the deferred movements. Each round
                         ' takes at least the first movement of every key out of the list, so the
-                        ' list shrinks every time. rVal then holds the result of the deferred
-                        ' round only. The round does not run if the user answers No, or if no
+                        ' list shrinks every time. rVal is then True only if both rounds
+                        ' succeed. The round does not run if the user answers No, or if no
                         ' movement was collectable.
-                        rVal = CreaIncassi(wDisposizioniRigetate)
+                        rVal = CreaIncassi(wDisposizioniRigetate) AndAlso rVal
                     End If
                 End If
 
@@ -1617,6 +1622,7 @@ Public Class CFlussoTelematicoRendicontazione
         Dim wFlussoPagoPA_Disposizione As String
         Dim wFlussoPagoPA_Messaggio As String
         Dim wMotivoIncoerenza As String
+        Dim wMsgRiepilogo As CMessaggio
 
         rVal = False
         wCausaliGestite = VerificaElaboraFlusso(pDisposizioni, Nothing, GetListaCausaliEsclusiveCBI_PagoPA, True)
@@ -1628,6 +1634,7 @@ Public Class CFlussoTelematicoRendicontazione
             wImageDaElaborare = My.Resources.Incasso16
             wMsg = New CMessaggio(wImageDaElaborare, wMessaggioLog, "Verifica operazione", "", False)
             LOG.Add(wMsg)
+            wMsgRiepilogo = wMsg
 
             ' With an empty selection nothing is checked and rVal stays False.
             If pDisposizioni.Count > 0 Then
@@ -1716,7 +1723,7 @@ Public Class CFlussoTelematicoRendicontazione
 
                 Next
 
-                rVal = IncassaBollettini(wDaElaborare, wMessaggioLog, wMsg)
+                rVal = IncassaBollettini(wDaElaborare, wMessaggioLog, wMsgRiepilogo)
             End If
         End If
 
