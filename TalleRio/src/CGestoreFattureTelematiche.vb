@@ -909,7 +909,10 @@ Public Class CGestoreFattureTelematiche
                                 ' The result becomes True as soon as one supplier is verified,
                                 ' even one with no invoices. A False from
                                 ' ScaricaFattureDisponibili returns False at once.
-                                If Not ScaricaFattureDisponibili(vFornitore, vContFattFornitore, "", vFrmAttesa) Then Return False
+                                If Not ScaricaFattureDisponibili(vFornitore, vContFattFornitore, "", vFrmAttesa) Then
+                                    vNuovaFornituraTrovata = False
+                                    Exit For
+                                End If
                             End If
                         Next
                     End If
@@ -2268,7 +2271,7 @@ Public Class CGestoreFattureTelematiche
         ' the same amount. The same day and amount with a different description is still a match.
         vSottoQuery &= " (registrazionicontabili.Data = " & MainDB.SqlDate(pData) & ")"
         vSottoQuery &= " And (registrazionicontabili.id_esercizio = esercizi.id)"
-        vSottoQuery &= " And ((registrazionicontabili.descrizione = " & LCase(MainDB.SqlString(pDescrizione)) & ")"
+        vSottoQuery &= " And ((" & MainDB.SqlLower & "(registrazionicontabili.descrizione) = " & LCase(MainDB.SqlString(pDescrizione)) & ")"
         vSottoQuery &= " Or (registrazionicontabili.importo = " & MainDB.SqlDouble(pImporto) & "))"
 
         vRis = New CPerCollection(True, Me, MainDB)
