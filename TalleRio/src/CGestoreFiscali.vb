@@ -422,7 +422,7 @@ Public Class CGestoreFiscali
 				If (Not FunzioniGlobali.FILE_WriteAllText(pPercorsoDestinazione, .DatiCfErrati, True, "", Nothing, pLog, pGruppoLog)) Then
 					strErrore = "Errore creazione file CF errati"
 					objMessaggio = New CMessaggio(My.Resources.Lvw_WarningRed16, strErrore, pGruppoLog)
-					pLog.Add(objMessaggio)
+					If (pLog IsNot Nothing) Then pLog.Add(objMessaggio)
 					Return False
 				End If
 			End With
@@ -723,7 +723,7 @@ Public Class CGestoreFiscali
 
 	Private Function ImportaFileElencoComuni(ByRef pPercorso As String, pValoreAttivoDaImpostare As Boolean, pValorePersonalizzatoDaImpostare As Boolean,
 											Optional pVerificaPresenzaDuplicati As Boolean = False) As List(Of CMessaggio)
-		Dim sr As StreamReader
+		Dim sr As StreamReader = Nothing
 		Dim strTemp As String
 		Dim objComune As CFiscali_DatiComune
 		Dim objElenco As New List(Of CFiscali_DatiComune)
@@ -737,6 +737,7 @@ Public Class CGestoreFiscali
 			frmTemp.Mostra("Verifica elenco comuni", My.Computer.FileSystem.GetName(pPercorso))
 		End If
 
+		Try
 		sr = New StreamReader(pPercorso)
 		strTemp = sr.ReadLine()
 		Do Until (strTemp Is Nothing)
@@ -761,11 +762,13 @@ Public Class CGestoreFiscali
 
 			strTemp = sr.ReadLine()
 		Loop
-		sr.Close()
+		Finally
+		If (sr IsNot Nothing) Then sr.Close()
 
 		If (frmTemp IsNot Nothing) Then
 			frmTemp.Close()
 		End If
+		End Try
 
 		Return lstMessaggi
 	End Function
