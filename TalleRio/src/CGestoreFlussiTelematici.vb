@@ -608,7 +608,7 @@ Public Class CGestoreFlussiTelematici
                     lCinFreccia1 = lFlusso.GetCINFreccia(lDatiDisposizione1)
                     lCinFreccia2 = lFlusso.GetCINFreccia(lDatiDisposizione2)
 
-                    lStringa = lDatiDisposizione1 & lCinFreccia1 & lDatiDisposizione2 & lCinFreccia2 & lDisposizione.LinkBarcode.LinkContoCorrente.GetIBANPulito & lNumeroCbill2 & lNumeroCbill2
+                    lStringa = lDatiDisposizione1 & lCinFreccia1 & lDatiDisposizione2 & lCinFreccia2 & lDisposizione.LinkBarcode.LinkContoCorrente.GetIBANPulito & lNumeroCbill1 & lNumeroCbill2
                     ' The final check characters are computed over the whole concatenation, the
                     ' two CBILL markers included, so they must be recomputed if any earlier part
                     ' changes.
@@ -636,8 +636,6 @@ Public Class CGestoreFlussiTelematici
                         Return False
 
                     End If
-
-                    lBollettino.Barcode = lCookie
 
                     'Costruzione del codice da stampare nella parte finale del bollettino
                     'le negritudini e le interruzioni possono essere impostate inserendo ">" e "<" nella stringa
@@ -675,6 +673,7 @@ Public Class CGestoreFlussiTelematici
                     End If
 
                     lBollettino.Testo9 = lCookie
+                    lBollettino.Barcode = lCookie
 
                     Dim lBmp As Bitmap
                     Dim lWriter As New BarcodeWriter
@@ -691,6 +690,7 @@ Public Class CGestoreFlussiTelematici
                     ' not the bare 62-character code.
                     lBmp = lWriter.Write(lCookie)
                     lImmagine.Immagine = lImgConverter.ConvertTo(lBmp, GetType(Byte()))
+                    lBmp.Dispose()
                     lImmagini.Add(lImmagine)
 
                     'Carica l'anagrafica
@@ -748,6 +748,9 @@ Public Class CGestoreFlussiTelematici
 
                 Case "RIT"
                     Return eTipoBollettinoTelematico.Ritorno
+
+                Case "CANC"
+                    Return eTipoBollettinoTelematico.Cancellazione
 
 
                 Case Else
