@@ -865,8 +865,12 @@ Public Class CGestoreImportaDati
         Dim NuovoMessaggio As New CMessaggio(Nothing, "", oGruppoLog)
         NuovoMessaggio.Testo = "Risultato importazione dati"
         LOG.Add(NuovoMessaggio)
-        Dim ris As Boolean = ImportaDatiSpecifici(oGruppoLog)
-        MainController.MainForm.Enabled = True
+        Dim ris As Boolean
+        Try
+            ris = ImportaDatiSpecifici(oGruppoLog)
+        Finally
+            MainController.MainForm.Enabled = True
+        End Try
         If ris Then
             NuovoMessaggio.Icona = My.Resources.Lvw_Ok16
         Else
@@ -1090,7 +1094,7 @@ Public Class CGestoreImportaDati
                        oFattura.Numero.ToLower = pNumeroFattura.ToLower Then
                     ' A date left as Nothing matches any invoice date.
                     If pDataFattura = Nothing OrElse oFattura.Data = pDataFattura Then
-                        If pFornitore IsNot Nothing AndAlso oFattura.LinkAnagrafica.Id = pFornitore.Id Then
+                        If pFornitore Is Nothing OrElse oFattura.LinkAnagrafica.Id = pFornitore.Id Then
                             oColl.AggiungiNuovo(oSpesa)
                         End If
                     End If
@@ -1754,9 +1758,11 @@ Public Class CGestoreImportaDati
                     LOG.Add(oMsg)
                 End If
             Else
-                oMsg = New CMessaggio(My.Resources.Lvw_Errore16, "Errore nella creazione dell'esercizio " & pNomeEsteso, pGruppoLog)
-                LOG.Add(oMsg)
+                Return oEs
             End If
+        Else
+            oMsg = New CMessaggio(My.Resources.Lvw_Errore16, "Errore nella creazione dell'esercizio " & pNomeEsteso, pGruppoLog)
+            LOG.Add(oMsg)
         End If
         Return Nothing
     End Function
