@@ -46,6 +46,7 @@ Public Class CGestoreServizi_CassettoFiscale
           vMessaggio = vCond.Nome.ToUpper & ": la delega sarà compilata utilizzando i dati anagrafici di " & vCond.LinkRappresentanteFiscale770.LinkAnagrafica.RagioneSociale
           vMsgIntestazione = New CMessaggio(My.Resources.Lvw_OkParziale16, vMessaggio, "Utilizzo dati da modello 770 invece che da ""rappresentante fiscale""")
           vDatiMess.Add(vMsgIntestazione)
+          vCiSonoErroriOAvvertenze = True
         End If
       End If
       ' One condominium can add both a tax code error and this warning.
