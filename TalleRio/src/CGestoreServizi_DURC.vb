@@ -279,9 +279,10 @@ Public Class CGestoreServizi_DURC
                     ' The parameter value is in seconds.
                     oClient.Timeout = TimeSpan.FromSeconds(GetParametroProgramma("DURC", "Timeout", True, "", "").ValoreNumerico)
 
+                    Dim oResponse As Http.HttpResponseMessage = Nothing
                     Try
                         Dim sJson As String = JsonConvert.SerializeObject(oRichiesta)
-                        Dim oResponse As Http.HttpResponseMessage = Await oClient.SendAsync(BuildRequestTMAX(sURL, oLogin.token, sJson, "post"))
+                        oResponse = Await oClient.SendAsync(BuildRequestTMAX(sURL, oLogin.token, sJson, "post"))
 
                         If oResponse Is Nothing OrElse oResponse.Content Is Nothing Then
                             oMessaggioInvio.Icona = My.Resources.Lvw_Errore16
@@ -316,6 +317,9 @@ Public Class CGestoreServizi_DURC
                             MainGestoreServizi.LOG.Add(oMessaggio)
                         End If
                         bErrore = True
+                    Finally
+                        If oResponse IsNot Nothing Then oResponse.Dispose()
+                        oClient.Dispose()
                     End Try
                 End If
             End If
