@@ -75,6 +75,7 @@ Public Class CGestoreServizi_Privacy
                 Dim mMsg As CMessaggio
                 Dim mRispostaSito As String
                 '
+                mRis = False
                 Try
                     mRispostaSito = ""
                     If Not gLauncherConnesso Then
