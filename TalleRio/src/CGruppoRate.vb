@@ -1024,6 +1024,7 @@ Public Class CGruppoRate
 								' assigned.
 								If lDivisore <> 0.0 Then
 									For Each lQuotaPers In lCollQuote
+										lRipartizione = New CRipartizione
 										lRipartizione.LinkQuotaPersona = lQuotaPers
 										' The origin rate is split by balance percentage. A rate
 										' of 300 over quotas at 60 and 40 gives 180 and 120.
@@ -1301,6 +1302,7 @@ Public Class CGruppoRate
 								lRata = lRateNormali.Item(lIndex)
 								Dim lResto As Double = lImportoMinimo - CDbl(lRata.Importo)
 								If lResto > 0 Then
+									lRatap = lRata
 									' Dalla lIndex+1 all'ultima
 									For lIndex2 = lIndex + 1 To lRateNormali.Count - 1
 										lRatap = lRateNormali.Item(lIndex2)
