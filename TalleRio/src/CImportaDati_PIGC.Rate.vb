@@ -41,7 +41,7 @@ Partial Public Class CImportaDati_PIGC
         Dim PIGC_DatiScadenza As CPIGC_DatiScadenza
         Dim ListaDatiScadenze As New List(Of CPIGC_DatiScadenza)
 
-        ListaComuniSU = FunzioniEStampeBralaTix.LeggiFileCSV(FileRate, ";", New System.Text.UTF7Encoding())
+        ListaComuniSU = FunzioniEStampeBralaTix.LeggiFileCSV(FileRate, ";", System.Text.Encoding.Default)
         If ListaComuniSU.Count > 0 Then
             EsercizioInLavorazione = GetEsercizio(n)
             If AssignedAndSet(EsercizioInLavorazione) Then
@@ -326,8 +326,11 @@ Partial Public Class CImportaDati_PIGC
                 Else
                     Msg = New CMessaggio(Lvw_WarningRed16, "Necessaria la presenza di una cassa o di un conto corrente", n, "", False)
                     LOG.Add(Msg)
+                    ErroreBloccante = True
                 End If
 
+            Else
+                ErroreBloccante = True
             End If
         Else
             MSMsgBox("Impossibile leggere dal file di importazione...", Nothing, vbExclamation, Nothing)
