@@ -666,6 +666,7 @@ dopo_intestario:
                                                                 End If
                                                             Next
                                                         End If
+                                                        If evitaCreazioneMovimento Then registrazione = Nothing
 
                                                     End If
                                                 End If
