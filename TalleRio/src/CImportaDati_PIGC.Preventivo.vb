@@ -86,6 +86,7 @@ Partial Public Class CImportaDati_PIGC
               idxvocedispesa = -1
               idxtotalegruppo = -1
               idxtotalevocedispesa = -1
+              idxtotaletabella = -1
 
               For col As Integer = 0 To DatiTabella.GetUpperBound(0)
                 r = DatiTabella(col).ToLower.Replace(" ", "")
@@ -189,9 +190,11 @@ Partial Public Class CImportaDati_PIGC
                         capitolo.Codice = (capitoli.Count + 1).ToString
                         capitolo.Nome = vds
 
-                        ' The heading must have a ")" after "(tabella". The text between them,
+                        ' The text after "(tabella", up to the last ")" when there is one after it,
                         ' minus the word "tabella", is the table code.
-                        NomeTab = TestoVoceDiSpesa.Substring(pos_lptt + 1, TestoVoceDiSpesa.LastIndexOf(")") - pos_lptt - 1)
+                        Dim pos_rp As Integer = TestoVoceDiSpesa.LastIndexOf(")")
+                        If (pos_rp < pos_lptt) Then pos_rp = TestoVoceDiSpesa.Length
+                        NomeTab = TestoVoceDiSpesa.Substring(pos_lptt + 1, pos_rp - pos_lptt - 1)
                         codicetag = NomeTab.ToLower.Replace("tabella", "").Trim
                         NomeTab = GetTagImportazione(esercizio, "TAB_" & codicetag, CODICE_PRECECDENTE)
                         t_scalare = Nothing
@@ -270,6 +273,7 @@ Partial Public Class CImportaDati_PIGC
                               capitoli.AggiungiNuovo(capitolo)
 
                             End If
+                            capitolo = Nothing
 
                           Else
                             r = cCODERR_TabellaNonIndicata & " - il conto " & TestoVoceDiSpesa & " (" & FunzioniEStampeBralaTix.FormattaValuta(valorepreventivo, True) & ") non è collegato a nessuna tabella ed è stato impossibile creare una tabella temporanea, questo dato non sarà importato"
@@ -293,6 +297,14 @@ Partial Public Class CImportaDati_PIGC
             progr.Aggiorna(ir, CODICE_PRECECDENTE, "Dettaglio " & ir)
           End If
         Next 'per i righe
+
+        ' A chapter still open when the rows end had no closing row.
+        If (ir = nr) AndAlso (capitolo IsNot Nothing) Then
+          r = capitolo.Nome & " - non è stata trovata la riga con la chiusura del conto di spesa"
+          messaggio = New CMessaggio(My.Resources.Resources.Lvw_WarningRed16, r, CODICE_PRECECDENTE)
+          FunzioniEStampeBralaTix.LOG_AggiungiMessaggio(LOG, messaggio)
+          errore_su_capitoli = True
+        End If
 
         If ((progr) IsNot Nothing) Then progr.Termina()
 
@@ -335,6 +347,8 @@ Partial Public Class CImportaDati_PIGC
           messaggio = New CMessaggio(My.Resources.Resources.Lvw_Errore16, "Alcuni dati non sono stati importati", CODICE_PRECECDENTE)
           LOG.Add(messaggio)
         End If
+      Else
+        errore_su_capitoli = True
       End If ' (esercizio) Then
 
     Else
