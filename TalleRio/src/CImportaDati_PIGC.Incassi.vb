@@ -26,10 +26,10 @@ Partial Public Class CImportaDati_PIGC
         Else
             Dim sPrefisso As String = "saldo iniziale"
             k = pDescrizioneIncasso.Trim.ToLower
-            ' The check uses the trimmed, lower-cased text, but the returned text is cut from
-            ' the description as passed.
+            ' The check uses the trimmed, lower-cased text, and the returned text is cut from
+            ' the trimmed description, keeping its case.
             If k.StartsWith(sPrefisso) Then
-                rValore = pDescrizioneIncasso.Substring(0, sPrefisso.Length)
+                rValore = pDescrizioneIncasso.Trim.Substring(0, sPrefisso.Length)
             End If
         End If
         If rValore = "" Then
@@ -68,7 +68,7 @@ Partial Public Class CImportaDati_PIGC
             Dim sPrefisso As String = "saldo iniziale"
             k = pDescrizioneDaLibroCassa.Trim.ToLower
             If k.StartsWith(sPrefisso) Then
-                rValore = pDescrizioneDaLibroCassa.Substring(0, sPrefisso.Length)
+                rValore = pDescrizioneDaLibroCassa.Trim.Substring(0, sPrefisso.Length)
             End If
         End If
         If rValore = "" Then
@@ -208,6 +208,7 @@ Partial Public Class CImportaDati_PIGC
                                 ' continues. The method returns False at the end.
                                 rEsito = True
                             End If
+                            pIndiceAttuale = i
                         End If
                     ElseIf sValore.ToLower = "(compropr.)" Then
                         If EsisteRagioneSocialeInUI(pUI, riga(pIndiceRagioneSociale).Trim, LinkProprietario, False, pGruppoLog, sRecapito) Then
@@ -222,6 +223,7 @@ Partial Public Class CImportaDati_PIGC
                                                  , pIndiceRecapito) Is Nothing Then
                                 rEsito = True
                             End If
+                            pIndiceAttuale = i
                         End If
                     ElseIf sValore.StartsWith("(") Then
                         If MainController.IsDebugging Then
@@ -379,7 +381,7 @@ Partial Public Class CImportaDati_PIGC
                 sValoreVoce = sRecapito.Replace("email ", "").Trim
                 pTipo = MainDB.TrovaCollezioneGlobale("TipiRecapiti").TrovaIlPrimoDalValoreDelCampo("Valore", "email")
             ElseIf sRecapito.StartsWith("email") Then
-                sValoreVoce = sRecapito.Replace("email", "").Trim
+                sValoreVoce = sRecapito.Substring("email".Length).Trim
                 pTipo = MainDB.TrovaCollezioneGlobale("TipiRecapiti").TrovaIlPrimoDalValoreDelCampo("Valore", "email")
             ElseIf sRecapito.StartsWith("web ") Then
                 sValoreVoce = sRecapito.Replace("web ", "").Trim
