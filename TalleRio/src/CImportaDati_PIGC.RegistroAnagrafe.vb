@@ -61,7 +61,7 @@ Partial Public Class CImportaDati_PIGC
 					Select Case vTmp.ToLower
 						Case "num"
 							'è una riga di intestazione, la uso per capire cosa leggere.
-							For vIndiceIntestazione = 1 To vNumRighe - 1
+							For vIndiceIntestazione = 1 To vTmpRigaFile.GetUpperBound(0)
 								vRiga = vTmpRigaFile(vIndiceIntestazione)
 								If vRiga <> "" Then
 									vNomeCampo = vRiga.ToLower
@@ -431,12 +431,13 @@ Partial Public Class CImportaDati_PIGC
 							End If
 
 						Case Else
-							If IsNumeric(vTmp) Then
+							If IsNumeric(vTmp) AndAlso vIndiceNumUI <> -1 Then
 								vTmp = GetTagImportazioneUI(vTmpRigaFile(vIndiceNumUI).Trim, vNomeGruppoLog)
 								vUI = GetOggettoImportato(GetType(CUnitàImmobiliare), vTmp, False, vNomeGruppoLog, "")
 
 								If Not Assigned(vUI) Then
 									vDatiInterno = ScorporaDatiInterno(vTmpRigaFile(vIndiceScalaInterno))
+									vNumScala = 0
 									vScala = TrovaScala(vListaScale, vDatiInterno.Scala, vDatiInterno.Edificio)
 									If Not AssignedAndSet(vScala) Then
 										vScala = New CScala
@@ -447,7 +448,7 @@ Partial Public Class CImportaDati_PIGC
 									End If
 
 									vScala.Nome = vDatiInterno.Scala
-									vScala.Codice = vDatiInterno.Edificio
+									If vDatiInterno.Edificio <> "" OrElse vScala.Codice = "?" Then vScala.Codice = vDatiInterno.Edificio
 									CompletaScala(vScala, vNumScala)
 
 									If vScala.State <> PerState.psNoModificato Then
