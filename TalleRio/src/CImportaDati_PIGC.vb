@@ -481,6 +481,7 @@ Partial Public Class CImportaDati_PIGC
 
                                     ' The first save failure returns at once; tables saved before
                                     ' it stay saved.
+                                    lFormAttesa.Close()
                                     Return False
 
                             End Select
