@@ -254,7 +254,6 @@ Partial Public Class CImportaDati_PIGC
                                 ' and quota carry over from earlier rows on purpose.
                                 IgnoraRiga = False
                                 Do_Add_riga = False
-                                Sc_OLD = Nothing
 
                                 MainController.IsDebugging()
 
@@ -901,6 +900,8 @@ Partial Public Class CImportaDati_PIGC
 
                                     ' One save failure ends the import at once. Later expenses are
                                     ' not saved and the summary counts are not logged.
+                                    attesa.Close()
+                                    If Not pProgresso Is Nothing Then pProgresso.Termina()
                                     Return False
                                 End If
 
@@ -943,7 +944,9 @@ Partial Public Class CImportaDati_PIGC
             ObjMsg = New CMessaggio(My.Resources.Lvw_Info16, MsgErr, DefNomeCapitolo, "", False)
             LOG.Add(ObjMsg)
 
-        ElseIf (NdxIntestCapitolo = -1 Or NdxIntestGruppoSpesa = -1) Then
+        End If
+
+        If (NdxIntestCapitolo = -1 Or NdxIntestGruppoSpesa = -1) Then
 
             CreaMessaggioIntestazioniNonValide(DefNomeCapitolo)
             pImportazioneSpeseStampaFallito = True
