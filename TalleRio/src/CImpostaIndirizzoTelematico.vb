@@ -142,6 +142,7 @@ Public Class CImpostaIndirizzoTelematico
                     Catch ex As Exception
                         ' Any failure becomes two summary rows: a generic one and the exception
                         ' text.
+                        If mProgresso IsNot Nothing Then mProgresso.Termina()
                         mMessaggio = New CMessaggio(My.Resources.Lvw_Errore16, "Errore durante la modifica dell'indirizzo telematico", mTitolo)
                         mMessaggi.Add(mMessaggio)
                         mMessaggio = New CMessaggio(My.Resources.Lvw_Errore16, ex.Message, mTitolo)
