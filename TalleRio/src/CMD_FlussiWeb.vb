@@ -342,7 +342,7 @@ Public Class CMD_FlussiWeb
             If IsNumeric(.errors) Then
                 If .errors > 0 Then
                     reg.PresenzaErrori = True
-                    If reg.LinkStato.Descrizione = "Consegnato" Then reg.LinkStato = GetCatalogoStatus("Consegnato Parzialmente")
+                    If AssignedAndSet(reg.LinkStato) AndAlso reg.LinkStato.Descrizione = "Consegnato" Then reg.LinkStato = GetCatalogoStatus("Consegnato Parzialmente")
                 End If
             End If
             reg.InvoiceNumber = .invoice_number
@@ -538,7 +538,7 @@ Public Class CMD_FlussiWeb
                                                         currDett.ReportPosta.dest(i) = cD
                                                     Next
                                                 End If
-                                            ElseIf qDet.queue_type_code.ToLower = "s" Then
+                                            ElseIf qDet.queue_type_code.ToLower = "s" Or qDet.queue_type_code.ToLower = "sp" Then
                                                 ' SMS children are not merged; each one replaces the
                                                 ' previous, so the last SMS in queue_details wins.
                                                 currDett.ReportSMS = currSend.ReportSMS
