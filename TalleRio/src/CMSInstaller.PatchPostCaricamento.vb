@@ -116,10 +116,10 @@ Partial Public Class CMSInstaller
       mMSPatch.EseguiPatch(Me, vLabel, vCheckList, mCollezioneParametri, True, vForzaGiaEseguiti, AddressOf mMSPatch.PatchAggiungiCatalogoTipoUI, "Aggiunge nuove categorie di unità immobiliari", "Installer", "Catalogo", "Unità Immobiliari")
 
       'Pagamenti
-      mMSPatch.EseguiPatch(Me, vLabel, vCheckList, mCollezioneParametri, True, vForzaGiaEseguiti, AddressOf mMSPatch.PatchAggiungiDatiCatalogoCausalePrestazioneFattura, "Aggiorna Id_Esercizio nei pagamenti", "Installer", "RegistrazioniContabiliPagamenti", "Id_Esercizio")
+      mMSPatch.EseguiPatch(Me, vLabel, vCheckList, mCollezioneParametri, True, vForzaGiaEseguiti, AddressOf mMSPatch.PatchAggiornaIdEsercizioPagamenti, "Aggiorna Id_Esercizio nei pagamenti", "Installer", "RegistrazioniContabiliPagamenti", "Id_Esercizio")
 
       'Catalogo
-      mMSPatch.EseguiPatch(Me, vLabel, vCheckList, mCollezioneParametri, True, vForzaGiaEseguiti, AddressOf mMSPatch.PatchAggiornaIdEsercizioPagamenti, "Aggiunge nuovi tipi di causale fattura", "Installer", "Catalogo", "Valori")
+      mMSPatch.EseguiPatch(Me, vLabel, vCheckList, mCollezioneParametri, True, vForzaGiaEseguiti, AddressOf mMSPatch.PatchAggiungiDatiCatalogoCausalePrestazioneFattura, "Aggiunge nuovi tipi di causale fattura", "Installer", "Catalogo", "Valori")
 
       'Incassi
       mMSPatch.EseguiPatch(Me, vLabel, vCheckList, mCollezioneParametri, True, vForzaGiaEseguiti, AddressOf mMSPatch.PatchAggiornaIdAnagraficaNullaInIncassi, "Aggiornamento di AnagraficaIncasso dai dettagli", "Installer", "Incassi", "IdAnagrafica")
