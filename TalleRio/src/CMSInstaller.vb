@@ -111,7 +111,7 @@ Partial Public Class CMSInstaller
     End Function
 
     Public Function Applicazione_GetURLPostalizzazione(Optional pIncludiHTTP As Boolean = True) As String
-        Return gConfigurazioneVersione.File.URL_SitoProdotto & "/postalizzazione.php"
+        Return IIf(pIncludiHTTP, "https://", "") & gConfigurazioneVersione.File.URL_SitoProdotto & "/postalizzazione.php"
     End Function
 
     Public Function Applicazione_GetURLServizi(Optional pIncludiHTTP As Boolean = True, Optional pServerTest As Boolean = False) As String
@@ -151,7 +151,7 @@ Partial Public Class CMSInstaller
         If pServerTest Then
             Return vStringa_http & "www.sviluppo.example/f24"
         Else
-            Return "www.gestionale.example/f24/"
+            Return vStringa_http & "www.gestionale.example/f24/"
         End If
     End Function
 
@@ -192,7 +192,7 @@ Partial Public Class CMSInstaller
     End Sub
 
     Public Sub Applicazione_ApriSitoManualiConfigurazione()
-        Dim vURL As String = Applicazione_GetURLBignaminoSito(True) & "\project\configurazione-gestionale"
+        Dim vURL As String = Applicazione_GetURLBignaminoSito(True) & "/project/configurazione-gestionale"
         Web_OpenURL(vURL, Nothing, "")
     End Sub
 
@@ -264,8 +264,8 @@ Partial Public Class CMSInstaller
                         If Not Assigned(vBONode.OpenSubKey("Wow6432Node")) Then
                             If Assigned(vBONode.OpenSubKey("SAP BusinessObjects\Crystal Reports for .NET Framework 4.0")) Then
                                 MainController.ForzaCome32Bit = True
+                                fCRDriversInstallato = "Crystal Reports for .NET Framework 4.0"
                             End If
-                            fCRDriversInstallato = "Crystal Reports for .NET Framework 4.0"
                         Else
                             If Assigned(vBONode.OpenSubKey("SAP BusinessObjects\Crystal Reports for .NET Framework 4.0")) Then
                                 fCRDriversInstallato = "Crystal Reports for .NET Framework 4.0"
