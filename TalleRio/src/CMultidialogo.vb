@@ -150,7 +150,7 @@ Public Class CMultidialogo
             If MainController.IsDebugging Then
                 Stop
             End If
-            aMessaggio.Testo = aMessaggio.Testo & ": " & pRisposta.Content.ToString
+            aMessaggio.Testo = aMessaggio.Testo & ": " & pRisposta.Content.ReadAsStringAsync().Result
         End If
 
         If pInvio IsNot Nothing Then
@@ -375,12 +375,12 @@ Public Class CMultidialogo
         Dim aLog As New List(Of CMessaggio)
 
         If EsisteConnessioneConServer(pFornitoreServizio) Then
+            Dim aRequest As WebRequest = Nothing
+            Dim aResponse As WebResponse = Nothing
             Try
                 Dim aMessaggio As CMessaggio
-                Dim aRequest As WebRequest
                 Dim aDati() As Byte
                 Dim aStream As System.IO.Stream
-                Dim aResponse As WebResponse
 
                 ' Each step's log line is added before the step runs, with a warning icon and a
                 ' trailing "...". It is changed to OK only after the step completes. After an
@@ -454,6 +454,9 @@ Public Class CMultidialogo
                 aResponse.Close()
 
             Catch ex As Exception
+                If aResponse IsNot Nothing Then aResponse.Close()
+                If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+                If aRequest IsNot Nothing Then aRequest.Abort()
                 MSMsgBox("ChiamaAPI: " & ex.Message & ", operazione annullata", Nothing, MsgBoxStyle.Exclamation, Nothing)
             End Try
         End If
@@ -2021,20 +2024,22 @@ Public Class CMultidialogo
 
             ' A fresh HttpClient with its default 100-second timeout is used here, not the shared
             ' MD_Http.
-            Dim aHttpClient = New HttpClient()
+            Using aHttpClient = New HttpClient()
 
             aHttpClient.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
 
             Dim sURL As String = GetURL_API(GetCatalogoFornitoreServizioDP, True, True, False) & "/account/login"
             Dim sJSON As String = JsonConvert.SerializeObject(pLicenza.DP_API_CreaRichiestaLogin)
 
-            Dim aHttpResponse As HttpResponseMessage = Await aHttpClient.SendAsync(MainPostalizzazione.DP_API_BuildRequest(sURL, "", sJSON, "post"))
+            Using aHttpResponse As HttpResponseMessage = Await aHttpClient.SendAsync(MainPostalizzazione.DP_API_BuildRequest(sURL, "", sJSON, "post"))
 
             ' The status code is not checked. Whatever body the server returns is deserialized
             ' into CDP_API_RispostaLogin.
             Dim sResponseJSON As String = Await aHttpResponse.Content.ReadAsStringAsync
 
             aDP_API_Risposta = JsonConvert.DeserializeObject(sResponseJSON, GetType(CDP_API_RispostaLogin))
+            End Using
+            End Using
 
         Catch ex As Exception
             MSMsgBox("Accesso a portale " & pLicenza.LinkFornitoreServizio.Descrizione & " - " & ex.Message, Nothing, MsgBoxStyle.Critical, Nothing)
@@ -2050,7 +2055,7 @@ Public Class CMultidialogo
 
         Try
 
-            Dim aHttpClient = New HttpClient()
+            Using aHttpClient = New HttpClient()
             aHttpClient.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
 
             Dim sURL As String = GetURL_API(GetCatalogoFornitoreServizioDP, True, True, False) & "/account/genera-api-key"
@@ -2058,11 +2063,13 @@ Public Class CMultidialogo
 
             ' Same pattern as DP_API_GetLogin: no status check, and Nothing is returned on
             ' exception.
-            Dim aHttpResponse As HttpResponseMessage = Await aHttpClient.SendAsync(MainPostalizzazione.DP_API_BuildRequest(sURL, "", sJSON, "post"))
+            Using aHttpResponse As HttpResponseMessage = Await aHttpClient.SendAsync(MainPostalizzazione.DP_API_BuildRequest(sURL, "", sJSON, "post"))
 
             Dim sResponseJSON As String = Await aHttpResponse.Content.ReadAsStringAsync
 
             aDP_API_Risposta = JsonConvert.DeserializeObject(sResponseJSON, GetType(CDP_API_RispostaApiKey))
+            End Using
+            End Using
 
 
         Catch ex As Exception
@@ -2128,6 +2135,7 @@ Public Class CMultidialogo
 
         Dim aMessaggio As CMessaggio
         Dim bUscita As Boolean = False
+        Dim bRiautenticato As Boolean = False
 
         ' In VB a Nothing token also equals "". A refresh is tried first, and a full MD_Login runs
         ' only when the refresh itself answers 401.
@@ -2145,9 +2153,9 @@ Public Class CMultidialogo
 
         Dim aRisposta As HttpResponseMessage
 
-        ' Every status except 401 ends the loop after a single call. On 401 the call is repeated
-        ' after a refresh, or after a full login if the refresh is also refused. The loop stops
-        ' early only when MD_Login returns False.
+        ' Every status except 401 ends the loop after a single call. On the first 401 the call is
+        ' repeated once after a refresh, or after a full login if the refresh is also refused. The
+        ' loop stops on a second 401, or early when MD_Login returns False.
         Do
             aRisposta = Await ExecuteCall(pLicenza, url, json, method, iTimeout)
 
@@ -2185,9 +2193,14 @@ Public Class CMultidialogo
                 bUscita = True
 
             ElseIf aRisposta.StatusCode = HttpStatusCode.Unauthorized Then
-                If (Await pLicenza.MD_LoginRefresh(pGruppoLog, pInvio, pLog)).StatusCode = HttpStatusCode.Unauthorized Then
-                    If Not Await pLicenza.MD_Login(pGruppoLog, pInvio, pLog) Then
-                        bUscita = True
+                If bRiautenticato Then
+                    bUscita = True
+                Else
+                    bRiautenticato = True
+                    If (Await pLicenza.MD_LoginRefresh(pGruppoLog, pInvio, pLog)).StatusCode = HttpStatusCode.Unauthorized Then
+                        If Not Await pLicenza.MD_Login(pGruppoLog, pInvio, pLog) Then
+                            bUscita = True
+                        End If
                     End If
                 End If
 
