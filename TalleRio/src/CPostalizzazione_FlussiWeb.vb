@@ -534,7 +534,7 @@ Public Class CPostalizzazione_FlussiWeb
                                                 Select Case mqueq.queue_type_code.ToLower
                                                     Case "pa", "p"
                                                         mDettaglio.ReportPosta = mTestReport.ReportPosta
-                                                    Case "s"
+                                                    Case "s", "sp"
                                                         mDettaglio.ReportSMS = mTestReport.ReportSMS
                                                     Case "m"
                                                         mDettaglio.ReportEmail = mTestReport.ReportEmail
