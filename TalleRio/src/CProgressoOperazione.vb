@@ -10,7 +10,11 @@ Public Class CProgressoOperazione
             Return mValoreRefresh
         End Get
         Set(value As Integer)
-            mValoreRefresh = value
+            If value < 1 Then
+                mValoreRefresh = 1
+            Else
+                mValoreRefresh = value
+            End If
         End Set
     End Property
 
@@ -29,7 +33,7 @@ Public Class CProgressoOperazione
     Public Sub Inizializza(Optional pApriNuovaProgressBar As Boolean = True, Optional pMinimo As Integer = 0, Optional pMassimo As Integer = 100, Optional pValoreRefresh As Integer = 1, Optional pPuòAnnullare As Boolean = False,
                            Optional pDelegatoAnnullamento As DelegatoAnnullamentoProgressoOperazione = Nothing, Optional pTopMost As Boolean = False, Optional pMDIParent As Form = Nothing,
                            Optional pAllineamento As ContentAlignment = ContentAlignment.MiddleCenter)
-        If pApriNuovaProgressBar OrElse mFrmProgressBar Is Nothing Then
+        If pApriNuovaProgressBar OrElse mFrmProgressBar Is Nothing OrElse mFrmProgressBar.IsDisposed Then
             mFrmProgressBar = New frmProgressBar
             mFrmProgressBar.DelegatoAnnullamento = pDelegatoAnnullamento
             If pTopMost Then
