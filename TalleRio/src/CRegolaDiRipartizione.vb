@@ -181,7 +181,7 @@ Public Class CRegolaDiRipartizione
                     vLogItemDettaglio.Gruppo = "REGOLE DI RIPARTIZIONE"
                     vLogItemDettaglio.Icona = My.Resources.Lvw_Errore16
                     vRDR_Dettaglio.CalcolaRiferimento(vRiferimentoStringa)
-                    vLogItemDettaglio.Testo = " - il dettaglio della regola non collegato ad un sottocapitolo..."
+                    vLogItemDettaglio.Testo = " - il dettaglio della regola non collegato ad un sottocapitolo (" & vRiferimentoStringa & ")..."
                     pLog.Add(vLogItemDettaglio)
                     vErrore = True
                 Else
