@@ -75,7 +75,7 @@ Public Class CSetDiParametri
                                       Optional vEliminazioneDiretta As Boolean = False,
                                       Optional ByVal vCaller As Object = Nothing) As SqlRisultato
 
-        CaricaIParametri()
+        If Assigned(fListaParametri) Then CaricaIParametri()
         ' The set stays in psCancellazione if deleting the rows fails; it becomes psCancellato
         ' only on success.
         MyBase.State = PerState.psCancellazione
@@ -95,8 +95,9 @@ Public Class CSetDiParametri
         Dim vParametroSistema As CParametroSistema
         Dim vDataOraModifica As DateTime = Nothing
         For Each vParametroSistema In ListaParametri
-            If vParametroSistema.DataAggiornamento > vDataOraModifica Then
-                vDataOraModifica = vParametroSistema.OraAggiornamento
+            Dim vDataOra As DateTime = vParametroSistema.DataAggiornamento.Date + vParametroSistema.OraAggiornamento.TimeOfDay
+            If vDataOra > vDataOraModifica Then
+                vDataOraModifica = vDataOra
             End If
         Next
 
