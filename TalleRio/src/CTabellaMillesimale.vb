@@ -907,7 +907,7 @@ Public Class CTabellaMillesimale
                     ' overlap.
                     For j = i + 1 To vNum - 1
                         UI2 = Millesimi(j)
-                        If UI1.LinkUI.Id = UI2.LinkUI.Id AndAlso UI2.Valido Then
+                        If UI2.Valido AndAlso UI1.LinkUI.Id = UI2.LinkUI.Id Then
                             If Data_GiorniSovrapposti(UI1.DataInizio, UI1.DataFine, UI2.DataInizio, UI2.DataFine) Then
                                 UI1.LinkUI.CalcolaCodiceEdificioCodiceScalaInterno(vDescUI1)
                                 vDescUI1 &= " - " & UI1.LinkUI.Nome & ": per questa unità immobiliare sono stati indicati periodi con date sovrapposte, è necessario indicare correttamente"
@@ -1023,7 +1023,7 @@ Public Class CTabellaMillesimale
             CreaColTotaleMillesimi()
         End If
 
-        Return MyBase.Persisti(vAncheFigli, vLog, vNoTrans, vSender, vOptimisticLock)
+        Return MyBase.Persisti(vAncheFigli, vLog, vNoTrans, vSender, vOptimisticLock, vRefreshControls, pCaricaCache)
 
     End Function
 
