@@ -140,6 +140,7 @@ Public Class CVerificaIndirizzoTelematico
                         MainGestoreGeCoWebScaping.AggiornaLogConEsito_Old(mEsito, mMessaggi, mTitolo, , 100, AddressOf GestisciEsitoWebScaping)
                         mProgresso.Termina()
                     Catch ex As Exception
+                        If Assigned(mProgresso) Then mProgresso.Termina()
                         ' Any failure becomes two summary rows: a generic one and the exception
                         ' text.
                         mMessaggio = New CMessaggio(My.Resources.Lvw_Errore16, "Errore durante la verifica dell'indirizzo telematico", mTitolo)
