@@ -175,7 +175,7 @@ Public Class CFlussoPagamento
                 ' Choosing .xml still yields the .txt name, and any other extension gets .txt
                 ' appended.
                 If vFile.ToLower.EndsWith(".xml") Then
-                    vFile = vFile.Replace(".xml", ".txt")
+                    vFile = vFile.Substring(0, vFile.Length - 4) & ".txt"
                 Else
                     If Not vFile.ToLower.EndsWith(".txt") Then
                         vFile = vFile & ".txt"
@@ -209,12 +209,13 @@ Public Class CFlussoPagamento
             End If
 
         Loop
+        Dialog.Dispose()
 
         If vFile <> "" Then
             Try
                 ' The CBI file always ends in .txt. The SEPA file uses the same name with .xml.
                 Dim vOldFile As String = vFile
-                Dim vNewfilexml As String = vOldFile.Replace(".txt", ".xml")
+                Dim vNewfilexml As String = vOldFile.Substring(0, vOldFile.Length - 4) & ".xml"
 
                 ' Both files are deleted first. The text is written with append, so an existing
                 ' file would be extended. A stale .xml would also remain when SEPA is off or
