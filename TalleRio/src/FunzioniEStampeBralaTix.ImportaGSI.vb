@@ -23,8 +23,8 @@ Partial Public Module FunzioniEStampeBralaTix
       ' Rows are split on CR only, so in a CRLF file each row after the first starts with an LF.
       ' The replacements on each row strip it.
       mRighe = mTestoFile.Split(New Char() {CChar(vbCr)})
-      ' UBound is the index of the last piece, and the loop stops one short of it. For example,
-      ' "A\rB\r" splits into three pieces, UBound is 2, and pieces 0 and 1 are read.
+      ' UBound is the index of the last piece, and the loop reads up to it. For example,
+      ' "A\rB\r" splits into three pieces, UBound is 2, and the empty piece 2 is skipped.
       mTotaleInstallazioni = UBound(mRighe)
 
       Dim mCount As Integer, mTotImportati As Integer
@@ -44,7 +44,7 @@ Partial Public Module FunzioniEStampeBralaTix
       ' This keeps its value across rows. After a name lookup fails, every detail row is skipped
       ' until the next name row.
       Dim mSaltaAnaErrata As Boolean
-      For mCount = 0 To mTotaleInstallazioni - 1
+      For mCount = 0 To mTotaleInstallazioni
         mTestoFile = mRighe(mCount)
         mTestoFile = mTestoFile.Replace(vbCrLf, "").Replace(vbLf, "").Replace(vbTab, "")
         mValori = mTestoFile.Split(New Char() {"|"c})
@@ -146,7 +146,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
         If Trim(mValori(0)) <> "" Then
           'Verifico se la riga contiene il nome della ditta e non il recapito
-          Dim mIsRagSoc As Boolean = Not IsNumeric(mValori(0).Trim.Substring(0, 2))
+          Dim mIsRagSoc As Boolean = Not IsNumeric(Strings.Left(mValori(0).Trim, 2))
 
           ' A name row must both start with a non-number and be all uppercase.
           If mIsRagSoc AndAlso Trim(mValori(0)).ToUpper = Trim(mValori(0)) Then
@@ -165,7 +165,7 @@ Partial Public Module FunzioniEStampeBralaTix
             ' A contact row carries up to two contacts: a value in field 0 with its label in field
             ' 1, and a value in field 2 with its label in field 3.
             If mValori(0).Length > 0 Then
-              If IsNumeric(mValori(0).Trim.Substring(0, 2)) Then
+              If IsNumeric(Strings.Left(mValori(0).Trim, 2)) Then
                 mRecapito = mAnag.Recapiti.AggiungiNuovo
                 ' The label matches case-insensitively on a substring. "tel" is tested first, then
                 ' "fax", then "cell".
@@ -214,7 +214,7 @@ Partial Public Module FunzioniEStampeBralaTix
               mMessaggio.Gruppo = "Importati"
               mLista.Add(mMessaggio)
             Else
-              Dim mTesto As String = mAnag.RagioneSociale & ": " & mRecapito.ValoreVoce & " è stato importato ma non è stato salvato nel database"
+              Dim mTesto As String = mAnag.RagioneSociale & ": " & If(mRecapito IsNot Nothing, mRecapito.ValoreVoce, "") & " è stato importato ma non è stato salvato nel database"
               mMessaggio = New CMessaggio(My.Resources.Lvw_Errore16, mTesto)
               mMessaggio.Gruppo = "Errori"
               mLista.Add(mMessaggio)
@@ -289,16 +289,20 @@ Partial Public Module FunzioniEStampeBralaTix
             'Riconosco il tipo di campo e assegno il campo
             If mValori(0).Contains("IVA") Then
               mCampo = "Piva"
-            ElseIf mValori(0).Contains("fiscale") Then
+            ElseIf mValori(0).ToLower.Contains("fiscale") Then
               mCampo = "CF"
+            Else
+              mCampo = Nothing
             End If
 
-            mAnag.getCampo(mCampo).AsString = mValori(1).Trim
+            If mCampo IsNot Nothing Then mAnag.getCampo(mCampo).AsString = mValori(1).Trim
 
 
             ' Only the chosen field is written, through its own SelfUpdate, rather than by saving
             ' the whole record.
-            If mAnag.getCampo(mCampo).SelfUpdate = SqlRisultato.srOk Then
+            If mCampo Is Nothing Then
+              'Etichetta non riconosciuta
+            ElseIf mAnag.getCampo(mCampo).SelfUpdate = SqlRisultato.srOk Then
               mTotImportati += 1
               mMessaggio = New CMessaggio(My.Resources.Lvw_Ok16, mAnag.RagioneSociale & " - OK")
               mMessaggio.Gruppo = "Importati"
@@ -366,7 +370,7 @@ Partial Public Module FunzioniEStampeBralaTix
         mValori = mTestoFile.Split(New Char() {"|"c})
 
         ' A row is treated as blank only when both of its first two fields are empty.
-        If mValori(0).Trim = "" And mValori(1).Trim = "" Then
+        If mValori(0).Trim = "" AndAlso (mValori.Length < 2 OrElse mValori(1).Trim = "") Then
           'Se vuota la riga salto
         Else
           'Verifico se la riga contiene il nome della ditta e non il recapito
@@ -389,6 +393,7 @@ Partial Public Module FunzioniEStampeBralaTix
             If mAnag Is Nothing Then
               'Nuova anagrafica
               mAnag = New CAnagrafica
+              mIndirDomFisc = Nothing
               mSaltaAnaErrata = False
               mEsisteInsiemeVuoto = True
               mAnag.RagioneSociale = Trim(mValori(0) & " " & mValori(2))
@@ -403,6 +408,7 @@ Partial Public Module FunzioniEStampeBralaTix
               mIndirDomFisc = mAnag.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza)
               mIndirDomFisc.Indirizzo = mValori(1).Trim
             ElseIf IsNumeric(mValori(1).Trim) Then
+              If mIndirDomFisc Is Nothing Then mIndirDomFisc = mAnag.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza)
               mIndirDomFisc.CAP = mValori(1).Trim
               mIndirDomFisc.Comune = mValori(2).Trim
               mIndirDomFisc.Provincia = mValori(3).Trim
