@@ -306,7 +306,7 @@ Partial Public Module FunzioniEStampeBralaTix
 		Dim v As String
 
 		If TestoValore_EsisteNome(pTestoAttuale, pNome, pSeparatore) Then
-			v = TestoValore_GetValore(pTestoAttuale, pNome, pSeparatore)
+			v = TestoValore_GetValore(pTestoAttuale, pNome, pSeparatore).Replace(pSeparatore, cTESTOVALORE_SostitutoSeparatore)
 			' Removing b from "a=1|b=2|c=3" leaves "a=1||c=3". The next three steps collapse the
 			' doubled separator and trim a leading or trailing one, giving "a=1|c=3".
 			r = r.Replace(pNome & "=" & v, "")
@@ -330,7 +330,7 @@ Partial Public Module FunzioniEStampeBralaTix
 			v = pValore.Substring(nome.Length)
 		End If
 		If TestoValore_EsisteNome(pTestoAttuale, pNome, pSeparatore) Then
-			nome = TestoValore_GetValore(pTestoAttuale, pNome, "|")
+			nome = TestoValore_GetValore(pTestoAttuale, pNome, pSeparatore).Replace(pSeparatore, cTESTOVALORE_SostitutoSeparatore)
 			' An existing entry is rewritten in place by text replacement, which keeps its
 			' position among the other entries. Otherwise the pair is appended.
 			stringa = pTestoAttuale.Replace(pNome & "=" & nome, pNome & "=" & v)
@@ -502,7 +502,7 @@ Partial Public Module FunzioniEStampeBralaTix
 			Else
 				MSMsgBox("Errore nella conferma delle spese personali, operazione annullata!", , MsgBoxStyle.Exclamation)
 			End If
-		ElseIf reg.RichiamaModificaModale(pSender, pSender) Then
+		ElseIf reg IsNot Nothing AndAlso reg.RichiamaModificaModale(pSender, pSender) Then
 			r = SqlRisultato.srOk
 		End If
 		Return r
@@ -543,11 +543,11 @@ Partial Public Module FunzioniEStampeBralaTix
 		stringa = pTesto
 		Do
 			n = stringa.ToLower
-			If pIndicePartenza <= n.Length - 1 Then Exit Do
-			i = n.IndexOf(pStringaDaRimuovere.ToLower)
+			If pIndicePartenza > n.Length - 1 Then Exit Do
+			i = n.IndexOf(pStringaDaRimuovere.ToLower, pIndicePartenza)
 			If i = -1 Then Exit Do
 
-			stringa = stringa.Substring(pIndicePartenza, i) & stringa.Substring(pIndicePartenza + i)
+			stringa = stringa.Substring(0, i) & stringa.Substring(i + pStringaDaRimuovere.Length)
 			occorrenzeRimosse += 1
 		Loop Until occorrenzeRimosse >= pNumeroOccorrenzeDaRimuovere
 
