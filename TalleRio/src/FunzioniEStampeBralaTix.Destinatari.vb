@@ -553,7 +553,7 @@ Partial Public Module FunzioniEStampeBralaTix
         Dim lAna As CAnagrafica
 
         For Each lAna In pAnagrafiche
-            lAssoc = RECAPITI_AssociaDestinatari_InizializzaAssociatore(pSender, pTipoRecapito, lAna, Nothing, pSoloCertificati, pPrecedenzaCertificati)
+            lAssoc = RECAPITI_AssociaDestinatari_InizializzaAssociatore(CStr(lAna.Id), pTipoRecapito, lAna, Nothing, pSoloCertificati, pPrecedenzaCertificati)
 
             lAssociatori.AggiungiNuovo(lAssoc, -1, Nothing, True, Nothing, True)
         Next
@@ -591,7 +591,7 @@ Partial Public Module FunzioniEStampeBralaTix
         Dim lInd As CIndirizzo = pIndirizzoGiàSelezionato
 
         If Not AssignedAndSet(lInd) AndAlso pTipoIndirizzo <> eTipoIndirizzo.eTI_Invalido Then
-            lInd = pAnagrafica.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Postale)
+            lInd = pAnagrafica.GetIndirizzoPerTipo(pTipoIndirizzo)
         End If
 
         lAss.LinkAnagrafica = pAnagrafica
@@ -633,7 +633,7 @@ Partial Public Module FunzioniEStampeBralaTix
         Dim lAna As CAnagrafica
 
         For Each lAna In pAnagrafiche
-            lAssoc = INDIRIZZI_AssociaDestinatari_InizializzaAssociatore(pSender, pTipoIndirizzo, lAna, Nothing)
+            lAssoc = INDIRIZZI_AssociaDestinatari_InizializzaAssociatore(CStr(lAna.Id), pTipoIndirizzo, lAna, Nothing)
 
             lAssociatori.AggiungiNuovo(lAssoc, -1, Nothing, True, Nothing, True)
         Next
