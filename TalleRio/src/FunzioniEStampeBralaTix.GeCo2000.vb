@@ -118,9 +118,14 @@ Partial Module FunzioniEStampeBralaTix
               vPONTEBANCA = Nothing
             End If
 
-            ' Item(0) assumes the exercise has at least one cash account. The bank account may be
-            ' missing, leaving vPONTEBANCA as Nothing.
-            vPONTE = vEsercizio.GetPontiContiCorrenti(False, vListaPontiCassa, True, False, "").Item(0)
+            ' The cash account or the bank account may be missing, leaving vPONTE or vPONTEBANCA
+            ' as Nothing.
+            vListaDiPonti = vEsercizio.GetPontiContiCorrenti(False, vListaPontiCassa, True, False, "")
+            If vListaDiPonti.Count > 0 Then
+              vPONTE = vListaDiPonti.Item(0)
+            Else
+              vPONTE = Nothing
+            End If
 
           End If
 
