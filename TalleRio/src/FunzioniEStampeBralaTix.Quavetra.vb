@@ -60,8 +60,8 @@ Partial Public Module FunzioniEStampeBralaTix
             vRigheFile = vTestoFile.Split(ControlChars.Cr)
 
             ' UBound is the last index, not the count. A file of three lines, each ending in CR,
-            ' splits into four pieces, so UBound is 3 and the loop reads pieces 0 to 2. The piece
-            ' after the last CR is never read.
+            ' splits into four pieces, so UBound is 3 and the loop reads pieces 0 to 3. The piece
+            ' after the last CR holds at most a line break and is skipped as an empty name.
             vNumeroRighe = UBound(vRigheFile)
             'separa i campi
             vNumeroImportati = 0
@@ -82,7 +82,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
             End If
 
-            For vRowIndex = 0 To vNumeroRighe - 1
+            For vRowIndex = 0 To vNumeroRighe
                 vResidenteAltrove = False
 
                 vTestoFile = vRigheFile(vRowIndex)
@@ -123,12 +123,12 @@ Partial Public Module FunzioniEStampeBralaTix
                                 ' CAP becomes "12345" and vWork becomes "Borgo (BG)". Then ii is
                                 ' 6, Provincia is "BG", and vWork ends as "Borgo" because the cut
                                 ' at ii - 1 also drops the space.
-                                vTestoFile = vWork.Substring(0, 5)
+                                vTestoFile = If(vWork.Length >= 5, vWork.Substring(0, 5), "")
                                 If IsNumeric(vTestoFile) Then
                                     .CAP = vTestoFile
                                     ' The sixth character is taken as the separator between CAP
                                     ' and town and is skipped.
-                                    vWork = vWork.Substring(6)
+                                    vWork = vWork.Substring(Math.Min(6, vWork.Length))
                                 End If
 
                                 'estrae la provincia
@@ -138,7 +138,7 @@ Partial Public Module FunzioniEStampeBralaTix
                                 ' also strip a trailing province suffix from the town name. Any
                                 ' other town gets "." as province.
                                 If ii <> -1 Then
-                                    vTestoFile = vWork.Substring(ii + 1, vWork.IndexOf(")") - ii - 1)
+                                    vTestoFile = vWork.Substring(ii + 1, If(vWork.IndexOf(")") > ii, vWork.IndexOf(")"), vWork.Length) - ii - 1)
                                     .Provincia = vTestoFile
                                     vWork = vWork.Substring(0, ii - 1)
                                 ElseIf vWork.ToLower.Trim = "bergamo" Then
@@ -177,7 +177,7 @@ Partial Public Module FunzioniEStampeBralaTix
                                     vWork = "Milano"
                                     .Provincia = "MI"
                                 Else
-                                    Stop
+                                    If MainController.IsDebugging Then Stop
                                     .Provincia = "."
 
                                 End If
@@ -268,7 +268,7 @@ Partial Public Module FunzioniEStampeBralaTix
                     End If
                     If vRowIndex = 700 Then
 
-                        Stop
+                        If MainController.IsDebugging Then Stop
 
                     End If
                 End With
@@ -348,6 +348,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
                 ' Looks for this fund's opening row so that earlier records are summed into it
                 ' instead of adding a second one.
+                vNuovoFondo = False
                 For Each vCR_Item2Esistente In pStampaMovimenti
                     If vCR_Item2Esistente.Id2 = vCR_Item1.Id1 Then
                         If vCR_Item2Esistente.PosizioneC1 = "A" Then
@@ -701,8 +702,8 @@ Partial Public Module FunzioniEStampeBralaTix
 
         If vTestoFile <> "" Then
             'separa le righe
-            vRighe = vTestoFile.Split(ControlChars.Cr)
-            vNumeroRighe = UBound(vRighe)
+            vRighe = vTestoFile.TrimEnd(ControlChars.Cr, ControlChars.Lf).Split(ControlChars.Cr)
+            vNumeroRighe = UBound(vRighe) + 1
             'separa i campi
             vRigheVisibili = 0
             ' A default cash branch must be available first. Without it no row is imported, and
@@ -729,6 +730,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
 
                     vTestoFile = vRighe(ii)
+                    If CSV_FixCaratteriNonValidi(vTestoFile).Trim = "" Then Continue For
                     vCampi = CSV_FixCaratteriNonValidi(vTestoFile).Split(";"c)
 
                     'legge codice e nome
@@ -816,9 +818,9 @@ Partial Public Module FunzioniEStampeBralaTix
             End If
 
 
-            ' vNumeroRighe - 1 is the number of data rows read. A header and three rows, each
-            ' ending in CR, split into five pieces; UBound is 4, the loop runs 1 to 3, and the
-            ' total is 3.
+            ' vNumeroRighe - 1 is the number of data rows read. A header and three rows, with
+            ' trailing line breaks trimmed, split into four pieces; vNumeroRighe is 4, the loop
+            ' runs 1 to 3, and the total is 3.
             vNome = "Importati " & vRigheVisibili & " condomini su " & vNumeroRighe - 1
             vMessaggio = New CMessaggio(My.Resources.Lvw_Info16, vNome, "", "", False)
             vMessaggio.Gruppo = "Risultato"
