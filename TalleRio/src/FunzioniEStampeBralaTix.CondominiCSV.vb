@@ -29,6 +29,7 @@ Partial Public Module FunzioniEStampeBralaTix
             ' CRLF give five pieces, UBound 4, and the loop reads pieces 1 to 3, skipping the
             ' header and the empty last piece.
             Dim sRigheOk As Integer = UBound(sRighe)
+            If sRighe(sRigheOk).Trim <> "" Then sRigheOk += 1
             iIstanzeAggiunte = 0
             ' Progress is shown only when there are more than five pieces.
             If sRigheOk <= 5 Then
@@ -45,6 +46,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
             ' A row with fewer than three fields throws here, and a new row needs at least eight
             ' (indices 0 to 7). Field 8 is never read.
+            Try
             For iCnt = 1 To sRigheOk - 1
                 sRiga = sRighe(iCnt)
                 sCampi = CSV_FixCaratteriNonValidi(sRiga).Split(";")
@@ -139,9 +141,11 @@ Partial Public Module FunzioniEStampeBralaTix
                     oListaMsg.Add(msg)
                 End If
             Next
+            Finally
             If pMostraProgresso Then
                 olfrmProgressBar.Close()
             End If
+            End Try
 
             ' The total counts every row looped over, including discarded, failed and unread rows,
             ' not only valid ones.
@@ -231,7 +235,7 @@ Partial Public Module FunzioniEStampeBralaTix
         If IsNumeric(pValoreLetto) Then
             ' IsNumeric and CDec use the current culture. With a comma decimal separator, "12.50"
             ' becomes "12,50", which reads as 12.5.
-            Return CDec(pValoreLetto.Replace(".", ","))
+            Return CDec(pValoreLetto.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator))
         Else
             Return pValoreDefaultSeVuoto
         End If
