@@ -45,6 +45,7 @@ Partial Public Module FunzioniEStampeBralaTix
 		' Row 0 is the header. With a trailing line break the split yields one empty item at the
 		' end. So a header, 3 rows and a final CR give UBound 4, and 3 rows are read.
 		lNumeroFattureTotali = UBound(laFatture) - 1 'tolgo 1 per l'intestazione (riga 0)
+		If laFatture(UBound(laFatture)).Trim <> "" Then lNumeroFattureTotali = UBound(laFatture)
 
 		Dim lNumeroFattureImportateOk As Integer
 		Dim lNumeroFattureImportatePrecedentemente As Integer
@@ -186,6 +187,8 @@ Partial Public Module FunzioniEStampeBralaTix
 									If Not Assigned(lFornitore) OrElse lFornitore.RagioneSociale <> lcValore Then
 										lFornitore = MainDB.CaricaOggettoDaCampoTesto(GetType(CAnagrafica), "Ragione_Sociale", lcValore, False, True)
 									End If
+								Else
+									lFornitore = Nothing
 								End If
 							End If
 						End If
@@ -469,7 +472,7 @@ Partial Public Module FunzioniEStampeBralaTix
 										End If
 
 										lcValore = laCampi(14)
-										If Not IsDate(lcValore) Then
+										If Not IsDate(lcValore) AndAlso Not lbImportatoPagamentoRitenuta Then
 											lcValore = laCampi(16) 'cerco la data di pagamento della ritenuta d'acconto
 											If IsDate(lcValore) Then
 												' With no invoice payment date, the first day of the
@@ -676,7 +679,7 @@ Partial Public Module FunzioniEStampeBralaTix
 													End If
 												Else
 													If pMostraLogCompleto Then
-														loMsg = New CMessaggio(My.Resources.Lvw_Info16, " - Già importato: pagamento fattura di " & FormattaValuta(CDec(laCampi(15))) & " del " & FormattaData(CDate(laCampi(5))))
+														loMsg = New CMessaggio(My.Resources.Lvw_Info16, " - Già importato: pagamento fattura di " & FormattaValuta(CDec(laCampi(15))) & " del " & FormattaData(CDate(laCampi(14))))
 														loMsg.Gruppo = lcErrore
 														laMessaggi.Add(loMsg)
 													End If
@@ -704,7 +707,7 @@ Partial Public Module FunzioniEStampeBralaTix
 												' Codes other than 1019, 1020 and 1040 fall back to
 												' the supplier's own withholding code, with a
 												' warning.
-												Select Case laCampi(19)
+												Select Case Val(laCampi(19))
 													Case 1019
 														loPagamentoRitenuta.LinkCodiceTributo = loCodiceTributo_1019
 													Case 1020
@@ -792,7 +795,7 @@ Partial Public Module FunzioniEStampeBralaTix
 															loPagamentoRitenutaAcconto.Data = CDate(laCampi(16))
 															loPagamentoRitenutaAcconto.Valuta = loPagamentoRitenutaAcconto.Data
 															loPagamentoRitenutaAcconto.MeseRiferimento = laCampi(20)
-															Select Case laCampi(19)
+															Select Case Val(laCampi(19))
 																Case 1019
 																	loPagamentoRitenutaAcconto.LinkCodiceTributo = loCodiceTributo_1019
 																Case 1020
