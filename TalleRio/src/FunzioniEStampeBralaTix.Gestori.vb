@@ -377,7 +377,7 @@ Partial Public Module FunzioniEStampeBralaTix
                 Dim l_lr As Integer = UBound(l_riga)
                 With New CProgressoOperazione
                     .Inizializza(True, 0, l_lr, 37)
-                    For l_indice = 1 To l_lr - 1
+                    For l_indice = 1 To l_lr
                         l_riga_corrente = l_riga(l_indice)
                         If l_riga_corrente.Trim <> "" Then
                             l_datiCampi = CSV_FixCaratteriNonValidi(l_riga_corrente).Split(";")
