@@ -110,16 +110,18 @@ Partial Public Module FunzioniEStampeBralaTix
                 If f.Scadenze.Count > 0 Then
                     s &= vbCrLf
                     If FunzioniFrameWorkMS.AssignedAndSet(f.LinkTipoPagamento) Then
-                        s = f.LinkTipoPagamento.Descrizione
+                        s &= f.LinkTipoPagamento.Descrizione
                     Else
-                        s = "Scadenze"
+                        s &= "Scadenze"
                     End If
                     s &= ": "
+                    Dim elencoScadenze As String = ""
                     For Each scadenza As CFatturaStudio_Scadenza In f.Scadenze
-                        ' Each due date is appended to Testo10 after the bank line, separated by "
-                        ' - ".
-                        item.Testo10 = Txt_ConcatenaStringa(item.Testo10, CStr(scadenza.Data) & " " & FormattaValuta(CDec(scadenza.Importo), True, 0, " "), " - ", False)
+                        ' Each due date is appended to Testo10 after the bank line and the heading,
+                        ' separated by " - ".
+                        elencoScadenze = Txt_ConcatenaStringa(elencoScadenze, CStr(scadenza.Data) & " " & FormattaValuta(CDec(scadenza.Importo), True, 0, " "), " - ", False)
                     Next
+                    item.Testo10 = s & elencoScadenze
                 End If
             End If
 
