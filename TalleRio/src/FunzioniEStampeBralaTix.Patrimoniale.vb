@@ -202,9 +202,9 @@ Partial Public Module FunzioniEStampeBralaTix
         ' withholding paid over through F24. A missing F24 row counts as 0 through the left join
         ' and the Case.
         Ris &= " (Select fatture.id As idfattura, fatture.ritenuta_acc_calc, sum (registrazionicontabilipagamenti.importo) As nettopagato,"
-        Ris &= " sum (Case When f24erariodettaglio.importo_versato Is null Then 0 Else f24erariodettaglio.importo_versato End) As ritenutaversata"
+        Ris &= " max (Case When f24fattura.importo_versato Is null Then 0 Else f24fattura.importo_versato End) As ritenutaversata"
         Ris &= " From registrazionicontabili, registrazionicontabilipagamenti,"
-        Ris &= " fatture Left Join f24erariodettaglio On f24erariodettaglio.id_fattura = fatture.id"
+        Ris &= " fatture Left Join (Select f24erariodettaglio.id_fattura, sum (f24erariodettaglio.importo_versato) As importo_versato From f24erariodettaglio Group by f24erariodettaglio.id_fattura) As f24fattura On f24fattura.id_fattura = fatture.id"
         Ris &= " Where (fatture.ritenuta_acc_calc <> 0)"
         Ris &= " And (registrazionicontabilipagamenti.id_registrazione_contabile =  registrazionicontabili.id)"
         Ris &= " And (fatture.id_registrazione_contabile = registrazionicontabili.id)"
@@ -511,8 +511,8 @@ Partial Public Module FunzioniEStampeBralaTix
         ' A zero amount leaves pTesto unchanged. Otherwise a new line is appended with the
         ' financial year name, the account reference and the amount, in that order.
         If pImporto Then
-            pTesto = Txt_ConcatenaStringa(pTesto, pContoEsercizio.LinkEsercizio.Nome, vbCrLf, False)
             If AssignedAndSet(pContoEsercizio) Then
+                pTesto = Txt_ConcatenaStringa(pTesto, pContoEsercizio.LinkEsercizio.Nome, vbCrLf, False)
                 pTesto = Txt_ConcatenaStringa(pTesto, CR_Patrimoniale_GetRiferimentoContoEsercizio(pContoEsercizio), " ", False)
             End If
             pTesto = Txt_ConcatenaStringa(pTesto, FormattaValuta(pImporto, True, 0, " "), ": ", False)
