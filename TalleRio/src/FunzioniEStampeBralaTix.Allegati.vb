@@ -18,7 +18,6 @@ Partial Public Module FunzioniEStampeBralaTix
 		Next
 	End Sub
 	Public Sub Collection_ImportaDaListOf(ByRef pCollectionDaRiempire As CPerCollection, ByRef pListaOrigine As List(Of CPerElement))
-		Stop
 		For Each El As CPerElement In pListaOrigine
 			pCollectionDaRiempire.AggiungiNuovo(El)
 		Next
@@ -172,10 +171,10 @@ Partial Public Module FunzioniEStampeBralaTix
 		End If
 		' When the building filter is "-1", no Id list is applied. With pSoloAttivi the query
 		' falls back to active buildings only; the years filter below works the same way.
-		If WhereAnagrCondomini <> "-1" Then
+		If WhereAnagrCondomini <> "-1" AndAlso WhereAnagrCondomini <> "" Then
 			SelectAnagrRuoliPersone &= " And (Esercizi.id_condominio In (" & WhereAnagrCondomini & "))"
 		Else
-			If pSoloAttivi Then
+			If pSoloAttivi AndAlso WhereAnagrCondomini = "-1" Then
 				SelectAnagrRuoliPersone &= " And (condomini.Attivo = 'S')"
 			End If
 		End If
