@@ -622,10 +622,12 @@ Partial Public Module FunzioniEStampeBralaTix
     Public Sub TXT_EliminaSeparatoriInutili(ByRef pTesto As String, pSeparatore As String)
         Dim lPos As Integer
 
-        Do
-            pTesto = pTesto.Replace("||", "")
-            lPos = pTesto.IndexOf("||")
-        Loop While lPos <> -1
+        If pSeparatore <> "" Then
+            Do
+                pTesto = pTesto.Replace(pSeparatore & pSeparatore, pSeparatore)
+                lPos = pTesto.IndexOf(pSeparatore & pSeparatore)
+            Loop While lPos <> -1
+        End If
 
         If pTesto = pSeparatore Then pTesto = ""
     End Sub
