@@ -241,12 +241,12 @@ Partial Public Module FunzioniEStampeBralaTix
     Public Function DATA_IsPrimavera(pData As Date) As Boolean
         If IsDate(pData) Then
             ' The literal is converted to Date under the current culture, so it is read as
-            ' day/month/year. The bounds are midnight, so a value with a time of day on the last
-            ' day of the season falls outside it.
+            ' day/month/year. The upper bound is compared on the date part only, so a value with a
+            ' time of day on the last day of the season still falls inside it.
             Dim vPrimoGiorno As Date = "20/03/" & pData.Year
             Dim vUltimoGiorno As Date = "20/06/" & pData.Year
 
-            If vPrimoGiorno <= pData AndAlso pData <= vUltimoGiorno Then Return True
+            If vPrimoGiorno <= pData AndAlso pData.Date <= vUltimoGiorno Then Return True
         End If
         Return False
     End Function
@@ -255,7 +255,7 @@ Partial Public Module FunzioniEStampeBralaTix
             Dim vPrimoGiorno As Date = "21/06/" & pData.Year
             Dim vUltimoGiorno As Date = "22/09/" & pData.Year
 
-            If vPrimoGiorno <= pData AndAlso pData <= vUltimoGiorno Then Return True
+            If vPrimoGiorno <= pData AndAlso pData.Date <= vUltimoGiorno Then Return True
         End If
         Return False
     End Function
@@ -264,7 +264,7 @@ Partial Public Module FunzioniEStampeBralaTix
             Dim vPrimoGiorno As Date = "23/09/" & pData.Year
             Dim vUltimoGiorno As Date = "20/12/" & pData.Year
 
-            If vPrimoGiorno <= pData AndAlso pData <= vUltimoGiorno Then Return True
+            If vPrimoGiorno <= pData AndAlso pData.Date <= vUltimoGiorno Then Return True
         End If
         Return False
     End Function
@@ -280,7 +280,7 @@ Partial Public Module FunzioniEStampeBralaTix
             Dim vPrimoGiorno As Date = "21/12/" & vAnnoInizio
             Dim vUltimoGiorno As Date = "19/03/" & vAnnoInizio + 1
 
-            If vPrimoGiorno <= pData AndAlso pData <= vUltimoGiorno Then Return True
+            If vPrimoGiorno <= pData AndAlso pData.Date <= vUltimoGiorno Then Return True
         End If
         Return False
     End Function
@@ -438,8 +438,8 @@ Partial Public Module FunzioniEStampeBralaTix
         Dim vCollezione As New List(Of String())
         Dim vEncoding As Encoding = pEncoding
 
-        ' With no encoding given, the file is read as UTF-7.
-        If vEncoding Is Nothing Then vEncoding = New UTF7Encoding()
+        ' With no encoding given, the file is read with the system's default ANSI code page.
+        If vEncoding Is Nothing Then vEncoding = Encoding.Default
 
         ' Any other failure, e.g. a missing file, is swallowed, and the rows read so far are
         ' returned, possibly none.
