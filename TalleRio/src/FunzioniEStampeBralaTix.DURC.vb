@@ -161,6 +161,7 @@ Partial Public Module FunzioniEStampeBralaTix
           Dim frm As frmMessaggio = New frmMessaggio
           Call frm.Carica(eTipoFrmMessaggio.Lista, Errori, "Condomini", "Modifica rappresentante fiscale attuale", "Risultato operazione", "Dettagli")
         Else
+          ris = SqlRisultato.srOk
           MSMsgBox("Operazione completata con successo", , vbInformation)
         End If
       End If
@@ -197,6 +198,7 @@ Partial Public Module FunzioniEStampeBralaTix
           Dim frm As frmMessaggio = New frmMessaggio
           Call frm.Carica(eTipoFrmMessaggio.Lista, Errori, "Amministratore", "Modifica amministratore", "Risultato operazione", "Dettagli")
         Else
+          ris = SqlRisultato.srOk
           MSMsgBox("Operazione completata con successo", , vbInformation)
         End If
       End If
