@@ -141,6 +141,7 @@ Partial Public Module FunzioniEStampeBralaTix
                 frmProgressoOperazione.Aggiorna(0, "Importazione dati", "Lettura dati....")
 
                 myFile = New StreamReader(NomeFileFonte, Encoding)
+                Try
                 line = myFile.ReadLine()
                 Dim pStatementIndex As Integer = 0
                 Dim pDaAccorpare As Boolean
@@ -218,7 +219,7 @@ Partial Public Module FunzioniEStampeBralaTix
                                         statement.Clear()
 
                                         If pStatement.EndsWith(";;") Then
-                                            pStatement = pStatement.Substring(0, pStatement.Length - 3)
+                                            pStatement = pStatement.Substring(0, pStatement.Length - 2)
                                         End If
 
                                         statement.Stmt = pStatement
@@ -240,7 +241,9 @@ Partial Public Module FunzioniEStampeBralaTix
                         line = myFile.ReadLine()
                     End If
                 Loop
-                myFile.Close()
+                Finally
+                    myFile.Close()
+                End Try
                 frmProgressoOperazione.Termina()
                 'GESTIONE COLLEGAMENTI
                 If pDaPassaggioConsegne Then
@@ -407,10 +410,10 @@ Partial Public Module FunzioniEStampeBralaTix
                                                     pCampiDaAggiornare = "Update " & pObjectDaAnalizzare.NomeTabella & " set id = " & pNuovoId
                                                     pCampiDaAggiornare = pCampiDaAggiornare & " Where id = " & pObjectFiglio.Id_Oggetto
 
-                                                    MainDB.EseguiSql(pCampiDaAggiornare, "", True, True, False, Nothing, Nothing, True, "")
+                                                    If MainDB.EseguiSql(pCampiDaAggiornare, "", True, True, False, Nothing, Nothing, True, "") <> MITDataError.miteOK Then ElementoTrovato = True
 
                                                     pCampiDaAggiornare = "Update " & pObjectDaAnalizzare.NomeSequence & " set currval = " & pNuovoId & " where id = 0"
-                                                    MainDB.EseguiSql(pCampiDaAggiornare, "", True, True, False, Nothing, Nothing, True, "")
+                                                    If MainDB.EseguiSql(pCampiDaAggiornare, "", True, True, False, Nothing, Nothing, True, "") <> MITDataError.miteOK Then ElementoTrovato = True
                                                     pListaRecords = MainDB.PassaggioConsegne.Importa.CampiModificati.TrovaCampi(0, "", Math.Abs(pObjectFiglio.Id_Oggetto), pObjectDaAnalizzare.NomeTabella)
                                                     For Each pCampo In pListaRecords
                                                         pCampo.NuovoIdElemento = pNuovoId
@@ -447,7 +450,7 @@ Partial Public Module FunzioniEStampeBralaTix
                                                         pCampiDaAggiornare = pCampiDaAggiornare & -pCampo.IdElemento
                                                     End If
 
-                                                    MainDB.EseguiSql(pCampiDaAggiornare, "", True, True, False, Nothing, Nothing, True, "")
+                                                    If MainDB.EseguiSql(pCampiDaAggiornare, "", True, True, False, Nothing, Nothing, True, "") <> MITDataError.miteOK Then ElementoTrovato = True
                                                     pListaCampiAggiornati.Add(pCampo)
                                                 Next
                                                 For Each pCampo In pListaCampiAggiornati
