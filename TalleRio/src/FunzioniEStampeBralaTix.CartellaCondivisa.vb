@@ -504,6 +504,7 @@ Partial Public Module FunzioniEStampeBralaTix
             End If
         End If
 
+        Return True
     End Function
 
 #End Region
