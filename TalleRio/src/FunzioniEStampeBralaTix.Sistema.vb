@@ -279,7 +279,7 @@ Partial Public Module FunzioniEStampeBralaTix
       End If
       ' When a log list is given, the message goes there instead of a message box.
       If Not pLog Is Nothing Then
-         Dim iMsg As New CMessaggio(Launcher_GetIconaDaEsito(pEsito), iTesto, pGruppoLog)
+         Dim iMsg As New CMessaggio(If(pEsito Is Nothing, My.Resources.Lvw_Errore16, Launcher_GetIconaDaEsito(pEsito)), iTesto, pGruppoLog)
          pLog.Add(iMsg)
       Else
          MSMsgBox(iTesto, , iTipoMsg, pTitolo)
@@ -294,7 +294,7 @@ Partial Public Module FunzioniEStampeBralaTix
       ' Sub-outcomes are always walked, even when this outcome is OK and is skipped. pIgnoraOK is
       ' passed down unchanged.
       If pIgnoraOK = False OrElse Not pEsito.IsOk Then
-         iMsg = Launcher_EsitoToCMessaggio(pEsito, pGruppoLog)
+         iMsg = Launcher_EsitoToCMessaggio(pEsito, pGruppoLog, pIgnoraOK)
          LOG_AggiungiMessaggio(pLog, iMsg)
       End If
       For Each iEsito As CEsitoOperazione In pEsito.listaSottoEsiti
