@@ -92,8 +92,8 @@ Partial Public Module FunzioniEStampeBralaTix
 
         ' Example: entrate 1200 and uscite 1500 give mAvanzo = -300.
         mAvanzo = (pPatrimoniale.TotaleEntrateCE() - pPatrimoniale.TotaleUsciteCE)
-        CR_AggiornaParametro(pReport, "p_Avanzo", IIf(mAvanzo <= 0, mAvanzo, 0), pSubReport)
-        CR_AggiornaParametro(pReport, "p_Disavanzo", IIf(mAvanzo > 0, mAvanzo, 0), pSubReport)
+        CR_AggiornaParametro(pReport, "p_Avanzo", IIf(mAvanzo > 0, mAvanzo, 0), pSubReport)
+        CR_AggiornaParametro(pReport, "p_Disavanzo", IIf(mAvanzo <= 0, mAvanzo, 0), pSubReport)
 
 
         ' No additional financial years means a single-year report. Detail text then comes from
