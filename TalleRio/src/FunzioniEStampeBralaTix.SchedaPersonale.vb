@@ -168,7 +168,7 @@ Partial Public Module FunzioniEStampeBralaTix
                                 ' Aggiunge gli interni
                                 If lBarCode IsNot Nothing Then
                                     If pIncludiDettagliUI Then
-                                        lBarCode.Causale = Txt_ConcatenaStringa(lBarCode.Causale, lBarCode.GetRiferimentiUI(False), "<UI>")
+                                        lBarCode.Causale = Txt_ConcatenaStringa(lBarCode.Causale, lBarCode.GetRiferimentiUI(False), pSeparatoreDettagliInterno)
                                     End If
                                 End If
                             Next
