@@ -77,9 +77,9 @@ Partial Public Module FunzioniEStampeBralaTix
                 If pEscludiIVA Then
                     oFattura = pRipartizione.LinkRegistrazioneContabileDettaglio.LinkRegistrazioneContabile.GetFattura(False)
                     If AssignedAndSet(oFattura) Then
-                        ' The VAT share is subtracted as a percentage of the recorded amount.
-                        ' For example, 122 at 22 gives 122 - 26.84 = 95.16.
-                        oImporto = oImporto - oImporto * oFattura.PercentualeIVA / 100
+                        ' The VAT share is removed by dividing the recorded amount by one plus the rate.
+                        ' For example, 122 at 22 gives 122 / 1.22 = 100.
+                        oImporto = oImporto / (1 + oFattura.PercentualeIVA / 100)
                     End If
                 End If
                 oCRItem.Importo1 = oImporto
