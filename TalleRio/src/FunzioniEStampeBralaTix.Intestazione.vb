@@ -199,7 +199,7 @@ Partial Public Module FunzioniEStampeBralaTix
                 oItem.Testo3 &= " - " & oInd.StringaIndirizzo(False, False, False)
                 oItem.Testo4 = CR_StringaRecapitiAmministratorePerIntestazione(pAmministratore, pCondominio)
                 'Note amministratore
-                sNote = pCondominio.LinkAnagraficaStudio.NoteIntestazione
+                sNote = pAmministratore.LinkLicenza.NoteIntestazione
             Else
                 'Studio
                 oInd = pCondominio.LinkAnagraficaStudio.Indirizzi(0)
@@ -560,7 +560,7 @@ Partial Public Module FunzioniEStampeBralaTix
             End If
             sDescr = ""
             If Not pRaggruppa Then
-                pVersamento.Descrizione = ""
+                sDescr = ""
             End If
             ' Testo4 is always empty in this overload.
             oDettaglio.Testo4 = sDescr
