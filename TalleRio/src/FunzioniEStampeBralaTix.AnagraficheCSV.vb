@@ -467,7 +467,7 @@ Partial  Public Module FunzioniEStampeBralaTix
                 lp.Show()
                 lp.Aggiorna(0, "Importazione dati", "Creazione quote...")
             End If
-            For i = 0 To max - 1
+            For i = 0 To max
                 testo = righeFile(i)
                 ' Rows are split on carriage return only, so the line feed of a CRLF pair stays at
                 ' the start of the next piece and is removed here. Tabs are dropped too.
@@ -496,6 +496,7 @@ Partial  Public Module FunzioniEStampeBralaTix
                         anagrafica = MainDB.CaricaOggettoDaCampoTesto(GetType(CAnagrafica), "Ragione_Sociale", Trim(righe(0) & " " & righe(2)), False, True, False)
                         If anagrafica Is Nothing Then
                             anagrafica = New CAnagrafica
+                            indirizzoResidenza = Nothing
                             anagrAttiva = False
                             anagrInCompilazione = True
                             anagrafica.RagioneSociale = Trim(righe(0) & " " & righe(2))
@@ -512,6 +513,7 @@ Partial  Public Module FunzioniEStampeBralaTix
                                 indirizzoResidenza = anagrafica.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza)
                                 indirizzoResidenza.Indirizzo = righe(0).Trim
                             ElseIf IsNumeric(righe(0).Trim) Then
+                                If indirizzoResidenza Is Nothing Then indirizzoResidenza = anagrafica.GetIndirizzoPerTipo(eTipoIndirizzo.eTI_Residenza)
                                 indirizzoResidenza.CAP = righe(0).Trim
                                 indirizzoResidenza.Comune = righe(1).Trim
                                 indirizzoResidenza.Provincia = righe(2).Trim
