@@ -292,7 +292,7 @@ Partial Public Module FunzioniEStampeBralaTix
     ' detail. Dettagli(0) relies on at least one detail having been added.
     If lImporto <> pImportoIncassato Then
       Dim lPrimoDettaglio As CRegistrazioneContabile_Dettaglio = lIncasso.Dettagli(0)
-      lPrimoDettaglio.Importo = lPrimoDettaglio.Importo + Math.Abs(lImporto - pImportoIncassato)
+      lPrimoDettaglio.Importo = lPrimoDettaglio.Importo + (pImportoIncassato - lImporto)
     End If
 
     Return lIncasso
@@ -365,7 +365,7 @@ Partial Public Module FunzioniEStampeBralaTix
     ' The rounding difference is moved onto the first detail, as in CreaIncassoDaRate_eliminare.
     If lImporto <> pImportoIncassato Then
       Dim lPrimoDettaglio As CRegistrazioneContabile_Dettaglio = lIncasso.Dettagli(0)
-      lPrimoDettaglio.Importo = lPrimoDettaglio.Importo + Math.Abs(lImporto - pImportoIncassato)
+      lPrimoDettaglio.Importo = lPrimoDettaglio.Importo + (pImportoIncassato - lImporto)
     End If
 
     Return lIncasso
@@ -415,10 +415,10 @@ Partial Public Module FunzioniEStampeBralaTix
     Next
 
     lImporto = lIncasso.Dettagli.Validi(True).SommaDiCampo("Importo", False)
-    ' Here the sum of the details is checked against the amount due, not the amount collected.
-    If lImporto <> pImportoDaIncassare Then
+    ' Here the sum of the details is checked against the amount collected.
+    If lImporto <> pImportoIncassato Then
       lDettaglio = lIncasso.Dettagli(0)
-      lDettaglio.Importo = lDettaglio.Importo + Math.Abs(lImporto - pImportoDaIncassare)
+      lDettaglio.Importo = lDettaglio.Importo + (pImportoIncassato - lImporto)
     End If
 
     Return lIncasso
@@ -465,10 +465,10 @@ Partial Public Module FunzioniEStampeBralaTix
     Next
 
     lImporto = lIncasso.Dettagli.Validi(True).SommaDiCampo("Importo", False)
-    ' The sum is checked against the amount due, not the amount collected.
-    If lImporto <> pImportoDaIncassare Then
+    ' The sum is checked against the amount collected.
+    If lImporto <> pImportoIncassato Then
       lDettaglio = lIncasso.Dettagli(0)
-      lDettaglio.Importo = lDettaglio.Importo + Math.Abs(lImporto - pImportoDaIncassare)
+      lDettaglio.Importo = lDettaglio.Importo + (pImportoIncassato - lImporto)
     End If
 
     Return lIncasso
@@ -598,7 +598,7 @@ Partial Public Module FunzioniEStampeBralaTix
     lSql &= " Group by master_guid having count(master_guid) > 1)"
     Dim lColl As New CPerCollection(GetType(CIdOggetto), Nothing, Nothing)
     lColl.CaricaDaQuery(lSql, False, MainDB(), GetType(CIdOggetto), "", True)
-    lColl.ListaCondizioni.AggiungiFiltro("", "id", " in ", "(" & lSql & ")", "", True, " AND ", "", "", Nothing, Nothing)
+    lColl.ListaCondizioni.AggiungiFiltro("", "id", " in ", "(select id from " & lOggetto.NomeTabella & " where master_guid in (select master_guid from " & lOggetto.NomeTabella & " group by master_guid having count(master_guid) > 1))", "", True, " AND ", "", "", Nothing, Nothing)
     ' Sorting on descrizione, which holds master_guid, puts the rows of each duplicate set next to
     ' each other.
     lColl.ListaOrdinamenti.Add("descrizione")
