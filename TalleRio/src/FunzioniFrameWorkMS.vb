@@ -850,7 +850,7 @@ Module FunzioniFrameWorkMS
                         End If
 
                     Case "UI"
-                        If pProprietà = "SeparatoreSubalterno" Then
+                        If pProprietà = "SeparatoreSubalterno" OrElse pProprietà = "SeparatoreInternoSubalterno" Then
                             vParametroProgramma.ValoreStringa = "-"
                         End If
 
