@@ -151,6 +151,7 @@ Public Class CGestoreServizi_VerificaDatiCatastali
         End If
         Me.VerificaInCorso = True
 
+        Try
         wLogin = MainGestoreGeCoWebScaping.InizializzaLogin(pAmministratore, Me)
         If MainGestoreGeCoWebScaping.IsLoginValida(wLogin, wMessaggi, "Verifica servizio", , True) Then
 
@@ -356,9 +357,14 @@ Public Class CGestoreServizi_VerificaDatiCatastali
                     wMessaggi.Add(wMessaggio)
                     wMessaggio = New CMessaggio(My.Resources.Lvw_Errore16, ex.Message, wVaTestoSingolaRisposta, , False)
                     wMessaggi.Add(wMessaggio)
+                    If Me.mProgresso IsNot Nothing Then Me.mProgresso.Termina()
                 End Try
             End If
         End If
+        Catch exGen As Exception
+            wMessaggio = New CMessaggio(My.Resources.Lvw_Errore16, exGen.Message, wVaTestoSingolaRisposta, , False)
+            wMessaggi.Add(wMessaggio)
+        End Try
 
         ' Cleared both when the login check fails and when the check ends, so a new check can be
         ' started.
