@@ -110,7 +110,7 @@ Public Class CGestoreServizi_Fiscale_CIR
     Dim vFrmOS_Fiscali_ModuloOrdine As New frmOS_Fiscali_ModuloOrdine
     If FunzioniEStampeBralaTix.MainController.IsDebugging Then Stop
     vFrmOS_Fiscali_ModuloOrdine.Mostra(vOO, vrptGestoreServizi_ModuloOrdineFiscali_CIR, _
-                                           Me, pAzione, 2021)
+                                           Me, pAzione, Me.GetAnnoFiscaleDaAttivare())
   End Sub
 
   Public Property TipoInterventoRichiestaAttivazione() As CCatalogo
