@@ -364,22 +364,21 @@ Partial Public Module mMSPatch
   End Function
 
   ''' <summary>
-  ''' Moves the two local Arxivar settings into LinkImpostazioniLocali. Each old parameter is
-  ''' deleted right after its value is copied, before LinkImpostazioniLocali is persisted below.
+  ''' Moves the two local Arxivar settings into LinkImpostazioniLocali. The old parameters are
+  ''' deleted only after LinkImpostazioniLocali has been persisted below.
   ''' </summary>
   Public Function Patch_ArxivarUpgradeImpostazioniLocali(ByRef vSender As Object, ByVal vCheckList As System.Windows.Forms.CheckedListBox) As Boolean
     Dim vParametro As CParametroSistema
+    Dim vParametroCartella As CParametroSistema
 
     vParametro = MainInstaller().GetParametroLocale("Arxivar", "FileExe", False)
     If AssignedAndSet(vParametro) Then
       MainArxivar.LinkImpostazioniLocali.ExeArxivarLocale = vParametro.ValorePath
-      vParametro.Elimina(True, True, Nothing)
     End If
 
-    vParametro = MainInstaller().GetParametroLocale("Arxivar", "CartellaEsporta", False)
-    If AssignedAndSet(vParametro) Then
-      MainArxivar.LinkImpostazioniLocali.CartellaEsportaArxivarLocale = vParametro.ValorePath
-      vParametro.Elimina(True, True, Nothing)
+    vParametroCartella = MainInstaller().GetParametroLocale("Arxivar", "CartellaEsporta", False)
+    If AssignedAndSet(vParametroCartella) Then
+      MainArxivar.LinkImpostazioniLocali.CartellaEsportaArxivarLocale = vParametroCartella.ValorePath
     End If
 
     ' Persisti runs only when a value was actually copied. If neither parameter exists, nothing is
@@ -389,6 +388,9 @@ Partial Public Module mMSPatch
       If MainController.IsDebugging Then Stop
       Return False
     End If
+
+    If AssignedAndSet(vParametro) Then vParametro.Elimina(True, True, Nothing)
+    If AssignedAndSet(vParametroCartella) Then vParametroCartella.Elimina(True, True, Nothing)
 
     Return True
   End Function
