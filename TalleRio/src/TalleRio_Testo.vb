@@ -1175,9 +1175,10 @@ Public Class CUnitàImmobiliare
             vDataFine = vEsercizioCorrente.DataFine
         End If
         'Controllo che se ci siano dei proprietari
-        If vRuolo.Valore = "PR" And vQuote.Count = 0 Then
-            ' This branch is entered only when vQuote is empty. The loop therefore finds nothing,
-            ' and the unit is always reported as having no owner.
+        If vRuolo.Valore = "PR" And (vQuote.Count = 0 Or Not TypeOf vSender Is CEsercizio) Then
+            ' The unit is reported as having no owner when no PR quote is open, including when
+            ' vQuote is empty. The quotes of an exercise all carry an end date, so with an
+            ' exercise only an empty vQuote is reported.
             Dim vPresentePF As Boolean = False
             For Each vEl In vQuote
                 vPresentePF = (vEl.getCampo("Data_Fine").AsDateTime.ToOADate = 0)
@@ -1379,6 +1380,8 @@ Public Class CUnitàImmobiliare
             If Not AssignedAndSet(LinkTipoCatastale) Then
                 LinkTipoCatastale = CType(MainDB.TrovaCollezioneGlobale("TipologiaImmobileCatastale").TrovaIlPrimoDalValoreDelCampo("Valore", "F"), CCatalogo)
             End If
+        Else
+            Return False
         End If
         Return True
     End Function
@@ -1469,8 +1472,9 @@ Public Class CUnitàImmobiliare
 
 
         ' Positions in Indici are read as positions in ImportiRipartiti, so both lists have to
-        ' grow together. An empty key is never stored, so it never matches an existing row.
-        vIndice = pRipartizioni.Indici.IndexOf(vStringaIndice)
+        ' grow together. An empty key is never looked up, so it never matches an existing row.
+        vIndice = -1
+        If vStringaIndice <> "" Then vIndice = pRipartizioni.Indici.IndexOf(vStringaIndice)
         If vIndice > -1 Then
             vRipartizione = DirectCast(pRipartizioni.ImportiRipartiti(vIndice), CRipartizione)
         End If
@@ -1654,7 +1658,7 @@ Public Class CUnitàImmobiliare
                     vRipartizione.PosizioneUI = vStringaPosizioneUI
                 End If
 
-                If vStringaIndice <> "" Then pRipartizioni.Indici.Add(vStringaIndice)
+                pRipartizioni.Indici.Add(vStringaIndice)
             Else
                 ' For an existing row, money and thousandths are added, while description and
                 ' links stay as first set.
