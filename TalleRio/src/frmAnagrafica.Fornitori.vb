@@ -131,8 +131,8 @@ Partial Public Class frmAnagrafica
         Dim vlcFornitori As CPerCollection, vlcScelte As CPerCollection
         If vlcGestoreServizi.PuòUsareServizioSuQuestaPostazione(True, "DURC", True, False, vlcCondominio, True, "SERVIZIO RICHIESTA DURC") Then
             ' The supplier's tax code is checked before any condominium is picked. On failure the
-            ' message goes into the shared log only if an equal one is not already there, and the
-            ' routine stops.
+            ' message goes into the shared log only if an equal one is not already there, it is
+            ' shown to the user, and the routine stops.
             If Not ValidazioneCodiceFiscale(mAnagraficaCorrente.GetCF_IVA_PerFiscali(), True, vlResult) Then
                 vlResult = Txt_ConcatenaStringa(mAnagraficaCorrente.RagioneSociale & " - C.F. " & mAnagraficaCorrente.GetCF_IVA_PerFiscali(), vlResult, ": ")
                 vlImmagine = My.Resources.Lvw_Errore16
@@ -141,6 +141,7 @@ Partial Public Class frmAnagrafica
 
                     MainGestoreServizi.LOG.Add(vlMsg)
                 End If
+                MSMsgBox(vlResult, , MsgBoxStyle.Exclamation)
                 Exit Sub
             End If
 
