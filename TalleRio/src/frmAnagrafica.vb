@@ -544,6 +544,10 @@ Partial Public Class frmAnagrafica
 
         mMsg = ""
         mMsgRitorno = CF_Calcola(mCognome, mNome, mDataNascita, mSesso, mCatastale, mMsg)
+        If mMsgRitorno = "" Then
+            mMsg = Txt_ConcatenaStringa("Impossibile calcolare il codice fiscale", mMsg, vbCrLf, False)
+            MSMsgBox(mMsg, Nothing, MsgBoxStyle.Exclamation, Nothing)
+        End If
 
         Return mMsgRitorno
     End Function
