@@ -330,7 +330,7 @@ Public Class frmCRPrint_Esporta
             If lDir <> "" Then
                 mUltimaCartellaAllegato = My.Computer.FileSystem.GetParentPath(lDir)
                 mUltimoTitoloEsportazione = llUltimiDati.Descrizione
-                llUltimiDati.LinkCartellaWeb = FunzioniEStampeBralaTix.MainGecoonline.GetCartellaWeb(eGecoonline_TipoCartella.Notizia, eGecoonline_CartelleDefault.NonDefinita)
+                If Not FunzioniFrameWorkMS.AssignedAndSet(llUltimiDati.LinkCartellaWeb) Then llUltimiDati.LinkCartellaWeb = FunzioniEStampeBralaTix.MainGecoonline.GetCartellaWeb(eGecoonline_TipoCartella.Notizia, eGecoonline_CartelleDefault.NonDefinita)
 
                 For Each lSt In mOpzioniStampe
 
@@ -588,9 +588,9 @@ Public Class frmCRPrint_Esporta
                     ' The "also export the single file" option is passed through for every file.
                     lErrore = Not lP.ElaboraFile(lDir2, "", Me.chkEsportaPersonaliEUnico.Checked, "", False)
                     FunzioniEStampeBralaTix.LOG_CopiaInAltroLog(lP.Log, lmsgs, True, False)
-                    If Not lErrore Then
+                    If lErrore Then
                         lMsg = New CMessaggio(My.Resources.Lvw_Errore16, "Errore elaborazione file " & lDir2, "Errori", "", False)
-                        lP.Log.Add(lMsg)
+                        lmsgs.Add(lMsg)
                     End If
                 Next
             Next
@@ -1217,6 +1217,7 @@ ErroreDiritti:
                 ' out of that file.
                 lSt.Report.ExportToDisk(lExpFormat, lDir)
             Catch ex As Exception
+                lForm.Close()
                 FunzioniGlobali.MSMsgBox(ex.Message, Nothing, MsgBoxStyle.Exclamation, Nothing)
                 llErrore = True
             End Try
