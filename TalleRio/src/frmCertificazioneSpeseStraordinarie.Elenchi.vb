@@ -230,7 +230,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 
 		mCondominio = (mCertificazione.GetCondominio)
 
-		If Assigned(mCondominio) Then
+		If AssignedAndSet(mCondominio) Then
 			lblCondominio.Text = mCondominio.Nome
 		Else
 			lblCondominio.Text = "Nessun condominio selezionato..."
