@@ -146,7 +146,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
                             ' (ignoring case) and the unit code all agree.
                             If (ceSTD.LinkCertificazioneUI.LinkIntervento.LinkTipo.Valore = ceComuDett.LinkComunicazione.LinkTipoIntervento.Valore _
                                 AndAlso ceSTD.Soggetto_CodiceFiscale.ToLower = ceComuDett.Soggetto_CF.ToLower _
-                                AndAlso ceSTD.LinkCertificazioneUI.Codice = ceComuDett.UI_Identificativo.ToLower) Then
+                                AndAlso ceSTD.LinkCertificazioneUI.Codice.ToLower = ceComuDett.UI_Identificativo.ToLower) Then
                                 ceRic = AggiungiOpzioni_SalvaOpzione(lstError, ceSTD, ceANA, ceComuDett.Fornitore_DataCessione, ceComuDett.Soggetto_ImportoOpzione, ceComuDett.LinkTipoCessione, ceComuDett.LinkTipoCessionario)
                                 If (ceRic IsNot Nothing) Then
                                     ceCompletato = True
@@ -208,11 +208,9 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
 
                 End If
             Else
-                ' The message appears only when there are no CIR details at all. If details exist
-                ' but none are unlinked for this supplier, nothing is shown.
-                If (ceCIC.Dettagli.Count = 0) Then
-                    MSMsgBox("Non sono presenti modelli CIR con dettagli da poter recuperare, tutti i dettagli sono già collegati al soggetto/unità corretti", , MsgBoxStyle.Information)
-                End If
+                ' The message appears whenever no unlinked detail exists for this supplier,
+                ' whether or not there are CIR details at all.
+                MSMsgBox("Non sono presenti modelli CIR con dettagli da poter recuperare, tutti i dettagli sono già collegati al soggetto/unità corretti", , MsgBoxStyle.Information)
             End If
 
 
