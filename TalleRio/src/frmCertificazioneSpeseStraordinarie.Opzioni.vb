@@ -176,9 +176,11 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
                                 lTotale = lTotale + lCertRate.ImportoAssegnato
                                 lTotaleRate = lTotaleRate + lCertRate.ImportoRipartizione
                             Next
-                            For Each lCertRate In lTelematicaUI.Dettagli
-                                lCertRate.ImportoAssegnato = FormattaValuta(lTotaleRate * lCertRate.ImportoAssegnato / lTotale, False)
-                            Next
+                            If lTotale <> 0 Then
+                                For Each lCertRate In lTelematicaUI.Dettagli
+                                    lCertRate.ImportoAssegnato = FormattaValuta(lTotaleRate * lCertRate.ImportoAssegnato / lTotale, False)
+                                Next
+                            End If
                         Next
                     Next
                 Next
