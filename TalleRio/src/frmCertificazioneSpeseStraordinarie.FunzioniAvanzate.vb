@@ -386,7 +386,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
                                 ' Each recipient is saved one at a time. On failure the loop
                                 ' stops, and recipients saved earlier keep their raised amounts.
                                 If r1X.LinkCLPDettaglioPersonale.State <> PerState.psNoModificato AndAlso r1X.LinkCLPDettaglioPersonale.Persisti(True, True, False) Then
-                                    msgX = New CMessaggio(My.Resources.Resources.Lvw_Errore16, "Errore memorizzazione dati", riferimentoIterX,,)
+                                    msgX = New CMessaggio(My.Resources.Resources.Lvw_Errore16, "Errore memorizzazione dati", riferimentoX,,)
                                     LOG_AggiungiMessaggio(msg, msgX)
                                     errore = True
                                     Exit For
@@ -399,7 +399,7 @@ Partial Public Class frmCertificazioneSpeseStraordinarie
                             r1.LinkCLPDettaglioPersonale.ImportoAssegnato = 0.1D
                             r1.ImportoAssegnato = 0
                             If r1.LinkCLPDettaglioPersonale.State <> PerState.psNoModificato AndAlso r1.LinkCLPDettaglioPersonale.Persisti(True, True, False) Then
-                                msgX = New CMessaggio(My.Resources.Resources.Lvw_Errore16, "Errore memorizzazione dati", riferimentoIterX,,)
+                                msgX = New CMessaggio(My.Resources.Resources.Lvw_Errore16, "Errore memorizzazione dati", riferimentoGlobX,,)
                                 LOG_AggiungiMessaggio(msg, msgX)
                                 errore = True
                                 Exit For
