@@ -292,7 +292,7 @@ Public Class frmFattura
                         If sotto.State <> PerState.psNoModificato Then
                             If det.LinkSottocapitolo.Persisti(True, True, False, Nothing, False, True, True) <> EC_SQL.NO_ERROR Then
                                 msgLst.Add(New CMessaggio(My.Resources.Lvw_Errore16, sotto.CreaDescrizioneLunga(False), "Errore aggiornamento sottocapitolo", "", False))
-                                Exit Sub
+                                Exit For
                             Else
                                 msgLst.Add(New CMessaggio(My.Resources.Lvw_Ok16, sotto.CreaDescrizioneLunga(False), "Aggiornamento sottocapitolo", "", False))
                             End If
@@ -318,7 +318,7 @@ Public Class frmFattura
 
     Private Sub cmdAnnullaFatturaStudio_Click(sender As Object, e As EventArgs) Handles cmdAnnullaFatturaStudio.Click
         If MSMsgBox("Annullo il collegamento tra questa fattura ed il corrispondente documento in ""Fatture di Studio""?" &
-                vbCrLf & vbCrLf & "N.B. Il collegamento verrà ripristinato automaticamente in caso esista una ""Fattura di Studio"" con stesso tipo, data e numero", Nothing, MsgBoxStyle.OkOnly, Nothing) Then
+                vbCrLf & vbCrLf & "N.B. Il collegamento verrà ripristinato automaticamente in caso esista una ""Fattura di Studio"" con stesso tipo, data e numero", Nothing, MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2 Or MsgBoxStyle.Question, Nothing) = MsgBoxResult.Yes Then
             mFattura.LinkFatturaStudio = Nothing
             AggiornaStatoFatturaStudio()
         End If
