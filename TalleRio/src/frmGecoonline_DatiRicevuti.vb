@@ -35,6 +35,7 @@ Public Class frmGecoonline_DatiRicevuti
                 pnlDatiRicevutiGiàApprovati.BringToFront()
         End Select
         mPannelloAttivo = pPannello
+        AggiornaStatoForm()
     End Sub
 
     ''' <summary>
@@ -377,15 +378,17 @@ Public Class frmGecoonline_DatiRicevuti
     Private Sub mnuAllegato_Mostra_Click(sender As Object, e As EventArgs) Handles mnuAllegato_Mostra.Click
 
         ' Attachment items are visible only for Download_Allegato_Generico rows (see
-        ' AggiornaStatoForm). The narrowing assignment below relies on that and on Option Strict
-        ' being Off.
+        ' AggiornaStatoForm). The assignment below yields Nothing for any other row type or when
+        ' no row is selected.
         Dim lDato As CGecoonline_DatoRicevuto_AllegatoGenerico
 
         If mPannelloAttivo = ePannello.ePnl_GiàApprovati Then
-            lDato = GetDettaglioGiàApprovato()
+            lDato = TryCast(GetDettaglioGiàApprovato(), CGecoonline_DatoRicevuto_AllegatoGenerico)
         Else
-            lDato = GetDettaglioDaApprovare()
+            lDato = TryCast(GetDettaglioDaApprovare(), CGecoonline_DatoRicevuto_AllegatoGenerico)
         End If
+
+        If lDato Is Nothing Then Exit Sub
 
         Dim lAllegato As CAllegato = lDato.LinkOggettoDaWeb
 
@@ -419,10 +422,12 @@ Public Class frmGecoonline_DatiRicevuti
         Dim lDato As CGecoonline_DatoRicevuto_AllegatoGenerico
 
         If mPannelloAttivo = ePannello.ePnl_GiàApprovati Then
-            lDato = GetDettaglioGiàApprovato()
+            lDato = TryCast(GetDettaglioGiàApprovato(), CGecoonline_DatoRicevuto_AllegatoGenerico)
         Else
-            lDato = GetDettaglioDaApprovare()
+            lDato = TryCast(GetDettaglioDaApprovare(), CGecoonline_DatoRicevuto_AllegatoGenerico)
         End If
+
+        If lDato Is Nothing Then Exit Sub
 
         Dim lAllegato As CAllegato = lDato.LinkOggettoDaWeb
 
@@ -481,6 +486,8 @@ Public Class frmGecoonline_DatiRicevuti
         Else
             lTmSchedaLavoro = GetDettaglioDaApprovare()
         End If
+
+        If lTmSchedaLavoro Is Nothing Then Exit Sub
 
         Dim lElement As CPerElement = lTmSchedaLavoro.GetOggettoDBDaVisualizzare
 
