@@ -281,7 +281,7 @@ Partial Public Class frmMain
         Dim ListaMessaggi As List(Of CMessaggio)
         Dim fileJson As String
 
-        Dim utf8 = New System.Text.ASCIIEncoding
+        Dim utf8 = New System.Text.UTF8Encoding(False)
         Dim messaggio As CMessaggio
         Dim CIR As CFiscali_Tracciato_CIR
         Dim ServizioCIR As CFiscali_Invio_CIR
