@@ -342,18 +342,24 @@ Partial Public Class frmMain
                 Else
                     'Prendi record A
                     Buffer &= Fiscali.FixTestoPerFile(ARecord)
-                    ' Row 0 is skipped as the header. The last element of the split is never read;
-                    ' it is empty when the file ends with a line feed.
+                    ' Row 0 is skipped as the header. The last element of the split is empty when
+                    ' the file ends with a line feed, and then ends the loop below.
                     Righe = Testo.Split(vbLf)
                     Dim UltimaRiga As Integer = UBound(Righe)
                     NumeroRecordB = 0
-                    For i = 1 To UltimaRiga - 1
+                    For i = 1 To UltimaRiga
                         ' Every data row must have at least 23 fields, because index 22 is read
                         ' below.
                         Pezzi = Righe(i).Split(";")
                         ' The first row with an empty first field ends the data, even if more rows
                         ' follow.
                         If Pezzi(0).Trim = "" Then Exit For
+                        If Pezzi.Length < 23 Then
+                            Msg = New CMessaggio(My.Resources.Lvw_Errore16, "Riga " & i & ": campi insufficienti (" & Pezzi.Length & ")", RaggruppaLog)
+                            LOG_AggiungiMessaggio(Messaggi, Msg)
+                            Buffer = ""
+                            Exit For
+                        End If
                         Blocco = New List(Of String)
                         Blocco.Add("B")
                         Blocco.Add(Pezzi(0))
