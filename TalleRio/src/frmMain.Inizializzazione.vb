@@ -61,6 +61,7 @@ End Sub
         Dim leftMargin As Single = ev.MarginBounds.Left
         Dim TopMargin As Single = ev.MarginBounds.Top
         Dim num As String
+        Dim mFormato As New StringFormat
 
         printFont = New Font("Arial", 10)
 
@@ -68,15 +69,17 @@ End Sub
         ' Each row sits one font line height below the previous one, starting at the top margin.
         ' With a top margin of 100 and a line height of 16, row 0 prints at 100 and row 1 at 116.
         YPos = TopMargin + (rowCount * printFont.GetHeight(ev.Graphics))
-        ev.Graphics.DrawString(num, printFont, Brushes.Black, leftMargin, YPos, New StringFormat)
+        ev.Graphics.DrawString(num, printFont, Brushes.Black, leftMargin, YPos, mFormato)
         rowCount = rowCount + 1
 
         num = "test stampa riga 2"
         YPos = TopMargin + (rowCount * printFont.GetHeight(ev.Graphics))
-        ev.Graphics.DrawString(num, printFont, Brushes.Black, leftMargin, YPos, New StringFormat)
+        ev.Graphics.DrawString(num, printFont, Brushes.Black, leftMargin, YPos, mFormato)
 
         ' Printing always stops after this single page.
         ev.HasMorePages = False
+        mFormato.Dispose()
+        printFont.Dispose()
     End Sub
 
     Private Sub cmdTest_Click(sender As System.Object, e As System.EventArgs) Handles cmdTest.Click
@@ -530,6 +533,8 @@ End Sub
                         EseguiIBackUpSeNecessario(Nothing)
 
                     Catch ex As Exception
+                        MainController.ScriviLog(pTipoLog:=TipoLog.Errore, pDescrizione:="Backup automatico in chiusura non riuscito", pErrore:=ex.Message, pDumpErrore:=ex.StackTrace)
+                        MSMsgBox("Il backup automatico non è stato eseguito: " & ex.Message,, MsgBoxStyle.Exclamation)
                         MainDB.Close()
                         MSDB.Close()
                     End Try
