@@ -290,7 +290,8 @@ Partial Public Class frmMain
 
                 ' The parse uses the system's current date/time settings. Any exception here stops
                 ' start-up with the format message.
-                formato_data_ora_corretto = CDate("2022-03-06 13:49:29")
+                formato_data_ora_corretto = CDate("13/03/2022 13:49:29")
+                If formato_data_ora_corretto.ToLongTimeString() <> "13:49:29" Then Throw New FormatException()
 
             Catch ex As Exception
 
@@ -307,7 +308,7 @@ Partial Public Class frmMain
 
         End If
 
-        Dim key As Microsoft.Win32.RegistryKey
+        Dim key As Microsoft.Win32.RegistryKey = Nothing
         ' Defaults used when the registry cannot be read: the pgpass rename is skipped, and the
         ' postgres default-password check still runs.
         Dim IgnoraCheckPGPass As Boolean = True
@@ -355,6 +356,10 @@ Partial Public Class frmMain
                 MSMsgBox("errore registro: " + ex.Message, Nothing, MsgBoxStyle.Information, Nothing)
 
                 MainController.ScriviLog(TipoLog.Errore, "Accesso registro Windows", ex.Message, "", ex)
+
+            Finally
+
+                If key IsNot Nothing Then key.Close()
 
             End Try
 
@@ -530,7 +535,7 @@ Partial Public Class frmMain
 
                     ' The form becomes visible only here, after login and the Windows version
                     ' check have passed.
-                    If MainInstaller.EsecuzioneApplicazioneAnnullata Then
+                    If MainInstaller.EsecuzioneApplicazioneAnnullata OrElse Not ControlloVersione Then
                         ControlloVersione = False
                     ElseIf Not CheckWindowVersion() Then
                         ControlloVersione = False
