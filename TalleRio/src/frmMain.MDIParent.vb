@@ -69,7 +69,6 @@ Partial Public Class frmMain
             mnuImportaPIGC.Visible = Not mnuImportaPIGC.Visible
             cmdImportaCityCloud.Visible = Not cmdImportaCityCloud.Visible
             cmdImportaCityUp.Visible = Not cmdImportaCityUp.Visible
-            mnuImportaSfera.Visible = Not mnuImportaSfera.Visible
             mnuImportaBuffetti_ElaboraSQL.Visible = Not mnuImportaBuffetti_ElaboraSQL.Visible
             mnuImportaGestionaleCondominioCloud.Visible = Not mnuImportaGestionaleCondominioCloud.Visible
             mnuCSV_ImportaFatture.Visible = Not mnuCSV_ImportaFatture.Visible
