@@ -336,6 +336,7 @@ Partial Public Class frmMultidialogo_Flusso
                                 If mRspCmb IsNot Nothing Then
                                     mA = mRspCmb.Oggetto
                                 Else
+                                    mA = Nothing
                                     Dim mMsg As New CMessaggio(My.Resources.Lvw_Warning16, mPercorso, "Fornitori non associati")
                                     mFlusso.Log.Add(mMsg)
                                 End If
