@@ -244,7 +244,7 @@ Partial Public Class frmMultidialogo_Flusso
             Dim Progr As CProgressoOperazione = Nothing
             If NumFiles > 5 Then
                 Progr = New CProgressoOperazione
-                Progr.Inizializza(True, 1, NumFiles, 1, False, Nothing, False, Nothing, ContentAlignment.MiddleCenter)
+                Progr.Inizializza(True, 1, NumFiles + 1, 1, False, Nothing, False, Nothing, ContentAlignment.MiddleCenter)
             End If
 
             PathSaveDir = dlgOpen.FileNames(0)
