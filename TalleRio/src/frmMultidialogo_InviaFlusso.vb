@@ -144,12 +144,12 @@ Public Class frmMultidialogo_InviaFlusso
                 vStato = "Invio addebitato a: "
                 If optAddebitaCondominio.Checked Then
                     If FunzioniFrameWorkMS.AssignedAndSet(mInvio.GetCondominio) Then
-                        vStato = mInvio.GetCondominio.SysDescrizioneBreve & vbNewLine
+                        vStato += mInvio.GetCondominio.SysDescrizioneBreve & vbNewLine
                     Else
-                        vStato = "*ERRORE*: nessun condominio selezionato nel flusso..." & vbNewLine
+                        vStato += "*ERRORE*: nessun condominio selezionato nel flusso..." & vbNewLine
                     End If
                 Else
-                    vStato = mInvio.LinkFlusso.LinkLicenza.GetRiferimentoUtente & vbNewLine
+                    vStato += mInvio.LinkFlusso.LinkLicenza.GetRiferimentoUtente & vbNewLine
                 End If
 
                 If mInvio.LinkFlusso.LinkLicenza.LinkFornitoreServizio Is FunzioniEStampeBralaTix.MainPostalizzazione.GetCatalogoFornitoreServizioMD Then
@@ -244,7 +244,7 @@ Public Class frmMultidialogo_InviaFlusso
         mInvio.LinkFlusso.LinkLicenza.DoRicarica()
     End Sub
 
-    Private Sub cmdAttivaCondominio_Click(sender As Object, e As EventArgs) Handles cmdAttivaCondominio.Click
+    Private Async Sub cmdAttivaCondominio_Click(sender As Object, e As EventArgs) Handles cmdAttivaCondominio.Click
         Dim mCondominio As CCondominio
         Dim mCollection As CPerCollection
 
@@ -254,7 +254,7 @@ Public Class frmMultidialogo_InviaFlusso
         mCollection = New CPerCollection(GetType(CCondominio), Me, FunzioniEStampeBralaTix.MainDB)
         mCollection.AggiungiNuovo(mCondominio, -1, Nothing, True, Nothing, True)
 
-        ChiediAttivazioneCondomini(mCollection)
+        Await ChiediAttivazioneCondomini(mCollection)
 
         AggiornaStatoCreditoResiduo()
 
