@@ -257,7 +257,7 @@ Public Class frmOS_RicevutaVersamento
                     If mDesAmministratore <> "" Then mDesAmministratore = " (" & mDesAmministratore.ToUpper & ")"
                 End If
             End If
-            mRes.Testo7 = mDesAmministratore
+            mRes.Testo7 &= mDesAmministratore
 
         End If
 
@@ -686,7 +686,7 @@ Public Class frmOS_RicevutaVersamento
         If Validazione() Then
             'come prima cosa gestisco il parametro dettagli registrazione che modifica il font
             mPar = mOpzioniStampa.TrovaParametroPerNomeProprietà("p_DimensioneCarattereTesto12", True, 12, False)
-            If chkDettagliRegistrazione.Checked Then mPar.ValoreStringa = 9
+            If chkDettagliRegistrazione.Checked Then mPar.ValoreStringa = 9 Else mPar.ValoreStringa = 12
 
             mPar = mOpzioniStampa.TrovaParametroPerNomeProprietà("p_NumeroRiferimentoSemplice", True, "", True)
             mPar.ValoreStringa = chkNumeroRiferimentoSemplice.Checked
