@@ -272,9 +272,11 @@ Public Class frmOS_RiepilogoSituazionePersonale
                 Else
                     If MainController.IsDebugging Then Stop
                 End If
+                mOpzioniStampa.ApplicaAlReport(mReport, FunzioniEStampeBralaTix.eLingua.Italiano)
+                frmCRViewer.MostraReport(mReport, mOpzioniStampa)
+            Else
+                MSMsgBox("Nessun dato da stampare...", Me, MsgBoxStyle.Exclamation, Nothing)
             End If
-            mOpzioniStampa.ApplicaAlReport(mReport, FunzioniEStampeBralaTix.eLingua.Italiano)
-            frmCRViewer.MostraReport(mReport, mOpzioniStampa)
         Else
             MSMsgBox("Nessun dato da stampare...", Me, MsgBoxStyle.Exclamation, Nothing)
         End If
