@@ -703,7 +703,7 @@ Partial Public Class frmMain
             Elenco.AggiungiNuovo(pGestore, -1, Nothing, True, Nothing, True)
         End If
 
-        Return IAF_Scarica(Elenco, False, pVerificaServizio)
+        Return IAF_Scarica(Elenco, pIgnoraLogSeNessunDocumento, pVerificaServizio)
 
     End Function
 
