@@ -82,14 +82,22 @@ Public Class frmtest
         ' ByteArrayContent has no Content-Type of its own, so it is set here to mark the body as
         ' JSON.
         data.Headers.ContentType = New MediaTypeHeaderValue("application/json")
-        Dim response As Object = client.PostAsync(Url, data)
+        Dim response As Object = Nothing
+        Try
+            response = Await client.PostAsync(CStr(Url), CType(data, HttpContent))
 
-        ' Response is declared as Object, so the cast is needed to reach Content. Reading Result
-        ' waits for the POST to complete first.
-        Dim result As String = Await CType(response.Result, HttpResponseMessage).Content.ReadAsStringAsync
-        ' With a debugger attached, execution stops here so the reply text in result can be
-        ' inspected.
-        System.Diagnostics.Debugger.Break()
+            ' Response is declared as Object, so the cast is needed to reach Content. Awaiting the
+            ' POST lets it complete first.
+            Dim result As String = Await CType(response, HttpResponseMessage).Content.ReadAsStringAsync
+            ' With a debugger attached, execution stops here so the reply text in result can be
+            ' inspected.
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+        Finally
+            If response IsNot Nothing Then CType(response, IDisposable).Dispose()
+            client.Dispose()
+        End Try
 
     End Sub
 
