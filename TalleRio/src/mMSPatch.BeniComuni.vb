@@ -323,7 +323,7 @@ Partial Public Module mMSPatch
       ' Rows are checked for duplicates by GUID and primary key
       ' (TipoControlloCloni.GUID_E_PRIMARY).
       If MainElaboratoreDati.ImportaSingoloFileXml(vFileName, TipoControlloCloni.GUID_E_PRIMARY, "") Then
-        vCheckList.SelectedValue = "Importazione dati da " & vFileName & ": OK"
+        vCheckList.Items(0) = "Importazione dati da " & vFileName & ": OK"
         vCheckList.SetItemChecked(0, True)
         Return True
       End If
