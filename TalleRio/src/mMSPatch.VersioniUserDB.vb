@@ -330,7 +330,7 @@ Partial Public Module mMSPatch
       ' CStr on an enum gives its numeric value as text, so Valore stores the number, not the
       ' member name.
       lCatRiv.Valore = CStr(eRivenditore.ComercializzaUnaPiattaforma_DraroVel)
-      If lCatRiv.State <> PerState.psNoModificato Then lCatRiv.Persisti(False, True, True, Nothing, False, True, True)
+      If lCatRiv.State <> PerState.psNoModificato AndAlso lCatRiv.Persisti(False, True, True, Nothing, False, True, True) <> SqlRisultato.srOk Then Return False
     End If
 
     Return True
