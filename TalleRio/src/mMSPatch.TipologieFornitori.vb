@@ -55,6 +55,7 @@ Partial Public Module mMSPatch
 		Dim vPrototipo As CPerElement
 		Dim vNomeTabella As String, vSql As String, vDT As DataTable
 		Dim vIndex As Integer = 0
+		Dim vErrore As Boolean = False
 		Dim vCatalogo As CPerCollection = new CPerCollection(GetType(CCatalogo), Nothing, Nothing)
 	
 	
@@ -68,7 +69,7 @@ Partial Public Module mMSPatch
 					If Not vPrototipo.VirtualDB Then
 	
 						' The Try is per table, so a failure on one table does not stop the
-						' others. Errors are not logged, and the function returns True regardless.
+						' others. Errors are logged, and the function then returns False.
 						Try
 							vIndex += 1
 							.Aggiorna(vIndex, "Aggiornamento indici", "Tabella " & vIndex)
@@ -85,12 +86,15 @@ Partial Public Module mMSPatch
 	
 	
 						Catch ex As Exception
+							MainController.ScriviLog(TipoLog.Errore, "Errore nell'aggiornamento degli indici della tabella: " & vPrototipo.NomeTabella & " - " & ex.Message, "Patch", "", Nothing)
+							vErrore = True
 						End Try
 	
 					End If
 				Next vPrototipo
 				.Termina()
 			End With
+			If vErrore Then Return False
 		End If
 	
 		Return True
