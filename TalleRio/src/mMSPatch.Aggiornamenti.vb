@@ -246,9 +246,11 @@ Partial Public Module mMSPatch
 		' The description of the D entry is rewritten on every run. It is saved only when the text
 		' actually differs.
 		lCatalogo = MainDB.TrovaCollezioneGlobale("TipoSpesaCertificazioneStraordinaria").TrovaIlPrimoDalValoreDelCampo("Valore", "D")
-		lCatalogo.Descrizione = "Intervento su involucro di edificio esistente, tranne serramenti ed infissi"
-		If lCatalogo.State <> PerState.psNoModificato Then
-			lCatalogo.Persisti(, , True)
+		If AssignedAndSet(lCatalogo) Then
+			lCatalogo.Descrizione = "Intervento su involucro di edificio esistente, tranne serramenti ed infissi"
+			If lCatalogo.State <> PerState.psNoModificato Then
+				lCatalogo.Persisti(, , True)
+			End If
 		End If
 
 		' Each new code stops the step on failure. The S correction and the D description above
