@@ -237,8 +237,8 @@ Partial Public Module mMSPatch
         Dim Lista As New CPerCollection(GetType(CCLPC_DettaglioPersonale))
 
         ' Both bounds are strict, so records dated exactly on either boundary day are not touched.
-        Lista.ListaCondizioni.AggiungiFiltro(FieldName:="data_agg", FieldValue:=MainDB.SqlDate(CDate("01/01/2019")), FieldCompareOperator:=" > ")
-        Lista.ListaCondizioni.AggiungiFiltro(FieldName:="data_agg", FieldValue:=MainDB.SqlDate(CDate("30/04/2019")), FieldCompareOperator:=" < ")
+        Lista.ListaCondizioni.AggiungiFiltro(FieldName:="data_agg", FieldValue:=MainDB.SqlDate(New Date(2019, 1, 1)), FieldCompareOperator:=" > ")
+        Lista.ListaCondizioni.AggiungiFiltro(FieldName:="data_agg", FieldValue:=MainDB.SqlDate(New Date(2019, 4, 30)), FieldCompareOperator:=" < ")
         Lista.Carica()
 
         For Each Record In Lista
@@ -415,7 +415,7 @@ Partial Public Module mMSPatch
                 dirittoIterator = diritti(index)
 
                 'calcolo il progressivo
-                progressivo = ultimoIndice - index + 1
+                progressivo = ultimoIndice - index
 
                 progresso.Aggiorna(progressivo, "Aggiornamento allegati E-Fatt", "Elemento " & progressivo & "/" & ultimoIndice)
 
