@@ -215,10 +215,11 @@ Partial Public Module mMSPatch
             Return False
         End If
         With MainFiscali_ImpostazioniGlobali
+            Dim vCriterioPrecedente = .LinkCLPCCiterioAccorpamentoInterventi
             .LinkCLPCCiterioAccorpamentoInterventi = vVoce
             If .State <> PerState.psNoModificato Then
                 If .Persisti <> RisultatoPersistenza.OK Then
-                    .LinkCLPCCiterioAccorpamentoInterventi = vVoce
+                    .LinkCLPCCiterioAccorpamentoInterventi = vCriterioPrecedente
                     Return False
                 End If
             End If
