@@ -270,13 +270,14 @@ Partial Public Module mMSPatch
 			lListaNomiFunzioni = pNomiFunzioni
 		End If
 
+		Dim lEsito As Boolean = True
 		For Each lNomeFile As String In lListaNomiFunzioni
-			' A failed import does not stop the loop or change the result; this function always
-			' returns True.
-			DB_ImportaFunzione(lNomeFile)
+			' A failed import does not stop the loop; this function returns False if any import
+			' failed.
+			If Not DB_ImportaFunzione(lNomeFile) Then lEsito = False
 		Next
 
-		Return True
+		Return lEsito
 
 	End Function
 
