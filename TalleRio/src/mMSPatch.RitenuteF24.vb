@@ -284,7 +284,10 @@ Partial Public Module mMSPatch
 						' The marker is appended to SysUtils with "|" as separator, so records
 						' changed by this patch can be told apart.
 						vRitenuta.SysUtils = Txt_ConcatenaStringa(vRitenuta.SysUtils, "FIX0001", "|", False)
-						vRis = vRitenuta.Persisti(True, True, False, Nothing, False, True, True)
+						Dim vRisPersisti As SqlRisultato = vRitenuta.Persisti(True, True, False, Nothing, False, True, True)
+						If vRisPersisti <> SqlRisultato.srOk Then
+							vRis = vRisPersisti
+						End If
 					End If
 				End If
 				vNumAggiornati += 1
