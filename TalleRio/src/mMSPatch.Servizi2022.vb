@@ -434,8 +434,8 @@ Partial Public Module mMSPatch
             ' for the lookup and the creation to agree.
             CatalogoGlobale_Crea("TipiUI", pValore, pDescrizione, True)
         Else
-            mCatalogo = pCataloghi.TrovaIlPrimoDalValoreDelCampo("Valore", pValore)
-            ' In the update branch mCatalogo comes from a second lookup by Valore and can be
+            mCatalogo = pCataloghi.TrovaIlPrimoDalValoreDelCampo("Descrizione", pDescrizione)
+            ' In the update branch mCatalogo comes from a second lookup by Descrizione and can be
             ' Nothing. In that case nothing is written.
             If mCatalogo IsNot Nothing Then
                 mCatalogo.Valore = pValore
