@@ -1,6 +1,7 @@
 Option Explicit On
 Imports System.Numerics
 Imports System.Runtime
+Imports System.Text.RegularExpressions
 Imports TalleRio.FunzioniEStampeBralaTix
 
 Partial Public Module mMSPatch
@@ -107,12 +108,12 @@ Partial Public Module mMSPatch
                     lElencoAggiornare.ListaCondizioni.AggiungiFiltro("", "SysUtils", " is not ", "null", "", False, " AND ", "", "", Nothing, Nothing)
                     lElencoAggiornare.Carica(True, TipoCaricamentoFigli.Delegato, Nothing, UserGrant.UNKNOWN, False, True)
                     For Each lTab As CPerElement In lElencoAggiornare
-                        ' SysUtils is upper-cased before matching, so "gc=" in any case is found.
-                        ' The whole string is written back upper-cased, so "gc=12;x=a" becomes
-                        ' "CUP=12;X=A".
-                        Dim lSysUtils As String = lTab.SysUtils.ToUpper
-                        If lSysUtils.Contains("GC=") Then
-                            lSysUtils = lSysUtils.Replace("GC=", "CUP=")
+                        ' The match ignores case, so "gc=" in any case is found.
+                        ' Only the key is renamed, so "gc=12;x=a" becomes
+                        ' "CUP=12;x=a".
+                        Dim lSysUtils As String = lTab.SysUtils
+                        If lSysUtils.ToUpper.Contains("GC=") Then
+                            lSysUtils = Regex.Replace(lSysUtils, "GC=", "CUP=", RegexOptions.IgnoreCase)
                             lTab.SysUtils = lSysUtils
                             If lTab.State <> PerState.psNoModificato Then lTab.Persisti(True, False, False, Nothing, False, True, True)
                         End If
