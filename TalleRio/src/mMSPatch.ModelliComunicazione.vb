@@ -167,7 +167,7 @@ Partial Public Module mMSPatch
         vRegistrazioniDettagliDaCancellare.CaricaDaQuery(vSQL, True, MainDB, GetType(CRegistrazioneContabile_Dettaglio))
 
         ' This keeps the IN list non-empty, since "IN ()" is invalid SQL. When nothing matches,
-        ' the patch returns False just as it does on an error.
+        ' there is nothing to delete and the patch returns True.
         If vRegistrazioniDettagliDaCancellare.Count > 0 Then
             vListaIdDettagliIn = vRegistrazioniDettagliDaCancellare.ListaValoriSeparati("Id")
             vSQL = "Delete from registrazionicontabilidettagli Where id IN (" & vListaIdDettagliIn & ")"
@@ -179,7 +179,7 @@ Partial Public Module mMSPatch
             End Try
 
         Else
-            vRet = False
+            vRet = True
         End If
 
         Return vRet
