@@ -289,7 +289,7 @@ Partial Public Module mMSPatch
         If AssignedAndSet(ParametroLocale) Then
             Dim Parametro As CParametroSistema = GetParametroProgramma("ModuloOnline", "IncludiSpesePersonali", True)
             Parametro.ValoreBooleano = ParametroLocale.ValoreBooleano
-            Parametro.Persisti(True, True, True)
+            If Parametro.Persisti(True, True, True) <> SqlRisultato.srOk Then Return False
 
             'Cancellazione parametro locale
             Dim sSQL As String = "Delete From Parametri Where Id = " & ParametroLocale.Id
