@@ -399,7 +399,7 @@ Partial Public Module mMSPatch
     Public Function PatchParametriMacchinaInAggiornamento(ByRef vSender As Object, ByVal vCheckList As System.Windows.Forms.CheckedListBox) As Boolean
         Dim lListaProprieta As CPerCollection
 
-        lListaProprieta = New CPerCollection(True, MainDB, Nothing)
+        lListaProprieta = New CPerCollection(True, Nothing, MainDB)
         ' Each parameter's long description is rebuilt and written alone through SelfUpdate. Any
         ' exception is logged and the patch still returns True.
         Try
