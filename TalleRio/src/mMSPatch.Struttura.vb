@@ -145,7 +145,12 @@ Partial Public Module mMSPatch
 						wNomeClasse = MainDB.LeggiDaSql(wSql)
 						' The class name is taken as the third space-separated word of the logged
 						' operation text.
-						wNomeClasse = CStr(Split(wNomeClasse, " ").GetValue(2))
+						Dim wParole() As String = Split(wNomeClasse & "", " ")
+						If wParole.Length > 2 Then
+							wNomeClasse = CStr(wParole.GetValue(2))
+						Else
+							wNomeClasse = ""
+						End If
 						If wNomeClasse <> "" Then
 							wSql = "Update registrolog set tabella = " & QuotaStringa(wNomeClasse) & " where tabella = " & QuotaStringa(wNomeTabella)
 							' A failed update is only logged. The loop continues and the method
