@@ -674,7 +674,7 @@ Public Class CGestoreFiscali
 
 	Private Function ImportaFileCFOmocodici(ByRef pPercorso As String, pValoreAttivoDaImpostare As Boolean, pValorePersonalizzatoDaImpostare As Boolean,
 											Optional pVerificaPresenzaDuplicati As Boolean = False) As List(Of CMessaggio)
-		Dim sr As StreamReader
+		Dim sr As StreamReader = Nothing
 		Dim strTemp As String
 		Dim objCFO As CFiscali_CFOmocode
 		Dim objElenco As New List(Of CFiscali_CFOmocode)
@@ -688,6 +688,7 @@ Public Class CGestoreFiscali
 			frmTemp.Mostra("Verifica elenco C.F. omocodici", My.Computer.FileSystem.GetName(pPercorso))
 		End If
 
+		Try
 		sr = New StreamReader(pPercorso)
 		strTemp = sr.ReadLine()
 		Do Until (strTemp Is Nothing)
@@ -712,11 +713,13 @@ Public Class CGestoreFiscali
 
 			strTemp = sr.ReadLine()
 		Loop
-		sr.Close()
+		Finally
+		If (sr IsNot Nothing) Then sr.Close()
 
 		If (frmTemp IsNot Nothing) Then
 			frmTemp.Close()
 		End If
+		End Try
 
 		Return lstMessaggi
 	End Function
