@@ -298,6 +298,27 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
+    ''' A supplier's flow is read byte by byte: a plus sign followed by letters in a row ("Luce+Gas") stays as written.
+    ''' </summary>
+    <Fact>
+    Public Sub UnPiuNellaDescrizioneDelFlussoDiFattureRestaComeScritto()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lEsercizio As CEsercizio = NuovoCondominio("UT3", "90012345725", 2047)
+        Dim lFornitore As CAnagrafica = NuovoFornitore("Energia Spa", "01122334475")
+        NuovaRegola(lEsercizio, "Luce e gas", "POD-IT002E5678")
+        Dim lFile As String = FileFlussoGenerico(CartellaProva(),
+            "POD-IT002E5678;Condominio UT3;90012345725;15/02/2047;LG-1;Luce+Gas scale gennaio;0,00;100,00;0,00;10,00;110,00;0,00;110,00;01/01/2047;31/01/2047;;")
+
+        Dim lFlusso As New CFlussoFatture
+        lFlusso.CodiceFornitoreFlusso = eFlussoFatture_CodiceFornitoreFlusso.SingoloFornitore
+        lFlusso.LinkFornitore = lFornitore
+        Using lRisposte As New RispostaFinestre(System.Windows.Forms.DialogResult.No)
+            lFlusso.ImportaFile(Nothing, lFile)
+        End Using
+        Assert.Equal("Luce+Gas scale gennaio", CType(Assert.Single(lFlusso.Dettagli), CFlussoFatture_Dettaglio).Descrizione)
+    End Sub
+
+    ''' <summary>
     ''' The P7M unwrap (OPENSSL_Decodifica, through the system's openssl): a signed DER file gives back the signed XML,
     ''' named after it without the .p7m; a signed file sent as base64 text is decoded first and unwrapped the same way;
     ''' a file that is no signed data is refused with the code's message and no XML.
@@ -700,6 +721,23 @@ Public Class FlussiTests
         Assert.Equal(1900, lV.Length)
         Assert.Equal("V" & "90012345691".PadRight(16) & "00000001" & "16042047" & "000000000014950" & "IT60X0542811101000000123456", lV.Substring(0, 75))
         Assert.Equal(2, lProgressivo)
+    End Sub
+
+    ''' <summary>
+    ''' The header (record A) of the revenue agency's F24 file for a supplier who is a person whose gender is not set:
+    ''' the gender is left blank and the record keeps its 1900 characters, so the file is written.
+    ''' </summary>
+    <Fact>
+    Public Sub IlRecordADelFileF24DiUnaPersonaSenzaSessoLasciaIlSessoVuoto()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lPersona As New CAnagrafica With {.GestoreDb = MainDB, .Cognome = "Rossi", .Nome = "Mario", .CodiceFiscale = "RSSMRA80A01H501U",
+                                              .DataNascita = New Date(1980, 1, 1), .LuogoNascita = "Roma", .ProvinciaNascita = "RM"}
+        Assert.Equal(SqlRisultato.srOk, lPersona.Persisti(True, False))
+        Dim lFlusso As New CFlussoF24 With {.GestoreDb = MainDB}
+        Dim lTesta As String = lFlusso.CreaTestaEntratel(eTipoF24Entratel.Intermediario, New CFileF24Entratel With {.Fornitore = lPersona}, "")
+        Assert.True(lFlusso.LOG.Count = 0, String.Join(" | ", lFlusso.LOG.Select(Function(m) m.Testo)))
+        Assert.Equal(1900, lTesta.Length)
+        Assert.Equal("04" & "RSSMRA80A01H501U" & "ROSSI".PadRight(24) & "MARIO".PadRight(20) & " " & "01011980" & "ROMA", lTesta.Substring(20, 75))
     End Sub
 
     ''' <summary>
