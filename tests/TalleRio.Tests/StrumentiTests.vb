@@ -387,6 +387,33 @@ Public Class StrumentiTests
     End Sub
 
     <Fact>
+    Public Sub PIGC_PreventivoConUnaVoceSingolaPrimaDiUnCapitoloSiImportaTutto()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        AnagraficaTests.Ruolo("PR", "Proprietario")
+        Dim lCodice As String = Unico()
+        Dim lGestore As New CImportaDati_PIGC
+        lGestore.LinkCondominio = CondominioConEdificio("PV" & lCodice)
+        lGestore.FileAnagraficheUI = FileDiProva("anagrafiche_ui.csv",
+            "Num;Scala e interno;Nominativo;Indirizzo;Recapito" & vbCrLf & "1;Scala A int. 1;VERDI " & lCodice & ";Via Roma, 1;" & vbCrLf)
+        lGestore.NomeEsercizio = "V" & lCodice
+        lGestore.DataInizioEsercizio = New Date(2026, 1, 1)
+        lGestore.DataFineEsercizio = New Date(2026, 12, 31)
+        lGestore.FileMillesimi = FileDiProva("millesimi.csv", "Num;Scala;Interno;Condomino;A / Generali" & vbCrLf & "1;A;1;VERDI;1000" & vbCrLf)
+        ' A single item with its amount, then a chapter of table A with one item and its closing row.
+        lGestore.FilePreventivo = FileDiProva("preventivo.csv",
+            "Descrizione delle spese;Totale spese;Totale gruppo;Totale tabella" & vbCrLf &
+            "Assicurazione;;;500" & vbCrLf &
+            "Pulizia (tabella A);;;" & vbCrLf &
+            "Scale;300;;" & vbCrLf &
+            ";;300;" & vbCrLf)
+
+        Dim lLog As String = ImportaDaAltroProgramma(lGestore)
+
+        Assert.DoesNotContain("non è stata trovata la riga con la chiusura", lLog)
+        Assert.Contains("Aggiornati 2 capitoli", lLog)
+    End Sub
+
+    <Fact>
     Public Sub FattureCSV_LaFatturaDelFornitoreArrivaNelCondominioUnaVoltaSola()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim lCodice As String = Unico()
