@@ -414,6 +414,35 @@ Public Class StrumentiTests
     End Sub
 
     <Fact>
+    Public Sub PIGC_LeSpeseDelSottocapitoloEDelNominativoArrivanoConIlLoroImporto()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        AnagraficaTests.Ruolo("PR", "Proprietario")
+        Dim lCodice As String = Unico()
+        Dim lGestore As New CImportaDati_PIGC
+        lGestore.LinkCondominio = CondominioConEdificio("SP" & lCodice)
+        lGestore.FileAnagraficheUI = FileDiProva("anagrafiche_ui.csv",
+            "Num;Scala e interno;Nominativo;Indirizzo;Recapito" & vbCrLf & "1;Scala A int. 1;GIALLI " & lCodice & ";Via Roma, 1;" & vbCrLf)
+        lGestore.NomeEsercizio = "S" & lCodice
+        lGestore.DataInizioEsercizio = New Date(2026, 1, 1)
+        lGestore.DataFineEsercizio = New Date(2026, 12, 31)
+        lGestore.FileMillesimi = FileDiProva("millesimi.csv", "Num;Scala;Interno;Condomino;A / Generali" & vbCrLf & "1;A;1;GIALLI;1000" & vbCrLf)
+        ' A chapter row, a sub-chapter row and one expense of 100 on it; then a person's row and one expense of 40 of that person.
+        lGestore.FileSpesePerConto = FileDiProva("spese.csv",
+            "Num;Gruppo/Conto di spesa;Prog;Descrizione;Fornitore;N. Fatt;Data doc;Data pag;Importo spesa;Importo conto;Importo gruppo" & vbCrLf &
+            "1;Pulizia;;;;;;;;;" & vbCrLf &
+            "1;Scale;;;;;;;;;" & vbCrLf &
+            ";;7;DETERSIVI " & lCodice & ";;;10/03/2026;;100;;" & vbCrLf &
+            ";UTENTE: GIALLI " & lCodice & ";8;QUOTA " & lCodice & ";;;10/03/2026;;0;;" & vbCrLf &
+            ";;9;LAMPADINE " & lCodice & ";;;10/03/2026;;40;;" & vbCrLf)
+
+        Dim lLog As String = ImportaDaAltroProgramma(lGestore)
+
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM RegistrazioniContabiliDettagli WHERE Descrizione = @p0 AND Importo = 100", "7 - DETERSIVI " & lCodice))
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM RegistrazioniContabiliDettagli WHERE Descrizione = @p0 AND Importo = 40 AND Id_Quota_Persona > 0", "9 - LAMPADINE " & lCodice))
+        Assert.DoesNotContain("Alcuni dati non sono stati importati", lLog)
+    End Sub
+
+    <Fact>
     Public Sub FattureCSV_LaFatturaDelFornitoreArrivaNelCondominioUnaVoltaSola()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim lCodice As String = Unico()
