@@ -139,7 +139,7 @@ Partial Public Module FunzioniEStampeBralaTix
       End If
 
       Dim mSaltaAnaErrata As Boolean
-      For mCount = 0 To mTotaleInstallazioni - 1
+      For mCount = 0 To mTotaleInstallazioni
         mTestoFile = mRighe(mCount)
         mTestoFile = mTestoFile.Replace(vbCrLf, "").Replace(vbLf, "").Replace(vbTab, "")
         mValori = mTestoFile.Split(New Char() {"|"c})
@@ -267,7 +267,7 @@ Partial Public Module FunzioniEStampeBralaTix
         frmP.Aggiorna(0, "Importazione dati", "Creazione quote...")
       End If
 
-      For mCount = 0 To mTotaleInstallazioni - 1
+      For mCount = 0 To mTotaleInstallazioni
         mTestoFile = mRighe(mCount)
         mTestoFile = mTestoFile.Replace(vbCrLf, "").Replace(vbLf, "").Replace(vbTab, "")
         mValori = mTestoFile.Split(New Char() {"|"c})
@@ -364,7 +364,7 @@ Partial Public Module FunzioniEStampeBralaTix
         frmP.Aggiorna(0, "Importazione dati", "Creazione quote...")
       End If
 
-      For mCount = 0 To mTotaleInstallazioni - 1
+      For mCount = 0 To mTotaleInstallazioni
         mTestoFile = mRighe(mCount)
         mTestoFile = mTestoFile.Replace(vbCrLf, "").Replace(vbLf, "").Replace(vbTab, "")
         mValori = mTestoFile.Split(New Char() {"|"c})
