@@ -176,6 +176,79 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
+    ''' Transfers > Crea file with the name typed in the save dialog in upper case: "Bonifici.XML" still writes the CBI
+    ''' file as Bonifici.txt, and "Bonifici.TXT" keeps the CBI text, the SEPA file (on by default) going beside it as .xml.
+    ''' </summary>
+    <Fact>
+    Public Sub IlFileCBIColNomeInMaiuscoloNonLoSovrascriveIlSEPA()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lEsercizio As CEsercizio = NuovoCondominio("BO2", "90012345725", 2046)
+        Dim lFornitore As CAnagrafica = NuovoFornitore("Idraulica Blu Snc", "09876543217")
+        Dim lPonteCondominio As New CPonteCondominioConto
+        lPonteCondominio.LinkCondominio = lEsercizio.LinkCondominio
+        lPonteCondominio.LinkConto = NuovoConto("03069", "01600", "000012345678", "IT40S0306901600000012345678", "Condominio BO2")
+        Dim lPonteEsercizio As New CPonteEsercizioConto
+        lPonteEsercizio.LinkEsercizio = lEsercizio
+        lPonteEsercizio.LinkContoCondominio = lPonteCondominio
+        Dim lContoFornitore As New CPonteAnagraficaConto
+        lContoFornitore.LinkAnagrafica = lFornitore
+        lContoFornitore.LinkConto = NuovoConto("05428", "11101", "000000123456", "IT60X0542811101000000123456", "Idraulica Blu Snc")
+        Dim lFattura As New CFattura
+        lFattura.GestoreDb = MainDB
+        lFattura.LinkAnagrafica = lFornitore
+        lFattura.LinkContoCorrente = lContoFornitore
+        lFattura.Numero = "78"
+        Dim lPagamento As New CRegistrazioneContabile_Pagamento
+        lPagamento.GestoreDb = MainDB
+        lPagamento.LinkEsercizio = lEsercizio
+        lPagamento.LinkContoEsercizio = lPonteEsercizio
+        lPagamento.Importo = 100D
+        lPagamento.DataScadenza = Today.AddDays(20)
+        lPagamento.Descrizione = "Riparazione"
+        Dim lFlusso As New CFlussoPagamento
+        lFlusso.GestoreDb = MainDB
+        Dim lTipo As New CCatalogo
+        lTipo.Valore = "BON"
+        lFlusso.LinkTipo = lTipo
+        Dim lDistinta As CDisposizionePagamento = lFlusso.Disposizioni.AggiungiNuovo()
+        lDistinta.LinkFlusso = lFlusso
+        lDistinta.Mittente = "A1B2C"
+        lDistinta.LinkBanca = lPonteCondominio.LinkConto.LinkFiliale.LinkBanca
+        lDistinta.DataCreazione = New Date(2046, 5, 4)
+        Dim lD10 As CDisposizione10 = lDistinta.Disposizioni10.AggiungiNuovo()
+        lD10.LinkDisposizione = lDistinta
+        Assert.True(lD10.RecuperaDati(1, lPagamento, lFattura))
+
+        For Each lNome As String In {"Bonifici.XML", "Bonifici.TXT"}
+            Dim lCartella As String = CartellaProva()
+            ' The save dialog answered as the user does: the name typed, then Save; any message closed with OK.
+            Using lTimer As New System.Windows.Forms.Timer With {.Interval = 200}
+                AddHandler lTimer.Tick, Sub()
+                                            For Each lForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                                If Not lForm.Modal Then Continue For
+                                                Dim lCampo As Reflection.FieldInfo = lForm.GetType.GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                                Dim lDialogo As System.Windows.Forms.FileDialog = If(lCampo Is Nothing, Nothing, TryCast(lCampo.GetValue(lForm), System.Windows.Forms.FileDialog))
+                                                If lDialogo Is Nothing Then
+                                                    lForm.DialogResult = System.Windows.Forms.DialogResult.OK
+                                                    Continue For
+                                                End If
+                                                Dim lTipoDialogo As Type = GetType(System.Windows.Forms.FileDialog)
+                                                CType(lTipoDialogo.GetField("fileNameComboBox", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lDialogo), System.Windows.Forms.ComboBox).Text = Path.Combine(lCartella, lNome)
+                                                CType(lTipoDialogo.GetField("openSaveButton", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lDialogo), System.Windows.Forms.Button).PerformClick()
+                                            Next
+                                        End Sub
+                lTimer.Start()
+                lFlusso.CreaFile("", Nothing, lCartella, False)
+            End Using
+
+            Dim lCBI As String = Path.Combine(lCartella, If(lNome = "Bonifici.XML", "Bonifici.txt", lNome))
+            Assert.True(File.Exists(lCBI), lNome & ": " & String.Join(", ", Directory.GetFiles(lCartella)))
+            Assert.StartsWith(" PC", File.ReadAllText(lCBI))
+            Assert.True(File.Exists(Path.Combine(lCartella, "Bonifici.xml")), lNome & ": " & String.Join(", ", Directory.GetFiles(lCartella)))
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Answers the program's modal windows while a job runs, as the user would: a question with pRispostaDomande (Yes or
     ''' No), any other window (message list, settings list) with OK. The titles and texts seen are kept in Viste.
     ''' </summary>
