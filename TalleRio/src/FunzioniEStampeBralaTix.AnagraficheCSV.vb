@@ -467,6 +467,7 @@ Partial  Public Module FunzioniEStampeBralaTix
                 lp.Show()
                 lp.Aggiorna(0, "Importazione dati", "Creazione quote...")
             End If
+            Try
             For i = 0 To max
                 testo = righeFile(i)
                 ' Rows are split on carriage return only, so the line feed of a CRLF pair stays at
@@ -547,7 +548,9 @@ Partial  Public Module FunzioniEStampeBralaTix
                     If i Mod 20 = 0 Then lp.Aggiorna(i, "Importazione dati", "Importati " & i & " elementi...")
                 End If
             Next
+            Finally
             If pMostraProgresso Then lp.Close()
+            End Try
 
             ' The result window opens only if at least one row was logged.
             If log.Count > 0 Then

@@ -377,6 +377,7 @@ Partial Public Module FunzioniEStampeBralaTix
                 Dim l_lr As Integer = UBound(l_riga)
                 With New CProgressoOperazione
                     .Inizializza(True, 0, l_lr, 37)
+                    Try
                     For l_indice = 1 To l_lr
                         l_riga_corrente = l_riga(l_indice)
                         If l_riga_corrente.Trim <> "" Then
@@ -392,7 +393,9 @@ Partial Public Module FunzioniEStampeBralaTix
                             End If
                         End If
                     Next l_indice
+                    Finally
                     .Termina()
+                    End Try
                 End With
             End If
         Else
