@@ -203,6 +203,22 @@ Public Class StrumentiTests
     End Sub
 
     <Fact>
+    Public Sub LUltimaRigaDelCSVDeiCondominiSenzaACapoFinaleSiLegge()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCodice As String = Unico()
+        Dim lCF As String = CodiceFiscaleCondominio()
+        NuovoCondominio(lCF, "U" & lCodice)
+        Dim lFile As String = FileDiProva("condomini.csv", "idted;descrizione;cf;indirizzo;civico;cap;comune;prov" & vbCrLf &
+                                                           "U" & lCodice & ";Condominio in fondo;" & lCF & ";Via Roma;1;10100;Torino;TO")
+
+        Dim lTesti = RispondiAiDialoghi(DialogResult.OK, Sub() CSV_ImportaCondomini(lFile, Amministratore(), False))
+
+        Dim lTutto As String = String.Join(vbLf, lTesti)
+        Assert.Contains("Condominio in fondo (c.f. " & lCF & ") già presente in archivio", lTutto)
+        Assert.Contains("Importati 0 condomini su 1", lTutto)
+    End Sub
+
+    <Fact>
     Public Sub IlPacchettoCSVCreaNominativiEUnitaNelCondominioGiaPresenteESoloUnaVolta()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Amministratore()
@@ -475,6 +491,36 @@ Public Class StrumentiTests
         lTesti = String.Join(vbLf, RispondiAiDialoghi(DialogResult.OK, Sub() CSV_ImportaFatture(lFile, False, True)))
         Assert.Contains("Importate 0 fatture su 2", lTesti)
         Assert.Equal(1, Conta("SELECT COUNT(*) FROM Fatture WHERE Numero_Fattura = @p0", "F" & lCodice))
+    End Sub
+
+    <Fact>
+    Public Sub FattureCSV_UnaRigaSenzaFornitoreNonPrendeQuelloPrecedenteELUltimaRigaSenzaACapoSiLegge()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCodice As String = Unico()
+        Dim lCondominio As CCondominio = CondominioConEdificio("FV" & lCodice)
+        lCondominio.LinkRappresentanteFiscale = Amministratore()
+        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
+        Dim lPIva As String = CodiceFiscaleCondominio()
+        Dim lFornitore As New CAnagrafica
+        lFornitore.GestoreDb = MainDB
+        lFornitore.RagioneSociale = "IDRAULICO " & lCodice
+        lFornitore.PartitaIva = lPIva
+        lFornitore.Fornitore = True
+        Assert.Equal(SqlRisultato.srOk, lFornitore.Persisti(True, False))
+        Dim lRiga = Function(pFornitore As String, pPIva As String, pNumero As String) ";" & lCondominio.CodiceFiscale & ";" & pFornitore & ";;" & pPIva & ";10/03/2026;" & pNumero & ";0;100;0;22;122;0;122;;;;0;0;;;;;;"
+        ' The second row has no supplier at all; the last row has no line break after it.
+        Dim lFile As String = FileDiProva("fatture.csv",
+            "riga;cf condominio;fornitore;cf;piva;data;numero;non imponibile;imponibile;cassa;iva;netto;ritenuta;totale;data pagamento;pagato;data pagamento ritenuta;ritenuta pagata;interessi;tributo;mese;esercizio;capitolo;sottocapitolo;conto" & vbCr &
+            "1" & lRiga("IDRAULICO " & lCodice, lPIva, "A" & lCodice) & vbCr &
+            "2" & lRiga("", "", "B" & lCodice) & vbCr &
+            "3" & lRiga("IDRAULICO " & lCodice, lPIva, "C" & lCodice))
+
+        Dim lTesti As String = String.Join(vbLf, RispondiAiDialoghi(DialogResult.OK, Sub() CSV_ImportaFatture(lFile, False, True)))
+
+        Assert.Contains(" - Fornitore non trovato (Nome:  P.IVA  C.F. )", lTesti)
+        Assert.Equal(0, Conta("SELECT COUNT(*) FROM Fatture WHERE Numero_Fattura = @p0", "B" & lCodice))
+        Assert.Equal(1, Conta("SELECT COUNT(*) FROM Fatture WHERE Numero_Fattura = @p0 AND Id_Anagrafica = @p1", "C" & lCodice, lFornitore.Id))
+        Assert.Contains("Importate 2 fatture su 3", lTesti)
     End Sub
 
     <Fact>
