@@ -82,6 +82,30 @@ Public Class RegoleComuniTests
     End Sub
 
     <Fact>
+    Public Sub LaRigaDiUnaSpesaAlNettoDellIVAScorporaLAliquotaDallImportoRegistrato()
+        Dim lRegistrazione As New CRegistrazioneContabile
+        lRegistrazione.GestoreDb = MainDB
+        Dim lFattura As CFattura = lRegistrazione.Fatture.AggiungiNuovo
+        lFattura.SetId(1)
+        lFattura.PercentualeIVA = 22
+        Dim lDettaglio As CRegistrazioneContabile_Dettaglio = lRegistrazione.Dettagli.AggiungiNuovo
+        lDettaglio.LinkRegistrazioneContabile = lRegistrazione
+        lDettaglio.Importo = 122
+        Dim lCapitolo As New CCapitolo
+        lCapitolo.GestoreDb = MainDB
+        lCapitolo.LinkTabellaMillesimale = AnagraficaTests.NuovaTabella(AnagraficaTests.EsercizioInMemoria(2024))
+        Dim lRipartizione As New CRipartizione
+        lRipartizione.GestoreDb = MainDB
+        lRipartizione.LinkCapitolo = lCapitolo
+        lRipartizione.LinkSottocapitolo = New CSottocapitolo With {.GestoreDb = MainDB}
+        lRipartizione.LinkRegistrazioneContabileDettaglio = lDettaglio
+
+        ' 122 with VAT at 22% is 100 net of VAT.
+        Assert.Equal(100D, CR_SR_InizializzaRipartizione(eTipoRiferimentoRipartizione.eTRR_Rendiconto, New CCR_Anagrafica, lRipartizione,
+                                                         eEvidenziaRipartizione.eER_Nessuno, False, True).Importo1)
+    End Sub
+
+    <Fact>
     Public Sub LeRigheDellUnitaSonoQuelleCheSiSovrappongonoAlPeriodoEstremiCompresi()
         Dim lTabella As CTabellaMillesimale = AnagraficaTests.NuovaTabella(AnagraficaTests.EsercizioInMemoria(2024))
         Dim lUI1 As CUnitàImmobiliare = AnagraficaTests.NuovaUI(1, "Rossi")
