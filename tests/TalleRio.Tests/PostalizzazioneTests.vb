@@ -366,4 +366,27 @@ Public Class PostalizzazioneTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A call the postal stand-in refuses (401) although the licence logs in, another account's dispatch: after one new
+    ''' login the refusal comes back to the caller, instead of calling and logging in again without end.
+    ''' </summary>
+    <Fact>
+    Public Sub UnaChiamataRifiutataNonostanteLAccessoTornaColRifiuto()
+        Dim lIndirizzo As String = Nothing
+        Using lServer As StandIn = StandIn.AvviaServiziServer(lIndirizzo)
+            Dim lLicenza As New CMultidialogo_Licenza
+            lLicenza.Utente = "studio"
+            lLicenza.Password = "segreta"
+            lLicenza.HostAPI = lIndirizzo & "/md"
+            Dim lContesto As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+            Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+            ' Late bound: the tests do not reference System.Net.Http, the type of the answer.
+            Dim lCompito As Object = CallByName(MainPostalizzazione, "SendRequest", CallType.Method, lLicenza, lLicenza.HostAPI & "/users/altro/queues/x", Nothing, "Get", "Prova")
+            Dim bFinito As Boolean = lCompito.Wait(30000)
+            Threading.SynchronizationContext.SetSynchronizationContext(lContesto)
+            Assert.True(bFinito, "La chiamata non finisce")
+            Assert.Equal(401, CInt(lCompito.Result.StatusCode))
+        End Using
+    End Sub
+
 End Class
