@@ -79,4 +79,21 @@ Public Class InstallazioneTests
         ' The sex is read by its value (eSesso) by the tax code and the fiscal forms.
         Assert.Equal("Femmina", CType(Catalogo_GetCollSesso().TrovaIlPrimoDalValoreDelCampo("Valore", eSesso.Femmina), CCatalogo).Descrizione)
     End Sub
+
+    ''' <summary>
+    ''' The patch that puts class names into the operation log, on a log (as older archives have) whose row for a table no
+    ''' longer known holds a one-word operation: it ends with True and leaves that row as it is.
+    ''' </summary>
+    <Fact>
+    Public Sub LaPatchDelRegistroLogConUnOperazioneDiUnaParolaFinisce()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        MainDB.EseguiNonQuery("CREATE TABLE registrolog (tabella varchar(100), operazione varchar(255))")
+        Try
+            MainDB.EseguiNonQuery("INSERT INTO registrolog (tabella, operazione) VALUES (@p0, @p1)", "tabellasoppressa", "Accesso")
+            Assert.True(mMSPatch.PatchCorreggiNomeTabellaInLogOperazioni(Nothing, Nothing))
+            Assert.Equal("tabellasoppressa", MainDB.LeggiDaSqlConParametri("Select tabella From registrolog"))
+        Finally
+            MainDB.EseguiNonQuery("DROP TABLE registrolog")
+        End Try
+    End Sub
 End Class
