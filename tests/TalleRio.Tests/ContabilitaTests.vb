@@ -158,6 +158,29 @@ Public Class ContabilitaTests
     End Sub
 
     <Fact>
+    Public Sub RaggruppandoPerTabellaUnAddebitoPersonaleRestaSullaSuaRigaELaTabellaSullaPropria()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lPR As CCatalogo = AnagraficaTests.Ruolo("PR", "Proprietario")
+        Dim lEsercizio As CEsercizio = AnagraficaTests.EsercizioInMemoria(2044)
+        Dim lTabella As CTabellaMillesimale = AnagraficaTests.NuovaTabella(lEsercizio)
+        lTabella.SetId(8700)
+        Dim lUI1 As CUnitàImmobiliare = AnagraficaTests.NuovaUI(8701, "Int. 1")
+        Dim lUI2 As CUnitàImmobiliare = AnagraficaTests.NuovaUI(8702, "Int. 2")
+        AnagraficaTests.AggiungiMillesimi(lTabella, lUI1, 600, lEsercizio.DataInizio, lEsercizio.DataFine, "PR", 100)
+        AnagraficaTests.AggiungiMillesimi(lTabella, lUI2, 400, lEsercizio.DataInizio, lEsercizio.DataFine, "PR", 100)
+        Dim lUno As CQuotaPersona = NuovaQuota(lEsercizio, 8711, lUI1, lPR, 100)
+        NuovaQuota(lEsercizio, 8712, lUI2, lPR, 100)
+
+        ' A personal charge has no table, chapter or sub-account: its line has no key of its own.
+        Dim lRiparto As New CRipartizioni With {.TipoRaggruppamento = eTipoRaggruppamentoRipartizione.eTRR_PerTabellaMillesimale}
+        lRiparto.AggiungiImportoDaRipartire(10, Nothing, Date.MinValue, Date.MinValue, "Spese personali", pQuotaPersona:=lUno)
+        lRiparto.AggiungiImportoDaRipartire(100, lTabella, lEsercizio.DataInizio, lEsercizio.DataFine, "Pulizie")
+        lRiparto.Ripartisci(False)
+
+        Assert.Equal({10D, 100D}, lRiparto.ImportiRipartiti.Cast(Of CRipartizione).Select(Function(r) r.Importo).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub LImportoDiUnaRegistrazioneSiDistribuisceSulleRigheInProporzioneELUltimaAssorbeIlResto()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim lRegistrazione As New CRegistrazioneContabile
