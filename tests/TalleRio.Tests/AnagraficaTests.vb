@@ -94,6 +94,33 @@ Public Class AnagraficaTests
     End Sub
 
     <Fact>
+    Public Sub UnaUnitaIlCuiProprietarioHaCedutoSenzaSubentroNonHaProprietariMaLeQuoteDellEsercizioSi()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lPR As CCatalogo = Ruolo("PR", "Proprietario")
+        Dim lUI As CUnitàImmobiliare = NuovaUI(8051, "Int. 5")
+        Dim lCeduta As CPonteQuotaUI = lUI.QuotePonte.AggiungiNuovo()
+        lCeduta.LinkTipoRuolo = lPR
+        lCeduta.Percentuale = 100
+        lCeduta.DataInizio = New Date(2020, 1, 1)
+        lCeduta.DataFine = New Date(2024, 6, 30)
+        Dim lLog As New List(Of CMessaggio)
+        Assert.False(lUI.VerificaRuolo(lPR, lUI.QuotePonte, Nothing, True, lLog))
+        Assert.Contains("Non risulta alcun proprietario", lLog(0).Testo)
+
+        ' The quotas of a year all end with it: the owner in force to the year's end is an owner.
+        Dim lEsercizio As CEsercizio = EsercizioInMemoria(2045)
+        lEsercizio.LinkCondominio = New CCondominio With {.Nome = "Condominio 8050"}
+        Dim lQuota As CQuotaPersona = lEsercizio.QuotePersona.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+        lQuota.LinkUI = lUI
+        lQuota.LinkTipoRuolo = lPR
+        lQuota.Percentuale = 100
+        lQuota.DataInizio = lEsercizio.DataInizio
+        lQuota.DataFine = lEsercizio.DataFine
+        lLog.Clear()
+        Assert.True(lUI.VerificaRuolo(lPR, lEsercizio.QuotePersona, lEsercizio, True, lLog), String.Join("; ", lLog.Select(Function(m) m.Testo)))
+    End Sub
+
+    <Fact>
     Public Sub IMillesimiSiDividonoPerRuoloEPerQuotaDellaPersona()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim lPR As CCatalogo = Ruolo("PR", "Proprietario")
