@@ -289,7 +289,7 @@ Partial Public Class frmMultidialogo_Flusso
             Dim mN = UBound(dlgOpen.FileNames)
             If mN > 5 Then
                 mProgresso = New CProgressoOperazione
-                mProgresso.Inizializza(True, 1, mN)
+                mProgresso.Inizializza(True, 1, mN + 1)
             End If
             Dim mPercorso = dlgOpen.FileNames(0)
             Dim mNfile = 0
@@ -406,7 +406,7 @@ Partial Public Class frmMultidialogo_Flusso
             Dim mN = UBound(dlgOpen.FileNames)
             If mN > 5 Then
                 mProgresso = New CProgressoOperazione
-                mProgresso.Inizializza(True, 1, mN)
+                mProgresso.Inizializza(True, 1, mN + 1)
             End If
 
             Dim N As Integer = 0
