@@ -346,7 +346,7 @@ Partial Public Module mMSPatch
     Function PatchEFATT_SetDataUltimoControllo1(ByRef vSender As Object, ByVal vCheckList As System.Windows.Forms.CheckedListBox) As Boolean
         Dim vSql As String
 
-        vSql = "Update parametri set valore_data = " & MainDB.SqlDate(CDate("28/01/2020"))
+        vSql = "Update parametri set valore_data = " & MainDB.SqlDate(New Date(2020, 1, 28))
         vSql = vSql & " where (nome_oggetto = 'Scaricate_Fino_Al')"
         ' The % makes the LIKE match every class name that starts with this prefix. The parameter
         ' is updated in every such settings class, not just one.
