@@ -266,6 +266,48 @@ Public Class StampeTests
         Next
     End Sub
 
+    ''' <summary>The receipt's options form, printing at once, for one payment of pCondominio's first owner.</summary>
+    Private Sub StampaRicevuta(pCondominio As CCondominio, pOpzioni As COpzioniStampa)
+        Dim lPersona As CAnagrafica = CType(pCondominio.GetAnagraficheFiltrate(False, Nothing)(0), CAnagrafica)
+        Dim lUI As CUnitàImmobiliare = CType(CType(CType(pCondominio.Edifici(0), CEdificio).Scale(0), CScala).UnitàImmobiliari(0), CUnitàImmobiliare)
+        Dim lPagamenti As New CPerCollection(GetType(CRegistrazioneContabile_Pagamento))
+        lPagamenti.AggiungiNuovo(Versamento(pCondominio, lPersona, lUI, 80D, New Date(2031, 2, 15)), -1, Nothing, True, Nothing, True)
+        ChiudendoIMessaggi(Sub() Call New frmOS_RicevutaVersamento().Mostra("RICEVUTA", pOpzioni, lPagamenti, True))
+        For Each lViewer As frmCRViewer In Application.OpenForms.OfType(Of frmCRViewer).ToList()
+            lViewer.Close()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub LaRicevutaRiportaIlCondominioDelVersamento()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCodice As String = "RIC" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim lCondominio As CCondominio = CondominioConProprietari(lCodice, "Rosa Anna")
+        Dim lPersona As CAnagrafica = CType(lCondominio.GetAnagraficheFiltrate(False, Nothing)(0), CAnagrafica)
+        Dim lUI As CUnitàImmobiliare = CType(CType(CType(lCondominio.Edifici(0), CEdificio).Scale(0), CScala).UnitàImmobiliari(0), CUnitàImmobiliare)
+        Using lForm As New frmOS_RicevutaVersamento
+            Dim lRicevuta As CCR_Item2 = lForm.InizializzaRicevuta(Versamento(lCondominio, lPersona, lUI, 80D, New Date(2031, 2, 15)), 1, Nothing)
+            Assert.Equal(lCodice & " - Condominio " & lCodice, lRicevuta.Testo7)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnaRicevutaSenzaDettagliDopoUnaConIDettagliTornaAlCarattereNormale()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCondominio As CCondominio = CondominioConProprietari("RIC" & Guid.NewGuid.ToString("N").Substring(0, 6), "Viola Ugo")
+        Dim lOpzioni As COpzioniStampa = Stampa_InizializzaOpzioni(New rptRicevutaVersamento, MainInstaller.AnagraficaStudio.Id, lCondominio, Nothing, "RICEVUTA DI VERSAMENTO")
+
+        ' The details are offered only with the units' references hidden.
+        lOpzioni.TrovaParametroPerNomeProprietà("p_NascondiRiferimentiUI", True, False, True).ValoreStringa = True
+        lOpzioni.TrovaParametroPerNomeProprietà("p_DettagliRegistrazione", True, False, True).ValoreStringa = True
+        StampaRicevuta(lCondominio, lOpzioni)
+        Assert.Equal("9", lOpzioni.TrovaParametroPerNomeProprietà("p_DimensioneCarattereTesto12", False, Nothing, False).ValoreStringa)
+
+        lOpzioni.TrovaParametroPerNomeProprietà("p_DettagliRegistrazione", True, False, True).ValoreStringa = False
+        StampaRicevuta(lCondominio, lOpzioni)
+        Assert.Equal("12", lOpzioni.TrovaParametroPerNomeProprietà("p_DimensioneCarattereTesto12", False, Nothing, False).ValoreStringa)
+    End Sub
+
     ''' <summary>The statement's options form, which on showing presses OK (the statement goes to the viewer) and closes.</summary>
     Private Class SchedaPersonaleDiProva
         Inherits frmOS_SchedaPersonaleRendiconto
