@@ -96,4 +96,12 @@ Public Class InstallazioneTests
             MainDB.EseguiNonQuery("DROP TABLE registrolog")
         End Try
     End Sub
+
+    <Fact>
+    Public Sub LaPatchDeiCodiciCLPC2018RiesceSuUnArchivioSenzaLaVoceD()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' The archive just installed has never had the D intervention type.
+        Assert.True(mMSPatch.PatchAggiungiTipoInterventoCLPC_2018(Nothing, Nothing))
+        Assert.True(MainDB.TrovaCollezioneGlobale("TipoSpesaCertificazioneStraordinaria").TrovaIlPrimoDalValoreDelCampo("Valore", "Q") IsNot Nothing)
+    End Sub
 End Class
