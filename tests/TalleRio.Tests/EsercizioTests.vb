@@ -611,4 +611,29 @@ Public Class EsercizioTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The year's "Duplica dati" (CDuplicaDatiEsercizio): the chapter of the table copied into the next year
+    ''' with a sub-account that has no table of its own brings only the chapter's table, no empty one.
+    ''' </summary>
+    <Fact>
+    Public Sub IlSottocontoSenzaTabellaNonDuplicaUnaTabellaVuota()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As Condominio = NuovoCondominio("D" & StrumentiTests.Unico(), 2026, 1000)
+        Dim lVarie As CSottocapitolo = c.Capitolo.Sottocapitoli.AggiungiNuovo()
+        lVarie.LinkEsercizio = c.Esercizio
+        lVarie.Codice = "A02"
+        lVarie.Descrizione = "Varie"
+        lVarie.UsaTabellaCapitolo = False
+        Salva(c.Capitolo)
+        Dim lNuovo As New CEsercizio With {.LinkCondominio = c.Esercizio.LinkCondominio, .LinkTipo = c.Esercizio.LinkTipo, .Nome = "2027", .NomeEsteso = "Esercizio ordinario 2027",
+                                           .DataInizio = New Date(2027, 1, 1), .DataFine = New Date(2027, 12, 31)}
+        Salva(lNuovo)
+
+        Dim lDuplica As New CDuplicaDatiEsercizio With {.LinkEsercizioOrigine = c.Esercizio, .LinkEsercizioDestinazione = lNuovo}
+        lDuplica.Capitoli.AggiungiNuovo(c.Capitolo)
+        Dim lLog As New List(Of CMessaggio)
+        ChiudendoIMessaggi(Sub() lDuplica.DuplicaDati(lLog))
+        Assert.Equal({c.Tabella.Descrizione}, MainDB.CaricaTabella("SELECT descrizione FROM tabellemillesimali WHERE id_esercizio = @p0", lNuovo.Id).Rows.Cast(Of System.Data.DataRow).Select(Function(r) CStr(r(0))).ToArray())
+    End Sub
+
 End Class
