@@ -633,6 +633,28 @@ Public Class FlussiTests
     End Sub
 
     ''' <summary>
+    ''' A FatturaPA invoice whose VAT rate is written "22.00", as the format has it, read on an Italian system: the
+    ''' invoice's rate is 22%, kept as the fraction 0.22.
+    ''' </summary>
+    <Fact>
+    Public Sub LAliquotaIVAColPuntoDecimaleSiLeggeComePercentuale()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCartella As String = CartellaProva()
+        NuovoFornitore("Giardini Verdi Srl", "07654321012")
+        NuovoCondominio("EF3", "90023456784", 2045)
+        Dim lXml As String = Path.Combine(lCartella, "IT07654321012_00001.xml")
+        File.WriteAllText(lXml, XMLFatturaPA("07654321012", "Giardini Verdi Srl", "90023456784", "G/5", New Date(2045, 5, 10), 100D, "Potatura alberi"))
+
+        Dim lGestore As New CFattureTelematiche_FatturazioneElettronica
+        lGestore.AggiungiFilesManuale(New List(Of String) From {lXml})
+        Assert.True(lGestore.ScaricaFornitoriDisponibili(Nothing, Nothing, "Verifica fornitori"), TestoLog(lGestore.LOG))
+        Dim lDisponibile As CFattureTelematiche_Fornitore = Assert.Single(lGestore.FornitoriDisponibili.Cast(Of CFattureTelematiche_Fornitore))
+        Assert.True(lDisponibile.VerificaFornitoreGeCo(""), TestoLog(lGestore.LOG))
+        Assert.True(lGestore.ScaricaFattureDisponibili(lDisponibile, 1, ""), TestoLog(lGestore.LOG))
+        Assert.Equal(0.22D, Assert.Single(lGestore.FattureDisponibili.Cast(Of CFattureTelematiche_Fattura)).PercentualeIVA)
+    End Sub
+
+    ''' <summary>
     ''' A condominium of year 2047 with one unit (interno 1) of 1000 millesimi owned by pProprietario, a budget of 720.00
     ''' and two instalments of 50% (1 March, 1 September); the first instalment is given back.
     ''' </summary>
