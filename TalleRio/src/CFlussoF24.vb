@@ -353,7 +353,6 @@ Public Class CFlussoF24
 		Dim xListaCampi As New List(Of String)
 		Dim xFinale As String
 		Dim xRiferimento As CAnagrafica
-		Dim xGenere As String
 		Dim xIndirizzo As CIndirizzo
 		' An intermediary file names the fiscal representative in the M record. A taxpayer file
 		' names a third party only when the supplier's fiscal code differs from the condominium's,
@@ -389,16 +388,7 @@ Public Class CFlussoF24
 				.Add("1")
 				.Add(Txt_Fill(xRiferimento.Cognome, , 24))
 				.Add(Txt_Fill(xRiferimento.Nome, , 20))
-				' Gender stays blank unless LinkSesso is 1 (M) or 2 (F).
-				xGenere = " "
-				If AssignedAndSet(xRiferimento.LinkSesso) Then
-					If xRiferimento.LinkSesso.Valore = 2 Then
-						xGenere = "F"
-					ElseIf xRiferimento.LinkSesso.Valore = 1 Then
-						xGenere = "M"
-					End If
-				End If
-				.Add(xGenere)
+				.Add(GetGenere(xRiferimento))
 				.Add(Txt_Fill(FormattaData(xRiferimento.DataNascita, eTipoFormatoData.eFTD_LungaNoSimboli), "0", 8))
 				.Add(Txt_Fill(xRiferimento.LuogoNascita.Trim, , 40))
 				.Add(Txt_Fill(xRiferimento.ProvinciaNascita.Trim, , 2))
@@ -495,20 +485,26 @@ Public Class CFlussoF24
 	''' Always adds 177 characters. The filled branch is 24 + 20 + 1 + 8 + 40 + 2 + 77 + 5; the
 	''' empty branch is 45 + 8 + 119 + 5.
 	''' </summary>
+	''' <summary>
+	''' The gender field of the F24 file's records: blank unless LinkSesso is 1 (M) or 2 (F).
+	''' </summary>
+	Private Function GetGenere(pAnagrafica As CAnagrafica) As String
+		If AssignedAndSet(pAnagrafica.LinkSesso) Then
+			If pAnagrafica.LinkSesso.Valore = 2 Then
+				Return "F"
+			ElseIf pAnagrafica.LinkSesso.Valore = 1 Then
+				Return "M"
+			End If
+		End If
+		Return " "
+	End Function
+
 	Private Function CreaTestaEntratel_FornitorePersonaFisica(ByRef pAnagrafica As CAnagrafica, ByRef pCampi As List(Of String)) As Boolean
 		With pCampi
 			If AssignedAndSet(pAnagrafica) Then
 				.Add(Txt_Fill(pAnagrafica.Cognome, , 24))
 				.Add(Txt_Fill(pAnagrafica.Nome, , 20))
-				Dim xGenere As String = " "
-				If AssignedAndSet(pAnagrafica.LinkSesso) Then
-					If pAnagrafica.LinkSesso.Valore = 2 Then
-						xGenere = "F"
-					ElseIf pAnagrafica.LinkSesso.Valore = 1 Then
-						xGenere = "M"
-					End If
-				End If
-				.Add(xGenere)
+				.Add(GetGenere(pAnagrafica))
 				.Add(Txt_Fill(FormattaData(pAnagrafica.DataNascita, eTipoFormatoData.eFTD_LungaNoSimboli), "0", 8))
 				.Add(Txt_Fill(pAnagrafica.LuogoNascita.Trim, , 40))
 				.Add(Txt_Fill(pAnagrafica.ProvinciaNascita.Trim, , 2))
