@@ -112,17 +112,14 @@ Public Class FlussiTests
     End Function
 
     ''' <summary>
-    ''' Transfers: a supplier's invoice paid from the condominium's account becomes a CBI transfer order (flow of
-    ''' payments, order to the bank, disposition 10 filled from the payment by RecuperaDati) and the CBI text the flow
-    ''' writes to its file: PC header, records 10-70 of the disposition, EF footer, every record 120 characters.
+    ''' A flow of payments with one CBI transfer order: pCodice's condominium (year 2046) pays from its account invoice
+    ''' pNumeroFattura of supplier pFornitore, to the supplier's account; disposition 10 filled from the payment by RecuperaDati.
     ''' </summary>
-    <Fact>
-    Public Sub UnPagamentoAFornitoreDiventaUnBonificoCBIConIRecordDelTracciato()
-        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
-        Dim lEsercizio As CEsercizio = NuovoCondominio("BO1", "90012345683", 2046)
-        Dim lFornitore As CAnagrafica = NuovoFornitore("Idraulica Verdi Snc", "09876543217")
+    Private Function BonificoAFornitore(pCodice As String, pCodiceFiscale As String, pFornitore As String, pNumeroFattura As String, pImporto As Decimal, pDescrizione As String) As CFlussoPagamento
+        Dim lEsercizio As CEsercizio = NuovoCondominio(pCodice, pCodiceFiscale, 2046)
+        Dim lFornitore As CAnagrafica = NuovoFornitore(pFornitore, "09876543217")
         ' The condominium's account at bank 03069 and the supplier's at bank 05428.
-        Dim lContoCondominio As CContoCorrente = NuovoConto("03069", "01600", "000012345678", "IT40S0306901600000012345678", "Condominio BO1")
+        Dim lContoCondominio As CContoCorrente = NuovoConto("03069", "01600", "000012345678", "IT40S0306901600000012345678", "Condominio " & pCodice)
         Dim lPonteCondominio As New CPonteCondominioConto
         lPonteCondominio.LinkCondominio = lEsercizio.LinkCondominio
         lPonteCondominio.LinkConto = lContoCondominio
@@ -131,20 +128,19 @@ Public Class FlussiTests
         lPonteEsercizio.LinkContoCondominio = lPonteCondominio
         Dim lContoFornitore As New CPonteAnagraficaConto
         lContoFornitore.LinkAnagrafica = lFornitore
-        lContoFornitore.LinkConto = NuovoConto("05428", "11101", "000000123456", "IT60X0542811101000000123456", "Idraulica Verdi Snc")
+        lContoFornitore.LinkConto = NuovoConto("05428", "11101", "000000123456", "IT60X0542811101000000123456", pFornitore)
         Dim lFattura As New CFattura
         lFattura.GestoreDb = MainDB
         lFattura.LinkAnagrafica = lFornitore
         lFattura.LinkContoCorrente = lContoFornitore
-        lFattura.Numero = "77"
+        lFattura.Numero = pNumeroFattura
         Dim lPagamento As New CRegistrazioneContabile_Pagamento
         lPagamento.GestoreDb = MainDB
         lPagamento.LinkEsercizio = lEsercizio
         lPagamento.LinkContoEsercizio = lPonteEsercizio
-        lPagamento.Importo = 1234.56D
+        lPagamento.Importo = pImporto
         lPagamento.DataScadenza = Today.AddDays(20)
-        lPagamento.Descrizione = "Riparazione colonna acqua"
-
+        lPagamento.Descrizione = pDescrizione
         Dim lFlusso As New CFlussoPagamento
         lFlusso.GestoreDb = MainDB
         Dim lTipo As New CCatalogo
@@ -158,6 +154,18 @@ Public Class FlussiTests
         Dim lD10 As CDisposizione10 = lDistinta.Disposizioni10.AggiungiNuovo()
         lD10.LinkDisposizione = lDistinta
         Assert.True(lD10.RecuperaDati(1, lPagamento, lFattura))
+        Return lFlusso
+    End Function
+
+    ''' <summary>
+    ''' Transfers: a supplier's invoice paid from the condominium's account becomes a CBI transfer order (flow of
+    ''' payments, order to the bank, disposition 10 filled from the payment by RecuperaDati) and the CBI text the flow
+    ''' writes to its file: PC header, records 10-70 of the disposition, EF footer, every record 120 characters.
+    ''' </summary>
+    <Fact>
+    Public Sub UnPagamentoAFornitoreDiventaUnBonificoCBIConIRecordDelTracciato()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lFlusso As CFlussoPagamento = BonificoAFornitore("BO1", "90012345683", "Idraulica Verdi Snc", "77", 1234.56D, "Riparazione colonna acqua")
 
         Dim lRighe As String() = lFlusso.CreaTesto().Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
         Dim lTesto As String = String.Join(vbLf, lRighe)
@@ -182,42 +190,7 @@ Public Class FlussiTests
     <Fact>
     Public Sub IlFileCBIColNomeInMaiuscoloNonLoSovrascriveIlSEPA()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
-        Dim lEsercizio As CEsercizio = NuovoCondominio("BO2", "90012345725", 2046)
-        Dim lFornitore As CAnagrafica = NuovoFornitore("Idraulica Blu Snc", "09876543217")
-        Dim lPonteCondominio As New CPonteCondominioConto
-        lPonteCondominio.LinkCondominio = lEsercizio.LinkCondominio
-        lPonteCondominio.LinkConto = NuovoConto("03069", "01600", "000012345678", "IT40S0306901600000012345678", "Condominio BO2")
-        Dim lPonteEsercizio As New CPonteEsercizioConto
-        lPonteEsercizio.LinkEsercizio = lEsercizio
-        lPonteEsercizio.LinkContoCondominio = lPonteCondominio
-        Dim lContoFornitore As New CPonteAnagraficaConto
-        lContoFornitore.LinkAnagrafica = lFornitore
-        lContoFornitore.LinkConto = NuovoConto("05428", "11101", "000000123456", "IT60X0542811101000000123456", "Idraulica Blu Snc")
-        Dim lFattura As New CFattura
-        lFattura.GestoreDb = MainDB
-        lFattura.LinkAnagrafica = lFornitore
-        lFattura.LinkContoCorrente = lContoFornitore
-        lFattura.Numero = "78"
-        Dim lPagamento As New CRegistrazioneContabile_Pagamento
-        lPagamento.GestoreDb = MainDB
-        lPagamento.LinkEsercizio = lEsercizio
-        lPagamento.LinkContoEsercizio = lPonteEsercizio
-        lPagamento.Importo = 100D
-        lPagamento.DataScadenza = Today.AddDays(20)
-        lPagamento.Descrizione = "Riparazione"
-        Dim lFlusso As New CFlussoPagamento
-        lFlusso.GestoreDb = MainDB
-        Dim lTipo As New CCatalogo
-        lTipo.Valore = "BON"
-        lFlusso.LinkTipo = lTipo
-        Dim lDistinta As CDisposizionePagamento = lFlusso.Disposizioni.AggiungiNuovo()
-        lDistinta.LinkFlusso = lFlusso
-        lDistinta.Mittente = "A1B2C"
-        lDistinta.LinkBanca = lPonteCondominio.LinkConto.LinkFiliale.LinkBanca
-        lDistinta.DataCreazione = New Date(2046, 5, 4)
-        Dim lD10 As CDisposizione10 = lDistinta.Disposizioni10.AggiungiNuovo()
-        lD10.LinkDisposizione = lDistinta
-        Assert.True(lD10.RecuperaDati(1, lPagamento, lFattura))
+        Dim lFlusso As CFlussoPagamento = BonificoAFornitore("BO2", "90012345725", "Idraulica Blu Snc", "78", 100D, "Riparazione")
 
         For Each lNome As String In {"Bonifici.XML", "Bonifici.TXT"}
             Dim lCartella As String = CartellaProva()

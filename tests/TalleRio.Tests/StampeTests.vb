@@ -241,14 +241,19 @@ Public Class StampeTests
         Return lPagamento
     End Function
 
+    ''' <summary>The Versamento of pCondominio's first owner for the first unit of its first stairway.</summary>
+    Private Shared Function VersamentoDelPrimoProprietario(pCondominio As CCondominio, pImporto As Decimal, pData As Date) As CRegistrazioneContabile_Pagamento
+        Dim lPersona As CAnagrafica = CType(pCondominio.GetAnagraficheFiltrate(False, Nothing)(0), CAnagrafica)
+        Dim lUI As CUnitàImmobiliare = CType(CType(CType(pCondominio.Edifici(0), CEdificio).Scale(0), CScala).UnitàImmobiliari(0), CUnitàImmobiliare)
+        Return Versamento(pCondominio, lPersona, lUI, pImporto, pData)
+    End Function
+
     <Fact>
     Public Sub LaRicevutaDiUnVersamentoRiportaChiHaPagatoQuantoEDove()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim lCondominio As CCondominio = CondominioConProprietari("RIC" & Guid.NewGuid.ToString("N").Substring(0, 6), "Gialli Sara")
-        Dim lPersona As CAnagrafica = CType(lCondominio.GetAnagraficheFiltrate(False, Nothing)(0), CAnagrafica)
-        Dim lUI As CUnitàImmobiliare = CType(CType(CType(lCondominio.Edifici(0), CEdificio).Scale(0), CScala).UnitàImmobiliari(0), CUnitàImmobiliare)
         Dim lPagamenti As New CPerCollection(GetType(CRegistrazioneContabile_Pagamento))
-        lPagamenti.AggiungiNuovo(Versamento(lCondominio, lPersona, lUI, 250.5D, New Date(2031, 1, 15)), -1, Nothing, True, Nothing, True)
+        lPagamenti.AggiungiNuovo(VersamentoDelPrimoProprietario(lCondominio, 250.5D, New Date(2031, 1, 15)), -1, Nothing, True, Nothing, True)
         Dim lReport As New rptRicevutaVersamento
         Dim lOpzioni As COpzioniStampa = Stampa_InizializzaOpzioni(lReport, MainInstaller.AnagraficaStudio.Id, lCondominio, Nothing, "RICEVUTA DI VERSAMENTO")
 
@@ -268,10 +273,8 @@ Public Class StampeTests
 
     ''' <summary>The receipt's options form, printing at once, for one payment of pCondominio's first owner.</summary>
     Private Sub StampaRicevuta(pCondominio As CCondominio, pOpzioni As COpzioniStampa)
-        Dim lPersona As CAnagrafica = CType(pCondominio.GetAnagraficheFiltrate(False, Nothing)(0), CAnagrafica)
-        Dim lUI As CUnitàImmobiliare = CType(CType(CType(pCondominio.Edifici(0), CEdificio).Scale(0), CScala).UnitàImmobiliari(0), CUnitàImmobiliare)
         Dim lPagamenti As New CPerCollection(GetType(CRegistrazioneContabile_Pagamento))
-        lPagamenti.AggiungiNuovo(Versamento(pCondominio, lPersona, lUI, 80D, New Date(2031, 2, 15)), -1, Nothing, True, Nothing, True)
+        lPagamenti.AggiungiNuovo(VersamentoDelPrimoProprietario(pCondominio, 80D, New Date(2031, 2, 15)), -1, Nothing, True, Nothing, True)
         ChiudendoIMessaggi(Sub() Call New frmOS_RicevutaVersamento().Mostra("RICEVUTA", pOpzioni, lPagamenti, True))
         For Each lViewer As frmCRViewer In Application.OpenForms.OfType(Of frmCRViewer).ToList()
             lViewer.Close()
@@ -283,10 +286,8 @@ Public Class StampeTests
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim lCodice As String = "RIC" & Guid.NewGuid.ToString("N").Substring(0, 6)
         Dim lCondominio As CCondominio = CondominioConProprietari(lCodice, "Rosa Anna")
-        Dim lPersona As CAnagrafica = CType(lCondominio.GetAnagraficheFiltrate(False, Nothing)(0), CAnagrafica)
-        Dim lUI As CUnitàImmobiliare = CType(CType(CType(lCondominio.Edifici(0), CEdificio).Scale(0), CScala).UnitàImmobiliari(0), CUnitàImmobiliare)
         Using lForm As New frmOS_RicevutaVersamento
-            Dim lRicevuta As CCR_Item2 = lForm.InizializzaRicevuta(Versamento(lCondominio, lPersona, lUI, 80D, New Date(2031, 2, 15)), 1, Nothing)
+            Dim lRicevuta As CCR_Item2 = lForm.InizializzaRicevuta(VersamentoDelPrimoProprietario(lCondominio, 80D, New Date(2031, 2, 15)), 1, Nothing)
             Assert.Equal(lCodice & " - Condominio " & lCodice, lRicevuta.Testo7)
         End Using
     End Sub

@@ -458,20 +458,30 @@ Public Class StrumentiTests
         Assert.DoesNotContain("Alcuni dati non sono stati importati", lLog)
     End Sub
 
+    ''' <summary>
+    ''' For the CSV invoices: condominium pCodice (with a building) whose fiscal representative is the administrator, and
+    ''' supplier pRagioneSociale (pFornitore) with a VAT number of its own, both saved.
+    ''' </summary>
+    Private Function CondominioEFornitore(pCodice As String, pRagioneSociale As String, ByRef pFornitore As CAnagrafica) As CCondominio
+        Dim lCondominio As CCondominio = CondominioConEdificio(pCodice)
+        lCondominio.LinkRappresentanteFiscale = Amministratore()
+        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
+        pFornitore = New CAnagrafica
+        pFornitore.GestoreDb = MainDB
+        pFornitore.RagioneSociale = pRagioneSociale
+        pFornitore.PartitaIva = CodiceFiscaleCondominio()
+        pFornitore.Fornitore = True
+        Assert.Equal(SqlRisultato.srOk, pFornitore.Persisti(True, False))
+        Return lCondominio
+    End Function
+
     <Fact>
     Public Sub FattureCSV_LaFatturaDelFornitoreArrivaNelCondominioUnaVoltaSola()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim lCodice As String = Unico()
-        Dim lCondominio As CCondominio = CondominioConEdificio("FT" & lCodice)
-        lCondominio.LinkRappresentanteFiscale = Amministratore()
-        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
-        Dim lPIva As String = CodiceFiscaleCondominio()
-        Dim lFornitore As New CAnagrafica
-        lFornitore.GestoreDb = MainDB
-        lFornitore.RagioneSociale = "ELETTRICISTA " & lCodice
-        lFornitore.PartitaIva = lPIva
-        lFornitore.Fornitore = True
-        Assert.Equal(SqlRisultato.srOk, lFornitore.Persisti(True, False))
+        Dim lFornitore As CAnagrafica = Nothing
+        Dim lCondominio As CCondominio = CondominioEFornitore("FT" & lCodice, "ELETTRICISTA " & lCodice, lFornitore)
+        Dim lPIva As String = lFornitore.PartitaIva
         ' Fields 0-24 as CSV_ImportaFatture reads them: row, condominium tax code, supplier (name, tax code, VAT
         ' number), invoice date and number, amounts (7-13), payments (14-17), interest, tribute code, month,
         ' fiscal year, chapter, subchapter, account.
@@ -497,16 +507,9 @@ Public Class StrumentiTests
     Public Sub FattureCSV_UnaRigaSenzaFornitoreNonPrendeQuelloPrecedenteELUltimaRigaSenzaACapoSiLegge()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim lCodice As String = Unico()
-        Dim lCondominio As CCondominio = CondominioConEdificio("FV" & lCodice)
-        lCondominio.LinkRappresentanteFiscale = Amministratore()
-        Assert.Equal(SqlRisultato.srOk, lCondominio.Persisti(True, False))
-        Dim lPIva As String = CodiceFiscaleCondominio()
-        Dim lFornitore As New CAnagrafica
-        lFornitore.GestoreDb = MainDB
-        lFornitore.RagioneSociale = "IDRAULICO " & lCodice
-        lFornitore.PartitaIva = lPIva
-        lFornitore.Fornitore = True
-        Assert.Equal(SqlRisultato.srOk, lFornitore.Persisti(True, False))
+        Dim lFornitore As CAnagrafica = Nothing
+        Dim lCondominio As CCondominio = CondominioEFornitore("FV" & lCodice, "IDRAULICO " & lCodice, lFornitore)
+        Dim lPIva As String = lFornitore.PartitaIva
         Dim lRiga = Function(pFornitore As String, pPIva As String, pNumero As String) ";" & lCondominio.CodiceFiscale & ";" & pFornitore & ";;" & pPIva & ";10/03/2026;" & pNumero & ";0;100;0;22;122;0;122;;;;0;0;;;;;;"
         ' The second row has no supplier at all; the last row has no line break after it.
         Dim lFile As String = FileDiProva("fatture.csv",
