@@ -402,19 +402,28 @@ Public Class StrumentiTests
         Assert.Equal(1000.0, lTabella.Millesimi.Cast(Of CMillesimiUI).Sum(Function(m) m.Millesimi), 2)
     End Sub
 
+    ''' <summary>
+    ''' The PIGC import into condominium pCondominio (with a building) of year pEsercizio 2026: one unit, Scala A int. 1,
+    ''' of owner pCognome (named pCognome pCodice) with all 1000 thousandths of table A.
+    ''' </summary>
+    Private Function PIGCConUnaUnita(pCondominio As String, pEsercizio As String, pCognome As String, pCodice As String) As CImportaDati_PIGC
+        Dim lGestore As New CImportaDati_PIGC
+        lGestore.LinkCondominio = CondominioConEdificio(pCondominio)
+        lGestore.FileAnagraficheUI = FileDiProva("anagrafiche_ui.csv",
+            "Num;Scala e interno;Nominativo;Indirizzo;Recapito" & vbCrLf & "1;Scala A int. 1;" & pCognome & " " & pCodice & ";Via Roma, 1;" & vbCrLf)
+        lGestore.NomeEsercizio = pEsercizio
+        lGestore.DataInizioEsercizio = New Date(2026, 1, 1)
+        lGestore.DataFineEsercizio = New Date(2026, 12, 31)
+        lGestore.FileMillesimi = FileDiProva("millesimi.csv", "Num;Scala;Interno;Condomino;A / Generali" & vbCrLf & "1;A;1;" & pCognome & ";1000" & vbCrLf)
+        Return lGestore
+    End Function
+
     <Fact>
     Public Sub PIGC_PreventivoConUnaVoceSingolaPrimaDiUnCapitoloSiImportaTutto()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         AnagraficaTests.Ruolo("PR", "Proprietario")
         Dim lCodice As String = Unico()
-        Dim lGestore As New CImportaDati_PIGC
-        lGestore.LinkCondominio = CondominioConEdificio("PV" & lCodice)
-        lGestore.FileAnagraficheUI = FileDiProva("anagrafiche_ui.csv",
-            "Num;Scala e interno;Nominativo;Indirizzo;Recapito" & vbCrLf & "1;Scala A int. 1;VERDI " & lCodice & ";Via Roma, 1;" & vbCrLf)
-        lGestore.NomeEsercizio = "V" & lCodice
-        lGestore.DataInizioEsercizio = New Date(2026, 1, 1)
-        lGestore.DataFineEsercizio = New Date(2026, 12, 31)
-        lGestore.FileMillesimi = FileDiProva("millesimi.csv", "Num;Scala;Interno;Condomino;A / Generali" & vbCrLf & "1;A;1;VERDI;1000" & vbCrLf)
+        Dim lGestore As CImportaDati_PIGC = PIGCConUnaUnita("PV" & lCodice, "V" & lCodice, "VERDI", lCodice)
         ' A single item with its amount, then a chapter of table A with one item and its closing row.
         lGestore.FilePreventivo = FileDiProva("preventivo.csv",
             "Descrizione delle spese;Totale spese;Totale gruppo;Totale tabella" & vbCrLf &
@@ -434,14 +443,7 @@ Public Class StrumentiTests
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         AnagraficaTests.Ruolo("PR", "Proprietario")
         Dim lCodice As String = Unico()
-        Dim lGestore As New CImportaDati_PIGC
-        lGestore.LinkCondominio = CondominioConEdificio("SP" & lCodice)
-        lGestore.FileAnagraficheUI = FileDiProva("anagrafiche_ui.csv",
-            "Num;Scala e interno;Nominativo;Indirizzo;Recapito" & vbCrLf & "1;Scala A int. 1;GIALLI " & lCodice & ";Via Roma, 1;" & vbCrLf)
-        lGestore.NomeEsercizio = "S" & lCodice
-        lGestore.DataInizioEsercizio = New Date(2026, 1, 1)
-        lGestore.DataFineEsercizio = New Date(2026, 12, 31)
-        lGestore.FileMillesimi = FileDiProva("millesimi.csv", "Num;Scala;Interno;Condomino;A / Generali" & vbCrLf & "1;A;1;GIALLI;1000" & vbCrLf)
+        Dim lGestore As CImportaDati_PIGC = PIGCConUnaUnita("SP" & lCodice, "S" & lCodice, "GIALLI", lCodice)
         ' A chapter row, a sub-chapter row and one expense of 100 on it; then a person's row and one expense of 40 of that person.
         lGestore.FileSpesePerConto = FileDiProva("spese.csv",
             "Num;Gruppo/Conto di spesa;Prog;Descrizione;Fornitore;N. Fatt;Data doc;Data pag;Importo spesa;Importo conto;Importo gruppo" & vbCrLf &
