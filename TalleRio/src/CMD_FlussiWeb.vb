@@ -342,7 +342,7 @@ Public Class CMD_FlussiWeb
             If IsNumeric(.errors) Then
                 If .errors > 0 Then
                     reg.PresenzaErrori = True
-                    If AssignedAndSet(reg.LinkStato) AndAlso reg.LinkStato.Descrizione = "Consegnato" Then reg.LinkStato = GetCatalogoStatus("Consegnato Parzialmente")
+                    If reg.LinkStato.Descrizione = "Consegnato" Then reg.LinkStato = GetCatalogoStatus("Consegnato Parzialmente")
                 End If
             End If
             reg.InvoiceNumber = .invoice_number

@@ -332,7 +332,7 @@ Public Class CPostalizzazione_FlussiWeb
             mDettaglio.PresenzaErrori = True
             ' When the service reports errors, a delivered send is downgraded to "Consegnato
             ' Parzialmente". Other states are kept and only flagged by PresenzaErrori.
-            If AssignedAndSet(mDettaglio.LinkStato) AndAlso mDettaglio.LinkStato.Descrizione = "Consegnato" Then mDettaglio.LinkStato = GetCatalogoStatus("Consegnato Parzialmente")
+            If mDettaglio.LinkStato.Descrizione = "Consegnato" Then mDettaglio.LinkStato = GetCatalogoStatus("Consegnato Parzialmente")
         End If
         mDettaglio.InvoiceNumber = pReport.invoice_number
         ' Missing or invalid invoice dates become Date.MinValue.
