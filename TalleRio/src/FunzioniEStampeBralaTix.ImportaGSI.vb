@@ -188,7 +188,7 @@ Partial Public Module FunzioniEStampeBralaTix
             End If
 
             If mValori(2).Length > 0 Then
-              If IsNumeric(mValori(2).Trim.Substring(0, 2)) Then
+              If IsNumeric(Strings.Left(mValori(2).Trim, 2)) Then
                 mRecapito = mAnag.Recapiti.AggiungiNuovo
                 If mValori(3).Trim.ToLower.Contains("tel") Then
                   mRecapito.LinkTipoRecapito = mTipoRecapito

@@ -104,6 +104,23 @@ Public Class StrumentiImportTests
         Assert.Equal(1, StrumentiTests.Conta("SELECT COUNT(*) FROM Anagrafica a JOIN Catalogo c ON c.Id = a.Id_Codice_Tributo_F24 WHERE a.Id = @p0 AND c.Valore = '1040'", lFornitore.Id))
     End Sub
 
+    ''' <summary>
+    ''' Importazione dei recapiti da gsi.it: a contact row whose second contact is one character long (an extension) is
+    ''' imported with both contacts, and the import goes on.
+    ''' </summary>
+    <Fact>
+    Public Sub RecapitiGSI_UnSecondoRecapitoDiUnaSolaCifraSiImporta()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCodice As String = StrumentiTests.Unico()
+        Dim lFornitore As New CAnagrafica With {.GestoreDb = MainDB, .RagioneSociale = "IDRAULICO " & lCodice, .Fornitore = True}
+        Assert.Equal(SqlRisultato.srOk, lFornitore.Persisti(True, False))
+        Dim lFile As String = StrumentiTests.FileDiProva("recapiti.csv", "IDRAULICO||" & lCodice & "|" & vbCrLf & "0612345678|tel|5|interno " & lCodice & vbCrLf)
+
+        StrumentiTests.RispondiAiDialoghi(DialogResult.OK, Sub() CSV_GSI_ImportaRecapitilAnagrafiche(lFile, False))
+
+        Assert.Equal(1, StrumentiTests.Conta("SELECT COUNT(*) FROM Recapiti WHERE Valore = '5' AND Contatto = @p0", "interno " & lCodice))
+    End Sub
+
 
     ''' <summary>
     ''' Fatturazione elettronica > Verifica stato condomini, after its licence and service checks: the enrolment state of
