@@ -147,4 +147,39 @@ Public Class RipartizioneERateTests
         Assert.Empty(lGruppo.GetRate(False))
     End Sub
 
+    ''' <summary>
+    ''' Issued PagoPA slips (CBollettiniEmessi) listed by payment date: the date is in each slip's SysUtils, so the list
+    ''' follows it and not the due dates.
+    ''' </summary>
+    <Fact>
+    Public Sub IBollettiniPagoPAEmessiElencatiPerDataDiPagamentoSeguonoQuellaData()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As EsercizioTests.Condominio = EsercizioTests.NuovoCondominio("P76", 2026, 1000)
+        Dim lGruppo As CGruppoRate = EsercizioTests.NuovoGruppoRate(c, New Date(2026, 3, 1), New Date(2026, 9, 1))
+        ' A PagoPA flow with Rossi's two slips: the March one paid on 20 March, the September one on 10 March. The PagoPA
+        ' origin as the flows find it by Valore (the test archive has only the installer's MAV, FR and BOL).
+        Dim lFlusso As New CFlussoTelematico With {.Descrizione = "PagoPA P76", .LinkOrigine = CatalogoGlobale_Crea("OrigineBarcode", "PPA", "PagoPA", True, Nothing, True, False, "PPA", "", 0, True)}
+        lFlusso.GestoreDb = MainDB
+        Dim lGruppoFlusso As CFlussoTelematico_Gruppo = lFlusso.Gruppi.AggiungiNuovo()
+        For Each r In {(1, New Date(2026, 3, 20)), (2, New Date(2026, 3, 10))}
+            Dim lRata As CRata = lGruppo.GetRate(False).Cast(Of CRata).First(Function(x) x.Numero = r.Item1)
+            Dim lBollettino As New CBarCodeRata
+            lBollettino.GestoreDb = MainDB
+            lBollettino.Inizializza(c.Rossi.LinkAnagrafica, c.Esercizio.LinkCondominio, lRata.Importo, New Date(2026, 2, 1), Now, Nothing, Nothing, "P76" & r.Item1, lRata.Data, "Rata " & r.Item1)
+            CType(lBollettino.Dettagli.AggiungiNuovo(), CBarCodeRata_Dettaglio).Inizializza(lGruppo, c.Rossi, lRata.Importo, lRata.Codice, lRata.Data, "Rata " & r.Item1, lRata)
+            Assert.Equal(SqlRisultato.srOk, lBollettino.Persisti(True, True))
+            Dim lDisp As CFlussoTelematico_Disposizione = lGruppoFlusso.Disposizioni.AggiungiNuovo()
+            lDisp.LinkBarcode = lBollettino
+            lDisp.LinkAnagrafica = c.Rossi.LinkAnagrafica
+            lDisp.LinkCondominio = c.Esercizio.LinkCondominio
+            lDisp.DataPagamentoBollettinoPagoPA = r.Item2
+        Next
+        Assert.Equal(SqlRisultato.srOk, lFlusso.Persisti(True, True))
+
+        Dim lBollettini As New CBollettiniEmessi With {.LinkOrigine = lFlusso.LinkOrigine, .EscludiFlussiNonAncoraInviati = False, .ProntiDaRegistrare = False,
+                                                       .Condomini = New CPerCollection(GetType(CCondominio))}
+        lBollettini.Condomini.Add(c.Esercizio.LinkCondominio)
+        Assert.Equal({New Date(2026, 3, 10), New Date(2026, 3, 20)}, lBollettini.GetDettagli(True, eTipoOrdinamento.eTO_DataPagamento).Cast(Of CBollettiniEmessi_Dettaglio).Select(Function(d) d.DataPagamento).ToArray())
+    End Sub
+
 End Class
