@@ -329,7 +329,7 @@ AggiornaStato:
         lvwDettagliEmail.BeginUpdate()
         For Each vItem As ListViewItem In lvwDettagliEmail.Items
             Dim vEmail As String
-            vEmail = vItem.SubItems.Item(colTelefono.Index).Text
+            vEmail = vItem.SubItems.Item(colInviareA_Email.Index).Text
             If vEmail = "" OrElse vEmail.StartsWith("*") Then
                 vItem.ForeColor = Color.Red
             End If
