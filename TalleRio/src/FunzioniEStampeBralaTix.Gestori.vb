@@ -5,7 +5,13 @@ Imports MSControls
 Imports System.Windows.Forms
 Imports TalleRio.FunzioniDB
 Partial Public Module FunzioniEStampeBralaTix
-    Public Const cPasswordAssistenza As String = "<password_assistenza>"
+    ''' <summary>The support password: the program parameter Utenti/PasswordAssistenza, none ("") while it is not set.</summary>
+    Public ReadOnly Property cPasswordAssistenza As String
+        Get
+            Dim lParametro As CParametroSistema = GetParametroProgramma("Utenti", "PasswordAssistenza", False)
+            Return If(lParametro Is Nothing, "", lParametro.ValoreStringa.ToLower)
+        End Get
+    End Property
     Public Sub FIX_TrovaSequenceErrate(pFixDatiErrati As Boolean, Optional pMostraLog As Boolean = True)
         Dim I As Integer
         Dim l_Messaggi As New List(Of CMessaggio)
