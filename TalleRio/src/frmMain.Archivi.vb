@@ -512,7 +512,7 @@ Partial Public Class frmMain
 			vAmministratore = MainController.CreaForm(vAmministratori, Nothing, Nothing, Application.OpenForms.Item(0), , Me, , True, True, False)
         End If
         If (Assigned(vAmministratore)) Then
-            vURL &= "&username=" & vAmministratore.LinkAnagrafica.UtenteOnline & "&password=" & vAmministratore.LinkAnagrafica.PasswordOnline
+            vURL &= "&username=" & Uri.EscapeDataString(vAmministratore.LinkAnagrafica.UtenteOnline) & "&password=" & Uri.EscapeDataString(vAmministratore.LinkAnagrafica.PasswordOnline)
         End If
         Dim proc As Process = Process.Start(vURL)
     End Sub
