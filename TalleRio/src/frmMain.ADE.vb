@@ -323,7 +323,11 @@ Partial Public Class frmMain
                 Blocco.Add(FormattaData(Today, eTipoFormatoData.eFTD_LungaNoSimboli))
                 Blocco.Add("AA508")
                 Blocco.Add("00")
-                Blocco.Add("RSSMRA80A01H501U")
+                ' The sender is the intermediary that the records commit to the telematic presentation (column 19,
+                ' before the CAF number), read from the first data row.
+                Righe = Testo.Split(vbLf)
+                Pezzi = If(UBound(Righe) > 0, Righe(1).Split(";"), New String() {})
+                Blocco.Add(Txt_Fill(If(Pezzi.Length > 19, Pezzi(19), ""), " "c, 16))
                 Blocco.Add(Space(591))
                 Blocco.Add(Space(1068))
                 Blocco.Add(Space(200))

@@ -617,6 +617,34 @@ Public Class FiscaliTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Fiscali > Variazione dati condomini > Crea file telematico AA5/AA6: each row of the chosen CSV is a B record, and
+    ''' the head record names as sender the intermediary that the rows commit to the telematic presentation.
+    ''' </summary>
+    <Fact>
+    Public Sub IlFileTelematicoAA5HaComeFornitoreLIntermediarioDelleSueRighe()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCampi As String() = Enumerable.Repeat("", 23).ToArray()
+        lCampi(0) = "80000130007" : lCampi(1) = "Condominio AA5" : lCampi(13) = "2" : lCampi(14) = "01/03/2025" : lCampi(15) = "51"
+        lCampi(12) = "RSSMRA80A01H501U" : lCampi(19) = "BNCGNN70A01L219X" : lCampi(21) = "1" : lCampi(22) = "02/03/2025"
+        Dim lFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "aa5_" & Guid.NewGuid.ToString("N"))
+        IO.File.WriteAllText(lFile & ".csv", String.Join(";", Enumerable.Range(0, 23)) & vbLf & String.Join(";", lCampi) & vbLf)
+        Try
+            ' The one name, with no extension, answers both the choice of the CSV and the saving of the file: each dialog
+            ' adds its own.
+            Using lMain As New frmMain()
+                Dim lTesti As List(Of String) = StrumentiTests.RispondiAiDialoghi(System.Windows.Forms.DialogResult.OK, Sub() lMain.mnuAA6_CreaFileTelematico.PerformClick(), lFile)
+                Assert.Contains(lTesti, Function(t) t.Contains("File creato con successo (1 modelli)"))
+            End Using
+            Dim lRighe As String() = IO.File.ReadAllLines(lFile & ".aa5")
+            Assert.Equal({"A", "B", "Z"}, lRighe.Select(Function(r) r.Substring(0, 1)).ToArray())
+            Assert.Equal("AA508" & "00" & "BNCGNN70A01L219X", lRighe(0).Substring(15, 23))
+        Finally
+            IO.File.Delete(lFile & ".csv")
+            IO.File.Delete(lFile & ".aa5")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub IlQuadroSTCheNonStaInUnRecordProsegueNeiRecordDelloStessoModuloEDodiciRigheFannoUnModulo()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
