@@ -433,9 +433,12 @@ Public Class CBollettiniEmessi
 				' The payment date is known only now, read from SysUtils, so the query could not order by
 				' it: the rows are ordered here, keeping the query's order among slips paid on the same day.
 				If pOrdinamento = eTipoOrdinamento.eTO_DataPagamento OrElse pOrdinamento = eTipoOrdinamento.eTO_Conto Then
-					Dim vOrdineQuery As List(Of CPerElement) = mDettagli.ToList()
-					Dim vData As Func(Of CPerElement, Date) = Function(d) CType(d, CBollettiniEmessi_Dettaglio).DataPagamento
-					mDettagli.Sort(Comparer(Of CPerElement).Create(Function(x, y) If(vData(x) = vData(y), vOrdineQuery.IndexOf(x).CompareTo(vOrdineQuery.IndexOf(y)), vData(x).CompareTo(vData(y)))))
+					Dim vPerData As New CPerElementItemComparer("Data_Pagamento", SortOrder.Ascending, eCPerElementCompareType.Data)
+					Dim vOrdineQuery As New Dictionary(Of CPerElement, Integer)
+					For Each vDettaglio As CPerElement In mDettagli
+						vOrdineQuery.Add(vDettaglio, vOrdineQuery.Count)
+					Next
+					mDettagli.Sort(Comparer(Of CPerElement).Create(Function(x, y) If(vPerData.Compare(x, y) <> 0, vPerData.Compare(x, y), vOrdineQuery(x).CompareTo(vOrdineQuery(y)))))
 				End If
 			End If
 		End If
