@@ -64,7 +64,7 @@ Public Class LoginTests
                                         For Each lForm As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
                                             If Not lForm.Modal OrElse Not lViste.Add(lForm) Then Continue For
                                             If TypeOf lForm Is frmChiediTesto Then
-                                                CType(GetType(frmChiediTesto).GetField("txtTesto", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(lForm), Windows.Forms.TextBox).Text = lRisposte.Dequeue()
+                                                MaschereGenerateTests.Discendenti(lForm).OfType(Of Windows.Forms.TextBox).First().Text = lRisposte.Dequeue()
                                                 lForm.DialogResult = Windows.Forms.DialogResult.OK
                                             Else
                                                 lForm.DialogResult = Windows.Forms.DialogResult.No
