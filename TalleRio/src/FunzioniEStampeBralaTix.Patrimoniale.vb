@@ -193,6 +193,10 @@ Partial Public Module FunzioniEStampeBralaTix
     End Function
 
 
+    ''' <summary>
+    ''' A 0 id means no filter on it. The caller passes the values as the parameters @p0 and @p1:
+    ''' MainDB.CaricaTabella(CreaSQL_RitenuteDaVersare(pIdCondominio, pIdFornitore), pIdCondominio, pIdFornitore).
+    ''' </summary>
     Public Function CreaSQL_RitenuteDaVersare(pIdCondominio As Integer, pIdFornitore As Integer) As String
         Dim Ris As String
         Ris = "Select"
@@ -208,6 +212,8 @@ Partial Public Module FunzioniEStampeBralaTix
         Ris &= " Where (fatture.ritenuta_acc_calc <> 0)"
         Ris &= " And (registrazionicontabilipagamenti.id_registrazione_contabile =  registrazionicontabili.id)"
         Ris &= " And (fatture.id_registrazione_contabile = registrazionicontabili.id)"
+        If pIdCondominio <> 0 Then Ris &= " And (registrazionicontabili.id_esercizio In (Select esercizi.id From esercizi Where esercizi.id_condominio = @p0))"
+        If pIdFornitore <> 0 Then Ris &= " And (fatture.id_anagrafica = @p1)"
         Ris &= " Group by fatture.id, fatture.numero_fattura, fatture.ritenuta_acc_calc) As calcolafatture"
         ' Keeps invoices whose withholding is not fully paid over, including those where more was
         ' paid over than computed.
@@ -217,6 +223,11 @@ Partial Public Module FunzioniEStampeBralaTix
 
     End Function
 
+    ''' <summary>
+    ''' A 0 id or a Nothing date means no filter on it; both dates are inclusive. The caller passes the
+    ''' values as the parameters @p0 to @p3: MainDB.CaricaTabella(CreaSQL_RitenuteVersate(pIdCondominio,
+    ''' pIdFornitore, pDataI, pDataF), pIdCondominio, pIdFornitore, pDataI, pDataF).
+    ''' </summary>
     Public Function CreaSQL_RitenuteVersate(pIdCondominio As Integer, pIdFornitore As Integer, Optional pDataI As Date = Nothing, Optional pDataF As Date = Nothing) As String
         Dim Ris As String
 
@@ -226,7 +237,13 @@ Partial Public Module FunzioniEStampeBralaTix
         Ris &= " From registrazionicontabilipagamenti"
         ' Pairs each payment with a withholding year with its F24 detail rows. A payment without
         ' F24 rows still appears, with a null idf24erario.
-        Ris &= " Where (registrazionicontabilipagamenti.anno_rit_acc <> 0)) As pagamenti,"
+        Ris &= " Where (registrazionicontabilipagamenti.anno_rit_acc <> 0)"
+        ' The condominium of the payment's entry, and the supplier of the invoice it pays the withholding of.
+        If pIdCondominio <> 0 Then Ris &= " And (registrazionicontabilipagamenti.id_registrazione_contabile In (Select registrazionicontabili.id From registrazionicontabili, esercizi Where (esercizi.id = registrazionicontabili.id_esercizio) And (esercizi.id_condominio = @p0)))"
+        If pIdFornitore <> 0 Then Ris &= " And (registrazionicontabilipagamenti.id_registrazione_contabile In (Select registrazionicontabili.id From registrazionicontabili, fatture Where (fatture.id = registrazionicontabili.id_fattura_ritenuta_acconto) And (fatture.id_anagrafica = @p1)))"
+        If pDataI <> Date.MinValue Then Ris &= " And (registrazionicontabilipagamenti.data >= @p2)"
+        If pDataF <> Date.MinValue Then Ris &= " And (registrazionicontabilipagamenti.data <= @p3)"
+        Ris &= ") As pagamenti,"
         Ris &= " (Select registrazionicontabilipagamenti.id As idpagamentof24, f24erariodettaglio.id As idf24erario"
         Ris &= " From"
         Ris &= " registrazionicontabilipagamenti left join f24erariodettaglio On f24erariodettaglio.id_registrazione_contabile_pagamento = registrazionicontabilipagamenti.id"

@@ -400,6 +400,43 @@ Public Class FiscaliRitenuteTests
         Assert.Contains("1040" & "0004" & "2025" & "000000000010000", lTributi(1))
     End Sub
 
+    ''' <summary>The withholding entry of an invoice of pFornitore, paid over on each of pDate, saved.</summary>
+    Private Shared Function RitenutaVersata(pEsercizio As CEsercizio, pFornitore As CAnagrafica, ParamArray pDate As Date()) As CRegistrazioneContabile
+        Dim lFattura As CFattura = FiscaliTests.NuovaFatturaConRitenuta(pEsercizio, pFornitore, Codice(), New Date(2038, 2, 2), 1000D, 1020D, New Date(2038, 2, 10))
+        Dim lRA As CRegistrazioneContabile = lFattura.LinkRegistrazioneContabile.InizializzaRegistrazioneConRitenutaAcconto(Nothing, eTipoRitenutaAcconto.eTRA_Ritenuta, 200D)
+        For Each lData As Date In pDate
+            Dim lPagamento As CRegistrazioneContabile_Pagamento = lRA.Pagamenti.AggiungiNuovo()
+            lPagamento.LinkEsercizio = pEsercizio
+            lPagamento.Data = lData
+            lPagamento.Importo = 100D
+            lPagamento.AnnoRitAcc = 2038
+        Next
+        lRA.GestoreDb = MainDB
+        Assert.Equal(SqlRisultato.srOk, lRA.Persisti(True, False))
+        Return lRA
+    End Function
+
+    <Fact>
+    Public Sub LeRitenuteVersateEDaVersareSiLeggonoPerCondominioFornitoreEPeriodo()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lUno As CEsercizio = FiscaliTests.NuovoEsercizioCondominio("Condominio Versate Uno", "91000000017", 2038)
+        Dim lRossi As CAnagrafica = NuovaPersona("Rossi", "Mario", "RSSMRA80A01H501U")
+        Dim lVerdi As CAnagrafica = NuovaPersona("Verdi", "Luigi", "VRDLGU75C15F205O")
+        ' Rossi's withholding in the first condominium paid over in March and in May; the others in March.
+        Dim lRossiUno As CRegistrazioneContabile = RitenutaVersata(lUno, lRossi, New Date(2038, 3, 16), New Date(2038, 5, 16))
+        Dim lVerdiUno As CRegistrazioneContabile = RitenutaVersata(lUno, lVerdi, New Date(2038, 3, 16))
+        RitenutaVersata(FiscaliTests.NuovoEsercizioCondominio("Condominio Versate Due", "91000000017", 2038), lRossi, New Date(2038, 3, 16))
+        Dim lId As Integer = lUno.LinkCondominio.Id
+        Dim lVersate = Function(pIdFornitore As Integer, pDataI As Date, pDataF As Date) MainDB.CaricaTabella(CreaSQL_RitenuteVersate(lId, pIdFornitore, pDataI, pDataF), lId, pIdFornitore, pDataI, pDataF).
+                                                                                           Rows.Cast(Of DataRow).Select(Function(r) CInt(r("idpagamento"))).OrderBy(Function(i) i).ToArray()
+        Dim lPagamenti = Function(pRA As CRegistrazioneContabile) pRA.Pagamenti.Cast(Of CRegistrazioneContabile_Pagamento).Select(Function(p) p.Id)
+
+        Assert.Equal({lPagamenti(lRossiUno).Min()}, lVersate(lRossi.Id, New Date(2038, 3, 1), New Date(2038, 3, 31)))
+        Assert.Equal(lPagamenti(lRossiUno).Concat(lPagamenti(lVerdiUno)).OrderBy(Function(i) i).ToArray(), lVersate(0, Nothing, Nothing))
+        ' The invoices whose withholding is still to pay over (none through F24): Rossi's in the first condominium.
+        Assert.Equal({lRossiUno.LinkFatturaRitenutaAcconto.Id}, MainDB.CaricaTabella(CreaSQL_RitenuteDaVersare(lId, lRossi.Id), lId, lRossi.Id).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("idfattura"))).ToArray())
+    End Sub
+
     <Fact>
     Public Sub LaSchedaDelFornitoreSalvaLaRitenutaDAccontoEIl770Spuntati()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
