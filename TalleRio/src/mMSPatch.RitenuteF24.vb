@@ -115,10 +115,18 @@ Partial Public Module mMSPatch
 		' CDisposizione402_F24. Any value stored in Saldo_Sezione is lost.
 		MainDB.EliminaCampo("Saldo_Sezione", vDisp.NomeTabella, "")
 
-		vSql = MainDB.AggiungiCampo("ALTER TABLE " & vDisp.NomeTabella & " ", vDisp.getCampo("Saldo_Sezione"))
-		MainDB.EseguiSql(vSql, "", True, True, False, Nothing, Nothing, False, "")
-		' The reported result is the commit's.
-		Return (MainDB.ConfermaTransazione(idTrans) = SqlRisultato.srOk)
+		' A failed drop fails the ALTER too. When the ALTER fails, or cannot be built (a class
+		' without the field throws), the drop is rolled back and the patch reports False.
+		Try
+			vSql = MainDB.AggiungiCampo("ALTER TABLE " & vDisp.NomeTabella & " ", vDisp.getCampo("Saldo_Sezione"))
+			If MainDB.EseguiSql(vSql, "", True, True, False, Nothing, Nothing, False, "") = SqlRisultato.srOk Then
+				' The reported result is the commit's.
+				Return (MainDB.ConfermaTransazione(idTrans) = SqlRisultato.srOk)
+			End If
+		Catch ex As Exception
+		End Try
+		MainDB.AnnullaTransazione()
+		Return False
 	End Function
 
 	Public Function PatchImpostaInteresseF24(ByRef vSender As Object, ByVal vCheckList As CheckedListBox) As Boolean

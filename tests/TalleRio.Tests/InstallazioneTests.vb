@@ -104,4 +104,12 @@ Public Class InstallazioneTests
         Assert.True(mMSPatch.PatchAggiungiTipoInterventoCLPC_2018(Nothing, Nothing))
         Assert.True(MainDB.TrovaCollezioneGlobale("TipoSpesaCertificazioneStraordinaria").TrovaIlPrimoDalValoreDelCampo("Valore", "Q") IsNot Nothing)
     End Sub
+
+    <Fact>
+    Public Sub LaPatchDelSaldoSezioneCheNonRiaggiungeLaColonnaRiportaFalsoEChiudeLaTransazione()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' The F24 disposition class of this archive declares no Saldo_Sezione, so the column cannot be added back.
+        Assert.False(mMSPatch.PatchSuSaldoSezione(Nothing, Nothing))
+        Assert.False(MainDB.InTransazione)
+    End Sub
 End Class
