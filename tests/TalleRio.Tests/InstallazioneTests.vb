@@ -112,4 +112,17 @@ Public Class InstallazioneTests
         Assert.False(mMSPatch.PatchSuSaldoSezione(Nothing, Nothing))
         Assert.False(MainDB.InTransazione)
     End Sub
+
+    <Fact>
+    Public Sub LaPatchDeiDettagliDiRendicontoNegliIncassiSenzaNullaDaEliminareRiesce()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        ' Run twice: the second run finds nothing to delete. What the first deletes of other tests' entries is rolled back.
+        MainDB.IniziaTransazione(Me)
+        Try
+            Assert.True(mMSPatch.PatchEliminaDettagliRendicontoInIncassi(Nothing, Nothing))
+            Assert.True(mMSPatch.PatchEliminaDettagliRendicontoInIncassi(Nothing, Nothing))
+        Finally
+            MainDB.AnnullaTransazione()
+        End Try
+    End Sub
 End Class
