@@ -2085,8 +2085,13 @@ Public Class CMultidialogo
     Public Shared Async Function ExecuteCall(pLicenza As CMultidialogo_Licenza, url As String, json As String, method As String, pTimeout As Integer) As Task(Of HttpResponseMessage)
 
         Dim aRequest As HttpRequestMessage = MD_Utils.CreateCurrTokenRequest(pLicenza, url, json, method)
-        ' Goes through the shared MD_Http, whose timeout is infinite. A call the server never
-        ' answers is awaited indefinitely.
+        ' Goes through the shared MD_Http, whose timeout is infinite: a pTimeout (ms) above 0 cancels
+        ' the call when it runs out; with 0 a call the server never answers is awaited indefinitely.
+        If pTimeout > 0 Then
+            Using aAnnulla As New System.Threading.CancellationTokenSource(pTimeout)
+                Return Await MD_Http.SendAsync(aRequest, aAnnulla.Token)
+            End Using
+        End If
         Return Await MD_Http.SendAsync(aRequest)
 
     End Function

@@ -389,4 +389,26 @@ Public Class PostalizzazioneTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A sending job's call to a provider that takes the connection and never answers: with the job's send timeout
+    ''' (300 ms) the call ends cancelled, instead of waiting for ever.
+    ''' </summary>
+    <Fact>
+    Public Sub UnaChiamataSenzaRispostaFinisceColTimeoutDellInvio()
+        Dim lServer As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        lServer.Start()
+        Try
+            Dim sUrl As String = "http://127.0.0.1:" & CType(lServer.LocalEndpoint, Net.IPEndPoint).Port & "/md/users/studio/queues"
+            Dim lContesto As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+            Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+            Dim lCompito As Threading.Tasks.Task = CallByName(MainPostalizzazione, "ExecuteCall", CallType.Method, New CMultidialogo_Licenza, sUrl, "{}", "Post", 300)
+            Dim bFinito As Boolean = Threading.Tasks.Task.WhenAny(lCompito).Wait(10000)
+            Threading.SynchronizationContext.SetSynchronizationContext(lContesto)
+            Assert.True(bFinito, "La chiamata senza risposta non finisce")
+            Assert.True(lCompito.IsCanceled)
+        Finally
+            lServer.Stop()
+        End Try
+    End Sub
+
 End Class
