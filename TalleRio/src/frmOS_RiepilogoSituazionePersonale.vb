@@ -169,7 +169,7 @@ Public Class frmOS_RiepilogoSituazionePersonale
                 End If
 
                 'Rate
-                For Each lRata In lAnagrafica.GetRateFiltrate(False, Nothing, Nothing)
+                For Each lRata In lAnagrafica.GetRateFiltrate(Not lMostraerrore, Nothing, mQuotePersona)
                     lTestoTipoDettaglio = "01"
                     lIDRiga = lRata.LinkGruppoRate_QuotaPersona.LinkGruppoRate_Anagrafica.LinkGruppoRate.Codice & vbCrLf & FunzioniGlobali.FormattaData(lRata.Data, eTipoFormatoData.eTFD_Italiano) & vbCrLf & lRata.Causale
                     ' The key joins the type code, the date as yyyy/MM/dd, the causale and the

@@ -182,15 +182,14 @@ Public Class StampeContabiliTests
         Assert.True(lEsito = SqlRisultato.srOk, pElemento.GetType.Name & ": " & String.Join("; ", lMessaggi) & " " & MainDB.UltimoMessaggioErrore)
     End Sub
 
-    <Fact>
-    Public Sub IlRiepilogoDellaSituazionePersonaleRiportaLeRateDelNominativo()
-        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
-        Dim lCondominio As CCondominio = StampeTests.CondominioConProprietari("RPS" & Guid.NewGuid.ToString("N").Substring(0, 6), "Indaco Pia", "Senape Ivo")
-        Dim lScala As CScala = CType(CType(lCondominio.Edifici(0), CEdificio).Scale(0), CScala)
-        Dim lIndaco As CAnagrafica = lCondominio.GetAnagraficheFiltrate(False, Nothing).Cast(Of CAnagrafica).Single(Function(p) p.RagioneSociale = "Indaco Pia")
-        ' An open year whose budget of 1000.00 is split by a table of 600/400 millesimi; its quotas imported from the units.
-        Dim lEsercizio As CEsercizio = AnagraficaTests.EsercizioInMemoria(2036)
-        lEsercizio.LinkCondominio = lCondominio
+    ''' <summary>
+    ''' An open year pAnno of pCondominio whose budget of 1000.00 is split by a table of 600/400 millesimi on its first two
+    ''' units, its quotas imported from the units, and its group of two instalments of 50% (1 March and 1 September).
+    ''' </summary>
+    Private Shared Function EsercizioConRate(pCondominio As CCondominio, pAnno As Integer) As CGruppoRate
+        Dim lScala As CScala = CType(CType(pCondominio.Edifici(0), CEdificio).Scale(0), CScala)
+        Dim lEsercizio As CEsercizio = AnagraficaTests.EsercizioInMemoria(pAnno)
+        lEsercizio.LinkCondominio = pCondominio
         lEsercizio.LinkTipo = MainDB.TrovaCollezioneGlobale("TipiEsercizi").TrovaIlPrimoDalValoreDelCampo("Valore", "ORD")
         lEsercizio.Attivo = True
         Salva(lEsercizio)
@@ -212,9 +211,9 @@ Public Class StampeContabiliTests
         lSottocapitolo.Descrizione = "Pulizia scale"
         lSottocapitolo.ImportoPreventivo = 1000
         Salva(lCapitolo)
-        ' Contabilità > Rate: two instalments of 50% (Indaco: 300.00 each).
+        ' Contabilità > Rate: two instalments of 50% (on the first unit: 300.00 each).
         Dim lGruppo As New CGruppoRate With {.LinkEsercizio = lEsercizio}
-        For Each r In {(1, New Date(2036, 3, 1)), (2, New Date(2036, 9, 1))}
+        For Each r In {(1, New Date(pAnno, 3, 1)), (2, New Date(pAnno, 9, 1))}
             Dim lScadenza As CGruppoRate_Scadenza = lGruppo.Scadenze.AggiungiNuovo()
             lScadenza.Tipo = eTipoScadenzaRata.eTSR_Normale
             lScadenza.Numero = r.Item1
@@ -224,6 +223,16 @@ Public Class StampeContabiliTests
         Next
         lGruppo.CalcolaRate(Nothing, Nothing, eTipoSpalmaImportoSuRate.eTSISR_Equamente)
         Salva(lGruppo)
+        Return lGruppo
+    End Function
+
+    <Fact>
+    Public Sub IlRiepilogoDellaSituazionePersonaleRiportaLeRateDelNominativo()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCondominio As CCondominio = StampeTests.CondominioConProprietari("RPS" & Guid.NewGuid.ToString("N").Substring(0, 6), "Indaco Pia", "Senape Ivo")
+        Dim lIndaco As CAnagrafica = lCondominio.GetAnagraficheFiltrate(False, Nothing).Cast(Of CAnagrafica).Single(Function(p) p.RagioneSociale = "Indaco Pia")
+        Dim lGruppo As CGruppoRate = EsercizioConRate(lCondominio, 2036)
+        Dim lEsercizio As CEsercizio = lGruppo.LinkEsercizio
 
         ' Indaco pays the first instalment (Incassi, on the group's instalment 1).
         Dim lQuota As CQuotaPersona = lEsercizio.QuotePersona.Validi(True).Cast(Of CQuotaPersona).Single(Function(q) q.LinkAnagrafica.Id = lIndaco.Id)
@@ -246,6 +255,26 @@ Public Class StampeContabiliTests
         For Each lAtteso In {("01/03/2036 / Rata 1", "300,00"), ("01/09/2036 / Rata 2", "300,00"), ("TOTALE / RATE", "600,00"), ("VERSAMENTI / EFFETTUATI", "300,00"), ("TOTALE / DA VERSARE", "300,00")}
             Dim lRigaStampa As String = Assert.Single(lRighe.Where(Function(r) r.Contains("DescrizioneRiga: " & lAtteso.Item1 & " ")))
             Assert.Contains("| Importo: " & lAtteso.Item2 & " |", lRigaStampa)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub IlRiepilogoDiUnSoloEsercizioRiportaSoloLeRateDelleSueQuote()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCondominio As CCondominio = StampeTests.CondominioConProprietari("RPE" & Guid.NewGuid.ToString("N").Substring(0, 6), "Corallo Ada", "Salvia Ugo")
+        Dim lEsercizio As CEsercizio = EsercizioConRate(lCondominio, 2037).LinkEsercizio
+        EsercizioConRate(lCondominio, 2038)
+        Dim lCorallo As CAnagrafica = lCondominio.GetAnagraficheFiltrate(False, Nothing).Cast(Of CAnagrafica).Single(Function(p) p.RagioneSociale = "Corallo Ada")
+
+        ' The statement of the year 2037 alone, as a flow's "Situazione personale" opens it, then "Stampa riepilogo": the
+        ' instalments of her 2037 quota only, not those of 2038.
+        Dim lSituazione As New CSituazionePersonale With {.RaggruppaVersamenti = True, .DataFine = New Date(2038, 12, 31), .LinkAnagrafica = lCorallo}
+        lSituazione.Esercizi.AggiungiNuovo(lEsercizio, -1, Nothing, True, Nothing, True)
+        Dim lTesto As String = StampaDalComando(lSituazione, "Stampa riepilogo")
+        Dim lRighe As String() = lTesto.Replace(vbLf, "").Split({"TipoColonna:"}, StringSplitOptions.None).Where(Function(r) r.Contains("IdColonna: Corallo Ada")).ToArray()
+        Assert.DoesNotContain(lRighe, Function(r) r.Contains("/2038 / Rata"))
+        For Each lAtteso In {("01/03/2037 / Rata 1", "300,00"), ("TOTALE / RATE", "600,00"), ("TOTALE / DA VERSARE", "600,00")}
+            Assert.Contains("| Importo: " & lAtteso.Item2 & " |", Assert.Single(lRighe.Where(Function(r) r.Contains("DescrizioneRiga: " & lAtteso.Item1 & " "))))
         Next
     End Sub
 
