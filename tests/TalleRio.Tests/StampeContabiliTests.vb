@@ -278,4 +278,21 @@ Public Class StampeContabiliTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub NelProspettoFondiIMovimentiPrimaDelSaldoInizialeFannoLaRigaDiApertura()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lConto As New CContoCorrente With {.IBAN = "IT60X0542811101000000654321"}
+        Dim lFondo As New CPonteEsercizioConto With {.LinkContoCondominio = New CPonteCondominioConto With {.LinkConto = lConto}}
+        ' The fund's first movement falls after the opening date of 1 January 2039, the next one before it.
+        Dim lRegistrazioni As New CPerCollection(GetType(CRegistrazioneContabile))
+        For Each m In {(New Date(2039, 2, 10), 50D), (New Date(2038, 11, 5), 100D)}
+            lRegistrazioni.AggiungiNuovo(New CRegistrazioneContabile With {.LinkFondoEsercizio = lFondo, .Data = m.Item1, .Importo = m.Item2}, -1, Nothing, True, Nothing, True)
+        Next
+        Dim lFondi As New List(Of CCR_Item1)
+        Dim lMovimenti As New List(Of CCR_Item2)
+        CR_SR_InizializzaFondi(lRegistrazioni, lFondi, lMovimenti, New Date(2039, 1, 1))
+        Assert.Single(lFondi)
+        Assert.Equal({("B", 50D), ("A", 100D)}, lMovimenti.Select(Function(r) (r.PosizioneC1, r.Importo1)).ToArray())
+    End Sub
+
 End Class
