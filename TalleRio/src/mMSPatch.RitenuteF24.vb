@@ -115,8 +115,7 @@ Partial Public Module mMSPatch
 		' CDisposizione402_F24. Any value stored in Saldo_Sezione is lost.
 		MainDB.EliminaCampo("Saldo_Sezione", vDisp.NomeTabella, "")
 
-		' A failed drop fails the ALTER too. When the ALTER fails, or cannot be built (a class
-		' without the field throws), the drop is rolled back and the patch reports False.
+		' When the ALTER fails or throws, the drop is rolled back and the patch reports False.
 		Try
 			vSql = MainDB.AggiungiCampo("ALTER TABLE " & vDisp.NomeTabella & " ", vDisp.getCampo("Saldo_Sezione"))
 			If MainDB.EseguiSql(vSql, "", True, True, False, Nothing, Nothing, False, "") = SqlRisultato.srOk Then

@@ -106,11 +106,11 @@ Public Class InstallazioneTests
     End Sub
 
     <Fact>
-    Public Sub LaPatchDelSaldoSezioneCheNonRiaggiungeLaColonnaRiportaFalsoEChiudeLaTransazione()
+    Public Sub LaPatchDelSaldoSezioneRicreaLaColonnaEChiudeLaTransazione()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
-        ' The F24 disposition class of this archive declares no Saldo_Sezione, so the column cannot be added back.
-        Assert.False(mMSPatch.PatchSuSaldoSezione(Nothing, Nothing))
+        Assert.True(mMSPatch.PatchSuSaldoSezione(Nothing, Nothing))
         Assert.False(MainDB.InTransazione)
+        Assert.Equal("1", MainDB.LeggiDaSqlConParametri("Select count(*) From information_schema.columns Where table_name = @p0 And column_name = @p1", "disposizione402f24", "saldo_sezione"))
     End Sub
 
     <Fact>

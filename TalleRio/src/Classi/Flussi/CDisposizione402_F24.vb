@@ -25,6 +25,8 @@ Public Class CDisposizione402_F24
         ElencoCampi.CreaEAggiungiCampo("Importo_Credito", PerFieldType.ftCurrency, 15, False, True, 0)
         ElencoCampi.CreaEAggiungiCampo("filler", PerFieldType.ftString, 41, False, True, "")
         ElencoCampi.CreaEAggiungiCampo("break_out", PerFieldType.ftString, 1, False, False, "-")
+        ' Fuori dal tracciato: il saldo della sezione, che PatchSuSaldoSezione ricrea.
+        ElencoCampi.CreaEAggiungiCampo("Saldo_Sezione", PerFieldType.ftCurrency, 15, False, True, 0)
     End Sub
 
 End Class
