@@ -289,8 +289,8 @@ Partial Public Module FunzioniEStampeBralaTix
 
     lImporto = lIncasso.Dettagli.Validi(True).SommaDiCampo("Importo", False)
     ' Rounded per-quota shares need not add up exactly, so the difference is moved onto the first
-    ' detail. Dettagli(0) relies on at least one detail having been added.
-    If lImporto <> pImportoIncassato Then
+    ' detail. When every quota was already paid no detail was added, and none is adjusted.
+    If lImporto <> pImportoIncassato AndAlso lIncasso.Dettagli.Count > 0 Then
       Dim lPrimoDettaglio As CRegistrazioneContabile_Dettaglio = lIncasso.Dettagli(0)
       lPrimoDettaglio.Importo = lPrimoDettaglio.Importo + (pImportoIncassato - lImporto)
     End If
@@ -363,7 +363,7 @@ Partial Public Module FunzioniEStampeBralaTix
 
     lImporto = lIncasso.Dettagli.Validi(True).SommaDiCampo("Importo", False)
     ' The rounding difference is moved onto the first detail, as in CreaIncassoDaRate_eliminare.
-    If lImporto <> pImportoIncassato Then
+    If lImporto <> pImportoIncassato AndAlso lIncasso.Dettagli.Count > 0 Then
       Dim lPrimoDettaglio As CRegistrazioneContabile_Dettaglio = lIncasso.Dettagli(0)
       lPrimoDettaglio.Importo = lPrimoDettaglio.Importo + (pImportoIncassato - lImporto)
     End If

@@ -147,6 +147,20 @@ Public Class RipartizioneERateTests
         Assert.Empty(lGruppo.GetRate(False))
     End Sub
 
+    <Fact>
+    Public Sub UnIncassoSulleRateGiaPagateNonHaRigheENonSiFerma()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim c As EsercizioTests.Condominio = EsercizioTests.NuovoCondominio("P77", 2026, 1000)
+        Dim lRate As CPerCollection = EsercizioTests.NuovoGruppoRate(c, New Date(2026, 3, 1), New Date(2026, 9, 1)).GetRate(False, New List(Of Integer) From {c.Rossi.Id})
+        ' Rossi's two instalments of 300.00 already paid with 600.00: 100.00 more collected on them has no quota to go to.
+        EsercizioTests.Registra(c, eTipoRegistrazioneContabile.eTRC_Incasso, New Date(2026, 3, 5), 600D, c.Rossi)
+        Dim lQuote As New CPerCollection(GetType(CQuotaPersona))
+        lQuote.Add(CType(lRate(0), CRata).LinkGruppoRate_QuotaPersona.LinkQuotaPersona)
+        Dim lIncassi() As Object = {CreaIncassoDaRate_eliminare(Nothing, c.Esercizio, c.Rossi.LinkAnagrafica, lQuote, lRate, New Date(2026, 10, 1), "", 100),
+                                    CreaIncassoDaRate_old(Nothing, c.Esercizio, c.Rossi.LinkAnagrafica, lQuote, lRate, New Date(2026, 10, 1), "", 100)}
+        Assert.All(lIncassi, Sub(i) Assert.Empty(CType(i, CRegistrazioneContabile).Dettagli))
+    End Sub
+
     ''' <summary>
     ''' Issued PagoPA slips (CBollettiniEmessi) listed by payment date: the date is in each slip's SysUtils, so the list
     ''' follows it and not the due dates.
