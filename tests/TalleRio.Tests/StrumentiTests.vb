@@ -436,6 +436,14 @@ Public Class StrumentiTests
 
         Assert.DoesNotContain("non è stata trovata la riga con la chiusura", lLog)
         Assert.Contains("Aggiornati 2 capitoli", lLog)
+
+        ' Another chapter with one item, and the file ends before its closing row: reported, and the import fails.
+        lGestore.FilePreventivo = FileDiProva("preventivo.csv",
+            "Descrizione delle spese;Totale spese;Totale gruppo;Totale tabella" & vbCrLf & "Giardino (tabella A);;;" & vbCrLf & "Siepi;200;;" & vbCrLf)
+        lLog = ImportaDaAltroProgramma(lGestore)
+        Assert.Contains("Giardino - non è stata trovata la riga con la chiusura del conto di spesa", lLog)
+        Assert.Contains("Alcuni dati non sono stati importati", lLog)
+        Assert.NotEqual("", lGestore.FilePreventivo)
     End Sub
 
     <Fact>
