@@ -219,6 +219,23 @@ Public Class StrumentiTests
     End Sub
 
     <Fact>
+    Public Sub IlFileDeiCondominiDel770ConUnaRigaVuotaEACapoInFondoSiLeggeTutto()
+        Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
+        Dim lCF() As String = {CodiceFiscaleCondominio(), CodiceFiscaleCondominio()}
+        NuovoCondominio(lCF(0), "S" & Unico())
+        NuovoCondominio(lCF(1), "T" & Unico())
+        ' Two condominiums already in the archive, a blank line between them and two more line breaks at the end.
+        Dim lFile As String = FileDiProva("condomini770.csv", "n;tipo;nome;cf;indirizzo;civico;cap;comune;prov" & vbCrLf &
+            "1;C;Condominio 770 uno;" & lCF(0) & ";Via Roma;1;10100;Torino;TO" & vbCrLf & vbCrLf &
+            "2;C;Condominio 770 due;" & lCF(1) & ";Via Po;2;10100;Torino;TO" & vbCrLf & vbCrLf & vbCrLf)
+
+        Dim lTesti = RispondiAiDialoghi(DialogResult.OK, Sub() CSV_770_ImportaCondomini(lFile, False))
+
+        Assert.Contains(lTesti, Function(t) t.StartsWith("Importati 0 condomini"))
+        Assert.All(lCF, Sub(c) Assert.Equal(1, Conta("SELECT COUNT(*) FROM Condomini WHERE CF = @p0", c)))
+    End Sub
+
+    <Fact>
     Public Sub IlPacchettoCSVCreaNominativiEUnitaNelCondominioGiaPresenteESoloUnaVolta()
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Amministratore()
