@@ -223,16 +223,18 @@ Public Class StrumentiTests
         Assert.True(fArchivio.InstallazioneRiuscita, fArchivio.MessaggioInstallazione)
         Dim lCF() As String = {CodiceFiscaleCondominio(), CodiceFiscaleCondominio()}
         NuovoCondominio(lCF(0), "S" & Unico())
-        NuovoCondominio(lCF(1), "T" & Unico())
-        ' Two condominiums already in the archive, a blank line between them and two more line breaks at the end.
+        ' A new condominium's fiscal representative is the studio's first administrator.
+        If MainInstaller.AnagraficaStudio.Amministratori.Count = 0 Then MainInstaller.AnagraficaStudio.Amministratori.AggiungiNuovo(Amministratore(), -1, Nothing, True, Nothing, True)
+        ' One condominium already in the archive and a new one, a blank line between them and two more line breaks at the end.
         Dim lFile As String = FileDiProva("condomini770.csv", "n;tipo;nome;cf;indirizzo;civico;cap;comune;prov" & vbCrLf &
             "1;C;Condominio 770 uno;" & lCF(0) & ";Via Roma;1;10100;Torino;TO" & vbCrLf & vbCrLf &
             "2;C;Condominio 770 due;" & lCF(1) & ";Via Po;2;10100;Torino;TO" & vbCrLf & vbCrLf & vbCrLf)
 
         Dim lTesti = RispondiAiDialoghi(DialogResult.OK, Sub() CSV_770_ImportaCondomini(lFile, False))
 
-        Assert.Contains(lTesti, Function(t) t.StartsWith("Importati 0 condomini"))
+        Assert.Contains(lTesti, Function(t) t.StartsWith("Importati 1 condomini"))
         Assert.All(lCF, Sub(c) Assert.Equal(1, Conta("SELECT COUNT(*) FROM Condomini WHERE CF = @p0", c)))
+        Assert.Equal("Via Po", CType(CType(MainDB.CaricaOggettoDaCampoTesto(GetType(CCondominio), "CF", lCF(1), False, True, False), CCondominio).Indirizzi(0), CIndirizzo).Indirizzo)
     End Sub
 
     <Fact>

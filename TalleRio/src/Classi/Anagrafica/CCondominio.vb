@@ -406,6 +406,8 @@ Public Class CCondominio
     Public ReadOnly Property Indirizzi As CPerDetails
         Get
             ElencoDettagli.Carica(fCollIndirizzi, GetType(CIndirizzo))
+            ' A new condominium is born with its address: the importers fill Indirizzi(0) of a New CCondominio.
+            If Id = 0 AndAlso fCollIndirizzi.Count = 0 Then fCollIndirizzi.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
             Return fCollIndirizzi
         End Get
     End Property
