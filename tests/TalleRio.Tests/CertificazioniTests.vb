@@ -47,7 +47,7 @@ Public Class CertificazioniTests
         lCondominio.Codice = pNome.Substring(pNome.Length - 4)
         lCondominio.CodiceFiscale = pCodiceFiscale
         lCondominio.LinkRappresentanteFiscale770 = lAmministratore
-        Dim lIndirizzo As CIndirizzo = lCondominio.Indirizzi.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+        Dim lIndirizzo As CIndirizzo = CType(lCondominio.Indirizzi(0), CIndirizzo)
         lIndirizzo.TipoIndirizzo = eTipoIndirizzo.eTI_Residenza
         lIndirizzo.Indirizzo = "Via dei Lavori 1"
         lIndirizzo.Comune = "ROMA"

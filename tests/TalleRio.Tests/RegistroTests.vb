@@ -219,9 +219,12 @@ Public Class RegistroTests
         Assert.Equal(0, lNuova.Id)
     End Sub
 
-    ''' <summary>A new address of the given type in a list of addresses (of a person, a condominium or a policy).</summary>
+    ''' <summary>
+    ''' A new address of the given type in a list of addresses (of a person, a condominium or a policy); a new
+    ''' condominium's blank first address is filled in.
+    ''' </summary>
     Private Shared Function NuovoIndirizzo(pIndirizzi As CPerDetails, pTipo As eTipoIndirizzo, pVia As String) As CIndirizzo
-        Dim lIndirizzo As CIndirizzo = CType(pIndirizzi.AggiungiNuovo(), CIndirizzo)
+        Dim lIndirizzo As CIndirizzo = CType(If(pIndirizzi.Cast(Of CIndirizzo).FirstOrDefault(Function(i) i.Indirizzo = ""), pIndirizzi.AggiungiNuovo()), CIndirizzo)
         lIndirizzo.TipoIndirizzo = pTipo
         lIndirizzo.Indirizzo = pVia
         lIndirizzo.Comune = "Torino"

@@ -39,7 +39,7 @@ Public Class StampeTests
         lCondominio.GestoreDb = MainDB
         lCondominio.Nome = "Condominio " & pCodice
         lCondominio.Codice = pCodice
-        Dim lIndirizzo As CIndirizzo = lCondominio.Indirizzi.AggiungiNuovo(Nothing, -1, Nothing, True, Nothing, True)
+        Dim lIndirizzo As CIndirizzo = CType(lCondominio.Indirizzi(0), CIndirizzo)
         lIndirizzo.Indirizzo = "Via Garibaldi"
         lIndirizzo.NumeroCivico = "10"
         lIndirizzo.Comune = "Torino"
