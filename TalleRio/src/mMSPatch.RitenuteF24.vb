@@ -115,15 +115,12 @@ Partial Public Module mMSPatch
 		' CDisposizione402_F24. Any value stored in Saldo_Sezione is lost.
 		MainDB.EliminaCampo("Saldo_Sezione", vDisp.NomeTabella, "")
 
-		' When the ALTER fails or throws, the drop is rolled back and the patch reports False.
-		Try
-			vSql = MainDB.AggiungiCampo("ALTER TABLE " & vDisp.NomeTabella & " ", vDisp.getCampo("Saldo_Sezione"))
-			If MainDB.EseguiSql(vSql, "", True, True, False, Nothing, Nothing, False, "") = SqlRisultato.srOk Then
-				' The reported result is the commit's.
-				Return (MainDB.ConfermaTransazione(idTrans) = SqlRisultato.srOk)
-			End If
-		Catch ex As Exception
-		End Try
+		vSql = MainDB.AggiungiCampo("ALTER TABLE " & vDisp.NomeTabella & " ", vDisp.getCampo("Saldo_Sezione"))
+		If MainDB.EseguiSql(vSql, "", True, True, False, Nothing, Nothing, False, "") = SqlRisultato.srOk Then
+			' The reported result is the commit's.
+			Return (MainDB.ConfermaTransazione(idTrans) = SqlRisultato.srOk)
+		End If
+		' A failed ALTER rolls the drop back, and the patch reports False.
 		MainDB.AnnullaTransazione()
 		Return False
 	End Function
